@@ -1,0 +1,41 @@
+Namespace My
+
+    Partial Friend Class MyApplication
+
+        Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            Try
+                ' This is created first so the Catch can call it. Until LogFile is set,
+                ' WriteException returns False and writes nothing.
+                ErrorLog = New clsLogWriter
+                PATH_APP = FixPath(My.Application.Info.DirectoryPath)
+
+                Dim platform As PlatformID = Environment.OSVersion.Platform
+                ' On Win32Windows or Win32S platforms, data is kept beside the executable.
+                ' Otherwise it goes under the per-user local application data folder, created if
+                ' missing.
+                If platform = PlatformID.Win32Windows Or platform = PlatformID.Win32S Then
+                    PATH_DATA = PATH_APP
+                Else
+                    PATH_DATA = FixPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))
+                    PATH_DATA &= "Nortavio\SyslogViewer\"
+                    If Not System.IO.Directory.Exists(PATH_DATA) Then
+                        System.IO.Directory.CreateDirectory(PATH_DATA)
+                    End If
+                End If
+
+                ErrorLog.LogFile = PATH_DATA & "SyslogViewer.log"
+
+                PATH_DOCS = FixPath(Environment.GetFolderPath(Environment.SpecialFolder.Personal))
+                PATH_DOCS &= "Nortavio\SyslogViewer\"
+
+            Catch ex As Exception
+                ' Cancelling stops startup, so the main form never opens.
+                e.Cancel = True
+                ErrorLog.WriteException(ex)
+                MsgBox("The program could not be initialized." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, My.Application.Info.Title)
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,42 @@
+Imports Nortavio.Common
+
+Namespace VoipComm
+Friend Class VoipPageItem
+    'Define a class that holds enough information to restart a text page.
+
+#Region "Public Properties"
+    Property PageDateTime As Date = Nothing
+    Property MsgType As CommEnums.PageMsgTypes = CommEnums.PageMsgTypes.PageUnknown
+    Property SourceIP As String = ""
+    Property GroupID As String = ""
+    Property NumGroups As Integer = 1
+    Property Priority As Integer = 0
+    Property CodecTag As String = ""
+    Property SSRC_String As String = ""
+    Property TextSettings As TextPageSettings = Nothing
+
+    ReadOnly Property CodecName As String
+        Get
+            Dim szName As String = String.Empty
+
+            Select Case CodecTag
+                Case "G.711"
+                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.MDCODEC_711_64K)
+
+                Case "G.722"
+                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.MDCODEC_722_64K)
+
+                Case Else
+                    szName = CodecTag
+
+            End Select
+
+            Return szName
+        End Get
+    End Property
+
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,52 @@
+Partial Class frmChannels
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents cmdGroups As System.Windows.Forms.Button
+    Friend WithEvents cmdNext As System.Windows.Forms.Button
+    Friend WithEvents cmdPrevious As System.Windows.Forms.Button
+    Friend WithEvents cboSecAutoDest As StringComboBox
+    Friend WithEvents cboAutoDest As StringComboBox
+    Friend WithEvents PanelControls As System.Windows.Forms.Panel
+    Friend WithEvents PanelMode As System.Windows.Forms.Panel
+    Friend WithEvents lblMode As System.Windows.Forms.Label
+    Friend WithEvents rbOneWay As System.Windows.Forms.RadioButton
+    Friend WithEvents rbTalkback As System.Windows.Forms.RadioButton
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdApply As System.Windows.Forms.Button
+    Friend WithEvents pbVOXInfo As System.Windows.Forms.PictureBox
+    Friend WithEvents lblAccessNight As System.Windows.Forms.Label
+    Friend WithEvents cboAccessNight As System.Windows.Forms.ComboBox
+    Friend WithEvents chkVoiceAnnounce As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAutoAnswer As System.Windows.Forms.CheckBox
+    Friend WithEvents dgHuntGroups As System.Windows.Forms.DataGridView
+    Friend WithEvents txtAutoDTMF As System.Windows.Forms.TextBox
+    Friend WithEvents lblAutoDTMF As System.Windows.Forms.Label
+    Friend WithEvents chkDisableSpeaker As System.Windows.Forms.CheckBox
+    Friend WithEvents pbHuntGroup As System.Windows.Forms.PictureBox
+    Friend WithEvents cmdSuperSettings As System.Windows.Forms.Button
+    Friend WithEvents chkAnalogFailover As System.Windows.Forms.CheckBox
+    Friend WithEvents lblPageValue As System.Windows.Forms.Label
+    Friend WithEvents tbPageVol As System.Windows.Forms.TrackBar
+    Friend WithEvents lblPageVol As System.Windows.Forms.Label
+    Friend WithEvents VolumeContextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuResetVolume As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblExtXmtValue As System.Windows.Forms.Label
+    Friend WithEvents lblExtRecValue As System.Windows.Forms.Label
+    Friend WithEvents tbExtXmtVol As System.Windows.Forms.TrackBar
+    Friend WithEvents lblExtRecVol As System.Windows.Forms.Label
+    Friend WithEvents tbExtRecVol As System.Windows.Forms.TrackBar
+    Friend WithEvents lblExtXmtVol As System.Windows.Forms.Label
+    Friend WithEvents colDay As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colNight As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents PanelButtons As System.Windows.Forms.Panel
+    Friend WithEvents PanelCard As System.Windows.Forms.Panel
+    Friend WithEvents PanelMain As System.Windows.Forms.Panel
+    Friend WithEvents cboNoFwdTimeout As System.Windows.Forms.ComboBox
+    Friend WithEvents lblNoFwdTimeout As System.Windows.Forms.Label
+    Friend WithEvents rbLineOut As System.Windows.Forms.RadioButton
+    Friend WithEvents lblRingTone As System.Windows.Forms.Label
+    Friend WithEvents cboRingTone As System.Windows.Forms.ComboBox
+    Friend WithEvents chkDTMFTone As System.Windows.Forms.CheckBox
+    Friend WithEvents txtStealthPassword As System.Windows.Forms.TextBox
+    Friend WithEvents lblStealthPassword As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,52 @@
+Partial Class frmChannels
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents GroupBoxChannel As System.Windows.Forms.GroupBox
+    Friend WithEvents lblDialCode As System.Windows.Forms.Label
+    Friend WithEvents lblAutoDest As System.Windows.Forms.Label
+    Friend WithEvents lblCIDName As System.Windows.Forms.Label
+    Friend WithEvents lblCIDNumber As System.Windows.Forms.Label
+    Friend WithEvents lblCodecType As System.Windows.Forms.Label
+    Friend WithEvents lblXmtVol As System.Windows.Forms.Label
+    Friend WithEvents txtDialCode As System.Windows.Forms.TextBox
+    Friend WithEvents txtAutoDest As System.Windows.Forms.TextBox
+    Friend WithEvents txtCIDName As System.Windows.Forms.TextBox
+    Friend WithEvents txtCIDNumber As System.Windows.Forms.TextBox
+    Friend WithEvents cboCodecType As System.Windows.Forms.ComboBox
+    Friend WithEvents txtFwdNoAnswer As System.Windows.Forms.TextBox
+    Friend WithEvents txtFwdBusy As System.Windows.Forms.TextBox
+    Friend WithEvents lblFwdNoAnswer As System.Windows.Forms.Label
+    Friend WithEvents lblFwdBusy As System.Windows.Forms.Label
+    Friend WithEvents cboNumRings As System.Windows.Forms.ComboBox
+    Friend WithEvents lblRecVol As System.Windows.Forms.Label
+    Friend WithEvents chkVOX As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents chkPrivacyTone As System.Windows.Forms.CheckBox
+    Friend WithEvents txtDesc As System.Windows.Forms.TextBox
+    Friend WithEvents lblDesc As System.Windows.Forms.Label
+    Friend WithEvents tbRecVol As System.Windows.Forms.TrackBar
+    Friend WithEvents tbXmtVol As System.Windows.Forms.TrackBar
+    Friend WithEvents lblRecValue As System.Windows.Forms.Label
+    Friend WithEvents lblXmtValue As System.Windows.Forms.Label
+    Friend WithEvents lblDNDOverride As System.Windows.Forms.Label
+    Friend WithEvents cboDNDOverride As System.Windows.Forms.ComboBox
+    Friend WithEvents chkPreAnnounce As System.Windows.Forms.CheckBox
+    Friend WithEvents txtSecAutoDest As System.Windows.Forms.TextBox
+    Friend WithEvents lblSecAutoDest As System.Windows.Forms.Label
+    Friend WithEvents chkIncompleteMsg As System.Windows.Forms.CheckBox
+    Friend WithEvents chkRingbackTone As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdSecurity As System.Windows.Forms.Button
+    Friend WithEvents cmdCopy As System.Windows.Forms.Button
+    Friend WithEvents chkAuxInput As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdSamplePage As System.Windows.Forms.Button
+    Friend WithEvents cboCallTimer As Nortavio.Common.FlexRangeComboBox
+    Friend WithEvents lblCallTimer As System.Windows.Forms.Label
+    Friend WithEvents cboIdleTimeout As Nortavio.Common.FlexRangeComboBox
+    Friend WithEvents lblIdleTimeout As System.Windows.Forms.Label
+    Friend WithEvents cboCardNum As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCardNum As System.Windows.Forms.Label
+    Friend WithEvents lblAccessLevel As System.Windows.Forms.Label
+    Friend WithEvents cboAccessLevel As System.Windows.Forms.ComboBox
+    Friend WithEvents chkSuperInput As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSuperSpeaker As System.Windows.Forms.CheckBox
+End Class

@@ -1,0 +1,4 @@
+Partial Class frmInputs
+    Inherits System.Windows.Forms.Form
+
+End Class

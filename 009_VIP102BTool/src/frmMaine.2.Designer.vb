@@ -1,0 +1,54 @@
+Partial Class frmMaine
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents mnuFile As ToolStripMenuItem
+    Friend WithEvents mnuCommunications As ToolStripMenuItem
+    Friend WithEvents mnuDevice As ToolStripMenuItem
+    Friend WithEvents mnuSecurityMain As ToolStripMenuItem
+    Friend WithEvents mnuProgramming As ToolStripMenuItem
+    Friend WithEvents mnuSystem As ToolStripMenuItem
+    Friend WithEvents mnuConflicts As ToolStripMenuItem
+    Friend WithEvents mnuHelp As ToolStripMenuItem
+    Friend WithEvents mnuNew As ToolStripMenuItem
+    Friend WithEvents mnuOpen As ToolStripMenuItem
+    Friend WithEvents mnuClose As ToolStripMenuItem
+    Friend WithEvents mnuFileBar1 As ToolStripSeparator
+    Friend WithEvents mnuSave As ToolStripMenuItem
+    Friend WithEvents mnuSaveAs As ToolStripMenuItem
+    Friend WithEvents mnuExport As ToolStripMenuItem
+    Friend WithEvents mnuFileBar2 As ToolStripSeparator
+    Friend WithEvents mnuJobInfo As ToolStripMenuItem
+    Friend WithEvents mnuFileBar3 As ToolStripSeparator
+    Friend WithEvents mnuNetworks As ToolStripMenuItem
+    Friend WithEvents mnuToolNetwork As ToolStripMenuItem
+    Friend WithEvents mnuFileBar4 As ToolStripSeparator
+    Friend WithEvents mnuOptions As ToolStripMenuItem
+    Friend WithEvents mnuFileBar5 As ToolStripSeparator
+    Friend WithEvents mnuClearFileCache As ToolStripMenuItem
+    Friend WithEvents mnuFileBar6 As ToolStripSeparator
+    Friend WithEvents mnuPrint As ToolStripMenuItem
+    Friend WithEvents mnuFileBar7 As ToolStripSeparator
+    Friend WithEvents mnuExit As ToolStripMenuItem
+    Friend WithEvents mnuScanAll As ToolStripMenuItem
+    Friend WithEvents mnuScanSingle As ToolStripMenuItem
+    Friend WithEvents mnuScanMissing As ToolStripMenuItem
+    Friend WithEvents mnuScanSelected As ToolStripMenuItem
+    Friend WithEvents mnuCommBar1 As ToolStripSeparator
+    Friend WithEvents mnuUpdateAll As ToolStripMenuItem
+    Friend WithEvents mnuUpdateSingle As ToolStripMenuItem
+    Friend WithEvents mnuUpdateChanged As ToolStripMenuItem
+    Friend WithEvents mnuUpdateSelected As ToolStripMenuItem
+    Friend WithEvents mnuCommBar2 As ToolStripSeparator
+    Friend WithEvents mnuResetAll As ToolStripMenuItem
+    Friend WithEvents mnuResetSingle As ToolStripMenuItem
+    Friend WithEvents mnuResetUpdated As ToolStripMenuItem
+    Friend WithEvents mnuResetSelected As ToolStripMenuItem
+    Friend WithEvents mnuCommBar3 As ToolStripSeparator
+    Friend WithEvents mnuVerifyDevices As ToolStripMenuItem
+    Friend WithEvents mnuVerifySingle As ToolStripMenuItem
+    Friend WithEvents mnuCommBar4 As ToolStripSeparator
+    Friend WithEvents mnuNetworkDiag As ToolStripMenuItem
+    Friend WithEvents mnuPagingDiagnostics As ToolStripMenuItem
+    Friend WithEvents mnuSamplePage As ToolStripMenuItem
+End Class

@@ -1,0 +1,50 @@
+Partial Class frmMaine
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuViewSyslog As ToolStripMenuItem
+    Friend WithEvents mnuCommBar6 As ToolStripSeparator
+    Friend WithEvents mnuFirmware As ToolStripMenuItem
+    Friend WithEvents mnuUploadFiles As ToolStripMenuItem
+    Friend WithEvents mnuAddSampleDevices As ToolStripMenuItem
+    Friend WithEvents mnuDeviceBar1 As ToolStripSeparator
+    Friend WithEvents mnuRemoveAll As ToolStripMenuItem
+    Friend WithEvents mnuRemoveSelected As ToolStripMenuItem
+    Friend WithEvents mnuDeviceBar2 As ToolStripSeparator
+    Friend WithEvents mnuReplaceDevices As ToolStripMenuItem
+    Friend WithEvents mnuDeviceBar3 As ToolStripSeparator
+    Friend WithEvents mnuFindDevice As ToolStripMenuItem
+    Friend WithEvents mnuDeviceBar4 As ToolStripSeparator
+    Friend WithEvents mnuIgnoreList As ToolStripMenuItem
+    Friend WithEvents mnuSecurePermissions As ToolStripMenuItem
+    Friend WithEvents mnuSecurityBar1 As ToolStripSeparator
+    Friend WithEvents mnuPasswdChange As ToolStripMenuItem
+    Friend WithEvents mnuPasswdSet As ToolStripMenuItem
+    Friend WithEvents mnuSecurityBar2 As ToolStripSeparator
+    Friend WithEvents mnuPasswdRemove As ToolStripMenuItem
+    Friend WithEvents mnuSecurityBar3 As ToolStripSeparator
+    Friend WithEvents mnuHidePasswd As ToolStripMenuItem
+    Friend WithEvents mnuSecurityBar4 As ToolStripSeparator
+    Friend WithEvents mnuSecureComm As ToolStripMenuItem
+    Friend WithEvents mnuAssignIP As ToolStripMenuItem
+    Friend WithEvents mnuAssignNames As ToolStripMenuItem
+    Friend WithEvents mnuAssignDialCodes As ToolStripMenuItem
+    Friend WithEvents mnuAssignNetwork As ToolStripMenuItem
+    Friend WithEvents mnuProgrammingBar1 As ToolStripSeparator
+    Friend WithEvents mnuClearDNS As ToolStripMenuItem
+    Friend WithEvents mnuProgrammingBar2 As ToolStripSeparator
+    Friend WithEvents mnuChannelMode As ToolStripMenuItem
+    Friend WithEvents mnuSetFeatures As ToolStripMenuItem
+    Friend WithEvents mnuProgrammingBar3 As ToolStripSeparator
+    Friend WithEvents mnuVolumeAdjustments As ToolStripMenuItem
+    Friend WithEvents mnuDialCodeLength As ToolStripMenuItem
+    Friend WithEvents mnuNetworkSettings As ToolStripMenuItem
+    Friend WithEvents mnuScope As ToolStripMenuItem
+    Friend WithEvents mnuVolumeOffsets As ToolStripMenuItem
+    Friend WithEvents mnuSystemBar1 As ToolStripSeparator
+    Friend WithEvents mnuStaticCache As ToolStripMenuItem
+    Friend WithEvents mnuGroupCache As ToolStripMenuItem
+    Friend WithEvents mnuGroupMember As ToolStripMenuItem
+    Friend WithEvents mnuCIDRinging As ToolStripMenuItem
+    Friend WithEvents mnuCodeTranslation As ToolStripMenuItem
+    Friend WithEvents mnuControlGroups As ToolStripMenuItem
+End Class

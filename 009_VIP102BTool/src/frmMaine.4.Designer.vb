@@ -1,0 +1,50 @@
+Partial Class frmMaine
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuAllConflicts As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDialCodeLengthConflicts As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDialCodeConflicts As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuIPConflicts As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSIPConflicts As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuConflictsBar2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuDeviceCleanup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BoxContextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuBoxContextScan As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextReset As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextUpdate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBoxContextVerify As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBoxContextAssignIP As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBoxContextRemove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextRemoveIgnore As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBoxContextViewFiles As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DefaultContextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuExpandNode As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCollapseNode As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCollapseChildren As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDefaultContextBar1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuExpandTree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCollapseTree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDefaultContextBar2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuRebuildTree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents JobInfoImages As System.Windows.Forms.ImageList
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents tsButtonNetworks As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonJobInfo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsButtonSave As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsButtonScan As System.Windows.Forms.ToolStripSplitButton
+    Friend WithEvents mnuTSScanAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTSScanMissing As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsButtonUpdate As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonReset As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonAssignIP As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsButtonStaticCache As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonGroupCache As System.Windows.Forms.ToolStripButton
+End Class

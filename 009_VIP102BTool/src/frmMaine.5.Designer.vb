@@ -1,0 +1,52 @@
+Partial Class frmMaine
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tsButtonGroupMember As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonControlGroups As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsButtonSecurity As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsButtonConflicts As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsButtonCleanup As System.Windows.Forms.ToolStripButton
+    Friend WithEvents JobStatusStrip As StatusStrip
+    Friend WithEvents cmdJobClear As ToolStripDropDownButton
+    Friend WithEvents lblJobInfo As ToolStripStatusLabel
+    Friend WithEvents lblJobUpload As ToolStripStatusLabel
+    Friend WithEvents MainStatusStrip As StatusStrip
+    Friend WithEvents StatusLabelSecure As ToolStripStatusLabel
+    Friend WithEvents StatusLabelMain As ToolStripStatusLabel
+    Friend WithEvents StatusLabelNetwork As ToolStripStatusLabel
+    Friend WithEvents SFD1 As SaveFileDialog
+    Friend WithEvents TimerStartup As Timer
+    Friend WithEvents SCMain As SplitContainer
+    Friend WithEvents SCItems As SplitContainer
+    Friend WithEvents SCLegend As SplitContainer
+    Friend WithEvents cmdLegend As System.Windows.Forms.Button
+    Friend WithEvents lvLegend As System.Windows.Forms.ListView
+    Friend WithEvents ColLegend As System.Windows.Forms.ColumnHeader
+    Friend WithEvents treeHW As System.Windows.Forms.TreeView
+    Friend WithEvents listHW As System.Windows.Forms.ListView
+    Friend WithEvents MainTabControl As System.Windows.Forms.TabControl
+    Friend WithEvents SCNodes As System.Windows.Forms.SplitContainer
+    Friend WithEvents ehSearch As System.Windows.Forms.Integration.ElementHost
+    Friend WithEvents mnuViewSubnets As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDefaultContextBar3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuBoxContextRecovery As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuRecovery As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCommBar5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuConflictsBar1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuFeatureDefs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuConflictsBar3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuAssignFallback As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextFirmware As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextShutdown As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBoxContextBar4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents StatusToolTip As ToolTip
+    Friend WithEvents mnuEncryption As ToolStripMenuItem
+    Friend WithEvents mnuSecurityBar5 As ToolStripSeparator
+    Friend WithEvents mnuSecureAdjust As ToolStripMenuItem
+    Friend WithEvents StatusLabelProtocols As ToolStripStatusLabel
+    Friend WithEvents ProtocolContextMenu As ContextMenuStrip
+    Friend WithEvents mnuProtocolSettings As ToolStripMenuItem
+End Class

@@ -1,0 +1,56 @@
+Partial Class frmRelays
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents txtMonSecs As System.Windows.Forms.TextBox
+    Friend WithEvents txtMonHours As System.Windows.Forms.TextBox
+    Friend WithEvents cboMonMS As System.Windows.Forms.ComboBox
+    Friend WithEvents lblMaxMonitor As System.Windows.Forms.Label
+    Friend WithEvents lblMonMS As System.Windows.Forms.Label
+    Friend WithEvents lblMonSecs As System.Windows.Forms.Label
+    Friend WithEvents lblMonMins As System.Windows.Forms.Label
+    Friend WithEvents lblMonHours As System.Windows.Forms.Label
+    Friend WithEvents lblMonitor As System.Windows.Forms.Label
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdAddRelay As System.Windows.Forms.Button
+    Friend WithEvents lvSuper As System.Windows.Forms.ListView
+    Friend WithEvents txtSuperIP As System.Windows.Forms.TextBox
+    Friend WithEvents PanelStndSuper As System.Windows.Forms.Panel
+    Friend WithEvents PanelStndMain As System.Windows.Forms.Panel
+    Friend WithEvents cmdAddSuperIP As System.Windows.Forms.Button
+    Friend WithEvents chDevice As System.Windows.Forms.ColumnHeader
+    Friend WithEvents chIPAddr As System.Windows.Forms.ColumnHeader
+    Friend WithEvents cmdSuperAll As System.Windows.Forms.Button
+    Friend WithEvents cmdSuperNone As System.Windows.Forms.Button
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents cmdApply As System.Windows.Forms.Button
+    Friend WithEvents PanelHybrid As System.Windows.Forms.Panel
+    Friend WithEvents cboHybridFunction As System.Windows.Forms.ComboBox
+    Friend WithEvents lblHybridFunction As System.Windows.Forms.Label
+    Friend WithEvents PanelHybridClock As System.Windows.Forms.Panel
+    Friend WithEvents cboClockType As System.Windows.Forms.ComboBox
+    Friend WithEvents lblClockType As System.Windows.Forms.Label
+    Friend WithEvents cmSuper As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents cboFailThreshold As System.Windows.Forms.ComboBox
+    Friend WithEvents lblFailThreshold As System.Windows.Forms.Label
+    Friend WithEvents lblBlinkOn As System.Windows.Forms.Label
+    Friend WithEvents cboBlinkOn As System.Windows.Forms.ComboBox
+    Friend WithEvents cboBlinkMS As System.Windows.Forms.ComboBox
+    Friend WithEvents txtBlinkSecs As System.Windows.Forms.TextBox
+    Friend WithEvents lblBlinkMS As System.Windows.Forms.Label
+    Friend WithEvents lblBlinkSecs As System.Windows.Forms.Label
+    Friend WithEvents lblBlinkRate As System.Windows.Forms.Label
+    Friend WithEvents lblBlinkMsg As System.Windows.Forms.Label
+    Friend WithEvents lblHybridMsg As System.Windows.Forms.Label
+    Friend WithEvents cboDoorTime As System.Windows.Forms.ComboBox
+    Friend WithEvents lblDoorTime As System.Windows.Forms.Label
+    Friend WithEvents cboRelayTone As System.Windows.Forms.ComboBox
+    Friend WithEvents lblRelayTone As System.Windows.Forms.Label
+    Friend WithEvents txtHybridName As System.Windows.Forms.TextBox
+    Friend WithEvents lblHybridName As System.Windows.Forms.Label
+    Friend WithEvents txtNotifyDelay As System.Windows.Forms.TextBox
+    Friend WithEvents lblNotifyDelay As System.Windows.Forms.Label
+    Friend WithEvents PanelPulse As System.Windows.Forms.Panel
+    Friend WithEvents lblPulseStart As System.Windows.Forms.Label
+    Friend WithEvents dtpPulseStart As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblPulseDuration As System.Windows.Forms.Label
+End Class

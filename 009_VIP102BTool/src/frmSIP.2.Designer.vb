@@ -1,0 +1,3 @@
+Partial Class frmSIP
+    Inherits System.Windows.Forms.Form
+End Class

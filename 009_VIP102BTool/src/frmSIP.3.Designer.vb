@@ -1,0 +1,4 @@
+Partial Class frmSIP
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,55 @@
+Partial Class frmTime
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents cboMinsOffset As System.Windows.Forms.ComboBox
+    Friend WithEvents lblMinsOffset As System.Windows.Forms.Label
+    Friend WithEvents chkDST As System.Windows.Forms.CheckBox
+    Friend WithEvents cboHoursOffset As System.Windows.Forms.ComboBox
+    Friend WithEvents cboBoxTimeZone As System.Windows.Forms.ComboBox
+    Friend WithEvents lblHoursOffset As System.Windows.Forms.Label
+    Friend WithEvents lblBoxTimeZone As System.Windows.Forms.Label
+    Friend WithEvents chkFmt24Hour As System.Windows.Forms.CheckBox
+    Friend WithEvents dtp1 As System.Windows.Forms.DateTimePicker
+    Friend WithEvents txtTimeServer As System.Windows.Forms.TextBox
+    Friend WithEvents lblTimeServer As System.Windows.Forms.Label
+    Friend WithEvents cmdApply As System.Windows.Forms.Button
+    Friend WithEvents cmdCopy As System.Windows.Forms.Button
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents lblNTPErrorRate As System.Windows.Forms.Label
+    Friend WithEvents lblNTPRate As System.Windows.Forms.Label
+    Friend WithEvents dpNTPErrorRate As DurationPicker
+    Friend WithEvents dpNTPRate As DurationPicker
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents cmdDefaults As System.Windows.Forms.Button
+    Friend WithEvents rbPosix As System.Windows.Forms.RadioButton
+    Friend WithEvents rbManual As System.Windows.Forms.RadioButton
+    Friend WithEvents lblMethod As System.Windows.Forms.Label
+    Friend WithEvents txtPosix As System.Windows.Forms.TextBox
+    Friend WithEvents lblPosix As System.Windows.Forms.Label
+    Friend WithEvents lblLookup As System.Windows.Forms.Label
+    Friend WithEvents cboLookup As System.Windows.Forms.ComboBox
+    Friend WithEvents pbPosixWarn As System.Windows.Forms.PictureBox
+    Friend WithEvents cmdRefresh As System.Windows.Forms.Button
+    Friend WithEvents PanelMain As System.Windows.Forms.Panel
+    Friend WithEvents PanelIC As System.Windows.Forms.Panel
+    Friend WithEvents lblMsgIC As System.Windows.Forms.Label
+    Friend WithEvents lblClockColor As System.Windows.Forms.Label
+    Friend WithEvents cboClockColor As System.Windows.Forms.ComboBox
+    Friend WithEvents lblClockFormat As System.Windows.Forms.Label
+    Friend WithEvents lvClockFormat As System.Windows.Forms.ListView
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents PanelClock As System.Windows.Forms.Panel
+    Friend WithEvents cboClockStyle As System.Windows.Forms.ComboBox
+    Friend WithEvents PanelGW As System.Windows.Forms.Panel
+    Friend WithEvents chkDaytimeDaemon As System.Windows.Forms.CheckBox
+    Friend WithEvents chkNTPDaemon As System.Windows.Forms.CheckBox
+    Friend WithEvents dpRS485Interval As DurationPicker
+    Friend WithEvents lblRS485Interval As System.Windows.Forms.Label
+    Friend WithEvents chkRS485Enable As System.Windows.Forms.CheckBox
+    Friend WithEvents dpBCDInterval As DurationPicker
+    Friend WithEvents lblBCDInterval As System.Windows.Forms.Label
+    Friend WithEvents chkBCDEnable As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdAdjust As System.Windows.Forms.Button
+    Friend WithEvents lblNtpOrder As System.Windows.Forms.Label
+End Class
