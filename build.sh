@@ -1,0 +1,67 @@
+#!/usr/bin/env bash
+# Builds every part of the suite and runs the tests under Mono.
+#   bash build.sh          build, then run the tests
+#   bash build.sh build    build only
+# Parts in REQUIRED must compile (the run fails otherwise); parts in PENDING are still being
+# brought into the build: their error count is printed as a report and does not fail the run.
+set -u
+cd "$(dirname "$0")"
+
+REQUIRED=(
+  007_NortavioCommon/src/NortavioCommon.vbproj
+  tests/NortavioCommon.Tests/NortavioCommon.Tests.vbproj
+)
+PENDING=(
+  002_CloseConsoleUtil/src/CloseConsoleUtil.vbproj
+  004_StepListControl/src/StepListControl.vbproj
+  005_VoipSearch/src/VoipSearch.vbproj
+  008_SyslogViewer/src/SyslogViewer.vbproj
+  011_VoipDeviceInfo/src/VoipDeviceInfo.vbproj
+  010_VoipDataAccess/src/VoipDataAccess.vbproj
+  006_CAPDebugger/src/CAPDebugger.vbproj
+  003_VoipDataConverter/src/VoipDataConverter.vbproj
+  009_VIP102BTool/src/VIP102BTool.vbproj
+)
+
+failed=0
+for p in "${REQUIRED[@]}"; do
+  echo "=== build $p"
+  if ! dotnet build "$p" -nologo -v q -clp:ErrorsOnly > /tmp/build.$$.log 2>&1; then
+    grep -E "error" /tmp/build.$$.log | sort -u | head -40
+    echo "BUILD FAILED: $p"
+    failed=1
+  fi
+done
+for p in "${PENDING[@]}"; do
+  dotnet build "$p" -nologo -v q -clp:ErrorsOnly > /tmp/build.$$.log 2>&1
+  n=$(grep -E ": error " /tmp/build.$$.log | sort -u | wc -l)
+  echo "=== report only (not yet required): $p: $n errors"
+done
+rm -f /tmp/build.$$.log
+[ "$failed" = 0 ] || { echo "0 passed, 1 failed"; exit 1; }
+[ "${1:-}" = "build" ] && exit 0
+
+# Run every built test assembly of a required test project.
+export MONO_IOMAP=all
+runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
+dlls=()
+for p in "${REQUIRED[@]}"; do
+  case "$p" in tests/*)
+    name=$(basename "$p" .vbproj)
+    dlls+=("$(dirname "$p")/bin/Debug/$name.dll");;
+  esac
+done
+mono "$runner" "${dlls[@]}" -noappdomain -parallel none 2>&1 | tee /tmp/tests.$$.log
+rc=${PIPESTATUS[0]}
+python3 - /tmp/tests.$$.log <<'PY'
+import re, sys
+t = f = e = s = 0
+for line in open(sys.argv[1], errors="replace"):
+    m = re.search(r"^\s+\S+\s+Total: (\d+), Errors: (\d+), Failed: (\d+), Skipped: (\d+)", line)
+    if m:
+        a, b, c, d = map(int, m.groups())
+        t += a; e += b; f += c; s += d
+print(f"{t - f - e - s} passed, {f + e} failed, {s} skipped")
+PY
+rm -f /tmp/tests.$$.log
+exit $rc
