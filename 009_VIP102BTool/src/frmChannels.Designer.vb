@@ -39,9 +39,9 @@ Partial Class frmChannels
     Friend WithEvents cmdCopy As System.Windows.Forms.Button
     Friend WithEvents chkAuxInput As System.Windows.Forms.CheckBox
     Friend WithEvents cmdSamplePage As System.Windows.Forms.Button
-    Friend WithEvents cboCallTimer As Nortavio.Common.FlexRangeComboBox
+    Friend WithEvents cboCallTimer As VIP102BTool.FlexRangeComboBox
     Friend WithEvents lblCallTimer As System.Windows.Forms.Label
-    Friend WithEvents cboIdleTimeout As Nortavio.Common.FlexRangeComboBox
+    Friend WithEvents cboIdleTimeout As VIP102BTool.FlexRangeComboBox
     Friend WithEvents lblIdleTimeout As System.Windows.Forms.Label
     Friend WithEvents cboCardNum As System.Windows.Forms.ComboBox
     Friend WithEvents lblCardNum As System.Windows.Forms.Label

@@ -1,7 +1,7 @@
 Option Strict On
 Imports System.IO
 
-Module modFileControl
+Public Module FileControl
 
     Public Function CopyFile(ByVal src As String, ByVal dest As String) As Boolean
         Dim IsOkay As Boolean = False
@@ -190,6 +190,17 @@ Module modFileControl
             Return bRetVal
         Catch ex As Exception
             Return bRetVal
+        End Try
+    End Function
+
+    ' Clears the read-only attribute of a file; a missing file returns False.
+    Public Function ClearReadOnly(ByVal FileName As String) As Boolean
+        Try
+            If Not File.Exists(FileName) Then Return False
+            File.SetAttributes(FileName, File.GetAttributes(FileName) And Not FileAttributes.ReadOnly)
+            Return Not FileIsReadOnly(FileName)
+        Catch ex As Exception
+            Return False
         End Try
     End Function
 
