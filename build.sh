@@ -10,12 +10,15 @@ cd "$(dirname "$0")"
 REQUIRED=(
   007_NortavioCommon/src/NortavioCommon.vbproj
   tests/NortavioCommon.Tests/NortavioCommon.Tests.vbproj
-)
-PENDING=(
   002_CloseConsoleUtil/src/CloseConsoleUtil.vbproj
   004_StepListControl/src/StepListControl.vbproj
   005_VoipSearch/src/VoipSearch.vbproj
   008_SyslogViewer/src/SyslogViewer.vbproj
+  tests/CloseConsoleUtil.Tests/CloseConsoleUtil.Tests.vbproj
+  tests/StepListControl.Tests/StepListControl.Tests.vbproj
+  tests/SyslogViewer.Tests/SyslogViewer.Tests.vbproj
+)
+PENDING=(
   011_VoipDeviceInfo/src/VoipDeviceInfo.vbproj
   010_VoipDataAccess/src/VoipDataAccess.vbproj
   006_CAPDebugger/src/CAPDebugger.vbproj

@@ -124,6 +124,13 @@ Public Class StepList
 
   End Sub
 
+  ''' <summary>
+  ''' Names a step for SetupControl's ActiveItem: the value is the step's index in the list.
+  ''' </summary>
+  Public Enum LoadToEnum
+    SecondStr = 1
+  End Enum
+
   Public ReadOnly Property CurrentItem As Integer
     Get
       'Give back current item

@@ -1,9 +1,4 @@
-Module modUtility
-
-    Public PATH_APP As String
-    Public PATH_DATA As String
-    Public PATH_DOCS As String
-    Public ErrorLog As clsLogWriter
+Partial Module modUtility
 
     Public Const REG_KEY_SETTINGS As String = "Settings"
 
