@@ -60,7 +60,7 @@ python3 - /tmp/tests.$$.log <<'PY'
 import re, sys
 t = f = e = s = 0
 for line in open(sys.argv[1], errors="replace"):
-    m = re.search(r"^\s+\S+\s+Total: (\d+), Errors: (\d+), Failed: (\d+), Skipped: (\d+)", line)
+    m = re.search(r"^\s+[\w.]+\s+Total:\s+(\d+), Errors:\s+(\d+), Failed:\s+(\d+), Skipped:\s+(\d+)", line)
     if m:
         a, b, c, d = map(int, m.groups())
         t += a; e += b; f += c; s += d

@@ -5,7 +5,7 @@ Imports Xunit
 Public Class UsageTests
     ' The tool runs as its own process, so its exit code and console are its own.
     Private Shared Function RunTool(args As String, ByRef output As String) As Integer
-        Dim Exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CloseConsoleUtil.exe")
+        Dim Exe As String = Path.Combine(Path.GetDirectoryName(GetType(UsageTests).Assembly.Location), "CloseConsoleUtil.exe")
         Dim Info As New ProcessStartInfo("mono", """" & Exe & """ " & args) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         Using P As Process = Process.Start(Info)
