@@ -17,9 +17,10 @@ REQUIRED=(
   tests/CloseConsoleUtil.Tests/CloseConsoleUtil.Tests.vbproj
   tests/StepListControl.Tests/StepListControl.Tests.vbproj
   tests/SyslogViewer.Tests/SyslogViewer.Tests.vbproj
+  011_VoipDeviceInfo/src/VoipDeviceInfo.vbproj
+  tests/VoipDeviceInfo.Tests/VoipDeviceInfo.Tests.vbproj
 )
 PENDING=(
-  011_VoipDeviceInfo/src/VoipDeviceInfo.vbproj
   010_VoipDataAccess/src/VoipDataAccess.vbproj
   006_CAPDebugger/src/CAPDebugger.vbproj
   003_VoipDataConverter/src/VoipDataConverter.vbproj

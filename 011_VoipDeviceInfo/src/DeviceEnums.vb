@@ -239,6 +239,24 @@ Public Module DeviceEnums
         InputSMProtocol
         InputSMToken
         WebPassHash
+        CpyItm_UseSrvrTime
+        AllSettings
+        ExtStatusDisplay
+        CH_PrivacyGroups
+        CH_CallStatus
+        BrightnessRaw
+        BrightnessExtra
+        AltSIPPort
+        SIPProxyIP
+        SIPAndVideoRTPPorts
+        AltSIPRTPPort
+        SIPRelayToneSim
+        SIPRelayControl
+        SIPFwdBusyTrunk
+        SIPRingOnHold
+        SIPEAorEODisable
+        SIPConnectTime
+        MQTT
     End Enum
 
     'control relay pickup/drop styles
@@ -275,6 +293,7 @@ Public Module DeviceEnums
         HybridCPU
         HybridAdmin
         ClockGW
+        UnifiedSwitches
     End Enum
 
     Public Enum RelayStyles
@@ -295,6 +314,7 @@ Public Module DeviceEnums
         TimeoutOnly = 1
         InputTimeFirst = 2
         InputTimeLast = 3
+        ContinueActivation
     End Enum
 
     'Sequence of Server acquisition on power-up
@@ -310,6 +330,8 @@ Public Module DeviceEnums
         Unlimited
         IPOnly
         ShortHost
+        AddrStyle_NoAddress
+        AddrStyle_ShortIP
     End Enum
 
     'Number states For Devices
@@ -351,6 +373,29 @@ Public Module DeviceEnums
         ChannelPaging
         CSR_All
         CSR_Selected
+        AllAddresses
+        FirmwareAndBoot
+        VerifyResets
+        VerifyRecovery
+        VerifyADMs
+        VerifyIOCards
+        VerifyStreamPorts
+        StartStopTransmitters
+        VerifyDinRly
+        VerifyTempChecks
+        VerifyClock
+        VerifySerial
+        ShowRealTime
+        VerifyRealTime
+        VerifyUpgradeKey
+        VerifySwitches
+        FactoryDefaults
+        VerifyPrograms
+        CheckVoipCalls
+        VerifySipClientStartStop
+        VerifySipTransport
+        ShutdownTimes
+        VerifyScheduled
     End Enum
 
     'Used for Startup File Classes
@@ -404,6 +449,7 @@ Public Module DeviceEnums
         ConflictFlashGroups
         ConflictFeatureDefs
         ConflictEncryptComms
+        CodeTransMissing
     End Enum
 
     Public Enum FeatureStates
@@ -446,6 +492,11 @@ Public Module DeviceEnums
         VolumeOffset
         VPH
         UTM
+        ChHost
+        Input
+        SecurityDevices
+        MultipleLineSupport
+        CID
     End Enum
 
     Public Enum FeatureTypes
@@ -629,6 +680,50 @@ Public Module DeviceEnums
         GB_CodeTranslation
         Inputs_SiteManager
         SIP_TrunkMode
+        LanSecurityUseChannelKey
+        ChannelHost
+        Control
+        IPMic
+        DeviceSoftware3
+        AnnunciatorSupport
+        DeviceMonitoring
+        Ethernet100Mb
+        Ethernet1Gb
+        BuiltMWire
+        DeviceSoftware
+        FeatureLicense
+        DispatchConsole
+        DispatchStrobe
+        ECSupport
+        GPIOSupport
+        AudioPriority
+        SirenSupport
+        RCAControl
+        StaticCacheSize
+        StaticCaching
+        VirtualCOM
+        UtilityMode
+        SystemControl
+        RS232to485Support
+        CodeTransmit
+        MultiSelect
+        SubscribeCodes
+        FeatStrVal_ColorIcText
+        Fixed9600Baud
+        InputConfig
+        SerialCards
+        VoipSettings
+        NumRT_RingTones
+        NumRT_RingbackTones
+        NumRT_PrivacyTones
+        NumRT_PreAnnTones
+        SignTextColors
+        SIP
+        HWAssign
+        UPI
+        DisplayEncryptionCodeSet
+        LockdownCodeSet
+        ExtendedSuperviseCodeSet
     End Enum
 
     'NOTE: matches value in FeatureHdrs.h of C++ Code
@@ -796,6 +891,7 @@ Public Module DeviceEnums
         IOMapping
         Other
         Supervision
+        Device
     End Enum
 
     Public Enum ChannelModes
@@ -811,6 +907,7 @@ Public Module DeviceEnums
         ''' </summary>
         G722 = &H2
         G711_G722 = &H3
+        CODEC_UNDEF
     End Enum
 
     Public Enum SearchCategories
@@ -842,6 +939,9 @@ Public Module DeviceEnums
         Unknown
         User
         Port
+        Source
+        Dest
+        Group
     End Enum
 
     Public Enum CommStates 'Communication states
@@ -923,6 +1023,13 @@ Public Module DeviceEnums
         DoNotDisturb = 21
         SiteManager = 22
         NotActive = &HFF
+        Strobe
+        Silence
+        AnalogCapable
+        PwrLoss
+        BlockingErr
+        CallerAction
+        AnnounceRemote
     End Enum
 
     Public Enum RelayFuncsStnd
@@ -960,6 +1067,7 @@ Public Module DeviceEnums
     Public Enum SpeakerTypes
         Type25Volt
         Type45Ohm
+        DefaultSpeaker
     End Enum
 
     Public Enum SignColors
@@ -973,6 +1081,7 @@ Public Module DeviceEnums
         Cyan
         Magenta
         Blue
+        GrnAmbr
     End Enum
 
     Public Enum SignFonts
@@ -981,6 +1090,7 @@ Public Module DeviceEnums
         ''' </summary>
         Medium = 1
         Large
+        f7x5
     End Enum
 
     Public Enum SignLanguages
@@ -1125,6 +1235,168 @@ Public Module DeviceEnums
         LockdownList
         DevCert_CSR
         ExtSuperList
+        Flashers
+        NonNeighborBoxes
+        DialCodesSet
+        CodeTransChange
+        VoipBoxesOnly
+        FKBasedControlInt
+        IC_Server
+        LongAuxTones
+        AddressCalls
+        AdjProxy
+        AudioMaster
+        AudioMonitor
+        AudioPlay
+        AutoSerial
+        Built100G
+        Built1G
+        Built485
+        BuiltMWire
+        CallTerm
+        CardInfo
+        CHMC48
+        CICode
+        CodeMapping
+        Channelize
+        DelaySettings
+        DevVolumeOffset
+        DirAnn
+        DispatchConsole
+        DispatchStrobe
+        ECSupport
+        EncryptionSupport
+        EthernetSpeed
+        FailSafe
+        FlashOverrideBox
+        GatewaySupport
+        GlobalPause
+        GPIOSupport
+        GroupPriority
+        GroupSiren
+        GSMCellSupport
+        HHPGPIO
+        HiddenOutputs
+        IPCamBasic
+        IPRelayAudio
+        IPRelayControl
+        Serial485
+        SpeedDial
+        StaticCaching
+        TimeZones
+        SerialCM108
+        SerialCM14
+        SerialCM200
+        SerialCM300
+        DialList
+        Groups006Or008
+        GroupingBoard24x
+        ChimePackIpBell
+        Voip
+        Lockdown
+        HasExtendedSuperPages
+        VariableMultiplex
+        ConferenceKeypad
+        CanSetGroupNames
+        MultiCast
+        None
+        AlarmCall
+        SectionAlarmCall
+        ForwardBusy
+        AnnZoneCode
+        SupervisionDial
+        SupDialFailure
+        GlobalSupervision
+        DevSupCustomDial
+        Input848
+        BoxListsChanged
+        ActiveAudioGroupMemberships
+        ActiveAudioGroups
+        SecureSystemAudioGroups
+        SecurityEncrytion
+        SuperList
+        GroupMemList_FullList
+        UsesGroupMacsStart
+        G2I_O
+        DiscOrNotMine
+        LocalPolycom
+        LocalBox
+        RelayCfgChg
+        HasRelayCtl
+        SecureNetaxPortsLatest
+        SecureNetaxLatest
+        UpdateSecureGroupMap
+        ModSecure
+        RXOnTranslateForward
+        DCT_SerialCardsDetected
+        SIPAddrListUpdateFailed
+        SIPAddrListUpdateOverride
+        GroupsChgOnly
+        SIPConditions
+        NoNightRing
+        Value_SNMP
+        HasChildIfValid
+        IsExcludedFromCache
+        DevTypeHasLiveAudio
+        NotSet
+        MissingBoxList
+        MissingSipLit
+        MissingEncList
+        MissingLockdownList
+        MissingExtSuperList
+        Documus
+        BoxMeetsVersion
+        NotAssignedGroup
+        SipModuleWithRTP
+        ExcludeLiteOrMater
+        ExcludeCacheType
+        XcodePts
+        AllXcodeTypes
+        VoipBox
+        AllCisteras
+        DevGroupDefaultGroup
+        NotPrimaryDevice
+        CodeMapCacheStatic
+        ScanCodeSettings
+        HasFlashers
+        HasNonScopedGroups
+        HasScopedGroups
+        HasGroupMulticast
+        RELGchg
+        ParamLists
+        UnexpectedCodeListMatches
+        PointsToExcludedObject
+        DeviceIsOubox
+        ToneDetected
+        ToneMissing
+        IsGateway
+        IsPARecorder
+        IsPanicBox
+        CannotBeGrouped
+        HasGMCast
+        HasSIP
+        DevCondition_SL_DialStringChange
+        DevCondition_CodeTableChange
+        DevCondition_ConfigModification
+        StaticCacheBad
+        ExpandedGroups
+        CodeListsBad
+        BoxListBad
+        ClockSettings
+        ItemMemberList
+        MemberGroupListBad
+        Groups
+        HSLockdown
+        SilenceSched
+        SyncLeaderConflict
+        SelectedForStrobe
+        SocketInstalled_Alias
+        HasPrimaryCode
+        CanReceiveIP
+        SupportsStatusCache
+        HasExtendedSuper
+        CanHaveLockdown
+        SupportsTLS
     End Enum
 
     Public Enum RPDestTypes
@@ -1160,6 +1432,37 @@ Public Module DeviceEnums
         StateForCertManage
         StateForTimeZone
         StateForChannelPaging
+        RequiresServiceComm
+        Offline_PhoneSysOnline
+        BoxListsChanged
+        FullyScanned
+        IsReadable
+        VOXEnabled
+        BoxNeedsCey
+        UseChangesOnly
+        CIDRinging
+        StateEnabled
+        RecoveredOnly
+        Flashable
+        Stopped
+        Operating
+        OpReInitNR
+        OperatingOnly
+        AnyReInit
+        ResetOrReInit
+        Programs
+        VerifySipStartStop
+        OpRlyShutNoReInit
+        OpRlyNoReInit
+        Scheduled
+        NotReInit
+        AllStatesButNotInitialized
+        ImportAvailable
+        NotSelectedName2
+        MayAcceptUpdates
+        BoxHasInput848
+        ToneDetected
+        AllNotCalledIn
     End Enum
 
     Public Enum ScanStates
@@ -1180,6 +1483,10 @@ Public Module DeviceEnums
         StateIgnored
         StateScanFound
         StateShowOnly
+        StateBadPasswdLocked
+        StateRemoved
+        StateReplaced
+        StateFailover
     End Enum
 
     Public Enum CodeMapModes
@@ -1197,6 +1504,19 @@ Public Module DeviceEnums
         HybridStnFollow
         HybridSysFollow
         VirtRelay
+        Relay848
+        Partition
+        Alphabetic
+        PeerCode
+        TextMap
+        WavPrompt
+        SimpleEightDigit
+        PlxExt
+        LexExt
+        FenExt
+        Plx
+        DevicePath
+        DialCodeOnly
     End Enum
 
     ' list items for control group (must match enum 'CommandIdsInGroup[] in Cpp file
@@ -1241,6 +1561,21 @@ Public Module DeviceEnums
         AuxInput
         IOControl
         RelayStnd
+        AzanConfig
+        RelayTimer
+        AzanModes
+        SupExtNum
+        SystemsDirector
+        SystemsPortal
+        Group
+        ideviceResponse
+        idialCode
+        idialCodeReplace
+        Dial
+        DialTone
+        NewDial
+        MusicOnHold
+        PagingOnHold
     End Enum
 
     Public Enum CodeTypes
@@ -1277,6 +1612,69 @@ Public Module DeviceEnums
         SuperItemCode 'for extended super codes that can be used for any function
         LockdownCode 'Radio media code for Admin program only
         SIPIntercomCode
+        AutoAttnDest
+        Code_RCAList
+        ButtonCodes
+        InputAnnZones
+        FunctionalGroupCodes
+        InputDestination
+        CustomDialAlarm
+        HybridDialCode
+        ActivateDialCode
+        SpeedDial
+        PriorityCode
+        AutoPaging
+        AudioCodeTrans
+        ModuleAudio
+        DynamicExpansionInput
+        DynamicExpansionInputModule
+        InputSupervisory
+        IOCodeSet
+        InputCallFwd
+        MonitorLED
+        MonitorTransfer
+        MonitorCallFwd
+        CallFwd
+        DynamicExpansionCallFwd
+        IOAutoDest
+        ModuleIOCodeSet
+        DynamicExpansionCodeSet
+        ThreatProcedure
+        SPInputProcExecGroupID
+        PhoneBook
+        SPInputProcExecDI
+        SPInputProcExecNoDI
+        Preset
+        CodeTransmit
+        ProcedureSteps
+        SPInputProcExecution
+        CallList
+        Unicast
+        Group
+        HybridAccess
+        vircd
+        SystemsDirector
+        SystemsPortal
+        CodeListDirector
+        CodeListPortal
+        hd
+        ovr
+        HybridRule
+        RelayAssign
+        RelayGroupEntry
+        Extension
+        CallSign_1
+        SubCode_4
+        Mixer_2
+        ctScreen
+        ctVirt
+        idialCodeReplace
+        idevResponse
+        DialCodeRange
+        FullDatabase
+        CODE_COMPLETE
+        CODE_CONTAINER
+        CODE_IPCAMERA
     End Enum
 
     Public Enum IP_Precedence
@@ -1370,6 +1768,8 @@ Public Module DeviceEnums
     Public Enum UPIPageModes
         Analog
         Nortavio
+        NotSet
+        Cleared
     End Enum
 
     Public Enum UPIDialToneTypes
@@ -1458,6 +1858,10 @@ Public Module DeviceEnums
         Offsets
         NamedZones
         ServerOnly
+        UniSlave
+        PosixMaster
+        Time24
+        PosixTZ
     End Enum
 
     Public Enum CacheTypes
@@ -1471,6 +1875,10 @@ Public Module DeviceEnums
         Dual
         FixedOW
         FixedTB
+        ChannelSpecific
+        Unknown
+        ReadWrite
+        [ReadOnly]
     End Enum
 
     Public Enum SetupPortTypes
@@ -1485,6 +1893,7 @@ Public Module DeviceEnums
         TimeoutOnly 'responds to active status of control input only 
         InputTimeFirst 'check input for off, then timer for coming off
         InputTimeLast    'check timer for off, then input for coming off
+        SIP
     End Enum
 
     'Amped Relay events
@@ -1530,6 +1939,8 @@ Public Module DeviceEnums
         ''' </summary>
         UserDefined = &HFE
         Unknown = &HFF
+        InConfig
+        RLYX_Keypad
     End Enum
 
     Public Enum InputTypes
@@ -1539,12 +1950,22 @@ Public Module DeviceEnums
         VolumeUp
         VolumeDown
         Countdown 'Ver 1.045+
+        FunctionKey
+        NotUsed
+        Analog
+        Pwr_Loss
+        SpecialFunc
+        SysBlocking
     End Enum
 
     Public Enum InputConfigStyles
         FixedInputs
         SingleConfig
         MultiConfig 'multiple configurations
+        None
+        [Module]
+        StackedModular
+        InputConfigVoipCall2
     End Enum
 
     Public Enum StartupRevTypes
@@ -1585,6 +2006,10 @@ Public Module DeviceEnums
     Public Enum DevSuperModes
         IPAddress
         DialCode
+        Monitoring
+        Filtering
+        LinkUnit
+        CodeToChannel
     End Enum
 
     Public Enum VlanAppTypes
@@ -1612,6 +2037,11 @@ Public Module DeviceEnums
         RCAControl
         RCAHidden
         SNMP
+        WithMulticast
+        Address
+        Group
+        RcaInfo
+        TcpSettings
     End Enum
 
     Public Enum InputStates
@@ -1651,6 +2081,10 @@ Public Module DeviceEnums
         None
         Basic
         Advanced
+        Connect
+        Full
+        SIPPlus
+        Master
     End Enum
 
     Public Enum SIPTransports
@@ -1660,6 +2094,7 @@ Public Module DeviceEnums
         UdpInUdpOut
         TcpUdpInTcpOut
         TlsInTlsOut
+        Unknown
     End Enum
 
     Public Enum CountdownVerbosity
@@ -1739,6 +2174,10 @@ Public Module DeviceEnums
         Active
         Edit
         File
+        EncryptVoip
+        CommServer
+        DynamicBoot
+        InputPasswords
     End Enum
 
     Public Enum PotsPriorities
@@ -1758,11 +2197,15 @@ Public Module DeviceEnums
         RCA
         UPI
         ClockGW
+        LongAuxiliaryTones
+        DACU2
     End Enum
 
     Public Enum SIPAddressType
         Identity
         TrunkExt
+        Audio
+        Normal
     End Enum
 
     Public Enum SerialFlowControl

@@ -934,7 +934,7 @@ Public Class DeviceFeatures
                     ElseIf (Me.AltInputConfig.HasFeature(FeatSet, VersObj) = True) Then
                         MyReturn = False
                     ElseIf (Me.PageOnlyChans.HasFeature(FeatSet, VersObj) = True) Then
-                        Dim OnlyChan As List(Of Integer) = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.GB_PageOnlyChans)
+                        Dim OnlyChan As HashSet(Of Integer) = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.GB_PageOnlyChans)
                         If (OnlyChan.Contains(Channel) = True) Then
                             MyReturn = False
                         End If

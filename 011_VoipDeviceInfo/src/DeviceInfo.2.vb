@@ -58,7 +58,7 @@ Partial Public Class DeviceInfo
         DevFeats.DevType = DevType
 
         Select Case DevType
-          Case DeviceEnums.DeviceTypes.Uman_Std, DeviceEnums.DeviceTypes.Polycom, 37
+          Case DeviceEnums.DeviceTypes.DevPage, DeviceEnums.DeviceTypes.DevPageIC, 37
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -98,9 +98,9 @@ Partial Public Class DeviceInfo
             DevFeats.StunServer.SetVersion(2, 13)
             DevFeats.UseDebugPorts.SetVersion(2, 21)
             DevFeats.VersionInfo.SetVersion(3, 0)
-            ' Only Uman_Std gets the NTP keys here. Polycom and type 37 share the settings above
+            ' Only DevPage gets the NTP keys here. DevPageIC and type 37 share the settings above
             ' but not AddNtpOverride.
-            If DevType = DeviceEnums.DeviceTypes.Uman_Std Then
+            If DevType = DeviceEnums.DeviceTypes.DevPage Then
               AddNtpOverride = True
               DevFeats.Cistera.SetVersion(3, 20)
               DevFeats.RelayFailThreshold.SetVersion(3, 19)
@@ -119,7 +119,7 @@ Partial Public Class DeviceInfo
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Inputs_IgnoreBoot)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_IGMPKeepAlive)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SNMP_Main, 1)
-            ElseIf DevType = DeviceEnums.DeviceTypes.Polycom Then
+            ElseIf DevType = DeviceEnums.DeviceTypes.DevPageIC Then
               DevFeats.IC_Main.SetAllVersion()
               DevFeats.RelayFailThreshold.SetVersion(3, 19)
               DevFeats.WebStatus.SetVersion(3, 17)
@@ -236,7 +236,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_AutoDTMF)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_DTMFTone)
 
-          Case DeviceEnums.DeviceTypes.Polycom_2, 33, DeviceEnums.DeviceTypes.Polycom_sln
+          Case DeviceEnums.DeviceTypes.DevOWSpkr, 33, DeviceEnums.DeviceTypes.DevOWSpkrPlusIC
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -265,7 +265,7 @@ Partial Public Class DeviceInfo
             DevFeats.SIPSettings.SetVersion(2, 0)
             DevFeats.StunServer.SetVersion(2, 13)
             DevFeats.UseDebugPorts.SetVersion(2, 21)
-            If DevType = DeviceEnums.DeviceTypes.Polycom_2 Then
+            If DevType = DeviceEnums.DeviceTypes.DevOWSpkr Then
               DevFeats.SIPAutoDest.SetVersion(2, 0)
               DevFeats.ChannelAuxInput.SetVersion(2, 17)
             Else
@@ -282,7 +282,7 @@ Partial Public Class DeviceInfo
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Polycom_Main, 1)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_Volumes)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_AudioStatus)
-              If DevType = DeviceEnums.DeviceTypes.Polycom_sln Then
+              If DevType = DeviceEnums.DeviceTypes.DevOWSpkrPlusIC Then
                 DevFeats.IC_Main.SetAllVersion()
                 DevFeats.IC_Manual.SetVersion(3, 20, 5)
                 DevFeats.WebStatus.SetVersion(3, 17)
@@ -294,7 +294,7 @@ Partial Public Class DeviceInfo
               End If
             End If
 
-          Case DeviceEnums.DeviceTypes.UmanSlave, DeviceEnums.DeviceTypes.UmanSln, DeviceEnums.DeviceTypes.DoorSln, DeviceEnums.DeviceTypes.UmanSlave2, DeviceEnums.DeviceTypes.SipIntercomTx, DeviceEnums.DeviceTypes.DoorMaster2
+          Case DeviceEnums.DeviceTypes.DevTBSpkr, DeviceEnums.DeviceTypes.DevSpkrPlus, DeviceEnums.DeviceTypes.DevSpkrPlusIC, DeviceEnums.DeviceTypes.DevEmergTower, DeviceEnums.DeviceTypes.DevVideoDoor, DeviceEnums.DeviceTypes.DevEmergTowerIC
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -340,11 +340,11 @@ Partial Public Class DeviceInfo
               DevFeats.InputPushToPage.SetVersion(2, 19)
             End If
 
-            ' UmanSlave keeps the older 2.x SIP settings. Every other type in this Case list takes
+            ' DevTBSpkr keeps the older 2.x SIP settings. Every other type in this Case list takes
             ' the Else branch, so a type added to the list gets the shared 3.x settings and
-            ' Polycom_Main. It also gets FixedTB unless it is named in the UmanSln/DoorSln test
+            ' Polycom_Main. It also gets FixedTB unless it is named in the DevSpkrPlus/DevSpkrPlusIC test
             ' below.
-            If DevType = DeviceEnums.DeviceTypes.UmanSlave Then
+            If DevType = DeviceEnums.DeviceTypes.DevTBSpkr Then
               DevFeats.HasChannelAutoDest = True
               DevFeats.ForceDoorUnlock = True
               DevFeats.SplitDoorUnlock = True
@@ -371,7 +371,7 @@ Partial Public Class DeviceInfo
               If DevFeats.InputPushToPage.FeaturePossible Then
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_OverrideOrigPage)
               End If
-              If DevType = DeviceEnums.DeviceTypes.UmanSln Then
+              If DevType = DeviceEnums.DeviceTypes.DevSpkrPlus Then
                 DevFeats.Cistera.SetVersion(3, 20)
                 DevFeats.FlashGroups.SetVersion(3, 20, 4)
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_CallAnswerInput)
@@ -379,24 +379,24 @@ Partial Public Class DeviceInfo
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Inputs_SiteManager)
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Main, 1)
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Input)
-              ElseIf DevType = DeviceEnums.DeviceTypes.DoorSln Then
+              ElseIf DevType = DeviceEnums.DeviceTypes.DevSpkrPlusIC Then
                 DevFeats.IC_Main.SetAllVersion()
                 DevFeats.IC_Manual.SetVersion(3, 20, 5)
                 DevFeats.WebStatus.SetVersion(3, 17)
-              ElseIf DevType = DeviceEnums.DeviceTypes.UmanSlave2 Then
+              ElseIf DevType = DeviceEnums.DeviceTypes.DevEmergTower Then
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Main, 1)
                 DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Input)
-              ElseIf DevType = DeviceEnums.DeviceTypes.DoorMaster2 Then
+              ElseIf DevType = DeviceEnums.DeviceTypes.DevEmergTowerIC Then
                 DevFeats.IC_Main.SetAllVersion()
                 DevFeats.IC_Manual.SetAllVersion()
                 DevFeats.WebStatus.SetVersion(3, 17)
-              ElseIf DevType = DeviceEnums.DeviceTypes.SipIntercomTx Then
+              ElseIf DevType = DeviceEnums.DeviceTypes.DevVideoDoor Then
                 DevFeats.HasVideo = True
               End If
 
-              ' Only UmanSln and DoorSln get volume offsets, the NTP keys and Dual one-way mode.
-              ' UmanSlave2, SipIntercomTx and DoorMaster2 fall through to FixedTB.
-              If DevType = DeviceEnums.DeviceTypes.UmanSln Or DevType = DeviceEnums.DeviceTypes.DoorSln Then
+              ' Only DevSpkrPlus and DevSpkrPlusIC get volume offsets, the NTP keys and Dual one-way mode.
+              ' DevEmergTower, DevVideoDoor and DevEmergTowerIC fall through to FixedTB.
+              If DevType = DeviceEnums.DeviceTypes.DevSpkrPlus Or DevType = DeviceEnums.DeviceTypes.DevSpkrPlusIC Then
                 AddVolOffsets = True
                 AddNtpOverride = True
                 DevFeats.FlashStyle = DeviceEnums.FlashStyles.Audio
@@ -433,7 +433,7 @@ Partial Public Class DeviceInfo
               End If
             End If
 
-          Case DeviceEnums.DeviceTypes.University
+          Case DeviceEnums.DeviceTypes.DevTieLine
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -451,7 +451,7 @@ Partial Public Class DeviceInfo
             tmpClist.Add(1)
             DevFeats.ChannelsWithAutoDest = tmpClist
 
-          Case DeviceEnums.DeviceTypes.Uman_SR
+          Case DeviceEnums.DeviceTypes.DevIOUnit
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.AltBinDir = ALT_BIN_DIR
@@ -496,7 +496,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SNMP_Main, 1)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.VPH_Main, 1)
 
-          Case DeviceEnums.DeviceTypes.DDWin
+          Case DeviceEnums.DeviceTypes.DevFeatureServer
             'just the webapp / emulator...no files here
             TypeKnown = True
             DevFeats.AllowWebConfig = True
@@ -511,7 +511,7 @@ Partial Public Class DeviceInfo
             DevFeats.PasswdMsg.SetAllVersion()
             DevFeats.ResetMsgAllowed.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.Paging
+          Case DeviceEnums.DeviceTypes.DevPagingServer
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -551,7 +551,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_Volumes)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_FollowDTMF)
 
-          Case DeviceEnums.DeviceTypes.VCS_H, DeviceEnums.DeviceTypes.VCS_XS, DeviceEnums.DeviceTypes.VCS_M, DeviceEnums.DeviceTypes.VCS_H10, DeviceEnums.DeviceTypes.VCS_S
+          Case DeviceEnums.DeviceTypes.DevAppServer, DeviceEnums.DeviceTypes.DevCisco, DeviceEnums.DeviceTypes.DevAppServerPro, DeviceEnums.DeviceTypes.DevClockCtrl, DeviceEnums.DeviceTypes.DevSiteManager
             TypeKnown = True
             DevFeats.AllowWebConfig = True
             DevFeats.BoxNameLen = 30
@@ -583,21 +583,21 @@ Partial Public Class DeviceInfo
             DevFeats.StoresLastUpdate.SetVersion(1, 24)
             DevFeats.UseAltSSHPort.SetVersion(3, 1)
             DevFeats.UseDebugPorts.SetVersion(3, 0)
-            ' Every member of this case gets an AllowChannelSizeMax setting: 4.9 for VCS_S, VCS_M
-            ' and VCS_H10, and explicitly none for VCS_H and VCS_XS.
-            If DevType = DeviceEnums.DeviceTypes.VCS_S OrElse DevType = DeviceEnums.DeviceTypes.VCS_M Then
+            ' Every member of this case gets an AllowChannelSizeMax setting: 4.9 for DevSiteManager, DevAppServerPro
+            ' and DevClockCtrl, and explicitly none for DevAppServer and DevCisco.
+            If DevType = DeviceEnums.DeviceTypes.DevSiteManager OrElse DevType = DeviceEnums.DeviceTypes.DevAppServerPro Then
               DevFeats.AllowChannelSizeMax.SetVersion(4, 9)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_LockdownList)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_ExtSuperList)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_IGMPKeepAlive)
-            ElseIf DevType = DeviceEnums.DeviceTypes.VCS_H10 Then
+            ElseIf DevType = DeviceEnums.DeviceTypes.DevClockCtrl Then
               DevFeats.AllowChannelSizeMax.SetVersion(4, 9)
-            ElseIf DevType = DeviceEnums.DeviceTypes.VCS_H OrElse DevType = DeviceEnums.DeviceTypes.VCS_XS Then
+            ElseIf DevType = DeviceEnums.DeviceTypes.DevAppServer OrElse DevType = DeviceEnums.DeviceTypes.DevCisco Then
               DevFeats.IgnoresFeatFile = True
               DevFeats.AllowChannelSizeMax.SetNoVersion()
             End If
 
-          Case DeviceEnums.DeviceTypes.UTM, DeviceEnums.DeviceTypes.HelmMaster
+          Case DeviceEnums.DeviceTypes.DevDistrict, DeviceEnums.DeviceTypes.DevPhoneServer
             TypeKnown = True
             DevFeats.AllowWebConfig = True
             DevFeats.BoxNameLen = 30
@@ -624,16 +624,16 @@ Partial Public Class DeviceInfo
             DevFeats.StoresLastUpdate.SetVersion(1, 24)
             DevFeats.UseAltSSHPort.SetVersion(3, 1)
             DevFeats.UseDebugPorts.SetVersion(3, 0)
-            If DevType = DeviceEnums.DeviceTypes.UTM Then
+            If DevType = DeviceEnums.DeviceTypes.DevDistrict Then
               DevFeats.HideSample = True
               DevFeats.IgnoresFeatFile = True
               DevFeats.AllowChannelSizeMax.SetNoVersion()
-            ElseIf DevType = DeviceEnums.DeviceTypes.HelmMaster Then
+            ElseIf DevType = DeviceEnums.DeviceTypes.DevPhoneServer Then
               DevFeats.AllowChannelSizeMax.SetNoVersion()
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_IGMPKeepAlive)
             End If
 
-          Case DeviceEnums.DeviceTypes.VRC
+          Case DeviceEnums.DeviceTypes.DevSoftPage
             TypeKnown = True
             DevFeats.ExcludeFromCache = True
             DevFeats.FixedNetwork = True
@@ -654,7 +654,7 @@ Partial Public Class DeviceInfo
             DevFeats.PasswdMsg.SetAllVersion()
             DevFeats.ResetMsgAllowed.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.Extender
+          Case DeviceEnums.DeviceTypes.DevGeneric
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.ExcludeFromCache = True
@@ -664,7 +664,7 @@ Partial Public Class DeviceInfo
             DevFeats.ShellEnabled = True
             DevFeats.TimeLevel = DeviceEnums.TimeLevels.None
 
-          Case DeviceEnums.DeviceTypes.ValGateway
+          Case DeviceEnums.DeviceTypes.DevNortelStn
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -675,7 +675,7 @@ Partial Public Class DeviceInfo
             DevFeats.ShellEnabled = True
             DevFeats.ResetMsgAllowed.SetVersion(2, 17)
 
-          Case DeviceEnums.DeviceTypes.ValGateNet
+          Case DeviceEnums.DeviceTypes.DevNortelTrunk
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -687,7 +687,7 @@ Partial Public Class DeviceInfo
             DevFeats.ShellEnabled = True
             DevFeats.ResetMsgAllowed.SetVersion(2, 17)
 
-          Case DeviceEnums.DeviceTypes.ValBrigadeFD, DeviceEnums.DeviceTypes.ValBrigadeSIP
+          Case DeviceEnums.DeviceTypes.DevDigitalClock, DeviceEnums.DeviceTypes.DevAnalogClock
             TypeKnown = True
             AddNtpOverride = True
             DevFeats.AllowProgramFirmware = True
@@ -702,11 +702,11 @@ Partial Public Class DeviceInfo
             DevFeats.ResetMsgAllowed.SetVersion(2, 17)
             DevFeats.UseDebugPorts.SetVersion(2, 21)
             DevFeats.VersionInfo.SetVersion(3, 0)
-            If DevType = DeviceEnums.DeviceTypes.ValBrigadeFD Then
+            If DevType = DeviceEnums.DeviceTypes.DevDigitalClock Then
               DevFeats.Fmt24Hour.SetAllVersion()
             End If
 
-          Case DeviceEnums.DeviceTypes.BrigadeMaster, DeviceEnums.DeviceTypes.QuadMaster
+          Case DeviceEnums.DeviceTypes.DevVCSHybrid, DeviceEnums.DeviceTypes.DevVCSExpand
             TypeKnown = True
             DevFeats.AllowFullSyslog = True
             DevFeats.AllowProgramFirmware = True
@@ -745,7 +745,7 @@ Partial Public Class DeviceInfo
               Ok = False
             End If
 
-          Case DeviceEnums.DeviceTypes.Uplink
+          Case DeviceEnums.DeviceTypes.DevTBGateway
             TypeKnown = True
             DevFeats.AllowChannelAutoDestMatch = True
             DevFeats.AllowProgramFirmware = True
@@ -801,7 +801,7 @@ Partial Public Class DeviceInfo
               DevFeats.InputPushToPage.SetAllVersion()
             End If
 
-          Case DeviceEnums.DeviceTypes.LSS10, DeviceEnums.DeviceTypes.LSS40, DeviceEnums.DeviceTypes.LSSDAC5
+          Case DeviceEnums.DeviceTypes.DevVEM, DeviceEnums.DeviceTypes.DevRGM, DeviceEnums.DeviceTypes.DevAEM
             TypeKnown = True
             DevFeats.DeviceVisible = False
             DevFeats.ExcludeFromCache = True
@@ -813,7 +813,7 @@ Partial Public Class DeviceInfo
             DevFeats.LSSDevice = True
             DevFeats.ShellEnabled = True
 
-          Case DeviceEnums.DeviceTypes.UTMNew
+          Case DeviceEnums.DeviceTypes.DevRouter
             'new-style UTMs
             TypeKnown = True
             AddNtpOverride = True
@@ -833,7 +833,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.UTM_Main, 1)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.UTM_LoopBlocking)
 
-          Case DeviceEnums.DeviceTypes.TGF
+          Case DeviceEnums.DeviceTypes.DevELaunch
             TypeKnown = True
             DevFeats.AllowWebConfig = True
             DevFeats.BoxNameLen = 30
@@ -856,7 +856,7 @@ Partial Public Class DeviceInfo
             DevFeats.UseAltSSHPort.SetVersion(0, 2)
             DevFeats.UseDebugPorts.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.SignID, DeviceEnums.DeviceTypes.VCS_R
+          Case DeviceEnums.DeviceTypes.DevSign, DeviceEnums.DeviceTypes.DevSignIC
             TypeKnown = True
             AddNtpOverride = True
             AddClockColor = True
@@ -876,7 +876,7 @@ Partial Public Class DeviceInfo
             DevFeats.ScopeDefs.SetVersion(3, 20)
             DevFeats.UseDebugPorts.SetAllVersion()
             DevFeats.VersionInfo.SetAllVersion()
-            If DevType = DeviceEnums.DeviceTypes.VCS_R Then
+            If DevType = DeviceEnums.DeviceTypes.DevSignIC Then
               DevFeats.IC_Main.SetAllVersion()
               DevFeats.WebStatus.SetVersion(3, 17)
             Else
@@ -1011,7 +1011,7 @@ Partial Public Class DeviceInfo
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Sign_Language, sTmp2)
             End If
 
-          Case DeviceEnums.DeviceTypes.VCS_4600
+          Case DeviceEnums.DeviceTypes.DevMailServer
             TypeKnown = True
             DevFeats.HideSample = True
             DevFeats.AllowWebConfig = True
@@ -1034,7 +1034,7 @@ Partial Public Class DeviceInfo
             DevFeats.UseAltSSHPort.SetAllVersion()
             DevFeats.UseDebugPorts.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.VcsPi
+          Case DeviceEnums.DeviceTypes.DevCCServer
             TypeKnown = True
             DevFeats.AllowWebConfig = True
             DevFeats.BoxNameLen = 30
@@ -1056,7 +1056,7 @@ Partial Public Class DeviceInfo
             DevFeats.UseAltSSHPort.SetAllVersion()
             DevFeats.UseDebugPorts.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.SipRelaySrvr
+          Case DeviceEnums.DeviceTypes.DevVCSAdmin
             TypeKnown = True
             DevFeats.AllowFullSyslog = True
             DevFeats.AllowProgramFirmware = True
@@ -1085,7 +1085,7 @@ Partial Public Class DeviceInfo
             DevFeats.ResetMsgAllowed.SetAllVersion()
             DevFeats.UseDebugPorts.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.Talkaround
+          Case DeviceEnums.DeviceTypes.DevSerialGW
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -1101,7 +1101,7 @@ Partial Public Class DeviceInfo
             DevFeats.UseDebugPorts.SetAllVersion()
             DevFeats.VersionInfo.SetAllVersion()
 
-          Case DeviceEnums.DeviceTypes.Crash
+          Case DeviceEnums.DeviceTypes.DevStrobe
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -1131,7 +1131,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_NightRingStandard)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_StrobePriority)
 
-          Case DeviceEnums.DeviceTypes.Duo
+          Case DeviceEnums.DeviceTypes.DevStnPgCtl
             TypeKnown = True
             AddNtpOverride = True
             DevFeats.AllowProgramFirmware = True
@@ -1196,7 +1196,7 @@ Partial Public Class DeviceInfo
             sTmp = String.Format("{0},{1}", -12, 12)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_NightRingOffset, sTmp, True)
 
-          Case DeviceEnums.DeviceTypes.TerraSwitch
+          Case DeviceEnums.DeviceTypes.DevVAlert
             DevFeats.DeviceVisible = False
             TypeKnown = True
             DevFeats.AllowWebConfig = True
@@ -1533,8 +1533,8 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.VolOffset_PreAnn, sTmp, True)
           End If
 
-          ' This runs for every type with IC_Main possible (Polycom, Polycom_sln, DoorSln,
-          ' DoorMaster2, VCS_R and 40). It adds the IC_Manual key to KnownSet whether or not the
+          ' This runs for every type with IC_Main possible (DevPageIC, DevOWSpkrPlusIC, DevSpkrPlusIC,
+          ' DevEmergTowerIC, DevSignIC and 40). It adds the IC_Manual key to KnownSet whether or not the
           ' case gave IC_Manual a version.
           If DevFeats.IC_Main.FeaturePossible Then
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_Main, 1)
@@ -1542,7 +1542,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_TimeCtrl)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_RtpTimeout)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_DNSSrv)
-            ' Both a SIPSettings version and a non-zero SIPLevel are needed. VCS_R sets neither,
+            ' Both a SIPSettings version and a non-zero SIPLevel are needed. DevSignIC sets neither,
             ' so it never gets IC_SIPSupport.
             If DevFeats.SIPSettings.FeaturePossible And CInt(DevFeats.SIPLevel) <> 0 Then
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_SIPSupport)
@@ -1571,7 +1571,7 @@ Partial Public Class DeviceInfo
           ' would therefore end in the Catch with a False result, and m_Info would keep only the
           ' types added before that point.
           m_Info.Add(DevType, DevFeats)
-          ' m_VolumeExclude collects only known types. Here, types 1, 2 and 50 and Uman_SR set
+          ' m_VolumeExclude collects only known types. Here, types 1, 2 and 50 and DevIOUnit set
           ' ExcludeFromGlobalVolumes.
           If DevFeats.ExcludeFromGlobalVolumes Then
             m_VolumeExclude.Add(DevType)

@@ -7,8 +7,8 @@ Partial Public Class DeviceInfo
 	''' <summary>Check for function that allows ignore boot must be in manual mode</summary>
 	''' <param name="InputFunction">Input function</param>
 	Public Shared Function InputFuncAllowsIgnoreBoot(ByVal InputFunction As Integer) As Boolean
-		' Returns True for every input function except NotInstalled, NoSupervise, NoTicket and
-		' DoorContacts, so an integer the enumeration does not define also passes.
+		' Returns True for every input function except NotActive, VolumeUp, VolumeDown and
+		' GroupSelect, so an integer the enumeration does not define also passes.
 		' InputFuncAllowsValidityDelay uses the same exclusion list, so change both together if
 		' they should stay alike.
 		Dim RetVal As Boolean
@@ -16,10 +16,10 @@ Partial Public Class DeviceInfo
 		Try
 			RetVal = False
 
-			If (InputFunction <> DeviceEnums.InputFuncTypes.NotInstalled And
-				InputFunction <> DeviceEnums.InputFuncTypes.NoSupervise And
-				InputFunction <> DeviceEnums.InputFuncTypes.NoTicket And
-				InputFunction <> DeviceEnums.InputFuncTypes.DoorContacts) Then
+			If (InputFunction <> DeviceEnums.InputFuncsStnd.NotActive And
+				InputFunction <> DeviceEnums.InputFuncsStnd.VolumeUp And
+				InputFunction <> DeviceEnums.InputFuncsStnd.VolumeDown And
+				InputFunction <> DeviceEnums.InputFuncsStnd.GroupSelect) Then
 				RetVal = True
 			End If
 			Return RetVal
@@ -38,14 +38,14 @@ Partial Public Class DeviceInfo
 		Try
 			RetVal = False
 
-			' Both parts must hold: the style is anything other than InputItems, and the function
-			' is one of the four pager or text functions. A function value outside those four
+			' Both parts must hold: the style is anything other than FixedInputs, and the function
+			' is one of the four call or page functions. A function value outside those four
 			' always gives False, whatever the style.
-			If (ConfigStyle <> DeviceEnums.InputConfigStyles.InputItems AndAlso
-				(InputFunction = DeviceEnums.InputFuncTypes.ActivatePager Or
-				InputFunction = DeviceEnums.InputFuncTypes.DeactivatePager Or
-				InputFunction = DeviceEnums.InputFuncTypes.SendText Or
-				InputFunction = DeviceEnums.InputFuncTypes.PagerSpecialTone)) Then
+			If (ConfigStyle <> DeviceEnums.InputConfigStyles.FixedInputs AndAlso
+				(InputFunction = DeviceEnums.InputFuncsStnd.CallSwitch Or
+				InputFunction = DeviceEnums.InputFuncsStnd.CallSwitchEmerg Or
+				InputFunction = DeviceEnums.InputFuncsStnd.CallSwitch904 Or
+				InputFunction = DeviceEnums.InputFuncsStnd.PushToPage)) Then
 
 				RetVal = True
 			End If
@@ -64,11 +64,11 @@ Partial Public Class DeviceInfo
 		Try
 			RetVal = False
 
-			' Only the three relay functions qualify; every other value, defined or not, returns
+			' Only the three strobe functions qualify; every other value, defined or not, returns
 			' False.
-			If (InputFunction = DeviceEnums.InputFuncTypes.RelayClosure Or
-				InputFunction = DeviceEnums.InputFuncTypes.RelayToggle Or
-				InputFunction = DeviceEnums.InputFuncTypes.MomentaryRelayClosure) Then
+			If (InputFunction = DeviceEnums.InputFuncsStnd.PushToStrobe Or
+				InputFunction = DeviceEnums.InputFuncsStnd.ToggleStrobe Or
+				InputFunction = DeviceEnums.InputFuncsStnd.StrobeTimer) Then
 				RetVal = True
 			End If
 
@@ -87,9 +87,9 @@ Partial Public Class DeviceInfo
 		Try
 			RetVal = False
 
-			' This is a deny-list check. Any value other than NotInstalled allows supervision,
+			' This is a deny-list check. Any value other than NotActive allows supervision,
 			' including integers the enumeration does not define.
-			If (InputFunction <> DeviceEnums.InputFuncTypes.NotInstalled) Then
+			If (InputFunction <> DeviceEnums.InputFuncsStnd.NotActive) Then
 				RetVal = True
 			End If
 			Return RetVal
@@ -108,10 +108,10 @@ Partial Public Class DeviceInfo
 
 			' Same exclusion list as InputFuncAllowsIgnoreBoot; all other values, defined or not,
 			' allow a validity delay.
-			If (InputFunction <> DeviceEnums.InputFuncTypes.NotInstalled And
-				InputFunction <> DeviceEnums.InputFuncTypes.NoSupervise And
-				InputFunction <> DeviceEnums.InputFuncTypes.NoTicket And
-				InputFunction <> DeviceEnums.InputFuncTypes.DoorContacts) Then
+			If (InputFunction <> DeviceEnums.InputFuncsStnd.NotActive And
+				InputFunction <> DeviceEnums.InputFuncsStnd.VolumeUp And
+				InputFunction <> DeviceEnums.InputFuncsStnd.VolumeDown And
+				InputFunction <> DeviceEnums.InputFuncsStnd.GroupSelect) Then
 				RetVal = True
 			End If
 			Return RetVal
@@ -221,11 +221,11 @@ Partial Public Class DeviceInfo
 
 		Try
 			RetVal = DevType
-			' A VIP160_Bridge reporting major version 6 or later is treated as VIP16RM. For
-			' example, major 6 converts while major 5 keeps VIP160_Bridge. Every other type is
+			' A DevTieLine reporting major version 6 or later is treated as DevTBGateway. For
+			' example, major 6 converts while major 5 keeps DevTieLine. Every other type is
 			' returned unchanged.
-			If (DevType = DeviceEnums.EndpointType.VIP160_Bridge AndAlso VersMajor >= 6) Then
-				RetVal = DeviceEnums.EndpointType.VIP16RM
+			If (DevType = DeviceEnums.DeviceTypes.DevTieLine AndAlso VersMajor >= 6) Then
+				RetVal = DeviceEnums.DeviceTypes.DevTBGateway
 			End If
 
 		Catch ex As Exception
@@ -331,15 +331,15 @@ Partial Public Class DeviceInfo
 	''' <param name="ScanState">Scan State for device (Initial state parameter is the dialog state)</param>
 	''' <returns>True Allows function</returns>
 	Public Shared Function StateAllowsAssignIP(ByVal ScanState As Integer) As Boolean
-		' This is an allow-list check: only VerifyMatch, RecoveredApp and RecoveryNeeded permit
+		' This is an allow-list check: only StateScanFound, StateVersOK and StateNeedsFirmware permit
 		' assigning an IP. Because the parameter is an Integer, values outside ScanStates return
 		' False.
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveredApp Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveryNeeded) Then
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateVersOK Or
+				ScanState = DeviceEnums.ScanStates.StateNeedsFirmware) Then
 
 				RetVal = True
 			Else
@@ -355,14 +355,14 @@ Partial Public Class DeviceInfo
 	''' <param name="ScanState">Scan State for device (Initial state parameter is the dialog state)</param>
 	''' <returns>True Allows function</returns>
 	Public Shared Function StateAllowsBoxListRec(ByVal ScanState As Integer) As Boolean
-		' Unlike most checks here, this is a deny list. NotScanned, BoxListReordered and
-		' VerifyMatch block it, and every other integer, including undefined states, allows it.
+		' Unlike most checks here, this is a deny list. StateUnknown, StateRescan and
+		' StateScanFound block it, and every other integer, including undefined states, allows it.
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_NotScanned Or
-				ScanState = DeviceEnums.ScanStates.State_BoxListReordered Or
-				ScanState = DeviceEnums.ScanStates.State_VerifyMatch) Then
+			If (ScanState = DeviceEnums.ScanStates.StateUnknown Or
+				ScanState = DeviceEnums.ScanStates.StateRescan Or
+				ScanState = DeviceEnums.ScanStates.StateScanFound) Then
 
 				RetVal = False
 			Else
@@ -378,12 +378,12 @@ Partial Public Class DeviceInfo
 	''' <param name="ScanState">Scan State for device (Initial state parameter is the dialog state)</param>
 	''' <returns>True Allows function</returns>
 	Public Shared Function StateAllowsCertManage(ByVal ScanState As Integer) As Boolean
-		' Only ScanComplete allows certificate management. Channel paging, serial detection, time,
+		' Only StateLoaded allows certificate management. Channel paging, serial detection, time,
 		' time zone, update and volume checks use the same single-state rule.
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -398,17 +398,17 @@ Partial Public Class DeviceInfo
 	''' <param name="ScanState">Scan State for device (Initial state parameter is the dialog state)</param>
 	''' <returns>True Allows function</returns>
 	Public Shared Function StateAllowsChangePasswd(ByVal ScanState As Integer) As Boolean
-		' PasswordRequired appears in no other allow list in this region, so a device waiting for
+		' StateBadPasswd appears in no other allow list in this region, so a device waiting for
 		' a password can still have its password changed.
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_UploadFiles Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete Or
-				ScanState = DeviceEnums.ScanStates.State_PasswordRequired) Then
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateGotFiles Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded Or
+				ScanState = DeviceEnums.ScanStates.StateBadPasswd) Then
 
 				RetVal = True
 			Else
@@ -427,7 +427,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -445,12 +445,12 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' The states match the firmware check minus UploadFiles.
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveredApp Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			' The states match the firmware check minus StateGotFiles.
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateVersOK Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 
 				RetVal = True
 			Else
@@ -469,7 +469,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -487,14 +487,14 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' These six states match StateAllowsCommandShell; StateAllowsReset adds RecoveryNeeded
+			' These six states match StateAllowsCommandShell; StateAllowsReset adds StateNeedsFirmware
 			' to the same set.
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_UploadFiles Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveredApp) Then
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateGotFiles Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded Or
+				ScanState = DeviceEnums.ScanStates.StateVersOK) Then
 
 				RetVal = True
 			Else
@@ -513,7 +513,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_RecoveredApp) Then
+			If (ScanState = DeviceEnums.ScanStates.StateVersOK) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -534,17 +534,17 @@ Partial Public Class DeviceInfo
 		Try
 			RetVal = False
 
-			' NotScanned and BoxListReordered always allow recovery, and ScanComplete and Unable
+			' StateUnknown and StateRescan always allow recovery, and StateLoaded and StateIPConflict
 			' never do, whatever WasRecovered says. Every other state, including undefined values,
 			' follows WasRecovered.
 			Select Case ScanState
-				Case DeviceEnums.ScanStates.State_NotScanned
+				Case DeviceEnums.ScanStates.StateUnknown
 					RetVal = True
-				Case DeviceEnums.ScanStates.State_BoxListReordered
+				Case DeviceEnums.ScanStates.StateRescan
 					RetVal = True
-				Case DeviceEnums.ScanStates.State_ScanComplete
+				Case DeviceEnums.ScanStates.StateLoaded
 					RetVal = False
-				Case DeviceEnums.ScanStates.State_Unable
+				Case DeviceEnums.ScanStates.StateIPConflict
 					RetVal = False
 				Case Else
 					RetVal = WasRecovered
@@ -562,11 +562,11 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' Unlike reset, VerifyMatch and ScanComplete do not allow replacement.
-			If (ScanState = DeviceEnums.ScanStates.State_RecoveredApp Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveryNeeded Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run) Then
+			' Unlike reset, StateScanFound and StateLoaded do not allow replacement.
+			If (ScanState = DeviceEnums.ScanStates.StateVersOK Or
+				ScanState = DeviceEnums.ScanStates.StateNeedsFirmware Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld) Then
 
 				RetVal = True
 			Else
@@ -585,13 +585,13 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_UploadFiles Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveredApp Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveryNeeded) Then
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateGotFiles Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded Or
+				ScanState = DeviceEnums.ScanStates.StateVersOK Or
+				ScanState = DeviceEnums.ScanStates.StateNeedsFirmware) Then
 
 				RetVal = True
 			Else
@@ -610,10 +610,10 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' This is a deny list: only BoxListReordered and RecoveryNeeded block a selective
+			' This is a deny list: only StateRescan and StateNeedsFirmware block a selective
 			' scan, and undefined values are allowed.
-			If (ScanState = DeviceEnums.ScanStates.State_BoxListReordered Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveryNeeded) Then
+			If (ScanState = DeviceEnums.ScanStates.StateRescan Or
+				ScanState = DeviceEnums.ScanStates.StateNeedsFirmware) Then
 				RetVal = False
 			Else
 				RetVal = True
@@ -631,12 +631,12 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_VerifyMatch Or
-				ScanState = DeviceEnums.ScanStates.State_UploadFiles Or
-				ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete Or
-				ScanState = DeviceEnums.ScanStates.State_RecoveredApp) Then
+			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
+				ScanState = DeviceEnums.ScanStates.StateGotFiles Or
+				ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded Or
+				ScanState = DeviceEnums.ScanStates.StateVersOK) Then
 
 				RetVal = True
 			Else
@@ -655,7 +655,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -673,7 +673,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -691,7 +691,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False
@@ -709,11 +709,11 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' VerifyMatch and UploadFiles are not in this list, although both allow firmware and
+			' StateScanFound and StateGotFiles are not in this list, although both allow firmware and
 			' reset.
-			If (ScanState = DeviceEnums.ScanStates.State_Upgrade Or
-				ScanState = DeviceEnums.ScanStates.State_Run Or
-				ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateFirmOld Or
+				ScanState = DeviceEnums.ScanStates.StateToolOld Or
+				ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 
 				RetVal = True
 			Else
@@ -733,9 +733,9 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			' Only BoxListReordered blocks verification. That state is blocked by every deny-list
+			' Only StateRescan blocks verification. That state is blocked by every deny-list
 			' check here and is allowed by no allow list except recovery.
-			If (ScanState = DeviceEnums.ScanStates.State_BoxListReordered) Then
+			If (ScanState = DeviceEnums.ScanStates.StateRescan) Then
 				RetVal = False
 			Else
 				RetVal = True
@@ -753,7 +753,7 @@ Partial Public Class DeviceInfo
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.State_ScanComplete) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded) Then
 				RetVal = True
 			Else
 				RetVal = False

@@ -48,7 +48,7 @@ Namespace VCSDevice
             Dim CardType As Integer = CardList.Item(CardNum)
             ' Empty or undetected slots are skipped, as are card types not loaded for the current
             ' device type.
-            If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+            If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
               If m_Cards.ContainsKey(CardType) Then
                 If m_Cards.Item(CardType).HasGroupMems(CardPort) Then
                   blnRet = True
@@ -78,7 +78,7 @@ Namespace VCSDevice
           Dim CardPort As Integer = GetCardPort(ChannelNum)
           If (CardPort >= 0) And (CardNum >= 0) And (CardNum < CardList.Count) Then
             Dim CardType As Integer = CardList.Item(CardNum)
-            If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+            If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
               If m_Cards.ContainsKey(CardType) Then
                 If m_Cards.Item(CardType).HasInput(CardPort) Then
                   blnRet = True
@@ -108,7 +108,7 @@ Namespace VCSDevice
           Dim CardPort As Integer = GetCardPort(ChannelNum)
           If (CardPort >= 0) And (CardNum >= 0) And (CardNum < CardList.Count) Then
             Dim CardType As Integer = CardList.Item(CardNum)
-            If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+            If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
               If m_Cards.ContainsKey(CardType) Then
                 If m_Cards.Item(CardType).HasStation(CardPort) Then
                   blnRet = True
@@ -135,7 +135,7 @@ Namespace VCSDevice
         If (CardList IsNot Nothing) AndAlso (CardList.Count > 0) Then
           If (m_Cards IsNot Nothing) Then
             For Each CardType As Integer In CardList
-              If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+              If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
                 If m_Cards.ContainsKey(CardType) Then
                   If m_Cards.Item(CardType).HasGroups Then
                     blnRet = True
@@ -163,7 +163,7 @@ Namespace VCSDevice
         If (CardList IsNot Nothing) AndAlso (CardList.Count > 0) Then
           If (m_Cards IsNot Nothing) Then
             For Each CardType As Integer In CardList
-              If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+              If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
                 If m_Cards.ContainsKey(CardType) Then
                   If m_Cards.Item(CardType).NumStations > 0 Then
                     blnRet = True
@@ -191,7 +191,7 @@ Namespace VCSDevice
         If (CardList IsNot Nothing) AndAlso (CardList.Count > 0) Then
           If (m_Cards IsNot Nothing) Then
             For Each CardType As Integer In CardList
-              If (CardType <> CardTypes.NoCard) And (CardType <> CardTypes.NoCardFound) Then
+              If (CardType <> CardTypes.None) And (CardType <> CardTypes.Unknown) Then
                 If m_Cards.ContainsKey(CardType) Then
                   If (m_Cards.Item(CardType).IsTalkback) AndAlso (m_Cards.Item(CardType).NumTalkback > 0) Then
                     blnRet = True
