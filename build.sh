@@ -19,10 +19,11 @@ REQUIRED=(
   tests/SyslogViewer.Tests/SyslogViewer.Tests.vbproj
   011_VoipDeviceInfo/src/VoipDeviceInfo.vbproj
   tests/VoipDeviceInfo.Tests/VoipDeviceInfo.Tests.vbproj
+  006_CAPDebugger/src/CAPDebugger.vbproj
+  tests/CAPDebugger.Tests/CAPDebugger.Tests.vbproj
 )
 PENDING=(
   010_VoipDataAccess/src/VoipDataAccess.vbproj
-  006_CAPDebugger/src/CAPDebugger.vbproj
   003_VoipDataConverter/src/VoipDataConverter.vbproj
   009_VIP102BTool/src/VIP102BTool.vbproj
 )

@@ -282,6 +282,14 @@ Partial Friend Class frmMain
         End Try
     End Sub
 
+    Private Sub dgDevice_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles dgDevice.CellFormatting
+        ' Image cells that take only images (Mono's ignore ValuesAreIcons) get the icon as a bitmap.
+        If TypeOf e.Value Is Icon AndAlso e.DesiredType Is GetType(Image) Then
+            e.Value = DirectCast(e.Value, Icon).ToBitmap
+            e.FormattingApplied = True
+        End If
+    End Sub
+
     Private Sub dgLog_LostFocus(sender As Object, e As EventArgs) Handles dgLog.LostFocus
         Try
             ' Clearing the current cell when the grid loses focus keeps no row highlighted.
@@ -1101,9 +1109,9 @@ Partial Friend Class frmMain
 
                         '----- Set the row color based on the severity -----
                         Select Case SyslogMsg.Severity
-                            Case Syslog.SyslogSeverityTypes.Err
+                            Case Syslog.SEVERITY_TYPES.[Error]
                                 GridRow.DefaultCellStyle = m_ErrorStyle
-                            Case Syslog.SyslogSeverityTypes.Warning
+                            Case Syslog.SEVERITY_TYPES.Warning
                                 GridRow.DefaultCellStyle = m_WarningStyle
                         End Select
 

@@ -153,8 +153,8 @@ Class clsBoxMessage
         Dim RetVal As Boolean
         Try
             RetVal = False
-            ' eNotSet is rejected and returns False without storing anything.
-            If Not (ParamType = VIP_MSG_PARAMS.eNotSet) Then
+            ' Undefined is rejected and returns False without storing anything.
+            If Not (ParamType = VIP_MSG_PARAMS.Undefined) Then
                 ' An existing value is overwritten, so the last write for a type wins.
                 If m_Parameters.ContainsKey(ParamType) Then
                     m_Parameters.Item(ParamType) = ParamVal
