@@ -21,6 +21,7 @@ REQUIRED=(
   tests/VoipDeviceInfo.Tests/VoipDeviceInfo.Tests.vbproj
   006_CAPDebugger/src/CAPDebugger.vbproj
   tests/CAPDebugger.Tests/CAPDebugger.Tests.vbproj
+  stubs/EnterpriseDT.Net.Ftp/EnterpriseDT.Net.Ftp.vbproj
 )
 PENDING=(
   010_VoipDataAccess/src/VoipDataAccess.vbproj
