@@ -22,6 +22,8 @@ REQUIRED=(
   006_CAPDebugger/src/CAPDebugger.vbproj
   tests/CAPDebugger.Tests/CAPDebugger.Tests.vbproj
   stubs/EnterpriseDT.Net.Ftp/EnterpriseDT.Net.Ftp.vbproj
+  012_VoipShell/src/VoipShell.vbproj
+  tests/VoipShell.Tests/VoipShell.Tests.vbproj
 )
 PENDING=(
   010_VoipDataAccess/src/VoipDataAccess.vbproj
