@@ -41,7 +41,7 @@ Friend Class FtpTransfer
         Close()
         Try
             Dim Port As Integer = If(Settings.Port > 0, Settings.Port, FTP_PORT)
-            m_Client = New FtpClient(Settings.IPAddr, Port, Settings.UserName, Settings.Password)
+            m_Client = New FtpClient(Settings.IPAddr, Settings.UserName, Settings.Password, Port)
             m_Client.Config.ConnectTimeout = Settings.ConnectTimeout
             m_Client.Config.DataConnectionConnectTimeout = Settings.ConnectTimeout
             SetTimeout(Settings.CommandTimeout)
