@@ -24,9 +24,11 @@ REQUIRED=(
   stubs/EnterpriseDT.Net.Ftp/EnterpriseDT.Net.Ftp.vbproj
   012_VoipShell/src/VoipShell.vbproj
   tests/VoipShell.Tests/VoipShell.Tests.vbproj
+  010_VoipDataAccess/src/VoipDataAccess.vbproj
+  tests/VoipDataAccess.Tests/VoipDataAccess.Tests.vbproj
+  tests/DefaultDatabase.Tests/DefaultDatabase.Tests.vbproj
 )
 PENDING=(
-  010_VoipDataAccess/src/VoipDataAccess.vbproj
   003_VoipDataConverter/src/VoipDataConverter.vbproj
   009_VIP102BTool/src/VIP102BTool.vbproj
 )
@@ -59,7 +61,7 @@ for p in "${REQUIRED[@]}"; do
     dlls+=("$(dirname "$p")/bin/Debug/$name.dll");;
   esac
 done
-mono "$runner" "${dlls[@]}" -noappdomain -parallel none 2>&1 | tee /tmp/tests.$$.log
+mono "$runner" "${dlls[@]}" -noappdomain -noshadow -parallel none 2>&1 | tee /tmp/tests.$$.log
 rc=${PIPESTATUS[0]}
 python3 - /tmp/tests.$$.log <<'PY'
 import re, sys

@@ -223,7 +223,7 @@ Partial Public Class BaseAccess
             Dim dbBox As dbBox
             IsGood = True
 
-            ChangeFeatTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.SecurityFeatures)
+            ChangeFeatTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Security)
 
             ' AllFeats is read once, before any insert, and looked up by MacNum below.
             If Not Features_GetMultiSet(AllFeats, ChangeFeatTypes, Nothing, False) Then
@@ -232,7 +232,7 @@ Partial Public Class BaseAccess
 
             bc = New BoxConditions
             bc.UseScanState = True
-            bc.ScanState = ScanStates.ScanComplete
+            bc.ScanState = ScanStates.StateLoaded
 
             If Not Boxes_GetAll(dbBoxes, bc) Then
                 Return False
@@ -263,7 +263,7 @@ Partial Public Class BaseAccess
 
                             ' Firmware defaults apply only to a blank or Gen2 platform tag. The
                             ' MAC lists below can still turn on either flag for any platform.
-                            If String.IsNullOrWhiteSpace(PlatformTag) OrElse DeviceInfo.IsGen2Platform(PlatformTag) Then
+                            If String.IsNullOrWhiteSpace(PlatformTag) OrElse DeviceInfo.IsNextGenPlatform(PlatformTag) Then
                                 ListsUnavailable = DEVINFO(DevType).SecureDest_Legacy.HasFeature(DevVer)
                                 SetSource = DEVINFO(DevType).SecureSource_Legacy.HasFeature(DevVer)
                             End If
@@ -303,10 +303,10 @@ Partial Public Class BaseAccess
                                             FeatData = LanSecurityModes.PacketOnly
 
                                         Case 2
-                                            If SetSource Then FeatType = FeatureTypes.LanSecurityChannelKeySource
+                                            If SetSource Then FeatType = FeatureTypes.Secure_Source
 
                                         Case 3
-                                            If ListsUnavailable Then FeatType = FeatureTypes.LanSecurityChannelKeyDest
+                                            If ListsUnavailable Then FeatType = FeatureTypes.Secure_Dest
                                     End Select
 
                                     If FeatType <> 0 Then
@@ -705,7 +705,7 @@ Partial Public Class BaseAccess
             If String.IsNullOrWhiteSpace(DevCondText) Then Return False
 
             'Get all of the flashers set to use groups
-            sCmd = "SELECT COUNT(*) FROM BOXES AS B WHERE (B.Flashers > 0) AND (B.ScanState=" & ScanStates.ScanComplete & ") AND " & DevCondText
+            sCmd = "SELECT COUNT(*) FROM BOXES AS B WHERE (B.Flashers > 0) AND (B.ScanState=" & ScanStates.StateLoaded & ") AND " & DevCondText
 
             ' With ActiveOnly, a box counts only if at least one of its FLASHERS rows has
             ' UseGroups set. Otherwise any fully scanned box with flashers counts.

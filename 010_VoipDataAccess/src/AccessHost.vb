@@ -1096,6 +1096,8 @@ Public Class AccessHost : Implements IDisposable
                     Case JournalModes.Memory
                         'faster, no log file but not recoverable
                         strMode = "MEMORY"
+                    Case JournalModes.Wal
+                        strMode = "WAL"
                 End Select
                 ' NotSet has no mapping, so nothing is sent and False is returned.
                 If (strMode.Length > 0) Then

@@ -35,9 +35,9 @@ Partial Public Class BaseAccess
             ' Inputs and relays take their dial code from channel 0 of the same box, so a channel
             ' sync must resync them too. This extends the caller's set itself, since a HashSet
             ' passed ByVal is still the same object.
-            If SyncItems.Contains(CodeListItemTypes.VoipChannels) Then 'also check related items
-                SyncItems.Add(CodeListItemTypes.VoipInputs) 'voip inputs and relays
-                SyncItems.Add(CodeListItemTypes.VoipRelays)
+            If SyncItems.Contains(CodeListItemTypes.Channel) Then 'also check related items
+                SyncItems.Add(CodeListItemTypes.Input848) 'voip inputs and relays
+                SyncItems.Add(CodeListItemTypes.Relay848)
             End If
             ' Relay timer rows take their dial code from the AzanConfig item with index 0, so they
             ' are resynced with it.
@@ -47,7 +47,7 @@ Partial Public Class BaseAccess
             'check if a new item needs to be added
             Dim sc As New BoxConditions  'must have dialcodes downloaded
             sc.UseScanState = True
-            sc.ScanState = ScanStateTypes.SingleDownloadComplete
+            sc.ScanState = ScanStates.StateLoaded
             sc.DevCondition = DevConditionTypes.DialCodesSet
             Dim Boxes As List(Of dbBox) = Nothing
             If Not Boxes_GetAll(Boxes, sc) Then
@@ -99,11 +99,11 @@ Partial Public Class BaseAccess
                                 If SyncItems.Count = 0 Or SyncItems.Contains(ItemType) Then
                                     'determine applicable item types based on caller input
                                     Select Case ItemType
-                                        Case CodeListItemTypes.VoipChannels
+                                        Case CodeListItemTypes.Channel
                                             Success = True
                                         Case CodeListItemTypes.AzanModes
                                             Success = True
-                                        Case CodeListItemTypes.VoipInputs, CodeListItemTypes.VoipRelays
+                                        Case CodeListItemTypes.Input848, CodeListItemTypes.Relay848
                                             Success = Use848
                                         Case CodeListItemTypes.AzanConfig
                                             Success = AllowFeature
@@ -157,7 +157,7 @@ Partial Public Class BaseAccess
     ''' Adds, corrects and removes CODELIST rows of one item type from its source table. Returns
     ''' False for an unsupported type, a missing DevTypes map or any exception.
     ''' </summary>
-    Private Function CodeList_SynchFoundItems(ByVal SingleMac As String, ByVal ItemType As CodeListItemTypes, ByVal DevTypes As Generic.Dictionary(Of Integer, dbDevType), ByVal AvailBoxes As List(Of String), ByRef UpdateBoxes As List(Of String), ByRef ListChanged As Boolean) As Boolean
+    Private Function CodeList_SynchFoundItems(ByVal SingleMac As String, ByVal ItemType As CodeListItemTypes, ByVal DevTypes As Dictionary(Of Integer, dbDevType), ByVal AvailBoxes As List(Of String), ByRef UpdateBoxes As List(Of String), ByRef ListChanged As Boolean) As Boolean
         '================================================================================
         'determines if rebuilding the code list is necessary
         '================================================================================
@@ -188,19 +188,19 @@ Partial Public Class BaseAccess
 
             'always check for missing items to prevent anything from being erased
             Select Case ItemType
-                Case CodeListItemTypes.VoipChannels  'voip channels
+                Case CodeListItemTypes.Channel  'voip channels
                     sCmd = "SELECT A.MacNum, A.Channel AS ItemIndex, A.dialcode, A.Description, B.DevType FROM CHANNELS AS A " & _
                            "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum "
                     If Len(SingleMac) > 0 Then sCmd &= "WHERE (A.MacNum='" & FixString(SingleMac) & "') "
                     sCmd &= "ORDER BY A.MacNum, A.Channel"
-                Case CodeListItemTypes.VoipInputs  'voip inputs on v848/v848R/v880
+                Case CodeListItemTypes.Input848  'voip inputs on v848/v848R/v880
                     sCmd = "SELECT A.MacNum, A.InputNum AS ItemIndex, C.dialcode, A.Description, B.DevType " & _
                            "FROM (INPUTS848 AS A INNER JOIN BOXES AS B ON A.MacNum=B.MacNum) " & _
                            "LEFT OUTER JOIN CHANNELS AS C ON A.MacNum=C.MacNum " & _
                            "WHERE ((C.Channel=0) OR (C.Channel IS Null)) "
                     If Len(SingleMac) > 0 Then sCmd &= "AND (A.MacNum='" & FixString(SingleMac) & "') "
                     sCmd &= "ORDER BY A.MacNum, A.InputNum"
-                Case CodeListItemTypes.VoipRelays  'voip relays on v848/v848R/v880
+                Case CodeListItemTypes.Relay848  'voip relays on v848/v848R/v880
                     sCmd = "SELECT A.MacNum, A.RelayNum AS ItemIndex, C.dialcode, A.Description, B.DevType " & _
                            "FROM (RELAYS848 AS A INNER JOIN BOXES AS B ON A.MacNum=B.MacNum) " & _
                            "LEFT OUTER JOIN CHANNELS AS C ON A.MacNum=C.MacNum " & _
@@ -435,13 +435,13 @@ Partial Public Class BaseAccess
 
             'check for missing items
             Select Case ItemType
-                Case CodeListItemTypes.VoipChannels  'voip channels
+                Case CodeListItemTypes.Channel  'voip channels
                     ListName = "CHANNELS"
                     ItemKey = "Channel"
-                Case CodeListItemTypes.VoipInputs  'voip inputs on v848/v848R/v880
+                Case CodeListItemTypes.Input848  'voip inputs on v848/v848R/v880
                     ListName = "INPUTS848"
                     ItemKey = "InputNum"
-                Case CodeListItemTypes.VoipRelays     'voip relays on v848/v848R/v880
+                Case CodeListItemTypes.Relay848     'voip relays on v848/v848R/v880
                     ListName = "RELAYS848"
                     ItemKey = "RelayNum"
                 Case CodeListItemTypes.AzanModes, CodeListItemTypes.AzanConfig
@@ -459,7 +459,7 @@ Partial Public Class BaseAccess
 
             'not scheduled, but their were items in CODELIST that are no longer available or missing
             sCmd = "SELECT A.* FROM CODELIST AS A WHERE (A.ItemType=" & ItemType & ") " & _
-                   "AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=A.ItemMac) AND (B.ScanState=" & CInt(ScanStateTypes.SingleDownloadComplete) & "))) " & _
+                   "AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=A.ItemMac) AND (B.ScanState=" & CInt(ScanStates.StateLoaded) & "))) " & _
                    "AND (NOT EXISTS (SELECT C.MacNum FROM " & ListName & " AS C " & _
                    "WHERE (C.MacNum=A.ItemMac) AND (C." & ItemKey & "=A.ItemIndex)"
             ' The query picks rows of this type whose owner box has finished its download but
@@ -557,10 +557,10 @@ Partial Public Class BaseAccess
                 If PerformCommand(sCmd) > 0 Then ListChanged = True
 
                 'update inputs/relays if item is a voip channel (zone 1 of an 848)
-                If ItemIndex = 0 And ItemType = CodeListItemTypes.VoipChannels AndAlso DEVINFO(DevType).Use848Values = True Then
+                If ItemIndex = 0 And ItemType = CodeListItemTypes.Channel AndAlso DEVINFO(DevType).Use848Values = True Then
                     sCmd = "UPDATE CODELIST SET DialCode='" & FixString(NewCode) & "' " & _
-                           "WHERE (ItemMac='" & FixString(ItemMac) & "') AND ((ItemType=" & CodeListItemTypes.VoipInputs & ") " & _
-                           "OR (ItemType=" & CodeListItemTypes.VoipRelays & "))"
+                           "WHERE (ItemMac='" & FixString(ItemMac) & "') AND ((ItemType=" & CodeListItemTypes.Input848 & ") " & _
+                           "OR (ItemType=" & CodeListItemTypes.Relay848 & "))"
                     If PerformCommand(sCmd) > 0 Then ListChanged = True
                 End If
 

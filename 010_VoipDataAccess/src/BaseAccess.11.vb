@@ -184,7 +184,7 @@ Partial Public Class BaseAccess
                ' ItemIndex and ItemType) is excluded so it does not clash with itself. With
                ' None, every exact match is kept.
                ItemType = DeviceInfo.GetCodeListItemType(CodeItem.CodeType)
-               If ItemType <> CodeListItemTypes.None Then
+               If ItemType <> CodeListItemTypes.Unknown Then
                   SQL = SQL & _
                         " AND ((A.MacNum <> '" & FixString(CodeItem.MacNum) & "') OR" & _
                         " (A.ItemIndex <> " & CodeItem.ItemIndex & ") OR" & _
@@ -201,7 +201,7 @@ Partial Public Class BaseAccess
 
                CodeType = DeviceInfo.GetCodeListCodeType(ItemType, False)
                ' Rows whose ItemType has no code type are dropped rather than reported.
-               If CodeType <> CodeTypes.None Then
+               If CodeType <> CodeTypes.UnknownCode Then
                   ConflictItem = New dbCodeItem
                   ConflictItem.DialCode = DialCode
                   ConflictItem.CodeType = CodeType

@@ -108,15 +108,15 @@ Partial Public Class BaseAccess
                Dim DialCode As String = DR("DialCode")
 
                'NOTE : If current record is code translation, skip if it matches current code translation record
-               If (CodeItem.CodeType <> CodeTypes.CodeTrans) Or
-                  (CodeItem.CodeType = CodeTypes.CodeTrans And (Not (DialCode = CodeItem.CurrentCode))) Then
+               If (CodeItem.CodeType <> CodeTypes.TranslateCode) Or
+                  (CodeItem.CodeType = CodeTypes.TranslateCode And (Not (DialCode = CodeItem.CurrentCode))) Then
 
                   ' Every match is reported as a code translation, whatever type the item being
                   ' checked has. When the item is itself a translation, its own current code is
                   ' left out, so editing it doesn't conflict with itself.
                   Dim Item As New dbCodeItem
                   Item.DialCode = DialCode
-                  Item.CodeType = CodeTypes.CodeTrans
+                  Item.CodeType = CodeTypes.TranslateCode
                   Item.CurrentCode = DialCode
                   Conflicts.Add(Item)
 
@@ -200,7 +200,7 @@ Partial Public Class BaseAccess
          'NOTE : Only need to check VOIP boxes whose Scan State is "SCANCODETRANS"
          SqlStr = "SELECT B.MacNum, (SELECT COUNT(*) FROM CODETRANS AS C WHERE C.MacNum=B.MacNum) AS NumEntries " &
                   "FROM BOXES AS B WHERE " & DevCondStr & " AND " &
-                  "(B.ScanState=" & CInt(ScanStates.SCANCODETRANS) & ") ORDER BY B.MacNum"
+                  "(B.ScanState=" & CInt(ScanStates.StateLoaded) & ") ORDER BY B.MacNum"
 
          Dim DTBOXES As DataTable = FillDataTable("BOXES", SqlStr)
          Using DTBOXES
@@ -600,7 +600,7 @@ Partial Public Class BaseAccess
                   ' If countdown settings aren't requested, or the device's SignCD_Main feature
                   ' check fails for FeatSet and this version, nothing is copied. True is returned
                   ' with RecsChanged False.
-                  If CopyItems.Contains(ItemsToCopy.CountdownSettings) AndAlso DEVINFO(DevType).SignCD_Main.HasFeature(FeatSet, VersObj) Then
+                  If CopyItems.Contains(ItemsToCopy.SignCountdown) AndAlso DEVINFO(DevType).SignCD_Main.HasFeature(FeatSet, VersObj) Then
                      ' Each field is written only when it differs, so RecsChanged reports whether
                      ' anything actually changed.
                      If DR("DownSeconds") <> Rec.DownSeconds Then

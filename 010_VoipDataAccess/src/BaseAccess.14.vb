@@ -68,32 +68,32 @@ Partial Public Class BaseAccess
                         ' #############################################################################
                         ' Get major, minor, build for devCond if it has a version
                         Select Case condType
-                            Case DE.DevConditionTypes.ChansAreFixed ' BackPlateType
+                            Case DE.DevConditionTypes.AllowNetChange ' BackPlateType
                                 ' The row is recorded when FixedNetwork is False.
                                 hasCond = Not DEVINFO(devType).FixedNetwork
-                            Case DE.DevConditionTypes.Channel_8bit_Selector ' BoxList ' ByteValue = version
+                            Case DE.DevConditionTypes.BoxList ' BoxList ' ByteValue = version
                                 version = DEVINFO(devType).BoxList.GetVersion()
-                            Case DE.DevConditionTypes.Channel_IP_Selector ' BoxListIP
+                            Case DE.DevConditionTypes.BoxListIP ' BoxListIP
                                 version = DEVINFO(devType).BoxListIP.GetVersion()
-                            Case DE.DevConditionTypes.ChanHasAutoDest ' ChannelAutoDest
+                            Case DE.DevConditionTypes.ChannelAutoDest ' ChannelAutoDest
                                 hasCond = DEVINFO(devType).HasChannelAutoDest
-                            Case DE.DevConditionTypes.ChannelInput ' ChannelAuxInput
+                            Case DE.DevConditionTypes.ChannelAuxInput ' ChannelAuxInput
                                 version = DEVINFO(devType).ChannelAuxInput.GetVersion()
-                            Case DE.DevConditionTypes.ChanHasFwdBusy ' ChannelFwdBusy
+                            Case DE.DevConditionTypes.ChannelFwdBusy ' ChannelFwdBusy
                                 hasCond = DEVINFO(devType).HasChannelFwdBusy
-                            Case DE.DevConditionTypes.ChannelFwdOnNoAnswer ' ChannelFwdNoAnswer
+                            Case DE.DevConditionTypes.ChannelFwdNoAnswer ' ChannelFwdNoAnswer
                                 version = DEVINFO(devType).ChannelFwdNoAnswer.GetVersion()
                             Case DE.DevConditionTypes.ChannelIncompleteMsg
                                 version = DEVINFO(devType).ChannelIncompleteMsg.GetVersion()
-                            Case DE.DevConditionTypes.ChannelReceiveVolume
+                            Case DE.DevConditionTypes.ChannelRecVol
                                 version = DEVINFO(devType).ChannelRecVol.GetVersion()
-                            Case DE.DevConditionTypes.ChannelTransmitVolume
+                            Case DE.DevConditionTypes.ChannelXmtVol
                                 version = DEVINFO(devType).ChannelXmtVol.GetVersion()
-                            Case DE.DevConditionTypes.ChanPreAnnounce
+                            Case DE.DevConditionTypes.ChannelPreAnnounce
                                 version = DEVINFO(devType).ChannelPreAnnounce.GetVersion()
-                            Case DE.DevConditionTypes.ChanRinbackTone
+                            Case DE.DevConditionTypes.ChannelRingbackTone
                                 version = DEVINFO(devType).ChannelRingbackTone.GetVersion()
-                            Case DE.DevConditionTypes.ChanSecondaryAutoDest
+                            Case DE.DevConditionTypes.ChannelSecAutoDest
                                 version = DEVINFO(devType).ChannelSecAutoDest.GetVersion()
                             Case DE.DevConditionTypes.ChannelVolumes
                                 version = DEVINFO(devType).ChannelVolumes.GetVersion()
@@ -101,7 +101,7 @@ Partial Public Class BaseAccess
                                 hasCond = DEVINFO(devType).HasCIDRinging
                             Case DE.DevConditionTypes.CodeList
                                 version = DEVINFO(devType).CodeList.GetVersion()
-                            Case DE.DevConditionTypes.CodeTranLongAddr
+                            Case DE.DevConditionTypes.CodeTranslation
                                 version = DEVINFO(devType).CodeTranslation.GetVersion()
                             Case DE.DevConditionTypes.ControlGroups
                                 hasCond = DEVINFO(devType).HasControlGroups
@@ -119,9 +119,9 @@ Partial Public Class BaseAccess
                                 version = DEVINFO(devType).GroupMembers.GetVersion
                             Case DE.DevConditionTypes.GroupMemList
                                 version = DEVINFO(devType).GroupMemList.GetVersion
-                            Case DE.DevConditionTypes.GrpMembersWrite
+                            Case DE.DevConditionTypes.GroupMulticast
                                 version = DEVINFO(devType).GroupMulticast.GetVersion
-                            Case DE.DevConditionTypes.ManualGroupSelector
+                            Case DE.DevConditionTypes.ServerInputs
                                 version = DEVINFO(devType).ServerInputs.GetVersion
                             Case DE.DevConditionTypes.LSSDevice
                                 hasCond = DEVINFO(devType).LSSDevice
@@ -131,7 +131,7 @@ Partial Public Class BaseAccess
                                 hasCond = DEVINFO(devType).HasChannelPrivacyTone
                             Case DE.DevConditionTypes.RealTimeVolume
                                 version = DEVINFO(devType).RealTimeVolume.GetVersion
-                            Case DE.DevConditionTypes.RouterBoxes
+                            Case DE.DevConditionTypes.RouterVals
                                 hasCond = DEVINFO(devType).RouterVals
                             Case DE.DevConditionTypes.ScopeDefs
                                 version = DEVINFO(devType).ScopeDefs.GetVersion
@@ -141,39 +141,39 @@ Partial Public Class BaseAccess
                                 version = DEVINFO(devType).SecureSource.GetVersion
                             Case DE.DevConditionTypes.SIPActive
                                 version = DEVINFO(devType).SIPActive.GetVersion
-                            Case DE.DevConditionTypes.SIPChanAddr
+                            Case DE.DevConditionTypes.SIPAddressItem
                                 ' With SIPAddressItem False, version stays Nothing and no row is
                                 ' kept for this condition.
                                 If (DEVINFO(devType).SIPAddressItem) Then
                                     version = DEVINFO(devType).SIPSettings.GetVersion
                                 End If
-                            Case DE.DevConditionTypes.SIPListAddr
+                            Case DE.DevConditionTypes.SIPAddressList
                                 version = DEVINFO(devType).SIPAddressList.GetVersion
-                            Case DE.DevConditionTypes.SIPofLP
+                            Case DE.DevConditionTypes.SIPAdvanced
                                 ' Only SIPLevels.Advanced qualifies here, while SIPofNLP below
                                 ' accepts any level except None.
                                 If (DEVINFO(devType).SIPLevel = DE.SIPLevels.Advanced) Then
                                     version = DEVINFO(devType).SIPSettings.GetVersion
                                 End If
-                            Case DE.DevConditionTypes.SIPofNLP
+                            Case DE.DevConditionTypes.SIPSettings
                                 If (DEVINFO(devType).SIPLevel <> DE.SIPLevels.None) Then
                                     version = DEVINFO(devType).SIPSettings.GetVersion
                                 End If
-                            Case DE.DevConditionTypes.SIPasTrunk
+                            Case DE.DevConditionTypes.SIPTrunk
                                 version = DEVINFO(devType).SIPModeTrunk.GetVersion
                             Case DE.DevConditionTypes.StaticCache
                                 hasCond = DEVINFO(devType).HasStaticCache
-                            Case DE.DevConditionTypes.FilesDirectory
+                            Case DE.DevConditionTypes.UploadFiles
                                 hasCond = DEVINFO(devType).UploadFilesPossible
                             Case DE.DevConditionTypes.Use848Values
                                 hasCond = DEVINFO(devType).Use848Values
-                            Case DE.DevConditionTypes.UsesInputConfig
+                            Case DE.DevConditionTypes.UseInputConfig
                                 version = DEVINFO(devType).UseInputConfig.GetVersion
-                            Case DE.DevConditionTypes.UsesSchedInfo
+                            Case DE.DevConditionTypes.UseSchedInfo
                                 hasCond = DEVINFO(devType).UseSchedInfo
-                            Case DE.DevConditionTypes.UseSetClimitIgnoresCodes
+                            Case DE.DevConditionTypes.UsesCodes
                                 hasCond = Not DEVINFO(devType).IgnoresCodes
-                            Case DE.DevConditionTypes.UseVolumeOffsets
+                            Case DE.DevConditionTypes.VolumeOffsets
                                 hasCond = DEVINFO(devType).UseVolumeOffsets
                             Case DE.DevConditionTypes.ExcludeFromCache
                                 hasCond = DEVINFO(devType).ExcludeFromCache
@@ -185,15 +185,15 @@ Partial Public Class BaseAccess
                                 hasCond = DEVINFO(devType).AllowClearDNS
                             Case DE.DevConditionTypes.HasSerialCards
                                 hasCond = DEVINFO(devType).HasSerialCards
-                            Case DE.DevConditionTypes.AlwaysSecureComm
+                            Case DE.DevConditionTypes.AlwaysSecure
                                 hasCond = DEVINFO(devType).AlwaysSecureComm
                             Case DE.DevConditionTypes.RelayCtlReset
                                 hasCond = DEVINFO(devType).RelayCtlReset
-                            Case DE.DevConditionTypes.Use_EXT_848
+                            Case DE.DevConditionTypes.Ext848Values
                                 version = DEVINFO(devType).Ext848Values.GetVersion
-                            Case DE.DevConditionTypes.HuntGroups
+                            Case DE.DevConditionTypes.UseHuntGroups
                                 hasCond = DEVINFO(devType).UseHuntGroups
-                            Case DE.DevConditionTypes.StrobePad
+                            Case DE.DevConditionTypes.HasStrobeProps
                                 hasCond = DEVINFO(devType).HasStrobeProps
                             Case DE.DevConditionTypes.Polycom
                                 version = DEVINFO(devType).Polycom.GetVersion
@@ -205,7 +205,7 @@ Partial Public Class BaseAccess
                                 version = DEVINFO(devType).FlashGroups.GetVersion
                             Case DE.DevConditionTypes.IC_Server
                                 version = DEVINFO(devType).IC_Main.GetVersion
-                            Case DE.DevConditionTypes.SIPPreAnnounceBasic
+                            Case DE.DevConditionTypes.SIPPreAnnBasic
                                 ' Only device types at SIPLevels.Basic get this row, even if
                                 ' SIPPreAnnBasic has a version.
                                 If (DEVINFO(devType).SIPLevel = DE.SIPLevels.Basic) Then
@@ -213,33 +213,33 @@ Partial Public Class BaseAccess
                                 End If
                             Case DE.DevConditionTypes.DefaultDHCP
                                 version = DEVINFO(devType).DefaultDHCP.GetVersion
-                            Case DE.DevConditionTypes.SNMP_Credentials
+                            Case DE.DevConditionTypes.SNMP
                                 version = DEVINFO(devType).SNMP_Main.GetVersion
-                            Case DE.DevConditionTypes.LineSuperList
+                            Case DE.DevConditionTypes.LineSupervision
                                 version = DEVINFO(devType).LineSuper_Main.GetVersion
-                            Case DE.DevConditionTypes.InputSuperList
+                            Case DE.DevConditionTypes.InputSuper_Main
                                 version = DEVINFO(devType).InputSuper_Main.GetVersion
-                            Case DE.DevConditionTypes.GroundSuperList
+                            Case DE.DevConditionTypes.GroundSuper_Main
                                 version = DEVINFO(devType).GroundSuper_Main.GetVersion
                             Case DE.DevConditionTypes.LongAuxTones
                                 ' "=" here compares, so hasCond is True only when PropType equals
                                 ' LongAuxiliaryTones.
                                 hasCond = DEVINFO(devType).PropType = DE.PropTypes.LongAuxiliaryTones
-                            Case DE.DevConditionTypes.LSSCodeMode
+                            Case DE.DevConditionTypes.DevSuper_CodeMode
                                 version = DEVINFO(devType).DevSuper_CodeMode.GetVersion
-                            Case DE.DevConditionTypes.PagingCache_Static
+                            Case DE.DevConditionTypes.StaticFull
                                 ' Not the best way to make this test, 
                                 ' but will suffice for now
-                                hasCond = DEVINFO(devType).StaticCacheType = DE.CacheTypes.PagCache
-                            Case DE.DevConditionTypes.SourceCache_Static
+                                hasCond = DEVINFO(devType).StaticCacheType = DE.CacheTypes.Full
+                            Case DE.DevConditionTypes.StaticUsed
                                 ' Not the best way to make this test, 
                                 ' but will suffice for now, just in case we use it in the future
-                                hasCond = DEVINFO(devType).StaticCacheType = DE.CacheTypes.SourceCache
+                                hasCond = DEVINFO(devType).StaticCacheType = DE.CacheTypes.Used
                             Case DE.DevConditionTypes.EncryptComms
                                 version = DEVINFO(devType).EncryptComms.GetVersion
                             Case DE.DevConditionTypes.LockdownList
                                 version = DEVINFO(devType).LockdownList.GetVersion
-                            Case DE.DevConditionTypes.DevCertificate
+                            Case DE.DevConditionTypes.DevCert_CSR
                                 version = DEVINFO(devType).DevCert_CSR.GetVersion
                             Case DE.DevConditionTypes.ExtSuperList
                                 version = DEVINFO(devType).ExtSuperList.GetVersion

@@ -32,7 +32,7 @@ Partial Public Class BaseAccess
         Dim Txt As StringBuilder
 
         DevConds_Build = ""
-        FeatType = FeatureTypes.Undefined
+        FeatType = FeatureTypes.Unknown
 
         ' A Nothing Params, or a Nothing field name read via .Length, throws here, and the
         ' catch returns "". An empty DevTypeField also yields "", so callers must handle an
@@ -55,7 +55,7 @@ Partial Public Class BaseAccess
             'See if we can do anything
             If Prefix.Length > 0 And Params.DevTypeField.Length > 0 Then
                 'See if checking all versions
-                If Params.CondType = DevConditionTypes.AllCurrent Then
+                If Params.CondType = DevConditionTypes.AnyDevice Then
                     'Build a condition that checks all device types
                     'Note: This is not a certain value, we are including units we do not yet support
                     Cond = "({0}{1} >= 0)"
@@ -187,7 +187,7 @@ Partial Public Class BaseAccess
                         ' alternative. They reduce to the plain DEVCONDS type match.
                         Case Else
                             CheckVer = False
-                            FeatType = FeatureTypes.Undefined
+                            FeatType = FeatureTypes.Unknown
                     End Select
 
                     'Build the basic condition
@@ -234,7 +234,7 @@ Partial Public Class BaseAccess
                     Txt.Append("))")
 
                     'Add any order part from the feature type
-                    If FeatType <> FeatureTypes.Undefined Then
+                    If FeatType <> FeatureTypes.Unknown Then
                         If Params.MacNumField.Length > 0 Then
                             Cond = "(EXISTS (SELECT FeatType FROM FEATURES WHERE ({0}{1}=FEATURES.MacNum) AND (FEATURES.FeatType={2}) AND " & MiscSupport.BoolCond("FEATURES.FeatState", True) & "))"
                             Cond = String.Format(Cond, Prefix, Params.MacNumField, CInt(FeatType))
@@ -396,7 +396,7 @@ Partial Public Class BaseAccess
             'Look for any boxes
             If Not AnyPresent Then
                 'Now, look for any records that use any form of channelization
-                Cmd = "SELECT COUNT(*) FROM BOXES WHERE (Channels > " & ChannelSize & ") AND (ScanState <> " & CInt(ScanStates.Ignored) & ")"
+                Cmd = "SELECT COUNT(*) FROM BOXES WHERE (Channels > " & ChannelSize & ") AND (ScanState <> " & CInt(ScanStates.StateIgnored) & ")"
                 ' Only BOXES leaves out ignored scan states. The other tables count every row.
                 ' Each later step runs only while nothing has been found, so the search stops
                 ' at the first table with a hit.
@@ -480,7 +480,7 @@ Partial Public Class BaseAccess
                 ' the first conflict found stops the rest. The order of the checks below is
                 ' therefore their priority in that mode.
                 If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                    If FeatureDefs_Exists(Nothing) Then ConflictItems.Add(ConflictTypes.FeaturesExist)
+                    If FeatureDefs_Exists(Nothing) Then ConflictItems.Add(ConflictTypes.ConflictFeatureDefs)
                 End If
             End If
 
@@ -490,28 +490,28 @@ Partial Public Class BaseAccess
                 ' raise the conflict.
                 If Not Boxes_GetAllIPConflicts(AllIPConflicts) Then Valid = False
                 If AllIPConflicts IsNot Nothing AndAlso AllIPConflicts.Count > 0 Then
-                    ConflictItems.Add(ConflictTypes.IPMacConflicts)
+                    ConflictItems.Add(ConflictTypes.ConflictIPAddr)
                 End If
             End If
 
             'Check for communication encryption conflicts
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If EncryptComms_AnyConflicts() Then ConflictItems.Add(ConflictTypes.EncryptCommConflicts)
+                If EncryptComms_AnyConflicts() Then ConflictItems.Add(ConflictTypes.ConflictEncryptComms)
             End If
 
             'Check for the static cache being assigned to all boxes (no conflict yet) but boxes missing
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If StaticCache_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.StaticCacheConflicts)
+                If StaticCache_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictStatic)
             End If
 
             'Now, check for paging groups
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If Groups_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.GroupNumsInUse)
+                If Groups_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictGroup)
             End If
 
             'And, flash groups
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If FlashGroups_AnyConflicts() Then ConflictItems.Add(ConflictTypes.FlashGroupConflicts)
+                If FlashGroups_AnyConflicts() Then ConflictItems.Add(ConflictTypes.ConflictFlashGroups)
             End If
 
             'Check for descriptions not being assigned to code translation
@@ -527,28 +527,28 @@ Partial Public Class BaseAccess
 
             'Check for CID ringing missing records
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If CIDRinging_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.CIDRingingMissing)
+                If CIDRinging_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictCID)
             End If
 
             'Check the network table
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If Network_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.NetworkDataInvalid)
+                If Network_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictNetwork)
             End If
 
             'Now, check the scope items
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If ScopeItems_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ScopeItemsInvalid)
+                If ScopeItems_DataConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictScope)
             End If
 
 
             'Check SIP addresses
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If SIPAddress_ConflictsExist() Then ConflictItems.Add(ConflictTypes.SIPAddressConflicts)
+                If SIPAddress_ConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictSIPAddress)
             End If
 
             'Now, check for volume offset conflicts
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If VolumeOffsets_ConflictsExist() Then ConflictItems.Add(ConflictTypes.VolumeOffsetsConflict)
+                If VolumeOffsets_ConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictVolumeOffsets)
             End If
 
             'Now, check for the existence of RelayGroup records
@@ -556,19 +556,19 @@ Partial Public Class BaseAccess
                 ' All three relay-group problems report RelayGroupMissing, and only the first
                 ' one found is added.
                 If RelayGroup_DataConflictsExist() Then
-                    ConflictItems.Add(ConflictTypes.RelayGroupMissing)
+                    ConflictItems.Add(ConflictTypes.ConflictControlGroup)
                     'Now, check for missing memebrs
                 ElseIf RelayGroupMems_MaxExceeded() Then
-                    ConflictItems.Add(ConflictTypes.RelayGroupMissing)
+                    ConflictItems.Add(ConflictTypes.ConflictControlGroup)
                     'Now, check for a missing MIC
                 ElseIf RelayGroup_AnyEmpty() Then
-                    ConflictItems.Add(ConflictTypes.RelayGroupMissing)
+                    ConflictItems.Add(ConflictTypes.ConflictControlGroup)
                 End If
             End If
 
             'Now, check that all strobe relays always have the same state in all configs
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                If Strobe_SyncConflictsExist() Then ConflictItems.Add(ConflictTypes.StrobeStateSync)
+                If Strobe_SyncConflictsExist() Then ConflictItems.Add(ConflictTypes.ConflictStrobeSync)
             End If
 
             'See if any devices use dial codes
@@ -580,7 +580,7 @@ Partial Public Class BaseAccess
                     ' passed through unchanged.
                     If Not DialCodes_CheckLengths(CodeLength, True, CodeConflicts) Then Valid = False
                     If CodeConflicts IsNot Nothing AndAlso CodeConflicts.Count > 0 Then
-                        ConflictItems.Add(ConflictTypes.DialCodeLength)
+                        ConflictItems.Add(ConflictTypes.ConflictCodeLength)
                     End If
                 End If
 
@@ -588,7 +588,7 @@ Partial Public Class BaseAccess
                 If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
                     If Not DialCodes_GetAllConflicts(True, TransConflicts) Then Valid = False
                     If TransConflicts IsNot Nothing AndAlso TransConflicts.Count > 0 Then
-                        ConflictItems.Add(ConflictTypes.DialCodeTransConflicts)
+                        ConflictItems.Add(ConflictTypes.ConflictCodeTrans)
                     End If
                 End If
             End If
@@ -685,9 +685,9 @@ Partial Public Class BaseAccess
 
             'Build the query
             Cmd = "SELECT DISTINCT A.IPAddress FROM BOXES AS A" _
-                 & " WHERE (A.ScanState=" & CInt(ScanStates.Ignored) _
+                 & " WHERE (A.ScanState=" & CInt(ScanStates.StateIgnored) _
                      & ") AND (NOT EXISTS (SELECT B.IPAddress FROM BOXES AS B" _
-                        & " WHERE (B.ScanState <> " & CInt(ScanStates.Ignored) _
+                        & " WHERE (B.ScanState <> " & CInt(ScanStates.StateIgnored) _
                             & ") AND (B.IPAddress=A.IPAddress)))" _
                      & " AND (NOT EXISTS (SELECT N.MacNum FROM NETWORK AS N" _
                          & " WHERE (" & BoolCond("N.FileDHCP", False) & " AND (N.FileIP=A.IPAddress))" _

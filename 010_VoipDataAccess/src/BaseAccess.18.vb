@@ -357,13 +357,13 @@ Partial Public Class BaseAccess
 				If AllTypes.TryGetValue(DevType, TypeRec) Then
 					If TypeRec IsNot Nothing Then
 						Select Case TypeRec.ParentStyle
-							Case ParentStyles.Combined
+							Case ParentStyles.Always
 								OkayVal = TypeRec.ParentType
-							Case ParentStyles.SuperSet
+							Case ParentStyles.CacheOnly
 								If ForCache Then
 									OkayVal = TypeRec.ParentType
 								End If
-							Case ParentStyles.UsesFeature
+							Case ParentStyles.CacheByFeature
 								If ForCache And AllowByFeature Then OkayVal = TypeRec.ParentType
 						End Select
 					End If
@@ -397,11 +397,11 @@ Partial Public Class BaseAccess
 					Style = CType(RecRow("ParentStyle"), ParentStyles)
 					PType = CInt(RecRow("ParentType"))
 					Select Case Style
-						Case ParentStyles.Combined
+						Case ParentStyles.Always
 							OkayVal = PType
-						Case ParentStyles.SuperSet
+						Case ParentStyles.CacheOnly
 							If ForCache Then OkayVal = PType
-						Case ParentStyles.UsesFeature
+						Case ParentStyles.CacheByFeature
 							If ForCache And AllowByFeature Then OkayVal = PType
 					End Select
 				End If

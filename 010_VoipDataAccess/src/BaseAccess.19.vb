@@ -43,67 +43,67 @@ Partial Public Class BaseAccess
             InvalidCodes = New List(Of dbCodeItem)
             'check for presence of any invalid codes
             'do table CHANNELS fields DialCode as target
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "DialCode", "", CodeTypes.ExtDialCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "DialCode", "", CodeTypes.ChannelCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CODELIST fields DialCode as target
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CODELIST", "DialCode", "", CodeTypes.ButtonCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table LOCKDOWN fields DialCode as target
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "LOCKDOWN", "DialCode", "", CodeTypes.LockdownCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "LOCKDOWN", "DialCode", "", CodeTypes.LockdownCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table HUNTGROUPS fields DialCode as target
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "HUNTGROUPS", "DialCode", "", CodeTypes.HuntCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "HUNTGROUPS", "DialCode", "", CodeTypes.HuntGroupCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table CHANNELS fields AutoDestination as target ALARMCALL
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "AutoDestination", "", CodeTypes.AutomaticDestination, DevConditionTypes.AlarmCall) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "AutoDestination", "", CodeTypes.AutoDestCode, DevConditionTypes.AlarmCall) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CHANNELS fields SecAutoDestination as target SECTIONALARMCALL
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "SecAutoDestination", "", CodeTypes.SectionalAutoDestinations, DevConditionTypes.SectionAlarmCall) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "SecAutoDestination", "", CodeTypes.SecAutoDestCode, DevConditionTypes.SectionAlarmCall) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table CHANNELS fields FwdBusy as target FORWARD_BUSY
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "FwdBusy", "", CodeTypes.FwdBusyDest, DevConditionTypes.ForwardBusy) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "FwdBusy", "", CodeTypes.FwdBusyCode, DevConditionTypes.ForwardBusy) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CHANNELS fields FwdNoAnswer as target FORWARD_NOANSWER
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "FwdNoAnswer", "", CodeTypes.FwdNoAnswerDest, DevConditionTypes.ForwardNoAnswer) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "FwdNoAnswer", "", CodeTypes.FwdNoAnswerCode, DevConditionTypes.ChannelFwdNoAnswer) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table INPUTS fields ValAuto as target ALARM_FOLLOWVALAUTO
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS", "ValAuto", "", CodeTypes.ValAutoDestination, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS", "ValAuto", "", CodeTypes.InputValAutoCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table INPUTS fields ValSec as target ALARM_FOLLOWVALSEC
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS", "ValSec", "", CodeTypes.ValSectionDestination, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS", "ValSec", "", CodeTypes.InputValSecCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table INPUTS fields DestCode as target ALARM_PAGEZONES
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS", "DestCode", "", CodeTypes.InputAnnZones, DevConditionTypes.AnnZoneCode) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table INPUTCHANNELS fields SupExtDialCode as target SUPERVISIONDIAL/10 max length is 6 (SupExtDialCodeMaxLength)
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTCHANNELS", "SupExtDialCode", "", CodeTypes.SupExtDialCode, DevConditionTypes.SupervisionDial) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTCHANNELS", "SupExtDialCode", "", CodeTypes.SuperInputChnlCode, DevConditionTypes.SupervisionDial) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CHANNELS fields SupExtDialCode as target SUPERVISIONDIAL/CONNECTION FAILURE max length is 6 (SupExtDialCodeMaxLength)
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "SupExtDialCode", "", CodeTypes.SupExtDialCodeChannels, DevConditionTypes.SupDialFailure) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CHANNELS", "SupExtDialCode", "", CodeTypes.SuperChannelCode, DevConditionTypes.SupDialFailure) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table PROPERTIES fields GfSupExtDialCode as target GlobalSupervision/Failures max length is 6 (SupExtDialCodeMaxLength)
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "PROPERTIES", "GfSupExtDialCode", "", CodeTypes.GFSupExtDialCode, DevConditionTypes.GlobalSupervision) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "PROPERTIES", "GfSupExtDialCode", "", CodeTypes.SuperGroundCode, DevConditionTypes.GlobalSupervision) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table DEVSUPERITEMS field ItemText as target DEVICE SUPERVISION/Custom Dial (a.k.a Power Failure)
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "DEVSUPERITEMS", "ItemText", "", CodeTypes.PowerFail, DevConditionTypes.DevSupCustomDial) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "DEVSUPERITEMS", "ItemText", "", CodeTypes.SuperItemCode, DevConditionTypes.DevSupCustomDial) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table STATICCACHE field DialCode as target CACHECODES
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "STATICCACHE", "DialCode", "", CodeTypes.CacheCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "STATICCACHE", "DialCode", "", CodeTypes.StaticCacheCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table GROUPS field GroupID as target CALLGROUPS
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "GROUPS", "GroupID", "", CodeTypes.FunctionalGroupCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CIDRINGING field Destination as target CALLERID
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CIDRINGING", "Destination", "", CodeTypes.SpeedDialCallerID, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CIDRINGING", "Destination", "", CodeTypes.CIDDestCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table CODETRANS field DialCode as target CODETRANS (except CODETRANS dialcode may be a number range which makes it exempt from this check)
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, False, "CODETRANS", "DialCode", "", CodeTypes.CodeTransCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, False, "CODETRANS", "DialCode", "", CodeTypes.TranslateCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CODETRANS field Destination as target SPEEDDIAL/TRANSLATION
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CODETRANS", "Destination", "", CodeTypes.SpeedDialTranslation, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CODETRANS", "Destination", "", CodeTypes.TranslateDestCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table SIPINTERCOM field DialCode as target SipIntercomDialCodes
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "SIPINTERCOM", "DialCode", "", CodeTypes.SipIntercomDialCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "SIPINTERCOM", "DialCode", "", CodeTypes.SIPIntercomCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table INPUTS848 field DestCode as target INPUTDEST 848
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS848", "DestCode", "", CodeTypes.InputDestination, DevConditionTypes.Input848) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table INPUTS848 field DestCode as target INPUTDEST/POWER FAIL 848
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "INPUTS848", "DestCode", "", CodeTypes.CustomDialAlarm, DevConditionTypes.Input848) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table RELAYS848 field FollowCode as target FOLLOWCODE
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYS848", "FollowCode", "OFF", CodeTypes.FollowCode, DevConditionTypes.Input848) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYS848", "FollowCode", "OFF", CodeTypes.RelayFollowCode, DevConditionTypes.Input848) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table RELAYGROUP field DialCode as target RELAYGROUPS
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYGROUP", "DialCode", "", CodeTypes.RelayGroup, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYGROUP", "DialCode", "", CodeTypes.ControlGroupCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table RELAYGROUPMEMS field DestCode as RELAYGROUPMEMS
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYGROUPMEMS", "DestCode", "", CodeTypes.RelayGroupMems, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "RELAYGROUPMEMS", "DestCode", "", CodeTypes.ControlGroupMemCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table HYBRIDPROPS field AccessDialCode as HYBRID DIAL
             'not as big of an issue for this one because of number ranges
@@ -122,7 +122,7 @@ Partial Public Class BaseAccess
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CODELIST", "DialCode", "", CodeTypes.AutoPaging, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table VIRTCODES field DialCode as VIRTCODES
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "VIRTCODES", "DialCode", "", CodeTypes.VirtCodes, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "VIRTCODES", "DialCode", "", CodeTypes.VirtRelayCode, DevConditionTypes.None) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'If we were doing Detect only mode, no errors means return success 
             'otherwise invalid codes list contains items

@@ -177,7 +177,7 @@ Partial Public Class BaseAccess
             '3-2. Was a condition built 
             If DevCond.Length > 0 And StateCond.Length > 0 Then
                 '3-3. Build the Sql
-                Sql = "SELECT MacNum, UpdateRequired, DevType, SoftwareMajor, SoftwareMinor, SoftwareBuild FROM BOXES WHERE (ScanState=" & ScanStateTypes.ActionGroupSuccessful & ") AND " & DevCond
+                Sql = "SELECT MacNum, UpdateRequired, DevType, SoftwareMajor, SoftwareMinor, SoftwareBuild FROM BOXES WHERE (ScanState=" & ScanStates.StateLoaded & ") AND " & DevCond
 #Region "Get the BOXES result set..."
                 DTCB = New DataTable("BOXES")
                 Using DTCB

@@ -78,7 +78,7 @@ Partial Public Class BaseAccess
             ' to pick the query. Types not listed here, such as CallList, fall through to the
             ' DISTINCT query with no device join.
             Select Case CodeType
-                Case CodeTypes.Channel,
+                Case CodeTypes.ChannelCode,
                     CodeTypes.AudioCodeTrans,
                     CodeTypes.ModuleAudio,
                     CodeTypes.DynamicExpansionInput,
@@ -208,7 +208,7 @@ Partial Public Class BaseAccess
                         ' MonitorLED is limited to Monitor-function inputs here, which is why the
                         ' row loop applies the auto-destination check only to the other two
                         ' monitor types.
-                        Qry = Qry & "AND (A.function=" & CType(CgFcn.Monitor, Integer) & ") "
+                        Qry = Qry & "AND (A.function=" & CType(InputFuncsStnd.Monitor, Integer) & ") "
                     Case CodeTypes.InputSupervisory, CodeTypes.InputCallFwd
                         Qry = Qry & "AND " & BoolCond("A.Supervised", True) & " "
                     Case CodeTypes.SPInputProcExecGroupID
@@ -217,10 +217,10 @@ Partial Public Class BaseAccess
                     Case CodeTypes.IOCodeSet
                         ' IO code sets count only for Dio items on devices that have a time-based
                         ' supervision entry.
-                        Qry = Qry & "AND (A.ItemType=" & CType(DiIoLenItem.Dio, Integer) & ") " &
+                        Qry = Qry & "AND (A.ItemType=" & CType(CodeListItemTypes.IOControl, Integer) & ") " &
                                     "AND (EXISTS (SELECT * FROM DEVSUPERPROPS AS C " &
                                     "WHERE (C.MacNum=A.MacNum) AND (C.SuperMode=" &
-                                    CType(GfSuperModes.TimeBased, Integer) & "))) "
+                                    CType(DevSuperModes.TimeBased, Integer) & "))) "
                     Case CodeTypes.CallFwd
                         Qry = Qry & "AND " & BoolCond("A.DestGroup", False) & " "
                     Case CodeTypes.DynamicExpansionCallFwd
@@ -247,7 +247,7 @@ Partial Public Class BaseAccess
                     ItemType = DeviceInfo.GetCodeListItemType(CodeType)
                     ' Items of devices in the Removed scan state are skipped. A null ScanState
                     ' means no BOXES row matched, and such an item is kept.
-                    Qry = Qry & "AND (A.ItemType=" & CType(ItemType, Integer) & ") AND ((B.ScanState IS Null) OR (B.ScanState <> " & CType(DevScanStates.Removed, Integer) & ")) "
+                    Qry = Qry & "AND (A.ItemType=" & CType(ItemType, Integer) & ") AND ((B.ScanState IS Null) OR (B.ScanState <> " & CType(ScanStates.StateRemoved, Integer) & ")) "
                 End If
                 If GotProcCode Then
                     ItemType = DeviceInfo.GetCodeListItemType(CodeType)
@@ -261,7 +261,7 @@ Partial Public Class BaseAccess
                 End If
                 ' Channel is the only type whose blank codes stay eligible; for all other types an
                 ' unset code is not treated as a wrong length.
-                If CodeType <> CodeTypes.Channel Then
+                If CodeType <> CodeTypes.ChannelCode Then
                     Qry = Qry & "AND (" & FullFieldName & " <> '') "
                 End If
                 ' Secondary keys keep rows for the same code and device adjacent, since the
@@ -541,14 +541,14 @@ EarlyExit:
                     Success =
                         DialCodes_ClearBadLengthAutoDest(CodeLength,
                                                          AnyChanged)
-                Case CodeCategories.CallFwd
+                Case CodeCategories.CallForward
                     Success =
                         DialCodes_ClearBadLengthCallFwd(CodeLength,
                                                         AnyChanged)
-                Case CodeCategories.IO
+                Case CodeCategories.IOMapping
                     Success = DialCodes_ClearBadLengthIO(CodeLength,
                                                          AnyChanged)
-                Case CodeCategories.Supervise
+                Case CodeCategories.Supervision
                     Success = DialCodes_ClearBadLengthSupervise(CodeLength,
                                                                 AnyChanged)
                 Case CodeCategories.Other
@@ -688,7 +688,7 @@ EarlyExit:
                 ' ...and remove any members and unused group definitions that remain
                 Qry = String.Format("UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE " &
                                     BoolCond("UpdateRequired", False) &
-                                    " AND (ScanState=" & CInt(DevScanStates.Removed) & ") AND (EXISTS (SELECT A.ItemMac FROM {0} AS A " &
+                                    " AND (ScanState=" & CInt(ScanStates.StateRemoved) & ") AND (EXISTS (SELECT A.ItemMac FROM {0} AS A " &
                                     "WHERE (A.ItemMac=BOXES.MacNum) AND (A.{1} NOT LIKE '" &
                                     LenString & "')))",
                                     "GROUPMEMLIST", "GroupID")

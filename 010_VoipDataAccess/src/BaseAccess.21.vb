@@ -176,7 +176,7 @@ Partial Public Class BaseAccess
                     ' device address can be resolved below.
                     tmpStr = "SELECT C.MacNum, C.Channel, C.DialCode, B.IPAddress, B.DevType, N.EditDHCP, N.EditIP " &
                              "FROM (CHANNELS AS C INNER JOIN BOXES AS B ON C.MacNum=B.MacNum) " &
-                             "INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum WHERE (C.DialCode <> '') AND (B.ScanState=" & ScanStates.ssConfigured & ")"
+                             "INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum WHERE (C.DialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
                     CodeType = CodeTypes.Unicast
                 Case 2 ' Static Cache
                     CodesTable = "STATICCACHE"
@@ -184,7 +184,7 @@ Partial Public Class BaseAccess
                     ' Cases 2 to 5 read only distinct codes, so their items carry no device and a
                     ' repeat within one table counts once.
                     tmpStr = "SELECT DISTINCT DialCode FROM STATICCACHE"
-                    CodeType = CodeTypes.StaticCache
+                    CodeType = CodeTypes.StaticCacheCode
                 Case 3 ' Groups
                     CodesTable = "GROUPS"
                     FieldName = "GroupID"
@@ -194,23 +194,23 @@ Partial Public Class BaseAccess
                     CodesTable = "CODETRANS"
                     FieldName = "DialCode"
                     tmpStr = "SELECT DISTINCT DialCode FROM CODETRANS"
-                    CodeType = CodeTypes.Codetrans
+                    CodeType = CodeTypes.TranslateCode
                 Case 5 ' Relay Group
                     CodesTable = "RELAYGROUP"
                     FieldName = "DialCode"
                     tmpStr = "SELECT DISTINCT DialCode FROM RELAYGROUP"
-                    CodeType = CodeTypes.RelayGroup
+                    CodeType = CodeTypes.ControlGroupCode
                 Case 6 ' Hybrid Props
                     CodesTable = "HYBRIDPROPS"
                     FieldName = "AccessDialCode"
                     tmpStr = "SELECT A.MacNum, A.AccessDialCode, B.DevType FROM HYBRIDPROPS AS A " &
-                             "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.AccessDialCode <> '') AND (B.ScanState=" & ScanStates.ssConfigured & ")"
+                             "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.AccessDialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
                     CodeType = CodeTypes.HybridAccess
                 Case 7 ' Virtual Codes
                     CodesTable = "VIRTCODES"
                     FieldName = "DialCode"
                     tmpStr = "SELECT A.MacNum, A.DialCode, B.DevType FROM VIRTCODES AS A " &
-                             "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.DialCode <> '') AND (B.ScanState=" & ScanStates.ssConfigured & ")"
+                             "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.DialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
                     CodeType = CodeTypes.vircd
                 Case 8 ' CODEMISC
                     CodesTable = "CODEMISC"
@@ -225,7 +225,7 @@ Partial Public Class BaseAccess
                     WorkCond = Build_FieldMatchCond("A.ItemType", FieldList)
                     tmpStr = "SELECT A.*, B.DevType FROM CODEMISC AS A " &
                              "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum " &
-                             "WHERE " & WorkCond & " AND (A.DialCode <> '') AND (B.ScanState=" & ScanStates.ssConfigured & ")"
+                             "WHERE " & WorkCond & " AND (A.DialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
                 Case 9 ' CodeList
                     CodesTable = "CODELIST"
                     FieldName = "DialCode"
@@ -240,7 +240,7 @@ Partial Public Class BaseAccess
                     ' outer join) or not configured.
                     tmpStr = "SELECT DISTINCT A.ItemMac, A.ItemIndex, A.ItemType, A.DevType, A.DialCode FROM CODELIST AS A " &
                              "LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
-                             "WHERE " & WorkCond & " AND ((B.ScanState IS Null) OR (B.ScanState <> " & ScanStates.ssConfigured & ")) "
+                             "WHERE " & WorkCond & " AND ((B.ScanState IS Null) OR (B.ScanState <> " & ScanStates.StateLoaded & ")) "
                 End Select
 
                 If Not String.IsNullOrEmpty(tmpStr) Then
@@ -356,7 +356,7 @@ Partial Public Class BaseAccess
                                         Select Case ItemOne.CodeType
                                         Case CodeTypes.Unicast
                                             CountA += 1
-                                        Case CodeTypes.StaticCache
+                                        Case CodeTypes.StaticCacheCode
                                             CountB += 1
                                         Case CodeTypes.hd
                                             CountC += 1
@@ -366,7 +366,7 @@ Partial Public Class BaseAccess
                                     Select Case ItemTwo.CodeType
                                     Case CodeTypes.Unicast
                                         CountA += 1
-                                    Case CodeTypes.StaticCache
+                                    Case CodeTypes.StaticCacheCode
                                         CountB += 1
                                     Case CodeTypes.hd
                                         CountC += 1

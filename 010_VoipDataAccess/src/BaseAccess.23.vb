@@ -74,7 +74,7 @@ Partial Public Class BaseAccess
         SQL = "SELECT C.EncryptKey FROM ENCRYPTCACHE AS C WHERE " &
               "(EXISTS " &
               "(SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum='" & FixString(MacNum) & "') AND " &
-              "(B.ScanState <> " & DeviceEnums.ScanState.Removed & ") AND " &
+              "(B.ScanState <> " & DeviceEnums.ScanStates.StateRemoved & ") AND " &
               "(B.EncryptGroup <> '') AND " &
               "(B.EncryptGroup=C.EncryptGroup)))"
 
@@ -160,7 +160,7 @@ Partial Public Class BaseAccess
 
         SQL = "SELECT B.MacNum, C.EncryptKey FROM BOXES AS B INNER JOIN " &
               "ENCRYPTCACHE AS C ON B.EncryptGroup=C.EncryptGroup " &
-              "WHERE (B.ScanState <> " & DeviceEnums.ScanState.Removed & ") AND " &
+              "WHERE (B.ScanState <> " & DeviceEnums.ScanStates.StateRemoved & ") AND " &
               "(B.EncryptGroup <> '')"
 
         Using Dt As DataTable = FillDataTable("ENCRYPTCACHE", SQL)
@@ -720,7 +720,7 @@ Partial Public Class BaseAccess
       ' An item counts as missing when it has no BOXES row or its box is in the MissingBoard
       ' state. An empty ItemMac returns missing rows for all items.
       SQL = "SELECT A.* FROM EXTSUPERLIST AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
-        "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & DeviceEnums.ScanState.MissingBoard & ")) "
+        "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & DeviceEnums.ScanStates.StateRemoved & ")) "
       If (Not String.IsNullOrWhiteSpace(ItemMac)) Then SQL &= "AND (A.ItemMac='" & FixString(ItemMac) & "') "
       SQL &= "ORDER BY A.ItemMac, A.BaseIndex, A.InputNum, A.MacNum"
 

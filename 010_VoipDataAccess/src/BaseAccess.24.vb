@@ -26,7 +26,7 @@ Partial Public Class BaseAccess
                             "EXTSUPERLIST AS A LEFT OUTER JOIN BOXES AS B " &
                             "ON A.ItemMac=B.MacNum " &
                             "WHERE (B.MacNum IS Null) OR " &
-                            "(B.ScanState=" & CInt(eScanState.Unknown) & "))"
+                            "(B.ScanState=" & CInt(ScanStates.StateUnknown) & "))"
             DupCount = ExecuteIntQuery(CmdStr)
             If (DupCount > 0) Then
                 Result = True
@@ -205,7 +205,7 @@ Partial Public Class BaseAccess
             'First, get the list of boxes that will be added to the Super List
             BoxConds = New BoxConditions
             BoxConds.UseScanState = True
-            BoxConds.ScanState = eScanState.Found
+            BoxConds.ScanState = ScanStates.StateLoaded
             BoxConds.DevCondition = DevConditionTypes.SuperList
             If (Not Boxes_GetAll(BoxRecs, BoxConds)) Then
                 Result = False
@@ -300,9 +300,9 @@ Partial Public Class BaseAccess
 
             ' Only ActIfOK inputs on boxes whose ScanState is Found are considered, optionally
             ' narrowed to one MAC, channel and input.
-            CmdStr = "SELECT I.* FROM INPUTS AS I WHERE (I.[function]=" & CInt(eInpFunc.ActIfOK) _
+            CmdStr = "SELECT I.* FROM INPUTS AS I WHERE (I.[function]=" & CInt(InputFuncsStnd.ExtSupervision) _
                    & ") AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=I.MacNum) AND " _
-                   & "(B.ScanState=" & CInt(eScanState.Found) & "))) "
+                   & "(B.ScanState=" & CInt(ScanStates.StateLoaded) & "))) "
 
             If (Not String.IsNullOrWhiteSpace(SingleMac)) Then
                 'Case where we are only dealing with one box edit at a time
@@ -588,13 +588,13 @@ Partial Public Class BaseAccess
                         "(EXISTS " &
                             "(SELECT B.MacNum FROM BOXES AS B WHERE " &
                             "(B.MacNum=A.ItemMac) AND " &
-                            "(B.ScanState=" & CInt(eScanState.Found) & "))) AND " &
+                            "(B.ScanState=" & CInt(ScanStates.StateLoaded) & "))) AND " &
                         "(NOT EXISTS " &
                             "(SELECT I.MacNum FROM INPUTS AS I WHERE " &
                             "(I.MacNum=A.ItemMac) AND " &
                             "(I.BaseIndex=A.BaseIndex) AND " &
                             "(I.InputNum=A.InputNum) AND " &
-                            "(I.[function]=" & CInt(eInpFunc.ActIfOK) & ") AND " &
+                            "(I.[function]=" & CInt(InputFuncsStnd.ExtSupervision) & ") AND " &
                             "(I.Channel >= 0) AND " &
                             "(I.SyslogMsg <> '')" &
                             ")" &

@@ -146,7 +146,6 @@ Partial Public Class BaseAccess
     Public Function Flashers_GetAll(ByVal MacNum As String, ByRef FlashRecs As List(Of dbFlasher)) As Boolean
         Dim Rec As dbFlasher
         Dim DR As DataRow
-        Dim DT As DataTable
         Dim Cmd As String
         Dim OK As Boolean
 
@@ -199,7 +198,6 @@ Partial Public Class BaseAccess
         Dim FlashNum As Integer
         Dim Rec As dbFlasher
         Dim DR As DataRow
-        Dim DT As DataTable
 
         Try
             OK = True
@@ -235,7 +233,6 @@ Partial Public Class BaseAccess
     ''' but fails to read, Rec already holds the new, partly filled record.
     ''' </summary>
     Public Function Flashers_GetItem(ByRef Rec As dbFlasher, ByVal MacNum As String, ByVal FlashNum As Integer) As Boolean
-        Dim DT As DataTable
         Dim DR As DataRow
         Dim Cmd As String
         Dim OK As Boolean
@@ -264,7 +261,6 @@ Partial Public Class BaseAccess
     ''' An empty set means the MAC has no stored flashers, not an error.
     ''' </summary>
     Public Function Flashers_GetLoadedNums(ByVal MacNum As String, ByRef FlashNums As HashSet(Of Integer)) As Boolean
-        Dim DT As DataTable
         Dim Cmd As String
         Dim FlashNum As Integer
 
@@ -322,7 +318,7 @@ Partial Public Class BaseAccess
 
                 If Not Boxes_GetItem(Box, MacNum) Then
                     OK = False
-                ElseIf (Box.ScanState <> ScanStateTypes.ScanTaskDone) Then
+                ElseIf (Box.ScanState <> ScanStates.StateLoaded) Then
                     OK = False
                 Else
                     ' Shrinking the count sets OtherChange so flash groups are revalidated after

@@ -444,7 +444,7 @@ Partial Public Class BaseAccess
                     & DbTable.GROUP_GLOB_DATA_MAC & "') AND " _
                     & "(G.GroupID='" & FixString(GroupID) & "') AND " _
                     & "EXISTS (SELECT B.* FROM BOXES AS B WHERE (B.MacNum=G.ItemMac) AND " _
-                    & "(B.ScanState=" & CInt(ScanState.FullyScanned) & ")) " _
+                    & "(B.ScanState=" & CInt(ScanStates.StateLoaded) & ")) " _
                     & "ORDER BY G.ItemMac, G.DataIndex"
                 ' Only devices present in BOXES and fully scanned are returned. Membership rows
                 ' for other devices are ignored.
@@ -797,7 +797,7 @@ Partial Public Class BaseAccess
             Qry = "SELECT COUNT(*) FROM " _
                     & "(SELECT DISTINCT A.ItemMac FROM GROUPMEMLIST AS A LEFT OUTER JOIN " _
                     & "BOXES AS B ON A.ItemMac=B.MacNum WHERE (B.MacNum IS Null) OR " _
-                    & "(B.ScanState=" & CInt(ScanState.Missing) & "))"
+                    & "(B.ScanState=" & CInt(ScanStates.StateRemoved) & "))"
             Recs = ExecuteIntQuery(Qry)
             If (Recs > 0) Then Status = True
 
@@ -832,7 +832,7 @@ Partial Public Class BaseAccess
             'get all member groups that don't exist or are marked as missing in the devices file
             Qry = "SELECT DISTINCT A.ItemMac, A.GroupID FROM " _
                     & "GROUPMEMLIST AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " _
-                    & "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanState.Missing) & ")) "
+                    & "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanStates.StateRemoved) & ")) "
             If (Len(ItemMac) > 0) Then
                 Qry = Qry & "AND (A.ItemMac='" & FixString(ItemMac) & "') "
             End If
@@ -879,7 +879,7 @@ Partial Public Class BaseAccess
 
             'get
             Qry = "SELECT DISTINCT B.DevType FROM BOXES AS B " _
-                    & "WHERE (B.ScanState=" & CInt(ScanState.FullyScanned) & ") AND " _
+                    & "WHERE (B.ScanState=" & CInt(ScanStates.StateLoaded) & ") AND " _
                     & "(EXISTS (SELECT DISTINCT G.ItemMac FROM GROUPMEMLIST AS G " _
                     & "WHERE (G.ItemMac=B.MacNum) AND (G.DataMap > 0))) " _
                     & "ORDER BY B.DevType"
@@ -968,7 +968,7 @@ Partial Public Class BaseAccess
                     'if conditions changed then update all other records
                     If Status Then
                         ' Runs only when rows moved or the delete reported removed entries.
-                        If (UpdateDevCond AndAlso (Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.UsesGroupMembers) = False)) Then
+                        If (UpdateDevCond AndAlso (Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMembers) = False)) Then
                             Status = False
                         End If
                     End If

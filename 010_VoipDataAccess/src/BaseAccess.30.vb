@@ -274,7 +274,7 @@ Partial Public Class BaseAccess
       ' In that case it returns True with AnyChanged False.
       If RemoveAll Or (Len(OldCode) > 0 And OldCode <> NewCode) Then
 
-        BoxCond = StateConds_Build(StateConditionTypes.IsReadable)
+        BoxCond = StateConds_Build(StateConditionTypes.StateForGettingFiles)
 
         ' With no readable-box condition, the box flags cannot be built. The method returns
         ' False and queues no command.
@@ -725,7 +725,7 @@ Partial Public Class BaseAccess
       ' AudioGroupSelect function.
       q = "DELETE FROM GROUPSELECT WHERE (MacNum='" & FixString(MacNum) & "') AND " & "(NOT EXISTS (SELECT B.MacNum FROM INPUTS AS B " &
         "WHERE (B.MacNum=GROUPSELECT.MacNum) " & "AND (B.BaseIndex=GROUPSELECT.BaseIndex) AND " &
-        "(B.InputNum=GROUPSELECT.InputNum) AND (B.function=" & CInt(InputFunctions.AudioGroupSelect) & ")" & "))"
+        "(B.InputNum=GROUPSELECT.InputNum) AND (B.function=" & CInt(InputFuncsStnd.GroupSelect) & ")" & "))"
       ErrCnt = PerformCommand(q)
 
       If ErrCnt > 0 Then

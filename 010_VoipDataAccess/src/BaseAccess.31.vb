@@ -625,8 +625,8 @@ Inherits AccessHost
                 ' match.
                 SQL = "SELECT COUNT(*) FROM RELAYS848 " &
                       "WHERE (FollowCode='" & MiscSupport.FixString(DialCode) & "') " &
-                      "AND ((FollowFormat=" & DeviceEnums.RelayEnums.RelayFollowFormat.DialCodeOnly & ") " &
-                      "OR ((FollowFormat=" & DeviceEnums.RelayEnums.RelayFollowFormat.LogicOnly & ") AND " & Fields & "))"
+                      "AND ((FollowFormat=" & DeviceEnums.CodeMapFormats.DialCodeOnly & ") " &
+                      "OR ((FollowFormat=" & DeviceEnums.CodeMapFormats.HybridSysFollow & ") AND " & Fields & "))"
                 If ExecuteIntQuery(SQL) > 0 Then Result = True
             End If
             Return Result

@@ -41,12 +41,12 @@ Partial Public Class BaseAccess
             Conflicts.Clear()
             CmdText = "SELECT A.MacNum, A.AccessDialCode, B.DevType FROM HYBRIDPROPS AS A INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE "
             Select Case CodeItem.CodeType
-                Case DeviceEnums.CodeTypes.VirtualCodeDialed
+                Case DeviceEnums.CodeTypes.VirtRelayCode
                     ' For a dialed virtual code, any access code that starts with it also matches.
                     ' For example, "12" finds a controller whose access code is "123".
                     CmdText &= "((A.AccessDialCode LIKE '" & FixString(CodeItem.DialCode) & "%') OR " &
                         DialCodes_GetCodeCondition("A.AccessDialCode", CodeItem.DialCode) & ")"
-                Case DeviceEnums.CodeTypes.HybridSystemAccess
+                Case DeviceEnums.CodeTypes.SystemAccessCode
                     ' The controller's own row is excluded, so re-saving its current code is not a
                     ' conflict.
                     CmdText &= "(A.AccessDialCode='" & FixString(CodeItem.DialCode) & "') AND (A.MacNum <> '" & FixString(CodeItem.MacNum) & "')"
@@ -60,7 +60,7 @@ Partial Public Class BaseAccess
                     AccessCode = CodeRow.Item("AccessDialCode")
                     CodeRec = New dbCodeItem
                     CodeRec.DialCode = AccessCode
-                    CodeRec.CodeType = DeviceEnums.CodeTypes.HybridSystemAccess
+                    CodeRec.CodeType = DeviceEnums.CodeTypes.SystemAccessCode
                     CodeRec.CurrentCode = AccessCode
                     CodeRec.MacNum = CodeRow.Item("MacNum")
                     CodeRec.DevType = CodeRow.Item("DevType")
@@ -375,14 +375,14 @@ Partial Public Class BaseAccess
                             " AND " & StateConds & " AND (EXISTS (SELECT A.MacNum" &
                                 " FROM {0} AS A WHERE (A.MacNum=BOXES.MacNum) AND {1}))"
                     UpdateText = "UPDATE {0} SET {1}='" & FixString(NewCode) & "' WHERE ({1}='" & FixString(OldCode) & "')"
-                    RelayConds = "(A.FollowFormat=" & DeviceEnums.SpecialFollowFormat.FromSystemCode & ")"
+                    RelayConds = "(A.FollowFormat=" & DeviceEnums.CodeMapFormats.DialCodeOnly & ")"
                     ' When forced, or when OldCode is not used elsewhere, Programming-format
                     ' relays whose FollowRelay is any HybridSysFollowFuncs value are moved too.
                     ' Otherwise only FromSystemCode relays are moved.
                     If ForceSync Or Not AlreadySynced Then
                         Dim FollowVals As Integer() = [Enum].GetValues(GetType(DeviceEnums.HybridSysFollowFuncs))
                         Dim FuncCond As String = Build_FieldMatchCond("A.FollowRelay", FollowVals.ToList)
-                        RelayConds = "(" & RelayConds & " OR ((A.FollowFormat=" & DeviceEnums.SpecialFollowFormat.Programming & ") AND " & FuncCond & "))"
+                        RelayConds = "(" & RelayConds & " OR ((A.FollowFormat=" & DeviceEnums.CodeMapFormats.HybridSysFollow & ") AND " & FuncCond & "))"
                     End If
                     CmdText = String.Format("(A.FollowCode='{0}') AND {1}", FixString(OldCode), RelayConds)
                     CmdText = String.Format(TableText, "RELAYS848", CmdText)
@@ -393,7 +393,7 @@ Partial Public Class BaseAccess
                     ' With an empty new code the matching relays are switched off (FollowCode
                     ' 'OFF', FollowRelay 0, format None), not pointed at an empty code.
                     If Len(NewCode) = 0 Then
-                        CmdText = "UPDATE RELAYS848 SET FollowCode='OFF', FollowRelay=0, FollowFormat=" & DeviceEnums.SpecialFollowFormat.None &
+                        CmdText = "UPDATE RELAYS848 SET FollowCode='OFF', FollowRelay=0, FollowFormat=" & DeviceEnums.CodeMapFormats.Unknown &
                             " WHERE (FollowCode='" & FixString(OldCode) & "') AND " & RelayConds
                     Else
                         CmdText = String.Format(UpdateText, "RELAYS848", "FollowCode")

@@ -159,7 +159,7 @@ Done:
                         Else
                             Dim DR2 As DataRow = DT2.Rows(0)
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_ICEnable)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_Enabled)) Then
                                 If (DR2("ICEnabled") <> MainRec.ICEnabled) Then
                                     DR2("ICEnabled") = MainRec.ICEnabled
                                     RecsChanged = True
@@ -186,7 +186,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_SipRegist)) Then
+                            If (CopyItems.Contains(ItemsToCopy.SIPRegister)) Then
                                 If (DEVINFO(DT).IC_SIPSupport.HasFeature(FeatSet, V)) Then
                                     If (DR2("ConfigSIP") <> MainRec.ConfigSIP) Then
                                         DR2("ConfigSIP") = MainRec.ConfigSIP
@@ -195,7 +195,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_RtpTimeout)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_RtpTimeout)) Then
                                 If (DEVINFO(DT).IC_RtpTimeout.HasFeature(FeatSet, V)) Then
                                     If (DR2("RtpTimeout") <> MainRec.RtpTimeout) Then
                                         DR2("RtpTimeout") = MainRec.RtpTimeout
@@ -204,7 +204,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_Servers)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_Servers)) Then
                                 If (DEVINFO(DT).IC_Manual.HasFeature(FeatSet, V)) Then
                                     Dim DnsSrv As Boolean = DEVINFO(DT).IC_DNSSrv.HasFeature(FeatSet, V)
                                     ' A source that uses DNS server selection cannot be carried
@@ -273,7 +273,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_ColorIC)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_SignFontColor)) Then
                                 If (DEVINFO(DT).Allow_IC_SignFontColor(FeatSet, V)) Then
                                     If (DR2("ICFont") <> MainRec.ICFont) Then
                                         DR2("ICFont") = MainRec.ICFont
@@ -293,7 +293,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_ColorPrio)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_ColorPriority)) Then
                                 If (DEVINFO(DT).Allow_IC_ColorPriority(FeatSet, V)) Then
                                     If (DR2("UsePriorityColor") <> MainRec.UsePriorityColor) Then
                                         DR2("UsePriorityColor") = MainRec.UsePriorityColor

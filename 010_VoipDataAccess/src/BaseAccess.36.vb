@@ -157,7 +157,7 @@ Partial Public Class BaseAccess
                             InputType = DeviceInfo.GetInputType(DevType, clsConfig, InputConfig, InputNum)
                             Dim AvailFunctions As List(Of Integer) =
                                 DeviceInfo.GetStndInputFunctions(DevType, InputType, FeatSet)
-                            If (InputType = DeviceEnums.InputTypes.None) Then
+                            If (InputType = DeviceEnums.InputTypes.Unknown) Then
                                 OK = False
                             Else
                                 If (MustBeLinked) Then
@@ -200,7 +200,7 @@ Partial Public Class BaseAccess
                                         ' The function is only copied for unlinked inputs.
                                         ' Non-Normal input types never take a new function and
                                         ' only mark AnySkipped.
-                                        If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.FunctionOld)) Then
+                                        If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputFunction)) Then
                                             InputFunc = InputRec.InputFunction
                                             If (DBRow("function") <> InputFunc) Then
                                                 If (InputType <> DeviceEnums.InputTypes.Normal) Then
@@ -240,7 +240,7 @@ Partial Public Class BaseAccess
                                                     ' NoFunction and still sets AnySkipped.
                                                     If (Not OkForGrp) And (AllItems) Then
                                                         OkForGrp = True
-                                                        InputFunc = DeviceEnums.InputFunctions.NoFunction
+                                                        InputFunc = DeviceEnums.InputFuncsStnd.NotActive
                                                     End If
                                                     If (OkForGrp) Then
                                                         DBRow("function") = InputFunc
@@ -251,13 +251,13 @@ Partial Public Class BaseAccess
                                                         ' whenever the new function is anything other than
                                                         ' Select Speaker Group. This only happens when the
                                                         ' function was actually rewritten here.
-                                                        If (InputFunc <> DeviceEnums.InputFunctions.SelectSpeakerGroup) Then HaveGrpSel = True
+                                                        If (InputFunc <> DeviceEnums.InputFuncsStnd.GroupSelect) Then HaveGrpSel = True
                                                         ' After a function change, the fields the new
                                                         ' function cannot use are reset, so values left over
                                                         ' from the old function do not stay in the row. The
                                                         ' field copies further down can then fill the ones
                                                         ' that are still valid.
-                                                        If (InputFunc <> DeviceEnums.InputFunctions.ExtSupervisor) Then
+                                                        If (InputFunc <> DeviceEnums.InputFuncsStnd.ExtSupervision) Then
                                                             DBRow("DestCode") = ""
                                                             DBRow("SyslogMsg") = ""     'Clear supervisor msg val
                                                         End If
@@ -273,29 +273,29 @@ Partial Public Class BaseAccess
                                                         If (Not DeviceInfo.InputFuncAllowsSIPFwdRequest(clsConfig, InputFunc)) Then DBRow("SIPFwdRequest") = ""
                                                         If (Not DeviceInfo.InputFuncAllowsValidityDelay(InputFunc)) Then DBRow("ValidityDelay") = 0
                                                         If (Not DeviceInfo.InputFuncAllowsIgnoreBoot(InputFunc)) Then DBRow("IgnoreBoot") = False
-                                                        If (InputFunc <> DeviceEnums.InputFunctions.DoNotDisturb) Then
+                                                        If (InputFunc <> DeviceEnums.InputFuncsStnd.DoNotDisturb) Then
                                                             DBRow("DNDPriority") = 0
                                                             DBRow("DNDDuration") = 0
                                                             DBRow("DNDNotify") = 0
                                                         End If
-                                                        If (InputFunc <> DeviceEnums.InputFunctions.StreamingStart) Then
+                                                        If (InputFunc <> DeviceEnums.InputFuncsStnd.SiteManager) Then
                                                             DBRow("SMAddress") = ""
                                                             DBRow("SMToken") = ""
                                                             DBRow("SMPlaylist") = ""
                                                             DBRow("SMProtocol") = 0
                                                             DBRow("SMValidate") = False
                                                         End If
-                                                        If (InputFunc <> DeviceEnums.InputFunctions.Strobe) Then
+                                                        If (InputFunc <> DeviceEnums.InputFuncsStnd.Strobe) Then
                                                             DBRow("StrobeDuration") = 0
                                                             DBRow("AllowCancel") = False
                                                         End If
                                                         If (Not DeviceInfo.InputFuncAllowsStrobeGroup(InputFunc)) Then DBRow("StrobeGroup") = ""
                                                         ' Without an Activate On option, the activation type
                                                         ' falls back to Makes.
-                                                        If (Not DeviceInfo.InputFuncAllowsActivateOn(InputFunc)) Then DBRow("type") = DeviceEnums.ActPol.Makes
+                                                        If (Not DeviceInfo.InputFuncAllowsActivateOn(InputFunc)) Then DBRow("type") = DeviceEnums.InputTypes.Normal
                                                         If (Not DeviceInfo.InputFuncAllowsAccessLevel(IsSerCard, InputFunc)) Then
-                                                            DBRow("AccessLevel") = DeviceEnums.InputActPriority.P_Normal
-                                                            DBRow("AccessNight") = DeviceEnums.InputActPriority.P_Normal
+                                                            DBRow("AccessLevel") = DeviceEnums.AccessLevels.Normal
+                                                            DBRow("AccessNight") = DeviceEnums.AccessLevels.Normal
                                                         End If
                                                         If (Not DeviceInfo.InputFuncAllowsAutoAnsVoiceAnn(IsSerCard, InputFunc)) Then
                                                             ' Without Auto Answer or Voice Announce options, the
@@ -328,7 +328,7 @@ Partial Public Class BaseAccess
                                         ' inputs whose function allows a channel.
                                         If (IsSerCard And (Not MustBeLinked)) Then
                                             If (DeviceInfo.InputFuncAllowsChannel(InputFunc)) Then
-                                                If (AllItems OrElse CopyItems.Contains(DeviceEnums.ItemsToCopy.Channel)) Then
+                                                If (AllItems OrElse CopyItems.Contains(DeviceEnums.ItemsToCopy.InputChannel)) Then
                                                     If (DBRow("channel") <> InputRec.Channel) Then
                                                         DBRow("channel") = InputRec.Channel
                                                         RecsChanged = True
@@ -340,7 +340,7 @@ Partial Public Class BaseAccess
                                         ' Emergency inputs whose function allows them.
                                         If ((InputType = DeviceEnums.InputTypes.Normal) Or (InputType = DeviceEnums.InputTypes.Emergency)) AndAlso
                                            (DeviceInfo.InputFuncAllowsAutoDest(clsConfig, InputFunc)) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.ValAuto)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.ValSec)) Then
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputValAuto)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputValSec)) Then
                                                 ' The dial channel is read after the channel copy
                                                 ' above. The dial code therefore belongs to the
                                                 ' channel the row will keep.
@@ -351,7 +351,7 @@ Partial Public Class BaseAccess
                                                 Dim newValAuto As String = cValAuto
                                                 Dim newValSec As String = cValSec
                                                 Dim DialCode As String = Channels_GetDialCode(MacNum, DialChannel)
-                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.ValAuto)) Then     'Check Val Auto
+                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputValAuto)) Then     'Check Val Auto
                                                     ' A value that matches the channel's own dial code,
                                                     ' ignoring case, is stored as empty instead of being
                                                     ' repeated.
@@ -361,7 +361,7 @@ Partial Public Class BaseAccess
                                                         newValAuto = InputRec.ValAuto
                                                     End If
                                                 End If
-                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.ValSec)) Then     'Check Val Sec
+                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputValSec)) Then     'Check Val Sec
                                                     If (StrComp(DialCode, InputRec.ValSec, CompareMethod.Text) = 0) Then
                                                         newValSec = ""
                                                     Else
@@ -382,7 +382,7 @@ Partial Public Class BaseAccess
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPAuto)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPSec)) Then
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSIPAuto)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSIPSec)) Then
                                                 ' SIP values are only copied when the firmware has
                                                 ' SIP settings.
                                                 If (DEVINFO(DevType).SIPSettings.HasFeature(VersObj)) Then
@@ -391,10 +391,10 @@ Partial Public Class BaseAccess
                                                     Dim cValSec As String = DBRow("SIPSec")
                                                     Dim newValAuto As String = cValAuto
                                                     Dim newValSec As String = cValSec
-                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPAuto)) Then     'Check Val Auto
+                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSIPAuto)) Then     'Check Val Auto
                                                         newValAuto = InputRec.SIPAuto
                                                     End If
-                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPSec)) Then     'Check Val Sec
+                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSIPSec)) Then     'Check Val Sec
                                                         newValSec = InputRec.SIPSec
                                                     End If
                                                     ' The SIP values only get the duplicate check. There
@@ -412,7 +412,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) OrElse (InputType = DeviceEnums.InputTypes.Emergency) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPFwdRequest)) Then       'SIPFwdRequest
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSIPFwdRequest)) Then       'SIPFwdRequest
                                                 ' SIP forward request needs both the SIP settings
                                                 ' feature and its own feature, as well as a function
                                                 ' that allows it.
@@ -426,7 +426,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) OrElse (InputType = DeviceEnums.InputTypes.Emergency) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.IgnoreBoot)) Then       'IgnoreBoot
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputIgnoreBoot)) Then       'IgnoreBoot
                                                 If (DEVINFO(DevType).Inputs_IgnoreBoot.HasFeature(FeatSet, VersObj)) AndAlso (DeviceInfo.InputFuncAllowsIgnoreBoot(InputFunc)) AndAlso
                                                    (DBRow("IgnoreBoot") <> InputRec.IgnoreBoot) Then
                                                     DBRow("IgnoreBoot") = InputRec.IgnoreBoot
@@ -435,7 +435,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) OrElse (InputType = DeviceEnums.InputTypes.Emergency) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.ValidityDelay)) Then       'ValidityDelay
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputValidityDelay)) Then       'ValidityDelay
                                                 If (DEVINFO(DevType).Inputs_ValidityDelay.HasFeature(FeatSet, VersObj)) AndAlso (DeviceInfo.InputFuncAllowsValidityDelay(InputFunc)) AndAlso
                                                    (DBRow("ValidityDelay") <> InputRec.ValidityDelay) Then
                                                     DBRow("ValidityDelay") = InputRec.ValidityDelay
@@ -444,18 +444,18 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.DestCode)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SyslogMsg)) Then
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDestCode)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSyslog)) Then
                                                 ' DestCode and SyslogMsg are only copied while the
                                                 ' resulting function is ExtSupervisor. Any other
                                                 ' function clears them above.
-                                                If (InputFunc = DeviceEnums.InputFunctions.ExtSupervisor) Then      'Ext Supervisor
-                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.DestCode)) Then       'Add Dest Code
+                                                If (InputFunc = DeviceEnums.InputFuncsStnd.ExtSupervision) Then      'Ext Supervisor
+                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDestCode)) Then       'Add Dest Code
                                                         If (DBRow("DestCode") <> InputRec.DestCode) Then
                                                             DBRow("DestCode") = InputRec.DestCode
                                                             RecsChanged = True
                                                         End If
                                                     End If
-                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.SyslogMsg)) Then       'Add Syslog Message
+                                                    If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSyslog)) Then       'Add Syslog Message
                                                         If (DBRow("SyslogMsg") <> InputRec.SyslogMsg) Then
                                                             DBRow("SyslogMsg") = InputRec.SyslogMsg
                                                             RecsChanged = True
@@ -465,7 +465,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.Activate)) Then    'ActivateOn
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputActiveOn)) Then    'ActivateOn
                                                 If (DeviceInfo.InputFuncAllowsActivateOn(InputFunc)) Then
                                                     If (DBRow("type") <> InputRec.InputType) Then
                                                         DBRow("type") = InputRec.InputType
@@ -475,7 +475,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.AccessLevel)) Then    'Access Levels
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputAccessLevels)) Then    'Access Levels
                                                 If (DeviceInfo.InputFuncAllowsAccessLevel(IsSerCard, InputFunc)) Then
                                                     If (DBRow("AccessLevel") <> InputRec.AccessLevel) Then
                                                         DBRow("AccessLevel") = InputRec.AccessLevel
@@ -489,7 +489,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.AnsAnn)) Then 'AutoAnswer and Voice Announcement
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.AutoAnsVoiceAnn)) Then 'AutoAnswer and Voice Announcement
                                                 If (DeviceInfo.InputFuncAllowsAutoAnsVoiceAnn(IsSerCard, InputFunc)) Then
                                                     If (DBRow("AutoAnswer") <> InputRec.AutoAnswer) Then
                                                         DBRow("AutoAnswer") = InputRec.AutoAnswer
@@ -504,7 +504,7 @@ Partial Public Class BaseAccess
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
                                             If (IsSerCard) Then
-                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.Supervise)) Then 'Supervised
+                                                If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSuperLocal)) Then 'Supervised
                                                     ' Supervision is only copied onto a supervised card.
                                                     ' SupCard is always set on this path because serial
                                                     ' card devices fail earlier without it.
@@ -525,46 +525,46 @@ Partial Public Class BaseAccess
                                                 End If
                                             End If
                                         End If
-                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFunctions.Strobe) Then
+                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFuncsStnd.Strobe) Then
                                             ' SetFuncDefault forces these fields to be copied
                                             ' when the function was just set. Otherwise the
                                             ' zeros written by the reset above would remain for
                                             ' a Strobe function.
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StrobeDuration)) Then       'StrobeDuration
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputStrobeDuration)) Then       'StrobeDuration
                                                 If (DBRow("StrobeDuration") <> InputRec.StrobeDuration) Then
                                                     DBRow("StrobeDuration") = InputRec.StrobeDuration
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StrobeCancel)) Then       'AllowCancel
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputStrobeCancel)) Then       'AllowCancel
                                                 If (DBRow("AllowCancel") <> InputRec.AllowCancel) Then
                                                     DBRow("AllowCancel") = InputRec.AllowCancel
                                                     RecsChanged = True
                                                 End If
                                             End If
                                         End If
-                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFunctions.DoNotDisturb) Then
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.DNDPriority)) Then       'DNDPriority
+                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFuncsStnd.DoNotDisturb) Then
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDNDPriority)) Then       'DNDPriority
                                                 If (DBRow("DNDPriority") <> InputRec.DNDPriority) Then
                                                     DBRow("DNDPriority") = InputRec.DNDPriority
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.DNDDuration)) Then       'DNDDuration
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDNDDuration)) Then       'DNDDuration
                                                 If (DBRow("DNDDuration") <> InputRec.DNDDuration) Then
                                                     DBRow("DNDDuration") = InputRec.DNDDuration
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.DNDNotify)) Then       'DNDNotify
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDNDNotify)) Then       'DNDNotify
                                                 If (DBRow("DNDNotify") <> InputRec.DNDNotify) Then
                                                     DBRow("DNDNotify") = InputRec.DNDNotify
                                                     RecsChanged = True
                                                 End If
                                             End If
                                         End If
-                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFunctions.StreamingStart) Then
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StreamAddress)) Then       'StreamAddress
+                                        If (InputType = DeviceEnums.InputTypes.Normal) AndAlso (InputFunc = DeviceEnums.InputFuncsStnd.SiteManager) Then
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSMAddress)) Then       'StreamAddress
                                                 ' The streaming strings are compared
                                                 ' case-sensitively, unlike the case-insensitive dial
                                                 ' values above.
@@ -573,19 +573,19 @@ Partial Public Class BaseAccess
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StreamPlaylist)) Then       'StreamPlaylist
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSMPlaylist)) Then       'StreamPlaylist
                                                 If (StrComp(DBRow("SMPlaylist"), InputRec.SMPlaylist, CompareMethod.Binary) <> 0) Then
                                                     DBRow("SMPlaylist") = InputRec.SMPlaylist
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StreamToken)) Then       'StreamToken
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSMToken)) Then       'StreamToken
                                                 If (StrComp(DBRow("SMToken"), InputRec.SMToken, CompareMethod.Binary) <> 0) Then
                                                     DBRow("SMToken") = InputRec.SMToken
                                                     RecsChanged = True
                                                 End If
                                             End If
-                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StreamSettings)) Then     'StreamSettings
+                                            If (SetFuncDefault) OrElse (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSMProtocol)) Then     'StreamSettings
                                                 If (DBRow("SMProtocol") <> InputRec.SMProtocol) Then
                                                     DBRow("SMProtocol") = InputRec.SMProtocol
                                                     RecsChanged = True
@@ -629,7 +629,7 @@ Partial Public Class BaseAccess
                                             ' On unified switch devices, an Audio Toggle input
                                             ' turns VOX off on its channel when the device has
                                             ' channel VOX and the config enforces it.
-                                            If (cInputConfig = DeviceEnums.InputStyles.UnifiedSwitches) AndAlso (InputFunc = DeviceEnums.InputFunctions.AudioToggle) AndAlso
+                                            If (cInputConfig = DeviceEnums.InputStyles.UnifiedSwitches) AndAlso (InputFunc = DeviceEnums.InputFuncsStnd.AudioOnOff) AndAlso
                                            (DEVINFO(DevType).HasChannelVOX) AndAlso (DeviceInfo.EnforceVoxAudioToggle(clsConfig)) Then
                                                 If (Not Channels_SetVOX(MacNum, inChannel, False)) Then OK = False 'Set VOX off for channel
                                             End If
@@ -637,7 +637,7 @@ Partial Public Class BaseAccess
                                             ' resynchronised on partial copies. An all-settings
                                             ' copy skips them here.
                                             If (Not AllItems) Then
-                                                If (InputFunc = DeviceEnums.InputFunctions.LockdownButton) Or (cFunction = DeviceEnums.InputFunctions.LockdownButton) Then
+                                                If (InputFunc = DeviceEnums.InputFuncsStnd.Lockdown) Or (cFunction = DeviceEnums.InputFuncsStnd.Lockdown) Then
                                                     ' If the channel is unchanged and valid, only that
                                                     ' channel is resynchronised. Otherwise the whole
                                                     ' device is, since both the old and the new channel
@@ -655,7 +655,7 @@ Partial Public Class BaseAccess
                                             ' external supervisor resync, as long as the old or
                                             ' new function is ExtSupervisor.
                                             If (cFunction <> InputFunc) Or (inChannel <> cChannel) Or (StrComp(cSyslogMsg, tgt_MsgVal) <> 0) Then
-                                                If (InputFunc = DeviceEnums.InputFunctions.ExtSupervisor) Or (cFunction = DeviceEnums.InputFunctions.ExtSupervisor) Then
+                                                If (InputFunc = DeviceEnums.InputFuncsStnd.ExtSupervision) Or (cFunction = DeviceEnums.InputFuncsStnd.ExtSupervision) Then
                                                     If (Not ExtSuperList_Synchronize(MacNum, BaseIndex, InputNum)) Then
                                                         OK = False
                                                     End If

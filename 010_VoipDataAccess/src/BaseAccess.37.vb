@@ -87,13 +87,13 @@ Partial Public Class BaseAccess : Inherits AccessHost
 
             ' The none function is held in an Integer so it is written into the SQL as its numeric
             ' value.
-            NoneFunc = InputFuncs.None
+            NoneFunc = InputFuncsStnd.NotActive
             ' The WHERE clause is checked against the row as it was before the update. Rows are
             ' therefore picked by their old Channel and function, while channel is rewritten from
             ' BaseIndex or InputNum.
             Cmd = "UPDATE INPUTS SET " & _
                     ChanCond & ", " & _
-                    "[type]=" & InputTypes.None & ", " & _
+                    "[type]=" & InputTypes.Unknown & ", " & _
                     "[function]=" & NoneFunc & ", " & _
                     "DestCode='', " & _
                     "SyslogMsg='', " & _
@@ -157,7 +157,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
             Cmd = "SELECT A.* FROM INPUTS AS A INNER JOIN " & _
                     "BOXES AS B ON A.MacNum=B.MacNum " & _
                   "WHERE " & _
-                    "(B.ScanState=" & BoxScanStates.ScanMatch & ") "
+                    "(B.ScanState=" & ScanStates.StateLoaded & ") "
             ' A MacNum of Nothing throws here and is returned as False with an empty list. An
             ' empty MacNum selects every scan-matched device.
             If (MacNum.Length > 0) Then
@@ -628,7 +628,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
                         "DNDNotify=0 " & _
                   "WHERE " & _
                         "(MacNum='" & FixString(MacNum) & "') AND " & _
-                        "([function] <> " & InputFuncs.DND_option & ") AND " & _
+                        "([function] <> " & InputFuncsStnd.DoNotDisturb & ") AND " & _
                             "((DNDPriority <> 0) OR " & _
                              "(DNDDuration <> 0) OR " & _
                              "(DNDNotify <> 0))"
@@ -660,7 +660,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
                         "SyslogMsg='' " & _
                   "WHERE " & _
                         "(MacNum='" & FixString(MacNum) & "') AND " & _
-                        "([function] <> " & InputFuncs.Extended & ") AND " & _
+                        "([function] <> " & InputFuncsStnd.ExtSupervision & ") AND " & _
                             "((DestCode <> '') OR " & _
                              "(SyslogMsg <> ''))"
             If Me.PerformCommand(Cmd) > 0 Then RecsChanged = True
@@ -799,7 +799,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
                         "SMValidate=" & FixBool(False) & " " & _
                   "WHERE " & _
                         "(MacNum='" & FixString(MacNum) & "') AND " & _
-                        "([function] <> " & InputFuncs.SmplrMgr_Unicast & ") AND " & _
+                        "([function] <> " & InputFuncsStnd.SiteManager & ") AND " & _
                             "((SMAddress <> '') OR " & _
                              "(SMToken <> '') OR " & _
                              "(SMPlaylist <> '') OR " & _

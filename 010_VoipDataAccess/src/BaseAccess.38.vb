@@ -87,7 +87,7 @@ Partial Public Class BaseAccess
                                     ' funcVal is 0 here. The other tests limit the change to
                                     ' normal-input devices that have no serial cards and whose
                                     ' default input function is 3.
-                                    If (DEVINFO(DevType).InputStyle = InputStyles.Normal AndAlso funcVal = 0 AndAlso DEVINFO(DevType).InputFuncDefault = 3 AndAlso Not DEVINFO(DevType).HasSerialCards) Then
+                                    If (DEVINFO(DevType).InputStyle = InputStyles.Standard AndAlso funcVal = 0 AndAlso DEVINFO(DevType).InputFuncDefault = 3 AndAlso Not DEVINFO(DevType).HasSerialCards) Then
 
                                         Dim sf As FeatureSet = Nothing
                                         Dim Mac As String = CStr(devRow("MacNum"))
@@ -100,7 +100,7 @@ Partial Public Class BaseAccess
                                         ' When the box's InputConfig is BasedOnJP1_Jp2, the config
                                         ' number comes from PROPERTIES.InputConfig (WorkConfig).
                                         ' Any other value is used directly.
-                                        If (InputConfig = BoxInputConfigs.BasedOnJP1_Jp2) Then
+                                        If (InputConfig = InputConfigs.BasedOnJP1_Jp2) Then
                                             InputNum = CInt(devRow("WorkConfig"))
                                         Else
                                             InputNum = InputConfig

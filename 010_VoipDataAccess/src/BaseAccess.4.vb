@@ -48,7 +48,7 @@ Partial Public Class BaseAccess
       OneWayMode = DEVINFO(DevType).OneWayMode
 
       'We use different criteria depending on the initial one way mode
-      If OneWayMode <> DeviceEnums.OneWayModes.TwoWayOnly And OneWayMode <> DeviceEnums.OneWayModes.ChannelSpecific Then
+      If OneWayMode <> DeviceEnums.OneWayModes.FixedTB And OneWayMode <> DeviceEnums.OneWayModes.ChannelSpecific Then
         'Do we support One Way Toggle?
         If Not DEVINFO(DevType).AllowOneWayToggle(VersObj) Then
           'No, remove all use of the one way flag
@@ -208,25 +208,25 @@ Partial Public Class BaseAccess
       End If
 
       'RingToneVolume field
-      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.SupportsRingToneVol) Then
+      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_RingTone) Then
         Cmd = "UPDATE CHANNELS SET RingToneVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (RingToneVolume <> " & 0 & ")"
         CmdList.Add(Cmd)
       End If
 
       'RingbackVolume field
-      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.SupportsRingbackVol) Then
+      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_Ringback) Then
         Cmd = "UPDATE CHANNELS SET RingbackVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (RingbackVolume <> " & 0 & ")"
         CmdList.Add(Cmd)
       End If
 
       'PrivacyVolume field
-      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.SupportsPrivacyVol) Then
+      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_Privacy) Then
         Cmd = "UPDATE CHANNELS SET PrivacyVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (PrivacyVolume <> " & 0 & ")"
         CmdList.Add(Cmd)
       End If
 
       'PreAnnVolume field
-      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.SupportsPreAnnounceVol) Then
+      If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_PreAnn) Then
         Cmd = "UPDATE CHANNELS SET PreAnnVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (PreAnnVolume <> " & 0 & ")"
         CmdList.Add(Cmd)
       End If

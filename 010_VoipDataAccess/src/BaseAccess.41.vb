@@ -50,7 +50,7 @@ Partial Public Class BaseAccess
                          "WHERE (EXISTS (SELECT B.MacNum FROM BOXES AS B " &
                          "WHERE (B.MacNum=C.MacNum) AND (B.ScanState=" & 4 & "))) " &
                          "AND (EXISTS (SELECT I.* FROM INPUTS AS I WHERE (I.MacNum=C.MacNum) AND (I.Channel=C.Channel) " &
-                         "AND (I.[function]=" & Inputs.vipConferencing & "))) "
+                         "AND (I.[function]=" & InputFuncsStnd.Lockdown & "))) "
             If Not String.IsNullOrWhiteSpace(SingleMac) Then
                 BoxesQuery &= "AND (C.MacNum='" & FixString(SingleMac) & "') "
                 ' The channel filter only applies together with a MAC; a negative channel means
@@ -309,7 +309,7 @@ Partial Public Class BaseAccess
                         "AND ((NOT EXISTS (SELECT C.MacNum FROM CHANNELS AS C " &
                         "WHERE (C.MacNum=A.ItemMac) AND (C.Channel=A.ItemIndex) AND (C.DialCode <> ''))) " &
                         "OR (NOT EXISTS (SELECT I.MacNum FROM INPUTS AS I WHERE (I.MacNum=A.ItemMac) AND (I.Channel=A.ItemIndex) " &
-                        "AND (I.[function]=" & Inputs.vipConferencing & ")))) "
+                        "AND (I.[function]=" & InputFuncsStnd.Lockdown & ")))) "
             If Not String.IsNullOrWhiteSpace(SingleMac) Then
                 LockQuery &= "AND (A.ItemMac='" & FixString(SingleMac) & "') "
                 If SingleChannel >= 0 Then

@@ -327,7 +327,7 @@ Partial Public Class BaseAccess
                 'retreive the Network records for boxes that meet certain conditions and also returned a successful change in
                 'status from contnrol
                 Sql = "SELECT N.* FROM NETWORK AS N INNER JOIN BOXES AS B ON N.MacNum=B.MacNum" & _
-                      " WHERE (B.ScanState=" & CInt(ControlStates.ControlOK) & ")" & _
+                      " WHERE (B.ScanState=" & CInt(ScanStates.StateLoaded) & ")" & _
                       " AND " & BoolCond("N.EditDHCP", False) & _
                       " AND " & BoxCondition & _
                       " ORDER BY N.MacNum"
@@ -480,7 +480,7 @@ Partial Public Class BaseAccess
             For Index = 0 To Items.Count - 1
                 TempFields = ""
                 Select Case Items(Index)
-                    Case NetAddrTypes.V1status
+                    Case NetAddrTypes.V1Ctl
                         TempFields &= "v1ctlport, v1mcast"
                     Case NetAddrTypes.V2Ctl
                         TempFields &= "v2ctlport, v2ctlmcast"
@@ -509,7 +509,7 @@ Partial Public Class BaseAccess
                     If (Tbl.Rows.Count = 1) Then
                         Dim Row As DataRow = Tbl.Rows(0)
                         'everything is equal, save the value from the this record
-                        If (Items.Contains(NetAddrTypes.V1status)) Then
+                        If (Items.Contains(NetAddrTypes.V1Ctl)) Then
                             NetRec.V1CtlPort = CInt(Row.Item("v1ctlport"))
                             NetRec.V1Mcast = CStr(Row.Item("v1mcast"))
                         End If

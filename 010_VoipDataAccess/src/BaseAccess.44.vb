@@ -32,14 +32,14 @@ Partial Public Class BaseAccess
             If CondText.Length > 0 Then
                 ' Flag affected boxes for update...
                 theSql = "UPDATE BOXES SET UpdateRequired=" & CStr(FixBool(True)) & " WHERE " & BoolCond("UpdateRequired", False) &
-                         " AND (ScanState=" & CStr(ScanState.RecExists) & ") AND " & CondText &
+                         " AND (ScanState=" & CStr(ScanStates.StateLoaded) & ") AND " & CondText &
                          " AND (MacNum IN (SELECT DISTINCT MacNum FROM POLYCOM WHERE " & BoolCond("PolyEnabled", Not NewState) & "))"
                 ' Boxes already flagged UpdateRequired are skipped and do not count toward
                 ' AnyChanged.
                 If PerformCommand(theSql) > 0 Then AnyChanged = True
                 ' Change the enabled state...
                 theSql = "UPDATE POLYCOM SET PolyEnabled=" & CStr(FixBool(NewState)) & " WHERE " & BoolCond("PolyEnabled", Not NewState) &
-                         " AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState=" & CStr(ScanState.RecExists) & ") AND " & CondText & "))"
+                         " AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState=" & CStr(ScanStates.StateLoaded) & ") AND " & CondText & "))"
                 ' Only rows in the opposite state are updated, so applying the current state again
                 ' changes nothing and leaves AnyChanged False.
                 If PerformCommand(theSql) > 0 Then AnyChanged = True
@@ -166,12 +166,12 @@ Partial Public Class BaseAccess
                                 ' Compare and update changed fields...
                                 ' NOTE:  Clearing loglevel on destination in the event destination does not support loglevel (such as
                                 '        for an AXIS speaker) is done outside the scope of this function.
-                                If CopyItems.Contains(ItemsToCopy.LogLevel) AndAlso DEVINFO(DestDevType).HasLogLevel AndAlso
+                                If CopyItems.Contains(ItemsToCopy.PropLogLevel) AndAlso DEVINFO(DestDevType).HasLogLevel AndAlso
                                         (.Item("LogLevel") <> PropsRec.LogLevel) Then
                                     .Item("LogLevel") = PropsRec.LogLevel
                                     RecsChanged = True
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.TimeProps) Then
+                                If CopyItems.Contains(ItemsToCopy.PropTimeSettings) Then
                                     ' Copy Time Properties...
                                     If DEVINFO(DestDevType).TimeLevel = TimeLevels.UniSlave Then
                                         ' Update changed TimeZone...
@@ -232,7 +232,7 @@ Partial Public Class BaseAccess
                                 End If
                                 ' Pre and post delays are copied only for destination types that
                                 ' use schedule info; no version is checked here.
-                                If CopyItems.Contains(ItemsToCopy.PrePostDelay) AndAlso DEVINFO(DestDevType).UseSchedInfo Then
+                                If CopyItems.Contains(ItemsToCopy.PropPageDelays) AndAlso DEVINFO(DestDevType).UseSchedInfo Then
                                     If (.Item("PreDelay") <> PropsRec.PreDelay) Then
                                         .Item("PreDelay") = PropsRec.PreDelay
                                         RecsChanged = True
@@ -242,19 +242,19 @@ Partial Public Class BaseAccess
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.Fmt24Hour) AndAlso DEVINFO(DestDevType).Fmt24Hour.HasFeature(DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropFmt24Hour) AndAlso DEVINFO(DestDevType).Fmt24Hour.HasFeature(DestVersObj) Then
                                     If (.Item("Fmt24Hour") <> PropsRec.Fmt24Hour) Then
                                         .Item("Fmt24Hour") = PropsRec.Fmt24Hour
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.RelayControl) AndAlso DEVINFO(DestDevType).RelayCtl.HasFeature(DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropRelayCtl) AndAlso DEVINFO(DestDevType).RelayCtl.HasFeature(DestVersObj) Then
                                     If (.Item("RelayCtl") <> PropsRec.RelayCtl) Then
                                         .Item("RelayCtl") = PropsRec.RelayCtl
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.SpeakerType) AndAlso DEVINFO(DestDevType).SpeakerType.HasFeature(FeatSet, DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropSpeakerType) AndAlso DEVINFO(DestDevType).SpeakerType.HasFeature(FeatSet, DestVersObj) Then
                                     If (.Item("SpeakerType") <> PropsRec.SpeakerType) Then
                                         .Item("SpeakerType") = PropsRec.SpeakerType
                                         RecsChanged = True
@@ -272,7 +272,7 @@ Partial Public Class BaseAccess
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.OverrideOrigPage) AndAlso DEVINFO(DestDevType).OverrideOrigPage.HasFeature(FeatSet, DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropPageOverride) AndAlso DEVINFO(DestDevType).OverrideOrigPage.HasFeature(FeatSet, DestVersObj) Then
                                     If (.Item("DisablePageOverride") <> PropsRec.DisablePageOverride) Then
                                         .Item("DisablePageOverride") = PropsRec.DisablePageOverride
                                         RecsChanged = True
@@ -290,13 +290,13 @@ Partial Public Class BaseAccess
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.SIPActive) AndAlso DEVINFO(DestDevType).SIPActive.HasFeature(DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropSIPActive) AndAlso DEVINFO(DestDevType).SIPActive.HasFeature(DestVersObj) Then
                                     If (.Item("SIPActive") <> PropsRec.SIPActive) Then
                                         .Item("SIPActive") = PropsRec.SIPActive
                                         RecsChanged = True
                                     End If
                                 End If
-                                If CopyItems.Contains(ItemsToCopy.GMCastActive) AndAlso DEVINFO(DestDevType).GMCastActive.HasFeature(DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.PropGMCastActive) AndAlso DEVINFO(DestDevType).GMCastActive.HasFeature(DestVersObj) Then
                                     If (.Item("GMCastActive") <> PropsRec.GMCastActive) Then
                                         .Item("GMCastActive") = PropsRec.GMCastActive
                                         RecsChanged = True
@@ -306,7 +306,7 @@ Partial Public Class BaseAccess
                                 ' GfSupervision must stay the first field copied in this group,
                                 ' because the fields after it test its result.
                                 If (DEVINFO(DestDevType).GroundSuper_Main.HasFeature(FeatSet, DestVersObj) = True) Then
-                                    If CopyItems.Contains(ItemsToCopy.GfSupervision) AndAlso (.Item("GfSupervision") <> PropsRec.GfSupervision) Then
+                                    If CopyItems.Contains(ItemsToCopy.GroundSupervise) AndAlso (.Item("GfSupervision") <> PropsRec.GfSupervision) Then
                                         .Item("GfSupervision") = PropsRec.GfSupervision
                                         RecsChanged = True
                                     End If
@@ -317,19 +317,19 @@ Partial Public Class BaseAccess
                                     ' example, a source report interval of 30 is skipped on a
                                     ' disabled destination, while 0 is copied.
                                     Dim GroundEnabled As Boolean = CBool(.Item("GfSupervision"))
-                                    If CopyItems.Contains(ItemsToCopy.GfSupLogMsg) AndAlso
+                                    If CopyItems.Contains(ItemsToCopy.GroundSupMsg) AndAlso
                                         (GroundEnabled Or String.IsNullOrWhiteSpace(PropsRec.GfSupLogMsg)) AndAlso
                                         (StrComp(.Item("GfSupLogMsg"), PropsRec.GfSupLogMsg) <> 0) Then
                                         .Item("GfSupLogMsg") = PropsRec.GfSupLogMsg
                                         RecsChanged = True
                                     End If
-                                    If CopyItems.Contains(ItemsToCopy.GfSupRptInterval) AndAlso
+                                    If CopyItems.Contains(ItemsToCopy.GroundSupInterval) AndAlso
                                         (GroundEnabled Or (PropsRec.GfSupRptInterval = 0)) AndAlso
                                         (.Item("GfSupRptInterval") <> PropsRec.GfSupRptInterval) Then
                                         .Item("GfSupRptInterval") = PropsRec.GfSupRptInterval
                                         RecsChanged = True
                                     End If
-                                    If CopyItems.Contains(ItemsToCopy.GfSupExtDialCode) AndAlso
+                                    If CopyItems.Contains(ItemsToCopy.GroundSupCode) AndAlso
                                         (GroundEnabled Or String.IsNullOrWhiteSpace(PropsRec.GfSupExtDialCode)) AndAlso
                                         (.Item("GfSupExtDialCode") <> PropsRec.GfSupExtDialCode) Then
                                         .Item("GfSupExtDialCode") = PropsRec.GfSupExtDialCode
@@ -464,7 +464,7 @@ Partial Public Class BaseAccess
             If Len(CondText) > 0 Then
                 theSql = "SELECT B.MacNum FROM BOXES AS B " &
                          "INNER JOIN PROPERTIES AS P ON B.MacNum=P.MacNum " &
-                         "WHERE " & CondText & " AND (B.ScanState=" & CStr(ScanState.RecExists) & ") AND " & BoolCond("P.SIPTrunk", True) & " " &
+                         "WHERE " & CondText & " AND (B.ScanState=" & CStr(ScanStates.StateLoaded) & ") AND " & BoolCond("P.SIPTrunk", True) & " " &
                          "ORDER BY B.MacNum"
                 ' The ORDER BY does not carry over, because HashSet enumeration order is not
                 ' guaranteed.

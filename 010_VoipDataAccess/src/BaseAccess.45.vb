@@ -886,7 +886,7 @@ Partial Public Class BaseAccess
                 ' conflict, also counts as existing.
                 SqlStr = "SELECT DISTINCT A.DialCode FROM RELAYGROUP AS A WHERE (A.DialCode='" & FixString(DialCode) &
                          "') UNION SELECT DISTINCT B.DialCode FROM RELAYGROUPENTRY AS B WHERE (B.DialCode='" & FixString(DialCode) & "')"
-                Dim ExistsStr() As String = ExecuteStrQuery(SqlStr)
+                Dim ExistsStr As String = ExecuteStrQuery(SqlStr)
                 If ExistsStr.Length > 0 Then RetVal = True
             End If
 

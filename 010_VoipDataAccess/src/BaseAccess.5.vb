@@ -111,7 +111,7 @@ Partial Public Class BaseAccess
 				' Without a FeatSet the channel is never treated as page-only.
 				If DEVINFO(DevType).PageOnlyChans.HasFeature(FeatSet, FirmwareVersion) Then
 					Dim pgOnlyChans As HashSet(Of Integer) = FeatSet.GetFeatStringValues _
-					(FeatureTypes.FT_GENERAL_PAGE_ONLY_CHANS)
+					(FeatureTypes.GB_PageOnlyChans)
 					If pgOnlyChans.Contains(ChanNum) Then PageOnlyChan = True
 				End If
 			End If
@@ -190,7 +190,7 @@ Partial Public Class BaseAccess
 									' copy flag and we honor whatever is the source value regardless of whether or not
 									' we actually change the flag. We block access to the auto destinations below if
 									' the flag is set for this device.
-									If CopyItems.Contains(ItemsToCopy.CH_AuxInput) Then
+									If CopyItems.Contains(ItemsToCopy.ChnlAuxInput) Then
 										If r1.Item("AuxInput") <> ChanRec.AuxInput Then
 											r1.Item("AuxInput") = ChanRec.AuxInput
 											AuxInputChanged = True
@@ -208,7 +208,7 @@ Partial Public Class BaseAccess
 								' copy checks to take place. The if they aren't equal check prevents
 								' resetting the destination when AuxLimitsApply changed to TRUE from another
 								' setting or if the destinations are already blank.
-								If CopyItems.Contains(ItemsToCopy.CH_AutoDestination) Or (AuxInputChanged And AuxLimitsApply) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlAutoDest) Or (AuxInputChanged And AuxLimitsApply) Then
 									' This block also runs when AuxInput was just turned on under
 									' aux limits, even if CH_AutoDestination was not requested.
 									' That way a newly limited channel always has its auto
@@ -237,7 +237,7 @@ Partial Public Class BaseAccess
 								' allowing the copy checks to take place. The if they aren't equal check prevents
 								' resetting the destination when AuxLimitsApply changed to TRUE from another
 								' setting or if the destinations are already blank.
-								If CopyItems.Contains(ItemsToCopy.CH_SecAutoDestination) Or (AuxInputChanged And AuxLimitsApply) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlSecAutoDest) Or (AuxInputChanged And AuxLimitsApply) Then
 									If AuxLimitsApply Then
 										SecAutoDest = ""
 									ElseIf AutoDestAllowed AndAlso DEVINFO(DevType).ChannelSecAutoDest.HasFeature(FeatSet, FirmwareVersion) Then
@@ -292,7 +292,7 @@ Partial Public Class BaseAccess
 								' VOX is forced off under aux limits even when CH_VOX was not
 								' requested. On devices without channel VOX, a requested copy
 								' writes False.
-								If CopyItems.Contains(ItemsToCopy.CH_VOX) Or (AuxInputChanged And AuxLimitsApply) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlVOX) Or (AuxInputChanged And AuxLimitsApply) Then
 
 									Dim VOX As Boolean
 									If AuxLimitsApply Then
@@ -319,7 +319,7 @@ Partial Public Class BaseAccess
 #Region "Codec"
 								' A codec missing from the destination's supported list is not
 								' written and sets AnySkipped. The stored codec stays as it was.
-								If CopyItems.Contains(ItemsToCopy.CH_Codec) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlCodecType) AndAlso _
 								 DEVINFO(DevType).HasChannelCodec AndAlso r1.Item("codectype") <> ChanRec.CodecType Then
 									' Do not copy values not in the drop list for this device
 									If DEVINFO(DevType).GetSupportedCodecs(FeatSet, FirmwareVersion).Contains _
@@ -333,7 +333,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "Forward on Busy"
-								If CopyItems.Contains(ItemsToCopy.CH_ForwardBusy) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlFwdBusy) AndAlso _
 								 DEVINFO(DevType).HasChannelFwdBusy Then
 									' Forwarding to the channel's own dial code is stored as
 									' blank. The stored value is only cleared if it is not already
@@ -351,7 +351,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "Forward on No Answer"
-								If CopyItems.Contains(ItemsToCopy.CH_ForwardNoAnswer) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlFwdNoAnswer) AndAlso _
 								 DEVINFO(DevType).ChannelFwdNoAnswer.HasFeature(FeatSet, FirmwareVersion) Then
 									' Same rule as forward on busy: a target equal to the
 									' channel's own dial code is stored blank.
@@ -370,7 +370,7 @@ Partial Public Class BaseAccess
 #Region "Number of Rings"
 								' Ring count is gated on the forward-on-no-answer feature, the
 								' same test used for the forwarding target above.
-								If CopyItems.Contains(ItemsToCopy.CH_Rings) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlNumRings) AndAlso _
 								 DEVINFO(DevType).ChannelFwdNoAnswer.HasFeature(FeatSet, FirmwareVersion) Then
 									Dim SourceRings As Integer = ChanRec.NumRings
 									If r1.Item("numrings") <> SourceRings Then
@@ -390,7 +390,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "Active Call Timer"
-								If CopyItems.Contains(ItemsToCopy.CH_NoForwardTimeout) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlNoFwdTimeout) AndAlso _
 								 DEVINFO(DevType).ChannelNoFwdTimeout.HasFeature(FeatSet, FirmwareVersion) Then
 									If r1.Item("NoFwdTimeout") <> ChanRec.NoFwdTimeout Then
 										r1.Item("NoFwdTimeout") = ChanRec.NoFwdTimeout
@@ -403,8 +403,8 @@ Partial Public Class BaseAccess
 								'Volumes
 								If Not gwOneWay Then
 									'Receive volume
-									If CopyItems.Contains(ItemsToCopy.CH_RecVol) AndAlso _
-									 DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_Rx) Then
+									If CopyItems.Contains(ItemsToCopy.ChnlRecVol) AndAlso _
+									 DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.RecVol) Then
 										' Receive volume is reached only when the channel is not
 										' one-way.
 										If r1.Item("recvol") <> ChanRec.RecVol Then
@@ -415,14 +415,14 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'Transmit volume
-								If CopyItems.Contains(ItemsToCopy.CH_XmitVol) AndAlso _
-								 DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_Tx) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlXmtVol) AndAlso _
+								 DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.XmtVol) Then
 									If r1.Item("xmtvol") <> ChanRec.XmtVol Then
 										r1.Item("xmtvol") = ChanRec.XmtVol
 										RecsChanged = True
 										VolsChanged = True
 										'"PageVol" tracks transmit volume for non-page devices (GEN5)
-										If Not DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_Page) Then
+										If Not DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.PageVol) Then
 											' On devices without a page volume, PageVol mirrors
 											' the transmit volume. RecsChanged was already set by
 											' the xmtvol change, so this write is still committed.
@@ -433,8 +433,8 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'Page volume
-								If CopyItems.Contains(ItemsToCopy.CH_PageVol) AndAlso _
-									DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_Page) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlPageVol) AndAlso _
+									DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.PageVol) Then
 									If r1.Item("PageVol") <> ChanRec.PageVol Then
 										r1.Item("PageVol") = ChanRec.PageVol
 										RecsChanged = True
@@ -442,8 +442,8 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'extension receive volume
-								If Not gwOneWay AndAlso CopyItems.Contains(ItemsToCopy.CH_XMTVolext) AndAlso _
-								DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_ExtendedRx) Then
+								If Not gwOneWay AndAlso CopyItems.Contains(ItemsToCopy.ChnlExtXmtVol) AndAlso _
+								DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.ExtRecVol) Then
 									' Extended receive volume follows the same one-way rule as
 									' receive volume.
 									If r1.Item("ExtRecVol") <> ChanRec.ExtRecVol Then
@@ -453,8 +453,8 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'extension transmit volume
-								If CopyItems.Contains(ItemsToCopy.CH_RecVolext) AndAlso _
-								  DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.Volume_ExtendedTx) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlExtRecVol) AndAlso _
+								  DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.ExtXmtVol) Then
 									If r1.Item("ExtXmtVol") <> ChanRec.ExtXmtVol Then
 										r1.Item("ExtXmtVol") = ChanRec.ExtXmtVol
 										RecsChanged = True
@@ -467,7 +467,7 @@ Partial Public Class BaseAccess
 								' If its pre-ann copy bit is on and the source and target device types match and
 								'  if the target channel is a paging channel, allow the copy
 								'  CAUTION:  For iMG2, this could mean changing some of the trigger channels!
-								If CopyItems.Contains(ItemsToCopy.CH_PreAnnounce) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlPreAnnounce) AndAlso _
 								 DEVINFO(DevType).ChannelPreAnnounce.HasFeature(FirmwareVersion) Then
 									Dim SupRec As Boolean = False
 									' Serial card devices accept pre-announce only on a card port
@@ -496,22 +496,22 @@ Partial Public Class BaseAccess
 										Case 1
 											Name = "RingToneVolume"
 											SetValue = ChanRec.RingToneVolume
-											copyItem = ItemsToCopy.CH_RingToneVolume
+											copyItem = ItemsToCopy.VolOffset_RingTone
 											featItem = FeatureTypes.NumRT_RingTones
 										Case 2
 											Name = "RingbackVolume"
 											SetValue = ChanRec.RingbackVolume
-											copyItem = ItemsToCopy.CH_RingbackVolume
+											copyItem = ItemsToCopy.VolOffset_Ringback
 											featItem = FeatureTypes.NumRT_RingbackTones
 										Case 3
 											Name = "PrivacyVolume"
 											SetValue = ChanRec.PrivacyVolume
-											copyItem = ItemsToCopy.CH_PrivacyVolume
+											copyItem = ItemsToCopy.VolOffset_Privacy
 											featItem = FeatureTypes.NumRT_PrivacyTones
 										Case 4
 											Name = "PreAnnVolume"
 											SetValue = ChanRec.PreAnnVolume
-											copyItem = ItemsToCopy.CH_PreAnnVolume
+											copyItem = ItemsToCopy.VolOffset_PreAnn
 											featItem = FeatureTypes.NumRT_PreAnnTones
 									End Select
 									If Not String.IsNullOrWhiteSpace(Name) Then
@@ -566,7 +566,7 @@ Partial Public Class BaseAccess
 
 #Region "Ringback Tone"
 								' Only copy Ringback Tone if supported
-								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.CH_RingbackTone) AndAlso _
+								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.ChnlRingbackTone) AndAlso _
 								  DEVINFO(DevType).ChannelRingbackTone.HasFeature(FirmwareVersion) Then
 									If r1.Item("RingbackTone") <> ChanRec.RingbackTone Then
 										r1.Item("RingbackTone") = ChanRec.RingbackTone
@@ -577,7 +577,7 @@ Partial Public Class BaseAccess
 
 #Region "Incomplete Destination Action"
 								' Only copy IncompleteMsg (Actually work off RingbackTone) if supported
-								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.CH_IncompleteMsg) AndAlso _
+								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.ChnlIncompleteMsg) AndAlso _
 								  DEVINFO(DevType).ChannelIncompleteMsg.HasFeature(FirmwareVersion) Then
 									If r1.Item("IncompleteMsg") <> ChanRec.IncompleteMsg Then
 										r1.Item("IncompleteMsg") = ChanRec.IncompleteMsg
@@ -588,11 +588,11 @@ Partial Public Class BaseAccess
 
 #Region "RingTone Value"
 								' Only copy Ring Tone if supported and not a page-only device.
-								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.CH_RingToneValue) AndAlso _
+								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.ChnlRingToneValue) AndAlso _
 								  DEVINFO(DevType).RingTones.HasFeature(FeatSet, FirmwareVersion) Then
 									If r1.Item("RingToneValue") <> ChanRec.RingToneValue Then
 										' Do not copy values not in the drop list for this device
-										If FeatSet.GetFeatStringValues(FeatureTypes.RingToneValueList).Contains _
+										If FeatSet.GetFeatStringValues(FeatureTypes.GB_RingTones).Contains _
 										(ChanRec.RingToneValue) Then
 											r1.Item("RingToneValue") = ChanRec.RingToneValue
 											RecsChanged = True
@@ -604,7 +604,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "DND Override"
-								If CopyItems.Contains(ItemsToCopy.CH_DNDOverride) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlDNDOverride) AndAlso _
 							DEVINFO(DevType).HasChannelDNDOverride Then
 									If r1.Item("dndoverride") <> ChanRec.DNDOverride Then
 										r1.Item("dndoverride") = ChanRec.DNDOverride
@@ -615,13 +615,13 @@ Partial Public Class BaseAccess
 
 #Region "Idle and Call Timeouts"
 								If DEVINFO(DevType).ChannelTimers.HasFeature(FirmwareVersion) Then
-									If CopyItems.Contains(ItemsToCopy.CH_IdleTimeout) Then
+									If CopyItems.Contains(ItemsToCopy.ChnlIdleTimeout) Then
 										If r1.Item("IdleTimeout") <> ChanRec.IdleTimeout Then
 											r1.Item("IdleTimeout") = ChanRec.IdleTimeout
 											RecsChanged = True
 										End If
 									End If
-									If CopyItems.Contains(ItemsToCopy.CH_CallTimeout) Then
+									If CopyItems.Contains(ItemsToCopy.ChnlCallTimer) Then
 										If r1.Item("CallTimer") <> ChanRec.CallTimer Then
 											r1.Item("CallTimer") = ChanRec.CallTimer
 											RecsChanged = True
@@ -632,7 +632,7 @@ Partial Public Class BaseAccess
 
 #Region "Supervised"
 
-								If CopyItems.Contains(ItemsToCopy.CH_Supervised) Then
+								If CopyItems.Contains(ItemsToCopy.ChnlSupervise) Then
 									' Serial card devices need a supervised card type. Other
 									' devices need the speaker supervision feature.
 									Dim SupRec As Boolean = False
@@ -666,13 +666,13 @@ Partial Public Class BaseAccess
 									' (blank, zero, or the literal "0333" for test time).
 									' Otherwise they are left unchanged and AnySkipped is not set.
 									Dim chanCheck As Boolean = CBool(r1.Item("Supervised"))
-									If CopyItems.Contains(ItemsToCopy.CH_SupLogMsg) AndAlso (chanCheck Or _
+									If CopyItems.Contains(ItemsToCopy.ChnlSupMsg) AndAlso (chanCheck Or _
 									  String.IsNullOrWhiteSpace(ChanRec.SupLogMsg)) AndAlso _
 									  StrComp(CStr(r1.Item("SupLogMsg")), ChanRec.SupLogMsg) <> 0 Then
 										r1.Item("SupLogMsg") = ChanRec.SupLogMsg
 										RecsChanged = True
 									End If
-									If CopyItems.Contains(ItemsToCopy.CH_SupExtDialCode) AndAlso (chanCheck Or _
+									If CopyItems.Contains(ItemsToCopy.ChnlSupCode) AndAlso (chanCheck Or _
 									  String.IsNullOrWhiteSpace(ChanRec.SupExtDialCode)) AndAlso _
 									  r1.Item("SupExtDialCode") <> ChanRec.SupExtDialCode Then
 										r1.Item("SupExtDialCode") = ChanRec.SupExtDialCode
@@ -682,14 +682,14 @@ Partial Public Class BaseAccess
 									' Self-testing devices take SupTestTime and the rest take
 									' SupRptInterval, so one call never writes both.
 									If DEVINFO(DevType).LineSuper_Self.HasFeature(FeatSet, FirmwareVersion) Then
-										If CopyItems.Contains(ItemsToCopy.CH_SupTestTime) AndAlso (chanCheck Or _
+										If CopyItems.Contains(ItemsToCopy.ChnlSupTestTime) AndAlso (chanCheck Or _
 										  String.IsNullOrWhiteSpace(ChanRec.SupTestTime) Or ChanRec.SupTestTime = "0333") AndAlso _
 										  StrComp(CStr(r1.Item("SupTestTime")), ChanRec.SupTestTime) <> 0 Then
 											r1.Item("SupTestTime") = ChanRec.SupTestTime
 											RecsChanged = True
 										End If
 									Else
-										If CopyItems.Contains(ItemsToCopy.CH_SupRptInterval) AndAlso (chanCheck Or _
+										If CopyItems.Contains(ItemsToCopy.ChnlSupInterval) AndAlso (chanCheck Or _
 										  ChanRec.SupRptInterval = 0) AndAlso r1.Item("SupRptInterval") <> ChanRec.SupRptInterval Then
 											r1.Item("SupRptInterval") = ChanRec.SupRptInterval
 											RecsChanged = True
@@ -699,7 +699,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "Auto DTMF Tones Parameter"
-								If CopyItems.Contains(ItemsToCopy.CH_AutoDTMF) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlAutoDTMF) AndAlso _
 								  DEVINFO(DevType).ChannelAutoDTMF.HasFeature(FirmwareVersion) Then
 									If r1.Item("AutoDTMF") <> ChanRec.AutoDTMF Then
 										Dim m As Integer
@@ -721,7 +721,7 @@ Partial Public Class BaseAccess
 
 #Region "Auto Answer"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_AutoAnswer) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlAutoAnswer) AndAlso _
 								  DEVINFO(DevType).ChannelAutoAnswer.HasFeature(FirmwareVersion) Then
 									If r1.Item("AutoAnswer") <> ChanRec.AutoAnswer Then
 										r1.Item("AutoAnswer") = ChanRec.AutoAnswer
@@ -732,7 +732,7 @@ Partial Public Class BaseAccess
 
 #Region "Disable Speaker"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_DisableSpeaker) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlDisableSpeaker) AndAlso _
 								  DEVINFO(DevType).ChannelDisableSpeaker.HasFeature(FirmwareVersion) Then
 									If r1.Item("DisableSpeaker") <> ChanRec.DisableSpeaker Then
 										r1.Item("DisableSpeaker") = ChanRec.DisableSpeaker
@@ -743,7 +743,7 @@ Partial Public Class BaseAccess
 
 #Region "SIP Analog Failover"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_SipAnalogFailover) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.SIPAnalogFailover) AndAlso _
 								  DEVINFO(DevType).AllowSIPAnalogFailover(FeatSet, FirmwareVersion) Then
 									If r1.Item("AnalogFailover") <> ChanRec.AnalogFailover Then
 										r1.Item("AnalogFailover") = ChanRec.AnalogFailover
@@ -754,7 +754,7 @@ Partial Public Class BaseAccess
 
 #Region "DTMF Tone"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_DTMFTone) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlDTMFTone) AndAlso _
 									DEVINFO(DevType).ChannelDTMFTone.HasFeature(FeatSet, FirmwareVersion) Then
 									If r1.Item("DTMFTone") <> ChanRec.DTMFTone Then
 										r1.Item("DTMFTone") = ChanRec.DTMFTone
@@ -765,7 +765,7 @@ Partial Public Class BaseAccess
 
 #Region "Disable Call Queue"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_DisableCallQueue) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlCallQueue) AndAlso _
 									DEVINFO(DevType).DisableCallQueue.HasFeature(FeatSet, FirmwareVersion) Then
 									If r1.Item("DisableCallQueue") <> ChanRec.DisableCallQueue Then
 										r1.Item("DisableCallQueue") = ChanRec.DisableCallQueue
@@ -776,7 +776,7 @@ Partial Public Class BaseAccess
 
 #Region "Secondary Speaker"
 								' Only copy if destination device supports it in current firmware.
-								If CopyItems.Contains(ItemsToCopy.CH_SecondarySpkr) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlSecondSpkr) AndAlso _
 									DEVINFO(DevType).SecondarySpeaker.HasFeature(FeatSet, FirmwareVersion) Then
 									If r1.Item("SecondarySpeaker") <> ChanRec.SecondarySpeaker Then
 										r1.Item("SecondarySpeaker") = ChanRec.SecondarySpeaker
@@ -801,7 +801,7 @@ Partial Public Class BaseAccess
 #End Region
 
 #Region "Audio Status Settings"
-								If CopyItems.Contains(ItemsToCopy.CH_AudioStatus) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.AudioStatus) AndAlso _
 									DEVINFO(DevType).AudioStatus.HasFeature(FeatSet, FirmwareVersion) Then
 
 									Dim SupRec As Boolean = True
@@ -813,9 +813,9 @@ Partial Public Class BaseAccess
 									If destAddrStyle <> AddrStyles.AddrStyle_NoAddress And _
 									  Not String.IsNullOrWhiteSpace(ChanRec.AudioStatusAddress) AndAlso _
 									  Not IPSupport.ValidIPFormat(ChanRec.AudioStatusAddress) Then
-										If destAddrStyle = AddrStyles.AddrStyle_ShortIP Then
+										If destAddrStyle = AddrStyles.IPOnly Then
 											SupRec = False
-										ElseIf destAddrStyle = AddrStyles.AddrStyle_HostName Then
+										ElseIf destAddrStyle = AddrStyles.ShortHost Then
 											If DeviceInfo.AddrIsLongHost(ChanRec.AudioStatusAddress) Then SupRec = False
 										End If
 									End If
@@ -847,7 +847,7 @@ Partial Public Class BaseAccess
 
 #Region "Stealth Mode"
 								' Only copy stealth mode and password if it is currently supported
-								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.CH_StealthMode) AndAlso _
+								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.StealthMode) AndAlso _
 								  DEVINFO(DevType).AllowStealthMode(FeatSet, FirmwareVersion) Then
 									' Only write them if either or both are different (and both are valid)
 									If r1.Item("StealthEnable") <> ChanRec.StealthEnable Then

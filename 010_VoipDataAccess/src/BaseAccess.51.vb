@@ -171,7 +171,7 @@ Partial Public Class BaseAccess
                 'Step 3: See if the multicast items conflict with
                 '        normal multicast addresses and ports
                 AddrPortList = New List(Of AddrPortStyles)
-                AddrPortList.Add(AddrPortStyles.Multicast)
+                AddrPortList.Add(AddrPortStyles.GroupMulticast)
 
                 ' Pass 1 checks the other multicast address fields and pass 2 the port fields.
                 ' Either pass stops at the first match.
@@ -321,7 +321,7 @@ Partial Public Class BaseAccess
             ' MissingFromPdc. The OR is wrapped in parentheses so the MAC filter below applies to
             ' both cases.
             SelQuery = "SELECT A.* FROM SECUREBOXES AS A LEFT OUTER JOIN BOXES AS B ON A.MacNum=B.MacNum " & _
-                    "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & ScanStates.MissingFromPdc & ")) "
+                    "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateRemoved & ")) "
             ' An empty ItemMac returns every missing box.
             If Len(ItemMac) > 0 Then
                 SelQuery &= "AND (A.MacNum='" & FixString(ItemMac) & "') "
@@ -448,7 +448,7 @@ Partial Public Class BaseAccess
             IsAvailable = False
 
             SelQuery = "SELECT COUNT(*) FROM (SELECT A.MacNum FROM SECUREBOXES AS A LEFT OUTER JOIN BOXES AS B ON A.MacNum=B.MacNum " & _
-                "WHERE (B.MacNum IS Null) OR (B.ScanState=" & ScanStates.MissingFromPdc & "))"
+                "WHERE (B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateRemoved & "))"
             NumRecs = ExecuteIntQuery(SelQuery)
 
             If NumRecs > 0 Then IsAvailable = True

@@ -103,11 +103,11 @@ Partial Public Class BaseAccess
           ' device and its secure rows are loaded.
           If String.IsNullOrWhiteSpace(SingleMac) = False Then
             BoxCondition = "SELECT * FROM BOXES WHERE " &
-                           "(ScanState=" & CType(DevScanStates.Completed, Integer) & ") AND " &
+                           "(ScanState=" & CType(ScanStates.StateLoaded, Integer) & ") AND " &
                            "(MacNum='" & FixString(SingleMac) & "')"
           Else
             BoxCondition = "SELECT * FROM BOXES WHERE " &
-                           "(ScanState=" & CType(DevScanStates.Completed, Integer) & ") " &
+                           "(ScanState=" & CType(ScanStates.StateLoaded, Integer) & ") " &
                            "ORDER BY MacNum"
           End If
 

@@ -217,8 +217,8 @@ Partial Public Class BaseAccess
                 ' as known.
                 For Each CardType In CardArray
                     Select Case CardType
-                        Case VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.CT_NONE,
-                             VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.CT_NET_4_PORT
+                        Case VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None,
+                             VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.Unknown
                             'no action for this card type
                         Case Else
                             CardList.Add(CardType)
@@ -315,12 +315,12 @@ Partial Public Class BaseAccess
                                     ' starts as CT_NONE.
                                     If ForDetected Then
                                         'user is setting detected card types
-                                        DataRow("CardType") = VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.CT_NONE
+                                        DataRow("CardType") = VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None
                                         DataRow("DetectedType") = CardType
                                     Else
                                         'user is setting configured card types
                                         DataRow("CardType") = CardType
-                                        DataRow("DetectedType") = VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.CT_NONE
+                                        DataRow("DetectedType") = VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None
                                     End If
                                     tblCards.Rows.Add(DataRow)
                                     Changed = True
@@ -588,49 +588,49 @@ Partial Public Class BaseAccess
                             ' Each field is written only when it is selected in CopyItems and
                             ' differs from the stored value, so RecsChanged is True only for real
                             ' changes.
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_BaudRate) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialBaudRate) = True Then
                                 If DataRow("BaudRate") <> PropsRec.BaudRate Then
                                     DataRow("BaudRate") = PropsRec.BaudRate
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_StopBits) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialStopBits) = True Then
                                 If DataRow("StopBits") <> PropsRec.StopBits Then
                                     DataRow("StopBits") = PropsRec.StopBits
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_Parity) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialParity) = True Then
                                 If DataRow("Parity") <> PropsRec.Parity Then
                                     DataRow("Parity") = PropsRec.Parity
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_DataBits) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialDataBits) = True Then
                                 If DataRow("DataBits") <> PropsRec.DataBits Then
                                     DataRow("DataBits") = PropsRec.DataBits
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_FlowControl) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialFlowCtrl) = True Then
                                 If DataRow("FlowControl") <> PropsRec.FlowControl Then
                                     DataRow("FlowControl") = PropsRec.FlowControl
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_MaxConnections) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialMaxConnect) = True Then
                                 If DataRow("MaxConnections") <> PropsRec.MaxConnections Then
                                     DataRow("MaxConnections") = PropsRec.MaxConnections
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_ConnectionTimeout) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialConnectTimeout) = True Then
                                 If DataRow("ConnectionTimeout") <> PropsRec.ConnectionTimeout Then
                                     DataRow("ConnectionTimeout") = PropsRec.ConnectionTimeout
                                     RecsChanged = True
@@ -640,7 +640,7 @@ Partial Public Class BaseAccess
                             'don't attempt to change data ports if the source and 
                             'destination items are different, bypass this check if 
                             'we are updating just one item!
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.HTC_DataPorts) = True Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SerialTcpPorts) = True Then
                                 ' Data ports are copied only between ports with the same number,
                                 ' e.g. source port 2 to port 2 of another box; copying port 2 onto
                                 ' port 3 leaves both TCP ports unchanged.

@@ -569,7 +569,7 @@ Partial Public Class BaseAccess
                      If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignClockFormat) AndAlso
                               DEVINFO(DestDevType).Sign_ClockFormat.HasFeature(FeatSet, DestVersion) AndAlso
                               (DataRow("ClockFormat") <> SignRec.ClockFormat) Then
-                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.SignClockFormats).Contains(SignRec.ClockFormat) Then
+                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockFormat).Contains(SignRec.ClockFormat) Then
                            DataRow("ClockFormat") = SignRec.ClockFormat
                            RecsChanged = True
                         Else
@@ -583,7 +583,7 @@ Partial Public Class BaseAccess
                      If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignLanguage) AndAlso
                                     DEVINFO(DestDevType).Sign_Language.HasFeature(FeatSet, DestVersion) AndAlso
                                     (DataRow("Language") <> SignRec.Language) Then
-                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.SignLanguages).Contains(SignRec.Language) Then
+                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_Language).Contains(SignRec.Language) Then
                            DataRow("Language") = SignRec.Language
                            RecsChanged = True
                         Else
@@ -598,7 +598,7 @@ Partial Public Class BaseAccess
                      ' light sensor or the source has IgnoreLight set.
                      If SignHasTimedBrightness Then
                         UseTimedBrightness = CBool(DataRow("TimedBrightness"))
-                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.BrightnessMode) Then
+                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignBrightMode) Then
                            If SignRec.TimedBrightness Then
                               If Not UseTimedBrightness Then
                                  DataRow("TimedBrightness") = True
@@ -620,7 +620,7 @@ Partial Public Class BaseAccess
                      'Check for light sensor
                      If Not UseTimedBrightness And SignHasLightSensor Then
                         UseLight = CBool(DataRow("IgnoreLight"))
-                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.BrightnessMode) Then
+                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignBrightMode) Then
                            If UseLight <> SignRec.IgnoreLight Then
                               UseLight = SignRec.IgnoreLight
                               DataRow("IgnoreLight") = UseLight
@@ -633,7 +633,7 @@ Partial Public Class BaseAccess
 
                      'Check for generic light/brightness settings or instead get fixed brightness settings
                      If Not UseTimedBrightness And (SkipLight Or SignHasFixedBrightness) Then
-                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.Brightness) Then
+                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignBrightLevels) Then
                            If (SignRec.MinBrightness > MaxDestBrightness) Or (SignRec.MaxBrightness > MaxDestBrightness) Then
                               AnySkipped = True
                            Else

@@ -520,7 +520,7 @@ Partial Public Class BaseAccess
                     ' Extensions are also matched on BaseAddress, so one channel may hold several
                     ' extension rows. Other item types match one row per ItemMac, ItemType and
                     ' Channel.
-                    If ItemType = SIPAddressType.Extension Then
+                    If ItemType = SIPAddressType.TrunkExt Then
                         'see if a record exists in the DB for this extension
                         Sql = Sql & " AND (BaseAddress='" & FixString(BaseAddress) & "')"
                     End If
@@ -602,7 +602,7 @@ Partial Public Class BaseAccess
 
                 'set the update required flag
                 If NewDBCount > 0 Then
-                    Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.DevCondSIPAddressList)
+                    Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPAddressList)
                 End If
             End Using
 

@@ -35,13 +35,13 @@ Partial Public Class BaseAccess
                 Select Case KeyValue
                     Case DeviceEnums.VolumeTypes.RecVol
                         FieldName = "recvol"
-                    Case DeviceEnums.VolumeTypes.TxVol
+                    Case DeviceEnums.VolumeTypes.XmtVol
                         FieldName = "xmtvol"
                     Case DeviceEnums.VolumeTypes.PageVol
                         FieldName = "PageVol"
                     Case DeviceEnums.VolumeTypes.ExtRecVol
                         FieldName = "ExtRecVol"
-                    Case DeviceEnums.VolumeTypes.ExtTxVol
+                    Case DeviceEnums.VolumeTypes.ExtXmtVol
                         FieldName = "ExtXmtVol"
                 End Select
                 ' Volume types with no column mapping are skipped. If none of them map, no command
@@ -203,10 +203,10 @@ Partial Public Class BaseAccess
                 If (Not IsVirtual) Then
                     ' Only inputs whose function is Command carry a dial code in DestCode. Other
                     ' functions use the field differently and are left alone.
-                    UpdCmd = String.Format("(A.DestCode='{0}') AND (A.function=" & DeviceEnums.InputFunctions.Command & ")", OldCode)
+                    UpdCmd = String.Format("(A.DestCode='{0}') AND (A.function=" & DeviceEnums.InputFuncsStnd.CallSwitch & ")", OldCode)
                     UpdCmd = String.Format(FlagCmd, "INPUTS", UpdCmd)
                     CmdList.Add(UpdCmd)
-                    UpdCmd = String.Format(NewCmd, "INPUTS", "DestCode") & " AND (function=" & DeviceEnums.InputFunctions.Command & ")"
+                    UpdCmd = String.Format(NewCmd, "INPUTS", "DestCode") & " AND (function=" & DeviceEnums.InputFuncsStnd.CallSwitch & ")"
                     CmdList.Add(UpdCmd)
                 End If
 
@@ -275,20 +275,20 @@ Partial Public Class BaseAccess
 
                 'DEVSUPERITEMS table (Virtual codes are device specific)
                 If (Not IsVirtual) Then
-                    UpdCmd = String.Format("(A.ItemText='{0}') AND (A.ItemType={1})", OldCode, CInt(Channel_Popup.Item_Types.PhoneNumber))
+                    UpdCmd = String.Format("(A.ItemText='{0}') AND (A.ItemType={1})", OldCode, CInt(DevSuperModes.DialCode))
                     UpdCmd = String.Format(FlagCmd, "DEVSUPERITEMS", UpdCmd)
                     CmdList.Add(UpdCmd)
 
                     If (Len(NewCode) = 0) Then
-                        UpdCmd = String.Format("DELETE FROM DEVSUPERITEMS WHERE (ItemText='{0}') AND (ItemType={1})", OldCode, CInt(Channel_Popup.Item_Types.PhoneNumber))
+                        UpdCmd = String.Format("DELETE FROM DEVSUPERITEMS WHERE (ItemText='{0}') AND (ItemType={1})", OldCode, CInt(DevSuperModes.DialCode))
                         CmdList.Add(UpdCmd)
                     Else
                         ' A device's existing NewCode entry is dropped only when that same device
                         ' also holds the OldCode phone-number entry. The rename below then gives
                         ' it the single NewCode entry.
-                        UpdCmd = "DELETE FROM DEVSUPERITEMS WHERE (ItemText='" & NewCode & "') AND (EXISTS (SELECT B.* FROM DEVSUPERITEMS AS B WHERE (B.MacNum=DEVSUPERITEMS.MacNum) AND (B.ItemText='" & OldCode & "') AND (B.ItemType=" & Channel_Popup.Item_Types.PhoneNumber & ")))"
+                        UpdCmd = "DELETE FROM DEVSUPERITEMS WHERE (ItemText='" & NewCode & "') AND (EXISTS (SELECT B.* FROM DEVSUPERITEMS AS B WHERE (B.MacNum=DEVSUPERITEMS.MacNum) AND (B.ItemText='" & OldCode & "') AND (B.ItemType=" & DevSuperModes.DialCode & ")))"
                         CmdList.Add(UpdCmd)
-                        UpdCmd = String.Format(NewCmd, "DEVSUPERITEMS", "ItemText") & " AND (ItemType=" & Channel_Popup.Item_Types.PhoneNumber & ")"
+                        UpdCmd = String.Format(NewCmd, "DEVSUPERITEMS", "ItemText") & " AND (ItemType=" & DevSuperModes.DialCode & ")"
                         CmdList.Add(UpdCmd)
                     End If
                 End If
@@ -318,23 +318,23 @@ Partial Public Class BaseAccess
                 'Sort option changes based on whether current record is virtual or not.
                 If (IsVirtual) Then
                     'Only virtual codes are used in current record.
-                    RelayOption_List.Add(DeviceEnums.RelayFollowOptions.VirtualCode)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.VirtRelay)
                 Else
                     'Device name/path or group are used in current record.
-                    RelayOption_List.Add(DeviceEnums.RelayFollowOptions.GroupCode)
-                    RelayOption_List.Add(DeviceEnums.RelayFollowOptions.DeviceName)
-                    RelayOption_List.Add(DeviceEnums.RelayFollowOptions.DevicePath)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.CtrlGroup)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.Device)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.DevicePath)
                 End If
                 ' The FollowFormat values listed here are the only ones rewritten. OFF rows are
                 ' included only under ForceSync or when the old code has no other references, so
                 ' conflicting references left in OFF rows keep the old code.
                 If (ForceSync) Then
                     'Always sync changes, even if being done transparently.
-                    RelayOption_List.Add(DeviceEnums.RelayFollowOptions.OFF)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                 Else
                     If (Not IsConflicting) Then
                         'If not being used elsewhere, then it's safe to always replace.
-                        RelayOption_List.Add(DeviceEnums.RelayFollowOptions.OFF)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                     End If
                 End If
 
@@ -358,7 +358,7 @@ Partial Public Class BaseAccess
                     UpdCmd = "UPDATE RELAYS848 SET " &
                              "FollowCode='OFF', " &
                              "FollowRelay=0, " &
-                             "FollowFormat=" & DeviceEnums.RelayFollowOptions.OFF &
+                             "FollowFormat=" & DeviceEnums.CodeMapFormats.Unknown &
                              " WHERE (FollowCode='" & OldCode & "') AND " & RelayOption_Cond
                 Else
                     'Do regular sync of codes.
@@ -372,21 +372,21 @@ Partial Public Class BaseAccess
                 'Sort option changes based on whether current record is virtual or not.
                 If (IsVirtual) Then
                     'Only virtual codes are used in current record.
-                    RelayOption_List.Add(DeviceEnums.R848DestFormats.VirtualCode)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.VirtRelay)
                 Else
                     'Device name/path or group are used in current record.
-                    RelayOption_List.Add(DeviceEnums.R848DestFormats.GroupCode)
-                    RelayOption_List.Add(DeviceEnums.R848DestFormats.DeviceName)
-                    RelayOption_List.Add(DeviceEnums.R848DestFormats.DevicePath)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.CtrlGroup)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.Device)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.DevicePath)
                 End If
 
                 If (ForceSync) Then
                     'Always sync changes, even if being done transparently.
-                    RelayOption_List.Add(DeviceEnums.R848DestFormats.None)
+                    RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                 Else
                     If (Not IsConflicting) Then
                         'If not being used elsewhere, then it's safe to always replace.
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.None)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                     End If
                 End If
 
@@ -405,7 +405,7 @@ Partial Public Class BaseAccess
                 ' A blank new code clears the destination completely: empty code, relay 0, not a
                 ' group, format None.
                 If (Len(NewCode) = 0) Then
-                    UpdCmd = "UPDATE INPUTS848 SET DestCode='', DestRelay=0, DestGroup=" & FixBool(False) & ", DestFormat=" & DeviceEnums.R848DestFormats.None & " WHERE (DestCode='" & OldCode & "') AND " & BoolCond("DestGroup", False) & " AND " & RelayOption_Cond
+                    UpdCmd = "UPDATE INPUTS848 SET DestCode='', DestRelay=0, DestGroup=" & FixBool(False) & ", DestFormat=" & DeviceEnums.CodeMapFormats.Unknown & " WHERE (DestCode='" & OldCode & "') AND " & BoolCond("DestGroup", False) & " AND " & RelayOption_Cond
                 Else
                     UpdCmd = "UPDATE INPUTS848 SET DestCode='" & NewCode & "' WHERE (DestCode='" & OldCode & "') AND " & BoolCond("DestGroup", False) & " AND " & RelayOption_Cond
                 End If
@@ -440,21 +440,21 @@ Partial Public Class BaseAccess
                     'Sort option changes based on whether current record is virtual or not.
                     If (IsVirtual) Then
                         'Only virtual codes are used in current record.
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.VirtualCode)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.VirtRelay)
                     Else
                         'Device name/path or group are used in current record.
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.GroupCode)
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.DeviceName)
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.DevicePath)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.CtrlGroup)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.Device)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.DevicePath)
                     End If
 
                     If (ForceSync) Then
                         'Always sync changes, even if being done transparently.
-                        RelayOption_List.Add(DeviceEnums.R848DestFormats.None)
+                        RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                     Else
                         If (Not IsConflicting) Then
                             'If not being used elsewhere, then it's safe to always replace.
-                            RelayOption_List.Add(DeviceEnums.R848DestFormats.None)
+                            RelayOption_List.Add(DeviceEnums.CodeMapFormats.Unknown)
                         End If
                     End If
 

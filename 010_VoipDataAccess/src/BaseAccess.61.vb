@@ -110,7 +110,7 @@ Partial Public Class BaseAccess
 
 								'Copy selected items
 
-								If CopyItems.Contains(ItemsToCopy.VerifyTLSCert) AndAlso (SourceUsingTLS And DestUsingTLS) Then
+								If CopyItems.Contains(ItemsToCopy.SIP_ValidateCert) AndAlso (SourceUsingTLS And DestUsingTLS) Then
 									If .Item("ValidateCert") <> SIPRec.ValidateCert Then
 										.Item("ValidateCert") = SIPRec.ValidateCert
 										RecsChanged = True
@@ -124,7 +124,7 @@ Partial Public Class BaseAccess
 									End If
 								End If
 
-								If CopyItems.Contains(ItemsToCopy.SIPPassword) Then
+								If CopyItems.Contains(ItemsToCopy.SIPPassCode) Then
 									If .Item("Secret") <> SIPRec.Secret Then
 										.Item("Secret") = SIPRec.Secret
 										RecsChanged = True
@@ -142,7 +142,7 @@ Partial Public Class BaseAccess
 										End If
 									End If
 
-									If CopyItems.Contains(ItemsToCopy.SIPOutboundProxy) Then
+									If CopyItems.Contains(ItemsToCopy.SIPOutbound) Then
 
 										' Outbound proxy address and port are copied only when
 										' both ends use the same transport. Only the port matching
@@ -194,14 +194,14 @@ Partial Public Class BaseAccess
 
 								If DEVINFO(DevType).SIPCtrlTimers.HasFeature(VersObj) Then
 
-									If CopyItems.Contains(ItemsToCopy.SIPIdleTime) Then
+									If CopyItems.Contains(ItemsToCopy.SIPIdleTimeout) Then
 										If .Item("IdleTimeout") <> SIPRec.IdleTimeout Then
 											.Item("IdleTimeout") = SIPRec.IdleTimeout
 											RecsChanged = True
 										End If
 									End If
 
-									If CopyItems.Contains(ItemsToCopy.AltBusyTime) Then
+									If CopyItems.Contains(ItemsToCopy.SIPCallTimer) Then
 										If .Item("CallTimer") <> SIPRec.CallTimer Then
 											.Item("CallTimer") = SIPRec.CallTimer
 											RecsChanged = True
@@ -212,14 +212,14 @@ Partial Public Class BaseAccess
 
 								If DEVINFO(DevType).SIPOptTimers.HasFeature(VersObj) Then
 
-									If CopyItems.Contains(ItemsToCopy.SIPOptionsTimer) Then
+									If CopyItems.Contains(ItemsToCopy.SIPOptTimer) Then
 										If .Item("OptionsTimer") <> SIPRec.OptionsTimer Then
 											.Item("OptionsTimer") = SIPRec.OptionsTimer
 											RecsChanged = True
 										End If
 									End If
 
-									If CopyItems.Contains(ItemsToCopy.SIPKeepAliveTimer) Then
+									If CopyItems.Contains(ItemsToCopy.SIPKeepAlive) Then
 										If .Item("KeepAliveTimer") <> SIPRec.KeepAliveTimer Then
 											.Item("KeepAliveTimer") = SIPRec.KeepAliveTimer
 											RecsChanged = True
@@ -263,7 +263,7 @@ Partial Public Class BaseAccess
 								End If
 
 								' The SRTP item carries both SRTP and EncryptMedia together.
-								If CopyItems.Contains(ItemsToCopy.SRTPSetting) AndAlso DEVINFO(DevType).SIP_SRTP.HasFeature(FeatSet, VersObj) Then
+								If CopyItems.Contains(ItemsToCopy.SIP_SRTP) AndAlso DEVINFO(DevType).SIP_SRTP.HasFeature(FeatSet, VersObj) Then
 									If .Item("SRTP") <> SIPRec.SRTP Then
 										.Item("SRTP") = SIPRec.SRTP
 										RecsChanged = True
@@ -450,7 +450,7 @@ Partial Public Class BaseAccess
 
 									'Determine if primary destination is contained in SIP table
 									'Preset if unit controls own pager
-									If DEVINFO(DevType).PropType = PropTypes.UPPropType Then
+									If DEVINFO(DevType).PropType = PropTypes.UPI Then
 										' ModeCode is looked up only for the UP property type.
 										' Every other device passes UPIPageModes.NotSet to
 										' UseSIPAutoDest.

@@ -85,7 +85,7 @@ Partial Public Class BaseAccess
                 End If
                 'get the current search category field name
                 Select Case catID
-                    Case DeviceEnums.SearchCategories.SIPNumber
+                    Case DeviceEnums.SearchCategories.SIPPhoneNum
                         If I = 1 Then
                             CurField = "PhoneNumber"
                         Else
@@ -114,7 +114,7 @@ Partial Public Class BaseAccess
                       "INNER JOIN BOXES AS B ON C.MacNum=B.MacNum) " &
                       "LEFT OUTER JOIN PROPERTIES AS P ON P.MacNum=B.MacNum) " &
                       "LEFT OUTER JOIN UPIPROPS AS U ON U.MacNum=B.MacNum) " &
-                      "WHERE (B.ScanState <> " & CStr(DeviceEnums.ScanStates.Deleted) & ") AND " &
+                      "WHERE (B.ScanState <> " & CStr(DeviceEnums.ScanStates.StateRemoved) & ") AND " &
                       "(C." & CurField & " LIKE '%" & Replace(SearchString, "'", "''") & "%')"
                     ' SIPCHANNELS contributes every channel except 9999, and SIPEXTENSIONS
                     ' contributes only 9999 rows, so no channel appears twice in the union.

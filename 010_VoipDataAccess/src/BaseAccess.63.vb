@@ -363,7 +363,7 @@ Partial Public Class BaseAccess
                 ' its settings in extension 1 of its own channel number.
                 WhereChnl = 9999
                 'does destination have sip level2?, use item num. otherwise use 1
-                If DestSIPLevel = DeviceEnums.SIPLevels.SIPL2 Then
+                If DestSIPLevel = DeviceEnums.SIPLevels.Advanced Then
                     WhereExt = DestItem.ItemNum
                 Else
                     WhereExt = 1
@@ -410,8 +410,8 @@ Partial Public Class BaseAccess
 
                             ' Level 1 copies pre-announce and call priority here. The night ring
                             ' items are copied only for a standalone destination.
-                            If DestSIPLevel = DeviceEnums.SIPLevels.SIPL1 Then '5Bx
-                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPPreAnnBasic) AndAlso
+                            If DestSIPLevel = DeviceEnums.SIPLevels.Basic Then '5Bx
+                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPPreAnnounce) AndAlso
                                     DEVINFO(DestDevType).SIPPreAnnBasic.HasFeature(DestVersion) AndAlso
                                     Rec.Item("PreAnnounce") <> ExtRec.PreAnnounce Then
                                     Rec.Item("PreAnnounce") = ExtRec.PreAnnounce
@@ -435,7 +435,7 @@ Partial Public Class BaseAccess
                                         End If
 
                                         'do we have a night ring group and does this device support it
-                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPRingOnHoldGroup) AndAlso
+                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPNightRingGroup) AndAlso
                                                 Rec.Item("NightRingGroup") <> ExtRec.NightRingGroup AndAlso
                                                 DEVINFO(DestDevType).PropType = DeviceEnums.PropTypes.DACU2 Then
                                             IFMode = CType(UPIProps_GetIFMode(DestMAC), DeviceEnums.UPIPageModes)
@@ -445,14 +445,14 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         'do we have a Night Ring tone and does this device support it
-                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.NightRingTone) AndAlso
+                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPNightRingTone) AndAlso
                                                 Rec.Item("NightRingTone") <> ExtRec.NightRingTone AndAlso
                                                 DEVINFO(DestDevType).HasSIPNightRingTone(FeatSet, DestVersion) Then
                                             Rec.Item("NightRingTone") = ExtRec.NightRingTone
                                             RecsChanged = True
                                         End If
                                         'do we havr a Night Ring Offset and does this device support it
-                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.NightRingOffset) AndAlso
+                                        If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPNightRingOffset) AndAlso
                                             Rec.Item("NightRingOffset") <> ExtRec.NightRingOffset AndAlso
                                             DEVINFO(DestDevType).HasSIPNightRingOffset(FeatSet, DestVersion) Then
                                             Rec.Item("NightRingOffset") = ExtRec.NightRingOffset
@@ -461,7 +461,7 @@ Partial Public Class BaseAccess
                                     End If
                                 End If   'if we are not on a trunk
 
-                            ElseIf DestSIPLevel = DeviceEnums.SIPLevels.SIPL2 Then
+                            ElseIf DestSIPLevel = DeviceEnums.SIPLevels.Advanced Then
                                 'announce all overrides all for all SIP level 2 devices
                                 If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPEAorEODisable) AndAlso
                                 (Rec.Item("AnnounceAll") <> ExtRec.AnnounceAll Or Rec.Item("OverrideAll") <> ExtRec.OverrideAll) Then
@@ -485,7 +485,7 @@ Partial Public Class BaseAccess
                                     RecsChanged = True
                                 End If
 
-                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPPreAnnBasic) AndAlso
+                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPPreAnnounce) AndAlso
                                    Not Rec.Item("NightRing") AndAlso
                                    Rec.Item("PreAnnounce") <> ExtRec.PreAnnounce Then
                                     Rec.Item("PreAnnounce") = ExtRec.PreAnnounce
@@ -494,7 +494,7 @@ Partial Public Class BaseAccess
 
                                 ' StorePlay and PlayCount are copied together, and only when the
                                 ' destination's MaxStorePlay is 0 and night ring is off.
-                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.AudioStorePlay) AndAlso
+                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPStorePlay) AndAlso
                                     Not Rec.Item("NightRing") AndAlso
                                     DEVINFO(DestDevType).MaxStorePlay = 0 Then
                                     If Rec.Item("StorePlay") <> ExtRec.StorePlay Then
@@ -509,7 +509,7 @@ Partial Public Class BaseAccess
 
                                 'ctrltimer on trunk
                                 If DestOnTrunk AndAlso DEVINFO(DestDevType).SIPCtrlTimers.HasFeature(DestVersion) Then
-                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPIdleTime) AndAlso
+                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPIdleTimeout) AndAlso
                                         Rec.Item("IdleTimeout") <> ExtRec.IdleTimeout Then
                                         Rec.Item("IdleTimeout") = ExtRec.IdleTimeout
                                         RecsChanged = True

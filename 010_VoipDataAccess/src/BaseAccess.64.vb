@@ -474,7 +474,7 @@ Partial Public Class BaseAccess
       SIPExtensions_SetPreAnnounce = True
       AnyChanged = False
 
-      DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.PreAnnounce))
+      DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.ChannelPreAnnounce))
       If DevCond.Length = 0 Then
         SIPExtensions_SetPreAnnounce = False
       Else

@@ -516,8 +516,8 @@ Partial Public Class BaseAccess
 			RecsChanged = False
 
 			Dim MacNum As String
-			Dim DevType As DeviceTypeNums
-			Dim VersObj As VersionData
+			Dim DevType As DeviceTypes
+			Dim VersObj As Version
 
 			MacNum = DestItem.MacNum
 			DevType = DestItem.DevType
@@ -559,7 +559,7 @@ Partial Public Class BaseAccess
 							' differs. A copy of identical settings therefore reports no change
 							' and skips the write.
 							If PerfOK Then
-								If CopyItems.Contains(ItemsToCopy.SnmpEnabled) Then
+								If CopyItems.Contains(ItemsToCopy.SNMP_Enabled) Then
 									If Rslt.Item("SnmpEnabled") <> SrcRec.SnmpEnabled Then
 										Rslt.Item("SnmpEnabled") = SrcRec.SnmpEnabled
 										RecsChanged = True
@@ -568,7 +568,7 @@ Partial Public Class BaseAccess
 							End If
 
 							If PerfOK Then
-								If CopyItems.Contains(ItemsToCopy.SnmpPort) Then
+								If CopyItems.Contains(ItemsToCopy.SNMP_Port) Then
 									If Rslt.Item("SnmpPort") <> SrcRec.SnmpPort Then
 										Rslt.Item("SnmpPort") = SrcRec.SnmpPort
 										RecsChanged = True
@@ -577,7 +577,7 @@ Partial Public Class BaseAccess
 							End If
 
 							If PerfOK Then
-								If CopyItems.Contains(ItemsToCopy.SnmpCommunity) Then
+								If CopyItems.Contains(ItemsToCopy.SNMP_Community) Then
 									If Rslt.Item("SnmpCommunity") <> SrcRec.SnmpCommunity Then
 										Rslt.Item("SnmpCommunity") = SrcRec.SnmpCommunity
 										RecsChanged = True
@@ -586,7 +586,7 @@ Partial Public Class BaseAccess
 							End If
 
 							If PerfOK Then
-								If CopyItems.Contains(ItemsToCopy.SysLocation) Then
+								If CopyItems.Contains(ItemsToCopy.SNMP_Location) Then
 									If Rslt.Item("SysLocation") <> SrcRec.SysLocation Then
 										Rslt.Item("SysLocation") = SrcRec.SysLocation
 										RecsChanged = True
@@ -595,7 +595,7 @@ Partial Public Class BaseAccess
 							End If
 
 							If PerfOK Then
-								If CopyItems.Contains(ItemsToCopy.SysContact) Then
+								If CopyItems.Contains(ItemsToCopy.SNMP_Contact) Then
 									If Rslt.Item("SysContact") <> SrcRec.SysContact Then
 										Rslt.Item("SysContact") = SrcRec.SysContact
 										RecsChanged = True
@@ -760,7 +760,7 @@ Partial Public Class BaseAccess
 			"UpdateRequired=" & FixBool(True) & " " &
 			"WHERE " &
 			BoolCond("UpdateRequired", False) & " AND " &
-			"(ScanState=" & CStr(ScanStates.Online) & ") AND " &
+			"(ScanState=" & CStr(ScanStates.StateLoaded) & ") AND " &
 			DevConds & " AND " &
 			"(MacNum IN (SELECT DISTINCT MacNum " &
 			"FROM SNMP " &
@@ -778,7 +778,7 @@ Partial Public Class BaseAccess
 			"(MacNum IN (SELECT MacNum " &
 				"FROM BOXES " &
 				"WHERE " &
-					"(ScanState=" & CStr(ScanStates.Online) & ") AND " &
+					"(ScanState=" & CStr(ScanStates.StateLoaded) & ") AND " &
 					DevConds & "))"
 
 				If PerformCommand(SQL) > 0 Then AnyChanged = True

@@ -278,7 +278,7 @@ Partial Public Class BaseAccess
                                 Cmd = "SELECT C.MacNum, C.Channel, C.DialCode, B.DevType, B.SoftwareMajor, B.SoftwareMinor, B.SoftwareBuild, " &
                                     "N.EditDHCP, N.EditIP FROM (Channels AS C INNER JOIN BOXES AS B ON C.MacNum=B.MacNum) INNER JOIN " &
                                     "NETWORK AS N ON B.MacNum=N.MacNum WHERE (C.DialCode <> '') AND (B.ScanState=" &
-                                    CInt(ScanStates.NoProblem) & ") ORDER BY C.DialCode, N.EditDHCP, N.EditIP"
+                                    CInt(ScanStates.StateLoaded) & ") ORDER BY C.DialCode, N.EditDHCP, N.EditIP"
                                 Using Chans As New DataTable("CHANNELS"), Adapt2 As DbDataAdapter = GetDbDataAdapter(Cmd)
                                     Adapt2.FillSchema(Chans, SchemaType.Source)
                                     Adapt2.Fill(Chans)

@@ -563,8 +563,8 @@ Partial Public Class BaseAccess
 
 			'First look for all entries using Family or Group style
 			ParentStyles = New List(Of Integer)
-			ParentStyles.Add(DeviceEnums.ParentStyles.FamilyTypes_1)
-			ParentStyles.Add(DeviceEnums.ParentStyles.GroupTypes_2)
+			ParentStyles.Add(DeviceEnums.ParentStyles.Always)
+			ParentStyles.Add(DeviceEnums.ParentStyles.CacheOnly)
 			Dim TypeCond As String = Build_FieldMatchCond("B.ParentStyle", ParentStyles)
 			SqlQuery = "SELECT A.* FROM STATICCACHE AS A WHERE EXISTS (SELECT B.DevType " & _
 			  "FROM DEVTYPES AS B WHERE (B.DevType=A.DevType) AND " & TypeCond & ")"

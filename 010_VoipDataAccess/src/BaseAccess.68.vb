@@ -20,7 +20,7 @@ Partial Public Class BaseAccess
 
             SqlText &= " ORDER BY "
             ' Any sort type other than ByName falls back to sequence order.
-            If SortType = VoipDeviceInfo.DeviceEnums.SubnetSortTypes.ByName Then
+            If SortType = VoipDeviceInfo.DeviceEnums.SubnetSortTypes.Description Then
                 SqlText &= "Description, SeqNum, CIDR"
             Else
                 SqlText &= "SeqNum, CIDR, Description"
@@ -444,7 +444,7 @@ Partial Public Class BaseAccess
             Else
 
                 'Build state condition if applicable
-                If BoxConds.StateCondition <> VoipDeviceInfo.DeviceEnums.StateConditionTypes.NotSet Then
+                If BoxConds.StateCondition <> VoipDeviceInfo.DeviceEnums.StateConditionTypes.StateForAny Then
                     StateCond = StateConds_Build(BoxConds.StateCondition)
                 End If
 
@@ -591,7 +591,7 @@ Partial Public Class BaseAccess
                         ' The encryption list is first checked against the version alone. The
                         ' device's own feature set is read only if that check fails.
                         If DEVINFO.Item(DeviceType).CodeList.HasFeature(boxVersion) Then Exit Function
-                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New Generic.List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
+                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
                                             From {VoipDeviceInfo.DeviceEnums.FeatureTypes.DisplayEncryptionCodeSet}, False) Then Exit Function
                         If DEVINFO.Item(DeviceType).CodeList.HasFeature(deviceFeatures, boxVersion) Then Exit Function
 
@@ -601,7 +601,7 @@ Partial Public Class BaseAccess
                     Case VoipDeviceInfo.DeviceEnums.DevConditionTypes.MissingLockdownList
                         ' The lockdown and extended supervise lists are checked only together with
                         ' the device feature set.
-                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New Generic.List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
+                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
                                             From {VoipDeviceInfo.DeviceEnums.FeatureTypes.LockdownCodeSet}, False) Then Exit Function
                         If DEVINFO.Item(DeviceType).LockdownList.HasFeature(deviceFeatures, boxVersion) Then Exit Function
 
@@ -609,7 +609,7 @@ Partial Public Class BaseAccess
                         Exit Function
 
                     Case VoipDeviceInfo.DeviceEnums.DevConditionTypes.MissingExtSuperList
-                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New Generic.List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
+                        If Not Features_GetDeviceSet(deviceFeatures, MacNum, New List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) _
                                             From {VoipDeviceInfo.DeviceEnums.FeatureTypes.ExtendedSuperviseCodeSet}, False) Then Exit Function
                         If DEVINFO.Item(DeviceType).ExtSuperList.HasFeature(deviceFeatures, boxVersion) Then Exit Function
 
@@ -688,7 +688,7 @@ Partial Public Class BaseAccess
             If (ExcludeItems Is Nothing) Then ExcludeItems = New List(Of VoipDeviceInfo.DeviceEnums.AddrPortStyles)
 
             'Add multicast address items
-            If Not ExcludeItems.Contains(VoipDeviceInfo.DeviceEnums.AddrPortStyles.Multicast) Then
+            If Not ExcludeItems.Contains(VoipDeviceInfo.DeviceEnums.AddrPortStyles.GroupMulticast) Then
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v1mcast"))
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v2ctlmcast"))
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v2audiomcast"))
@@ -743,7 +743,7 @@ Partial Public Class BaseAccess
             If (ExcludeItems Is Nothing) Then ExcludeItems = New List(Of VoipDeviceInfo.DeviceEnums.AddrPortStyles)
 
             'Add multicast address items
-            If Not ExcludeItems.Contains(VoipDeviceInfo.DeviceEnums.AddrPortStyles.Multicast) Then
+            If Not ExcludeItems.Contains(VoipDeviceInfo.DeviceEnums.AddrPortStyles.GroupMulticast) Then
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v1ctlport"))
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v2ctlport"))
                 rcoll.Add(New DataSupport.TableFieldItem("NETWORK", "v2audioport"))

@@ -35,7 +35,7 @@ Partial Public Class BaseAccess
 
             ' With no condition type, every row whose scan state is zero or more qualifies. The
             ' allow rules below are not consulted.
-            If (CondType = StateConditionTypes.None) Then
+            If (CondType = StateConditionTypes.StateForAny) Then
                 Return "(" & ScanField & " >= 0)"
             End If
 
@@ -47,11 +47,11 @@ Partial Public Class BaseAccess
             Dim IsPositive As Boolean = True
 
             Select Case CondType
-                Case StateConditionTypes.SelectScan
+                Case StateConditionTypes.StateForSelectScan
                     IsPositive = False
-                Case StateConditionTypes.Verification
+                Case StateConditionTypes.StateForVerifiy
                     IsPositive = False
-                Case StateConditionTypes.BoxInfoReceive
+                Case StateConditionTypes.StateForBoxListRec
                     IsPositive = False
 
             End Select
@@ -67,43 +67,43 @@ Partial Public Class BaseAccess
 
                 Select Case CondType
 
-                    Case StateConditionTypes.AssignIP
+                    Case StateConditionTypes.StateForAssignIP
                         V = StateAllowsAssignIP(ScanVal)
-                    Case StateConditionTypes.ChangePasswds
+                    Case StateConditionTypes.StateForChangePasswd
                         V = StateAllowsChangePasswd(ScanVal)
-                    Case StateConditionTypes.Firmware
+                    Case StateConditionTypes.StateForFirmware
                         V = StateAllowsFirmware(ScanVal)
-                    Case StateConditionTypes.GetFiles
+                    Case StateConditionTypes.StateForGettingFiles
                         V = StateAllowsGettingFiles(ScanVal)
-                    Case StateConditionTypes.Reset
+                    Case StateConditionTypes.StateForReset
                         V = StateAllowsReset(ScanVal)
-                    Case StateConditionTypes.SelectScan
+                    Case StateConditionTypes.StateForSelectScan
                         V = StateAllowsSelectScan(ScanVal)
-                    Case StateConditionTypes.Update
+                    Case StateConditionTypes.StateForUpdate
                         V = StateAllowsUpdate(ScanVal)
-                    Case StateConditionTypes.Verification
+                    Case StateConditionTypes.StateForVerifiy
                         V = StateAllowsVerification(ScanVal)
-                    Case StateConditionTypes.BoxInfoReceive
+                    Case StateConditionTypes.StateForBoxListRec
                         V = StateAllowsBoxListRec(ScanVal)
-                    Case StateConditionTypes.VerifyPreview
+                    Case StateConditionTypes.StateForVolumeAdjust
                         V = StateAllowsVolumeAdjust(ScanVal)
-                    Case StateConditionTypes.UploadFiles
+                    Case StateConditionTypes.StateForUploadFiles
                         V = StateAllowsUploadFiles(ScanVal)
-                    Case StateConditionTypes.DetectSerialCards
+                    Case StateConditionTypes.StateForDetectSerial
                         V = StateAllowsDetectSerialCards(ScanVal)
-                    Case StateConditionTypes.ClearDNS
+                    Case StateConditionTypes.StateForClearDNS
                         V = StateAllowsClearDNS(ScanVal)
-                    Case StateConditionTypes.Replace
+                    Case StateConditionTypes.StateForReplace
                         V = StateAllowsReplace(ScanVal)
-                    Case StateConditionTypes.CommandShell
+                    Case StateConditionTypes.StateForCommandShell
                         V = StateAllowsCommandShell(ScanVal)
-                    Case StateConditionTypes.TimeAdjust
+                    Case StateConditionTypes.StateForTimeAdjust
                         V = StateAllowsTimeAdjust(ScanVal)
-                    Case StateConditionTypes.CertManager
+                    Case StateConditionTypes.StateForCertManage
                         V = StateAllowsCertManage(ScanVal)
-                    Case StateConditionTypes.SetTimeZone
+                    Case StateConditionTypes.StateForTimeZone
                         V = StateAllowsTimeZone(ScanVal)
-                    Case StateConditionTypes.ChannelPageVolume
+                    Case StateConditionTypes.StateForChannelPaging
                         V = StateAllowsChannelPaging(ScanVal)
 
                 End Select
@@ -277,7 +277,7 @@ Partial Public Class BaseAccess
                             ' Only StaticServers and SynAppsPort can be copied; SynAppsEnabled is
                             ' never taken from the source. Each field is written only when it
                             ' differs, so RecsChanged reports a real change.
-                            If (CopyItems.Contains(ItemsToCopy.SynStaticServers) = True) Then
+                            If (CopyItems.Contains(ItemsToCopy.SynAppsServers) = True) Then
                                 If (DR.Item("StaticServers") <> MainRec.StaticServers) Then
                                     DR.Item("StaticServers") = MainRec.StaticServers
                                     RecsChanged = True

@@ -140,28 +140,28 @@ Partial Public Class BaseAccess
                             ' Each group only overwrites fields whose stored value differs. This
                             ' is what lets RecsChanged report real changes rather than every
                             ' requested item.
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.QuickTimers) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHIdleTimeout) Then
                                 If (VoipPhoneRow("IdleTimeout") <> Rec.IdleTimeout) Then
                                     VoipPhoneRow("IdleTimeout") = Rec.IdleTimeout
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.CallTimer) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHCallTimer) Then
                                 If (VoipPhoneRow("CallTimer") <> Rec.CallTimer) Then
                                     VoipPhoneRow("CallTimer") = Rec.CallTimer
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.TransmitVolume) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHXmtVol) Then
                                 If (VoipPhoneRow("XmtVol") <> Rec.XmtVol) Then
                                     VoipPhoneRow("XmtVol") = Rec.XmtVol
                                     RecsChanged = True
                                 End If
                             End If
 
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SecurityPassCode) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHPassCode) Then
                                 If (VoipPhoneRow("PassCode") <> Rec.PassCode) Then
                                     VoipPhoneRow("PassCode") = Rec.PassCode
                                     RecsChanged = True
@@ -169,7 +169,7 @@ Partial Public Class BaseAccess
                             End If
 
                             ' KeypadTimeouts covers both the first-key and inter-key timeouts.
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.KeypadTimeouts) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHKeyTimeouts) Then
                                 If (VoipPhoneRow("FirstKeyTimeout") <> Rec.FirstKeyTimeout) Then
                                     VoipPhoneRow("FirstKeyTimeout") = Rec.FirstKeyTimeout
                                     RecsChanged = True
@@ -183,7 +183,7 @@ Partial Public Class BaseAccess
 
                             ' RelayActivation also carries StartKey and all three Switch fields,
                             ' not only the Relay ones.
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.RelayActivation) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHCtrlKeys) Then
 
                                 If (VoipPhoneRow("StartKey") <> Rec.StartKey) Then
                                     VoipPhoneRow("StartKey") = Rec.StartKey
@@ -741,15 +741,15 @@ Partial Public Class BaseAccess
 
             ' first make sure we're selecting a correct type of volume offset to read in
             Select Case PriorityType
-                Case Priorities.Low
+                Case PotsPriorities.Low
                     OffType = "VolOffLow"
-                Case Priorities.Medium
+                Case PotsPriorities.Medium
                     OffType = "VolOffMed"
-                Case Priorities.High
+                Case PotsPriorities.High
                     OffType = "VolOffHigh"
-                Case Priorities.Emergency
+                Case PotsPriorities.Emergency
                     OffType = "VolOffEmerg"
-                Case Priorities.Absolute
+                Case PotsPriorities.Absolute
                     OffType = "VolOffAbs"
                 Case Else
                     OffType = ""

@@ -44,7 +44,7 @@ Partial Public Class BaseAccess
     ''' The tool is marked active only after the base Connect succeeds. If marking it active
     ''' throws, the error is logged and the result still reflects the connection.
     ''' </summary>
-    Public Function Connect(SetActive As [Boolean]) As [Boolean]
+    Public Overloads Function Connect(SetActive As [Boolean]) As [Boolean]
         Dim bSuccess As [Boolean] = False
         Try
             'Make the call
@@ -66,7 +66,7 @@ Partial Public Class BaseAccess
     ''' Finally block disconnects even if the clearing throws. The result comes only from the
     ''' base Disconnect, and an exception from Disconnect itself is not caught here.
     ''' </summary>
-    Public Function Disconnect(ClearActive As [Boolean]) As [Boolean]
+    Public Overloads Function Disconnect(ClearActive As [Boolean]) As [Boolean]
         Dim bSuccess As [Boolean] = False
 
         Try
@@ -396,7 +396,7 @@ Partial Public Class BaseAccess
                                                 dbRow("MacNum") = strMacNum
 
                                                 ' Assume current is NEW
-                                                iScanState = ScanStateTypes.STATE_NEW
+                                                iScanState = ScanStates.StateScanFound
                                             Else
                                                 ' Already there 
                                                 ' Get Current Scan State
@@ -472,7 +472,7 @@ Partial Public Class BaseAccess
                                             ' Otherwise the input can only switch the stored
                                             ' flag on, never off: stored True with input False
                                             ' stays True.
-                                            If BoxRec.ScanState = ScanStateTypes.STATE_REPLACED Then
+                                            If BoxRec.ScanState = ScanStates.StateReplaced Then
                                                 ' Yes, always want to set for replaced
                                                 dbRow("UseDefaults") = False
 
@@ -487,11 +487,11 @@ Partial Public Class BaseAccess
                                             End If
 
                                             'Set usesecure and askedunsecure if we are not replaced
-                                            If BoxRec.ScanState = ScanStateTypes.STATE_REPLACED Then
+                                            If BoxRec.ScanState = ScanStates.StateReplaced Then
                                                 'In replaced state, these flags should be false to avoid confusion
                                                 dbRow("UseSecure") = False
                                                 dbRow("AskedUnsecure") = False
-                                            ElseIf (bAdd Or (iScanState = ScanStateTypes.STATE_REPLACED)) Then
+                                            ElseIf (bAdd Or (iScanState = ScanStates.StateReplaced)) Then
                                                 'coming from the replaced state, we will trust these flags
                                                 dbRow("UseSecure") = BoxRec.UseSecure
                                                 ' These two branches are the only writes of
@@ -601,7 +601,7 @@ Partial Public Class BaseAccess
             bRet = False
 
             ' Build base state condition
-            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.stcResetable)
+            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.StateForReset)
             ' StateConds_Build returning an empty string means no query is run and the result
             ' stays False.
             If (strConds.Length > 0) Then
@@ -669,7 +669,7 @@ Partial Public Class BaseAccess
             bRet = False
 
             ' Build base state condition
-            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.stcUpdateable)
+            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.StateForUpdate)
             If (strConds.Length > 0) Then
 
                 ' Build SQL
@@ -721,7 +721,7 @@ Partial Public Class BaseAccess
             bRet = False
 
             ' Build base state condition
-            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.stcUpdateable)
+            Dim strConds As String = Me.StateConds_Build(StateConditionTypes.StateForUpdate)
             If (strConds.Length > 0) Then
 
                 ' Build SQL

@@ -98,7 +98,7 @@ Partial Public Class BaseAccess
             ' Other boxes at the same address keep it.
             CommandText = "UPDATE BOXES SET IPAddress='0.0.0.0' WHERE " &
                           "(IPAddress='" & FixString(IPAddr) & "') AND " &
-                          "(ScanState=" & CInt(DeviceEnums.ScanStateTypes.IgnoredIP).ToString & ")"
+                          "(ScanState=" & CInt(DeviceEnums.ScanStates.StateIgnored).ToString & ")"
 
             Call PerformCommand(CommandText)
             Boxes_ClearIgnoredIP = True
@@ -344,7 +344,7 @@ Partial Public Class BaseAccess
 
                 CommandText = "SELECT COUNT(*) FROM BOXES AS B" &
                               " WHERE " &
-                              "(B.ScanState=" & CInt(DeviceEnums.ScanStateTypes.CanBeUpdated).ToString & ")" &
+                              "(B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded).ToString & ")" &
                               " AND " & DevCond & " AND " & NetCond
 
                 If ExecuteIntQuery(CommandText) > 0 Then
@@ -371,7 +371,7 @@ Partial Public Class BaseAccess
             SampleFilter = " AND (MacNum NOT LIKE 'FF-FF-FF%')"
 
             CommandText = "SELECT COUNT(*) FROM BOXES WHERE (IPAddress='" & FixString(IPAddr) & "')" &
-                          " AND (ScanState=" & CInt(DeviceEnums.ScanStateTypes.IPConflict).ToString & ")"
+                          " AND (ScanState=" & CInt(DeviceEnums.ScanStates.StateIPConflict).ToString & ")"
             If ExcludeSample Then
                 CommandText &= SampleFilter
             End If
@@ -418,7 +418,7 @@ Partial Public Class BaseAccess
                 Else
                     ' Only boxes in the CanBeUpdated state with no group assigned are flagged.
                     CommandText = "UPDATE BOXES SET HasDefaultGroup=" & FixBool(True) &
-                                  " WHERE (ScanState=" & CInt(DeviceEnums.ScanStateTypes.CanBeUpdated).ToString & ")" &
+                                  " WHERE (ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded).ToString & ")" &
                                   " AND " & DevCond
                     Call PerformCommand(CommandText)
                 End If
@@ -443,12 +443,12 @@ Partial Public Class BaseAccess
                           ", HasDefaultGroup=" & FixBool(False) &
                           ", FirmSuggest=" & FixBool(False) &
                           ", WasReplaced=" & FixBool(False) &
-                          ", ScanState=" & CInt(DeviceEnums.ScanStateTypes.IPConflict).ToString &
-                          " WHERE (ScanState <> " & CInt(DeviceEnums.ScanStateTypes.ConflictDetermined).ToString & ")" &
-                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStateTypes.IgnoredIP).ToString & ")" &
-                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStateTypes.ReplacementFound).ToString & ")" &
-                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStateTypes.CanBeUpdated).ToString & ")" &
-                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStateTypes.Failover).ToString & ")" &
+                          ", ScanState=" & CInt(DeviceEnums.ScanStates.StateIPConflict).ToString &
+                          " WHERE (ScanState <> " & CInt(DeviceEnums.ScanStates.StateIPConflict).ToString & ")" &
+                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateIgnored).ToString & ")" &
+                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateReplaced).ToString & ")" &
+                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateLoaded).ToString & ")" &
+                          " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateFailover).ToString & ")" &
                           " AND (IPAddress <> '0.0.0.0')" &
                           " AND (EXISTS" &
                           " (SELECT B.MacNum FROM BOXES AS B" &
@@ -517,11 +517,11 @@ Partial Public Class BaseAccess
             If BoxIPs.Count > 0 Then
                 'Don't include boxes set as 'IgnoredIP' when checking boxes with the same ip.
                 CommandText = "SELECT * FROM AllIPSettings WHERE (ScanState <> " & _
-                              CInt(DeviceEnums.ScanStateTypes.IgnoredIP).ToString & ")"
+                              CInt(DeviceEnums.ScanStates.StateIgnored).ToString & ")"
             Else
                 'Speed things up.
                 CommandText = "SELECT * FROM AllIPSettings WHERE (ScanState=" & _
-                              CInt(DeviceEnums.ScanStateTypes.IPConflict).ToString & ")"
+                              CInt(DeviceEnums.ScanStates.StateIPConflict).ToString & ")"
             End If
 
             'Check for conflict.
@@ -533,8 +533,8 @@ Partial Public Class BaseAccess
                     CurrentIP = CStr(BoxRow.Item("IPAddr"))
 
                     CurrentState = CInt(BoxRow.Item("ScanState"))
-                    If CurrentState <> CInt(DeviceEnums.ScanStateTypes.IgnoredIP) Then
-                        If CurrentState = CInt(DeviceEnums.ScanStateTypes.IPConflict) Then
+                    If CurrentState <> CInt(DeviceEnums.ScanStates.StateIgnored) Then
+                        If CurrentState = CInt(DeviceEnums.ScanStates.StateIPConflict) Then
                             'Definitely it is.
                             AddItem = True
                         Else
@@ -570,7 +570,7 @@ Partial Public Class BaseAccess
                     CurrentMac = CStr(dbRow.Item("MacNum"))
                     CurrentIP = CStr(dbRow.Item("IPAddress"))
                     CurrentState = CInt(dbRow.Item("ScanState"))
-                    If CurrentState <> CInt(DeviceEnums.ScanStateTypes.IgnoredIP) Then
+                    If CurrentState <> CInt(DeviceEnums.ScanStates.StateIgnored) Then
                         If DeviceSupport.IsDefinedAddress(CurrentIP) AndAlso Not LoadedBoxMacs.Contains(CurrentMac) Then
                             IPConf = New dbIPItem
                             IPConf.MacNum = CurrentMac
@@ -591,7 +591,7 @@ Partial Public Class BaseAccess
                     CurrentMac = CStr(BoxRow.Item("MacNum"))
                     CurrentIP = CStr(BoxRow.Item("IPAddr"))
                     CurrentState = CInt(BoxRow.Item("ScanState"))
-                    If CurrentState <> CInt(DeviceEnums.ScanStateTypes.IgnoredIP) Then
+                    If CurrentState <> CInt(DeviceEnums.ScanStates.StateIgnored) Then
                         If DeviceSupport.IsDefinedAddress(CurrentIP) Then 'Just in case a vip is 0.0.0.0.
                             ' LoadedBoxMacs is shared by all three passes, so each MAC is listed
                             ' once, with the IP from the first pass that found it. A box already

@@ -151,7 +151,7 @@ Partial Public Class BaseAccess
             ' includes verified boxes.
             If (VerifyType <> VerifyTypes.AllAddresses) And
                (VerifyType <> VerifyTypes.FirmwareAndBoot) And
-               (VerifyType <> VerifyTypes.VerifyFirmware) Then
+               (VerifyType <> VerifyTypes.ProgFirmware) Then
 
                 If Not IncludeVerified Then
                     If VerifyType = VerifyTypes.VerifyResets Then
@@ -175,8 +175,8 @@ Partial Public Class BaseAccess
                 Case VerifyTypes.VerifyRecovery
                     StateCondition = StateConds_Build(StateConditionTypes.RecoveredOnly)
 
-                Case VerifyTypes.VerifyFirmware, VerifyTypes.FirmwareAndBoot
-                    StateCondition = StateConds_Build(StateConditionTypes.Flashable)
+                Case VerifyTypes.ProgFirmware, VerifyTypes.FirmwareAndBoot
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForFirmware)
 
                 Case VerifyTypes.VerifyIOCards, VerifyTypes.VerifyStreamPorts, VerifyTypes.VerifyADMs
                     StateCondition = StateConds_Build(StateConditionTypes.Stopped)
@@ -190,8 +190,8 @@ Partial Public Class BaseAccess
                 Case VerifyTypes.VerifyRealTime, VerifyTypes.ShowRealTime
                     StateCondition = StateConds_Build(StateConditionTypes.OperatingOnly)
 
-                Case VerifyTypes.VerifyUploadAllFiles, VerifyTypes.VerifyUpgradeKey
-                    StateCondition = StateConds_Build(StateConditionTypes.VerifyUploadAllFiles)
+                Case VerifyTypes.UploadFiles, VerifyTypes.VerifyUpgradeKey
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForUploadFiles)
 
                 Case VerifyTypes.VerifySwitches
                     StateCondition = StateConds_Build(StateConditionTypes.AnyReInit)
@@ -205,7 +205,7 @@ Partial Public Class BaseAccess
                 Case VerifyTypes.CheckVoipCalls, VerifyTypes.VerifySipClientStartStop, VerifyTypes.VerifySipTransport
                     StateCondition = StateConds_Build(StateConditionTypes.VerifySipStartStop)
 
-                Case VerifyTypes.ShutdownNow
+                Case VerifyTypes.ShutdownDevice
                     StateCondition = StateConds_Build(StateConditionTypes.OpRlyShutNoReInit)
 
                 Case VerifyTypes.ShutdownTimes
@@ -215,7 +215,7 @@ Partial Public Class BaseAccess
                     StateCondition = StateConds_Build(StateConditionTypes.Scheduled)
 
                 Case Else
-                    StateCondition = StateConds_Build(StateConditionTypes.NotReInit)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
             End Select
 
@@ -284,12 +284,12 @@ Partial Public Class BaseAccess
                                 Case VerifyTypes.VerifyTempChecks
                                     AddThis = CBool(R("ResetRequired"))
 
-                                Case VerifyTypes.VerifyFirmware, VerifyTypes.FirmwareAndBoot
+                                Case VerifyTypes.ProgFirmware, VerifyTypes.FirmwareAndBoot
                                     ' This is where IncludeVerified takes effect for firmware,
                                     ' since the SQL skipped the WasVerified filter. A replaced box
                                     ' qualifies only when it is not Operating.
                                     If DEVINFO(DevType).AllowProgramFirmware AndAlso
-                                       (Not WasReplaced Or Not (ScanState = ScanStates.Operating)) AndAlso
+                                       (Not WasReplaced Or Not (ScanState = ScanStates.StateLoaded)) AndAlso
                                        (Not WasVerified Or IncludeVerified) Then
                                         AddThis = True
                                     End If
@@ -300,7 +300,7 @@ Partial Public Class BaseAccess
                                 Case VerifyTypes.VerifyRealTime, VerifyTypes.ShowRealTime
                                     If DEVINFO(DevType).RealTimeVolume.FeaturePossible Then AddThis = True
 
-                                Case VerifyTypes.VerifyUploadAllFiles, VerifyTypes.VerifyUpgradeKey
+                                Case VerifyTypes.UploadFiles, VerifyTypes.VerifyUpgradeKey
                                     If DEVINFO(DevType).UploadFilesPossible Then AddThis = True
 
                                 Case VerifyTypes.VerifySwitches
@@ -310,9 +310,9 @@ Partial Public Class BaseAccess
                                     ' The SQL state condition alone is not enough. Operating boxes
                                     ' are excluded here as well.
                                     If DEVINFO(DevType).AllowClearDNS AndAlso
-                                       (ScanState <> ScanStates.Operating) Then AddThis = True
+                                       (ScanState <> ScanStates.StateLoaded) Then AddThis = True
 
-                                Case VerifyTypes.ShutdownNow
+                                Case VerifyTypes.ShutdownDevice
                                     If DEVINFO(DevType).AllowShutdown Then AddThis = True
 
                                 Case VerifyTypes.ShutdownTimes
@@ -329,7 +329,7 @@ Partial Public Class BaseAccess
 
                             ' This runs after the type checks, so HideBadPasswd drops BadPassword
                             ' boxes for every verify type.
-                            If AddThis AndAlso (HideBadPasswd And (ScanState = ScanStates.BadPassword)) Then AddThis = False
+                            If AddThis AndAlso (HideBadPasswd And (ScanState = ScanStates.StateBadPasswd)) Then AddThis = False
 
                             If AddThis Then
                                 'Verifies that allow single select only use the items selected by the caller
@@ -427,7 +427,7 @@ Partial Public Class BaseAccess
             ChannelCounts = New Dictionary(Of String, Integer)
 
             'Returns data for all loaded boxes
-            SQL = "SELECT MacNum, Channels FROM BOXES WHERE (ScanState=" & ScanStates.Operating & ") ORDER BY MacNum"
+            SQL = "SELECT MacNum, Channels FROM BOXES WHERE (ScanState=" & ScanStates.StateLoaded & ") ORDER BY MacNum"
 
             Using BoxTable As DataTable = FillDataTable("BOXES", SQL)
                 For Each R As DataRow In BoxTable.Rows
@@ -467,7 +467,7 @@ Partial Public Class BaseAccess
             ' The inner join omits boxes that have no NETWORK row.
             SQL = "SELECT B.MacNum, B.IPAddress, B.BoxName, B.DevType, N.EditDHCP, N.EditIP " &
                   "FROM BOXES AS B INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum " &
-                  "WHERE (B.ScanState=" & ScanStates.Operating & ") " &
+                  "WHERE (B.ScanState=" & ScanStates.StateLoaded & ") " &
                   "ORDER BY B.BoxName, B.MacNum"
 
             Using BoxTable As DataTable = FillDataTable("BOXES", SQL)
@@ -531,7 +531,7 @@ Partial Public Class BaseAccess
 
             ' For any condition other than AllDevices, an empty built condition fails the call
             ' without querying. The "B" alias ties the condition to the BOXES alias used below.
-            If CondType <> DevConditionTypes.AllDevices Then
+            If CondType <> DevConditionTypes.AnyDevice Then
                 DevCond = DevConds_Build(New DevConditionParams("B", CondType))
                 If DevCond.Length = 0 Then Result = False
             End If
@@ -540,7 +540,7 @@ Partial Public Class BaseAccess
                 SQL = "SELECT B.MacNum, B.IPAddress, B.BoxName, B.DevType, " &
                              "B.WasReplaced, N.EditDHCP, N.EditIP " &
                          "FROM BOXES AS B INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum " &
-                         "WHERE (B.ScanState=" & ScanStates.Operating & ") "
+                         "WHERE (B.ScanState=" & ScanStates.StateLoaded & ") "
 
                 If StaticOnly Then
                     ' Static only means EditDHCP is off and the edited address is not 0.0.0.0.

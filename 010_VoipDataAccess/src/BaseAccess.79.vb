@@ -79,7 +79,7 @@ Partial Public Class BaseAccess
             ' dangling AND.
             If (Len(DevCondStr) > 0) Then
                 CmdStr = "SELECT DISTINCT DialCodeLength FROM BOXES " &
-                         "WHERE (ScanState=" & BoxScanStates.Loaded & ") AND " & DevCondStr
+                         "WHERE (ScanState=" & ScanStates.StateLoaded & ") AND " & DevCondStr
                 Using DataTab As DataTable = Me.FillDataTable("BOXES", CmdStr)
                     NumValues = DataTab.Rows.Count
                     If (NumValues = 0) Then
@@ -132,7 +132,7 @@ Partial Public Class BaseAccess
                 ' The device condition is negated, so this is the largest channel count among
                 ' loaded boxes that do not match ExcludeCacheType. An empty condition gives 0.
                 CmdStr = "SELECT MAX(Channels) FROM BOXES " &
-                         "WHERE (ScanState=" & BoxScanStates.Loaded & ") AND " &
+                         "WHERE (ScanState=" & ScanStates.StateLoaded & ") AND " &
                          "(NOT " & DevCondStr & ")"
                 Result = Me.ExecuteIntQuery(CmdStr)
             End If
@@ -157,7 +157,7 @@ Partial Public Class BaseAccess
             ' An empty device condition gives 0 without querying.
             If (DevCondStr.Length > 0) Then
                 CmdStr = "SELECT COUNT(*) FROM BOXES " &
-                         "WHERE (ScanState=" & BoxScanStates.Loaded & ") AND " & DevCondStr
+                         "WHERE (ScanState=" & ScanStates.StateLoaded & ") AND " & DevCondStr
                 ' The XcodePts count covers only single-channel boxes.
                 If (CondType = DevConditionTypes.XcodePts) _
                     Then CmdStr &= " AND (Channels=1)"
@@ -217,7 +217,7 @@ Partial Public Class BaseAccess
 
         Try
             CmdStr = "SELECT COUNT(*) FROM BOXES " &
-                     "WHERE (ScanState=" & BoxScanStates.Loaded & ")"
+                     "WHERE (ScanState=" & ScanStates.StateLoaded & ")"
             ' Boxes whose MacNum starts with FF-FF-FF are left out of the count when
             ' ExcludeSample is set.
             If (ExcludeSample = True) Then CmdStr &= " AND (MacNum NOT LIKE 'FF-FF-FF%')"
@@ -249,7 +249,7 @@ Partial Public Class BaseAccess
 
         Try
             CmdStr = "SELECT COUNT(*) FROM BOXES " &
-                     "WHERE (ScanState <> " & BoxScanStates.Ignore & ")"
+                     "WHERE (ScanState <> " & ScanStates.StateIgnored & ")"
             Result = Me.ExecuteIntQuery(CmdStr)
             Return Result
         Catch ex As Exception
@@ -383,7 +383,7 @@ Partial Public Class BaseAccess
             ' Ignored boxes and MacNums starting with FF-FF-FF are excluded, the same as in
             ' the list overload and the secure-comms count.
             CmdStr = "SELECT COUNT(*) FROM BOXES WHERE " &
-                     "(ScanState <> " & BoxScanStates.Ignore & ") AND " &
+                     "(ScanState <> " & ScanStates.StateIgnored & ") AND " &
                      "(MacNum NOT LIKE 'FF-FF-FF%') AND " &
                      "(CommState=" & CommState & ")"
             NumFound = Me.ExecuteIntQuery(CmdStr)
@@ -401,7 +401,7 @@ Partial Public Class BaseAccess
             If ((StateList IsNot Nothing) AndAlso (StateList.Count > 0)) Then
                 MatchCondStr = Build_FieldMatchCond("CommState", StateList)
                 CmdStr = "SELECT COUNT(*) FROM BOXES WHERE " &
-                         "(ScanState <> " & BoxScanStates.Ignore & ") AND " &
+                         "(ScanState <> " & ScanStates.StateIgnored & ") AND " &
                          "(MacNum NOT LIKE 'FF-FF-FF%') AND " & MatchCondStr
                 NumFound = Me.ExecuteIntQuery(CmdStr)
                 Return NumFound
@@ -439,7 +439,7 @@ Partial Public Class BaseAccess
             ' counted only for True.
             If (String.IsNullOrWhiteSpace(NextGenCond) = False) And (String.IsNullOrWhiteSpace(DevCondStr) = False) Then
                 CmdStr = "SELECT COUNT(*) FROM BOXES WHERE " &
-                               "(ScanState <> " & BoxScanStates.Ignore & ") AND " &
+                               "(ScanState <> " & ScanStates.StateIgnored & ") AND " &
                                "(MacNum NOT LIKE 'FF-FF-FF%') AND "
                 If (UseSecure = True) Then
                     CmdStr &= "(" & DBPlatformCond & " OR " & NextGenCond & " OR " & DevCondStr & ")"
@@ -504,7 +504,7 @@ Partial Public Class BaseAccess
             CmdStr = "SELECT MacNum FROM BOXES " &
                      "WHERE (IPAddress='" & MiscSupport.FixString(SourceRec.PeerIP) & "') AND " &
                      "(DevType=" & SourceRec.DevType & ") AND " &
-                     "(ScanState=" & BoxScanStates.NotPingable & ") AND " &
+                     "(ScanState=" & ScanStates.StateRemoved & ") AND " &
                      "(MacNum <> '" & MiscSupport.FixString(SourceRec.MacNum) & "') " &
                      "ORDER BY MacNum"
             Using DataTab As DataTable = Me.FillDataTable("BOXES", CmdStr)
@@ -587,7 +587,7 @@ Partial Public Class BaseAccess
                 CmdStr = "SELECT COUNT(*) FROM BOXES " &
                          "WHERE (IPAddress='" & MiscSupport.FixString(IPAddr) & "') AND " &
                          "(MacNum <> '" & MiscSupport.FixString(MacNum) & "') AND " &
-                         "(ScanState <> " & BoxScanStates.Ignore & ")"
+                         "(ScanState <> " & ScanStates.StateIgnored & ")"
                 If (ExecuteIntQuery(CmdStr) > 0) Then
                     AddrUsed = True
                 End If
@@ -608,7 +608,7 @@ Partial Public Class BaseAccess
                 CmdStr = "SELECT COUNT(*) FROM BOXES " &
                          "WHERE (IPAddress='" & MiscSupport.FixString(IPAddr) & "') AND " &
                          "(MacNum <> '" & MiscSupport.FixString(MacNum) & "') AND " &
-                         "(ScanState=" & BoxScanStates.Ignore & ")"
+                         "(ScanState=" & ScanStates.StateIgnored & ")"
                 If (ExecuteIntQuery(CmdStr) > 0) Then
                     AddrUsed = True
                     IgnoredOnly = True
@@ -641,8 +641,8 @@ Partial Public Class BaseAccess
         Dim CmdStr As String
 
         Try
-            CmdStr = "UPDATE BOXES SET ScanState=" & BoxScanStates.PasswdFailLocked &
-                     " WHERE ScanState=" & BoxScanStates.PasswordFailure
+            CmdStr = "UPDATE BOXES SET ScanState=" & ScanStates.StateBadPasswdLocked &
+                     " WHERE ScanState=" & ScanStates.StateBadPasswd
             PerformCommand(CmdStr)
             Return True
         Catch ex As Exception
@@ -672,7 +672,7 @@ Partial Public Class BaseAccess
                       "FirmSuggest=" & FixBool(False) & ", " &
                       "WasReplaced=" & FixBool(False) & ", " &
                       "HasDefaultGroup=" & FixBool(False) & ", " &
-                      "ScanState=" & BoxScanStates.Pingable &
+                      "ScanState=" & ScanStates.StateRescan &
                       " WHERE (MacNum='" & MiscSupport.FixString(MacNum) & "')"
             If (Me.PerformCommand(CmdStr) = 0) Then
                 Success = True

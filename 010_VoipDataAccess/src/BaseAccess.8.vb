@@ -72,7 +72,7 @@ Partial Public Class BaseAccess
                 Return RetVal
             End If
 
-            SelStr = $"SELECT B.MacNum, (SELECT COUNT(*) FROM CIDRINGING AS C WHERE C.MacNum=B.MacNum) AS NumEntries FROM BOXES AS B WHERE {SelCondsStr} AND (B.ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.dsEnabled)}) ORDER BY B.MacNum"
+            SelStr = $"SELECT B.MacNum, (SELECT COUNT(*) FROM CIDRINGING AS C WHERE C.MacNum=B.MacNum) AS NumEntries FROM BOXES AS B WHERE {SelCondsStr} AND (B.ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded)}) ORDER BY B.MacNum"
             Using dtBoxes As DataTable = FillDataTable("BOXES", SelStr)
                 If dtBoxes.Rows.Count = 0 Then Return True '-----------------------------------------------------------------------------------------------
                 Dim UpdBoxes As New List(Of String)
@@ -433,11 +433,11 @@ Partial Public Class BaseAccess
                 ' still holds the old state, and once CistEnabled is flipped that condition no
                 ' longer matches any row. Only enabled boxes that are not already flagged are
                 ' touched.
-                SQL = $"UPDATE BOXES SET UpdateRequired={FixBool(True)} WHERE {BoolCond("UpdateRequired", False)} AND (ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.dsEnabled)}) AND {SelCondsStr} AND (MacNum IN (SELECT DISTINCT MacNum FROM CISTERA WHERE {BoolCond("CistEnabled", (Not NewState))}))"
+                SQL = $"UPDATE BOXES SET UpdateRequired={FixBool(True)} WHERE {BoolCond("UpdateRequired", False)} AND (ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded)}) AND {SelCondsStr} AND (MacNum IN (SELECT DISTINCT MacNum FROM CISTERA WHERE {BoolCond("CistEnabled", (Not NewState))}))"
                 If PerformCommand(SQL) > 0 Then AnyChanged = True
 
                 'Then the enabled field
-                SQL = $"UPDATE CISTERA SET CistEnabled={FixBool(NewState)} WHERE {BoolCond("CistEnabled", Not NewState)} AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.dsEnabled)}) AND {SelCondsStr}))"
+                SQL = $"UPDATE CISTERA SET CistEnabled={FixBool(NewState)} WHERE {BoolCond("CistEnabled", Not NewState)} AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState={CInt(VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded)}) AND {SelCondsStr}))"
                 ' Only enabled boxes matching the device conditions are changed. AnyChanged is
                 ' True if either update touched a row.
                 If PerformCommand(SQL) > 0 Then AnyChanged = True

@@ -250,7 +250,7 @@ Partial Public Class BaseAccess
                     ParType = DeviceInfo.GetCodeListItemType(CodeItem.CodeType)
                     ' The row being checked is excluded from its own conflicts only when a parent
                     ' item type exists. With inone no exclusion is added.
-                    If Not ParType = DeviceEnums.CodeListItemTypes.inone Then
+                    If Not ParType = DeviceEnums.CodeListItemTypes.Unknown Then
                         Cmd &= " AND ((A.ItemMac <> '" & FixString(CodeItem.MacNum) & "') OR (A.ItemIndex <> " & CodeItem.ItemIndex & ") OR (A.ItemType <> " & ParType & "))"
                     End If
 
@@ -273,7 +273,7 @@ Partial Public Class BaseAccess
                     ' Get the codetype with a channel
                     CodeType = DeviceInfo.GetCodeListCodeType(ItemType, True)
                     ' Rows whose ItemType maps to no code type are skipped, never reported.
-                    If CodeType = DeviceEnums.CodeTypes.icodeNone Then
+                    If CodeType = DeviceEnums.CodeTypes.UnknownCode Then
                         Success = False
 
                     Else
@@ -712,7 +712,7 @@ Partial Public Class BaseAccess
 
             Pars = New List(Of Integer)
 
-            Pars.Add(DeviceEnums.DevTypeParents.ansPort)
+            Pars.Add(DeviceEnums.ParentStyles.Always)
 
             ParCond = Build_FieldMatchCond("B.ParentStyle", Pars)
 

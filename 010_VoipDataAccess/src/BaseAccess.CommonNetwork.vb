@@ -241,15 +241,15 @@ Partial Public Class BaseAccess
           For I = 0 To UpdateItems.Count - 1
             TempVal = ""
             Select Case UpdateItems(I)
-              Case NetAddrTypes.Ctl1Addr
+              Case NetAddrTypes.V1Ctl
                 TempVal = "v1ctlport=" & NetRec.V1CtlPort & ", v1mcast='" & EnsureIPData(NetRec.V1Mcast) & "'"
-              Case NetAddrTypes.Ctl2Addr
+              Case NetAddrTypes.V2Ctl
                 TempVal = "v2ctlport=" & NetRec.V2CtlPort & ", v2ctlmcast='" & EnsureIPData(NetRec.V2CtlMcast) & "'"
-              Case NetAddrTypes.Audio2Addr
+              Case NetAddrTypes.V2Audio
                 TempVal = "v2audioport=" & NetRec.V2AudioPort & ", v2audiomcast='" & EnsureIPData(NetRec.V2AudioMcast) & "'"
-              Case NetAddrTypes.SetupAddr
+              Case NetAddrTypes.Setup
                 TempVal = "setupport=" & NetRec.SetupPort & ", secsetupport=" & NetRec.SecSetupPort & ", RouterPort=" & NetRec.RouterPort & ", setupmcast='" & EnsureIPData(NetRec.SetupMcast) & "'"
-              Case NetAddrTypes.DebugAddr
+              Case NetAddrTypes.Debug
                 TempVal = "debugport=" & NetRec.DebugPort & ", debugsecport=" & NetRec.DebugSecPort & ", debugmcast='" & EnsureIPData(NetRec.DebugMcast) & "'"
             End Select
             ' A comma goes only between fragments, so the list never starts or ends with one.

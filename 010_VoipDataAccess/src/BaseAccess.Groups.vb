@@ -665,7 +665,7 @@ Partial Public Class BaseAccess
                     Else
                         UCond = DeviceEnums.DevConditionTypes.HasScopedGroups
                     End If
-                    MacCond = Me.StateConds_Build(DeviceEnums.StateConditionTypes.MayAcceptUpdates)
+                    MacCond = Me.StateConds_Build(DeviceEnums.StateConditionTypes.StateForUpdate)
                 End If
                 ' If flagging was asked for but no MAC condition could be built, nothing is
                 ' flagged or deleted and False is returned.

@@ -429,17 +429,17 @@ Partial Public Class BaseAccess
         Try
             Dim RetVal As String = ""
             Select Case AddrType
-                Case DeviceEnums.NetAddrTypes.V1Mcast
+                Case DeviceEnums.NetAddrTypes.V1Ctl
                     ' These names must match the columns read in Network_GetRowValues. For
                     ' example, DebugMcast maps to "debugmcast", the column that line reads.
                     RetVal = "v1mcast"
-                Case DeviceEnums.NetAddrTypes.V2CtlMcast
+                Case DeviceEnums.NetAddrTypes.V2Ctl
                     RetVal = "v2ctlmcast"
-                Case DeviceEnums.NetAddrTypes.V2AudioMcast
+                Case DeviceEnums.NetAddrTypes.V2Audio
                     RetVal = "v2audiomcast"
-                Case DeviceEnums.NetAddrTypes.SetupMcast
+                Case DeviceEnums.NetAddrTypes.Setup
                     RetVal = "setupmcast"
-                Case DeviceEnums.NetAddrTypes.DebugMcast
+                Case DeviceEnums.NetAddrTypes.Debug
                     RetVal = "debugmcast"
             End Select
             Return RetVal

@@ -74,7 +74,7 @@ Partial Public Class BaseAccess
                MapRec = New dbCodeMap
                ' Every row is tagged as the RelayGroup format. Member and conflict counts are not
                ' read for the map.
-               MapRec.MapFormat = CodeMapFormats.RelayGroup
+               MapRec.MapFormat = CodeMapFormats.CtrlGroup
                MapRec.DialCode = CStr(rec("DialCode"))
                MapRec.Description = CStr(rec("GroupName"))
                MapRecs.Add(MapRec)
@@ -260,13 +260,13 @@ Partial Public Class BaseAccess
                If RemoveAll = True Then
                   ' Just remove all group codes and references.
                   SQL = "UPDATE INPUTS848 SET DestCode='', DestRelay=0, DestGroup=" & MiscSupport.FixBool(False) &
-                           ", DestFormat=" & CInt(CodeMapFormats.None) &
+                           ", DestFormat=" & CInt(CodeMapFormats.Unknown) &
                            " WHERE " & MiscSupport.BoolCond("DestGroup", True)
 
                ElseIf Len(NewCode) = 0
                   ' Remove any references to the old code, if we are merely deleting it.
                   SQL = "UPDATE INPUTS848 SET DestCode='', DestRelay=0, DestGroup=" & MiscSupport.FixBool(False) &
-                     ", DestFormat=" & CInt(CodeMapFormats.None) &
+                     ", DestFormat=" & CInt(CodeMapFormats.Unknown) &
                      " WHERE " & MiscSupport.BoolCond("DestGroup", True) &
                      " AND (DestCode='" & MiscSupport.FixString(OldCode) & "')"
                Else

@@ -257,7 +257,7 @@ Partial Public Class BaseAccess
 
                             ' Each field is written only when it differs, so RecsChanged is True
                             ' only if some value really changes, and no update is sent otherwise.
-                            If CopyItems.Contains(ItemsToCopy.ThreatDescription) Then
+                            If CopyItems.Contains(ItemsToCopy.TLI_Desc) Then
                                 If StrComp(dbRow("Description"), MainRec.Description) <> 0 Then
                                     dbRow("Description") = MainRec.Description
                                     RecsChanged = True
@@ -265,7 +265,7 @@ Partial Public Class BaseAccess
                             End If
 
 
-                            If CopyItems.Contains(ItemsToCopy.ThreatBlink) Then
+                            If CopyItems.Contains(ItemsToCopy.TLI_Blink) Then
                                 If dbRow("Blink") <> MainRec.Blink Then
                                     dbRow("Blink") = MainRec.Blink
                                     RecsChanged = True
@@ -275,7 +275,7 @@ Partial Public Class BaseAccess
 
                             ' ThreatPriority copies MinPriority and MaxPriority together, keeping
                             ' the range as a pair.
-                            If CopyItems.Contains(ItemsToCopy.ThreatPriority) Then
+                            If CopyItems.Contains(ItemsToCopy.TLI_Priority) Then
                                 If dbRow("MinPriority") <> MainRec.MinPriority Then
                                     dbRow("MinPriority") = MainRec.MinPriority
                                     RecsChanged = True
@@ -287,7 +287,7 @@ Partial Public Class BaseAccess
                             End If
 
 
-                            If CopyItems.Contains(ItemsToCopy.ThreatClearGroup) Then
+                            If CopyItems.Contains(ItemsToCopy.TLI_ClearGroup) Then
                                 If StrComp(dbRow("ClearGroup"), MainRec.ClearGroup) <> 0 Then
                                     dbRow("ClearGroup") = MainRec.ClearGroup
                                     RecsChanged = True

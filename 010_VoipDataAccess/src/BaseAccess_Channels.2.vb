@@ -197,7 +197,7 @@ Partial Public Class BaseAccess
 
             RecsChanged = False
 
-            tmpCmd = "UPDATE CHANNELS SET CodecType=" & DeviceEnums.Codecs.G711_Ulaw_64k & " " &
+            tmpCmd = "UPDATE CHANNELS SET CodecType=" & DeviceEnums.Codecs.G711 & " " &
                         "WHERE (MacNum='" & FixString(MacNum) & "')"
 
             ' With ValidCodecs Nothing or empty, every channel of the MAC is set to G711 u-law.
@@ -233,9 +233,9 @@ Partial Public Class BaseAccess
             End If
 
             Select Case catID
-                Case DeviceEnums.SearchCategories.Codes
+                Case DeviceEnums.SearchCategories.DialCode
                     tmpField = "dialcode"
-                Case DeviceEnums.SearchCategories.Descriptions
+                Case DeviceEnums.SearchCategories.ChannelDesc
                     tmpField = "Description"
                 Case Else
                     tmpField = ""
@@ -249,7 +249,7 @@ Partial Public Class BaseAccess
                 tmpCmd = "SELECT B.*, C.Channel, C." & tmpField &
                     " FROM CHANNELS AS C" &
                     " INNER JOIN BOXES AS B ON C.MacNum=B.MacNum" &
-                    " WHERE (B.ScanState <> " & DeviceEnums.ScanStates.DontScan & ") AND " &
+                    " WHERE (B.ScanState <> " & DeviceEnums.ScanStates.StateIgnored & ") AND " &
                           "(C." & tmpField & " LIKE '%" & FixString(SearchString) & "%')" &
                     " ORDER BY C." & tmpField & ", C.MacNum, C.Channel"
 
@@ -514,15 +514,15 @@ Partial Public Class BaseAccess
 
             mToneName = ""
             Select Case CondType
-                Case DeviceEnums.DevConditionTypes.IncompleteMsg
+                Case DeviceEnums.DevConditionTypes.ChannelIncompleteMsg
                     mToneName = "IncompleteMsg"
-                Case DeviceEnums.DevConditionTypes.PreAnnounceTone
+                Case DeviceEnums.DevConditionTypes.ChannelPreAnnounce
                     mToneName = "preannounce"
-                Case DeviceEnums.DevConditionTypes.RingbackTone
+                Case DeviceEnums.DevConditionTypes.ChannelRingbackTone
                     mToneName = "RingbackTone"
                 Case DeviceEnums.DevConditionTypes.PrivacyTone
                     mToneName = "privacytone"
-                Case DeviceEnums.DevConditionTypes.AuxInIsActive
+                Case DeviceEnums.DevConditionTypes.ChannelAuxInput
                     mToneName = "AuxInput"
                 ' ToneDetected and ToneMissing leave the name empty, so nothing is updated and the
                 ' method returns False.
@@ -538,7 +538,7 @@ Partial Public Class BaseAccess
                     ' are skipped, so AnyChanged only counts new marks.
                     tmpCmd = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) &
                         " WHERE " & BoolCond("UpdateRequired", False) &
-                        " AND (ScanState=" & DeviceEnums.ScanStates.Monitoring & ")" &
+                        " AND (ScanState=" & DeviceEnums.ScanStates.StateLoaded & ")" &
                         " AND " & tmpDevConds &
                         " AND (MacNum IN (SELECT DISTINCT MacNum FROM CHANNELS WHERE " & BoolCond(mToneName, Not NewState) & "))"
 
@@ -548,7 +548,7 @@ Partial Public Class BaseAccess
 
                     tmpCmd = "UPDATE CHANNELS SET " & mToneName & "=" & FixBool(NewState) &
                         " WHERE " & BoolCond(mToneName, Not NewState) &
-                        " AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState=" & DeviceEnums.ScanStates.Monitoring & ") AND " & tmpDevConds & "))"
+                        " AND (MacNum IN (SELECT MacNum FROM BOXES WHERE (ScanState=" & DeviceEnums.ScanStates.StateLoaded & ") AND " & tmpDevConds & "))"
 
                     If PerformCommand(tmpCmd) > 0 Then
                         AnyChanged = True
@@ -589,13 +589,13 @@ Partial Public Class BaseAccess
                         val = de.Value
 
                         Select Case feature
-                            Case DeviceEnums.FeatureTypes.RingToneVolume
+                            Case DeviceEnums.FeatureTypes.VolOffset_RingTone
                                 mToneName = "RingToneVolume"
-                            Case DeviceEnums.FeatureTypes.RingbackToneVolume
+                            Case DeviceEnums.FeatureTypes.VolOffset_Ringback
                                 mToneName = "RingbackVolume"
-                            Case DeviceEnums.FeatureTypes.PrivacyToneVolume
+                            Case DeviceEnums.FeatureTypes.VolOffset_Privacy
                                 mToneName = "PrivacyVolume"
-                            Case DeviceEnums.FeatureTypes.PreAnnounceToneVolume
+                            Case DeviceEnums.FeatureTypes.VolOffset_PreAnn
                                 mToneName = "PreAnnVolume"
                         End Select
 

@@ -167,7 +167,7 @@ Partial Public Class BaseAccess
 
             '**** Get channel records for devices with completed scan status ****
             Dim SqlCommand = "SELECT C.*, B.BoxName FROM CHANNELS AS C INNER JOIN BOXES AS B ON " &
-                "C.MacNum=B.MacNum WHERE " & DevConds & " AND (B.ScanState=" & ScanStates.ScanComplete & ") " &
+                "C.MacNum=B.MacNum WHERE " & DevConds & " AND (B.ScanState=" & ScanStates.StateLoaded & ") " &
                 "ORDER BY B.BoxName, C.MacNum, C.Channel"
             Using DataTable As DataTable = FillDataTable("CHANNELS", SqlCommand)
                 For Each DataRow As DataRow In DataTable.Rows
@@ -456,7 +456,7 @@ Partial Public Class BaseAccess
             Dim SqlCmd = "SELECT B.BoxName, B.DevType, B.SoftwareMajor, B.SoftwareMinor, B.SoftwareBuild, " &
                            "B.Channels AS NumChannels, C.MacNum, C.Channel, C.dialcode, C.Description, C.cidname, " &
                            "C.cidnumber FROM CHANNELS AS C INNER JOIN BOXES AS B ON C.MacNum=B.MacNum " &
-                           "WHERE " & DevConds & " AND (B.ScanState=" & ScanStates.ScanComplete & ") " &
+                           "WHERE " & DevConds & " AND (B.ScanState=" & ScanStates.StateLoaded & ") " &
                            "ORDER BY B.BoxName, C.MacNum, C.Channel"
 
             Using DataTable As DataTable = FillDataTable("CHANNELS", SqlCmd)
@@ -507,7 +507,7 @@ Partial Public Class BaseAccess
                       "B.Channels AS NumChannels, C.MacNum, C.Channel, C.dialcode, C.Description, C.cidname, C.cidnumber, " &
                       "N.EditDHCP, N.EditIP FROM (CHANNELS AS C INNER JOIN BOXES AS B ON C.MacNum=B.MacNum) " &
                       "INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum WHERE " &
-                      "(B.ScanState=" & ScanStates.ScanComplete & ") ORDER BY B.BoxName, C.MacNum, C.Channel"
+                      "(B.ScanState=" & ScanStates.StateLoaded & ") ORDER BY B.BoxName, C.MacNum, C.Channel"
             Using DataTable As DataTable = FillDataTable("CHANNELS", SqlCmd)
                 Count = DataTable.Rows.Count
                 ' An empty result is a success with an empty list.

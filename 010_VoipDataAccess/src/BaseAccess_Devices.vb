@@ -404,7 +404,7 @@ Partial Public Class BaseAccess
                         ' state, so rows for devices in any other scan state are removed too.
                         CurStatement = "DELETE FROM GROUPMEMLIST WHERE (NOT EXISTS " & _
                             "(SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=GROUPMEMLIST.ItemMac) AND " & _
-                            "(B.ScanState=" & CInt(DeviceEnums.BoxState.PresentInDb) & ")))"
+                            "(B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ")))"
                         OpenCommand.CommandText = CurStatement
                         PerformCommand(OpenCommand)
                     End If

@@ -29,7 +29,7 @@ Partial Public Class BaseAccess
             ' field, so PerformCommand counts only rows that really change. Any field added to SET
             ' needs a matching "<>" test below, or rows differing only in that field are skipped.
             Dim Query As String = "UPDATE INPUTS SET " & _
-                                  "[type]=" & CInt(InputTypes.Contact) & _
+                                  "[type]=" & CInt(InputTypes.Normal) & _
                                   ", " & _
                                   "[function]=" & InputFuncDefault & _
                                   ", " & _
@@ -77,7 +77,7 @@ Partial Public Class BaseAccess
                                   "(MacNum='" & FixString(MacNum) & "') " & _
                                   "AND " & _
                                   "((" & _
-                                  "[type] <> " & CInt(InputTypes.Contact) & _
+                                  "[type] <> " & CInt(InputTypes.Normal) & _
                                   ") " & _
                                   "OR " & _
                                   "([function] <> " & _
@@ -259,7 +259,7 @@ Partial Public Class BaseAccess
             Dim devVer As Version
             ' Rows given defaults get ToolFlag = NotDef, which equals this value, so they always
             ' pass the re-sync check further down.
-            Const ToolFlag_ClearVal As Integer = CInt(InputConfigs.NotDef)
+            Const ToolFlag_ClearVal As Integer = CInt(InputConfigs.Unknown)
             Dim DoCleanup As Boolean
             Dim AllInputChannels As List(Of dbInputChannel) = Nothing
             Dim AllowsAutoDest As Boolean
@@ -280,7 +280,7 @@ Partial Public Class BaseAccess
             InputConfigStyle = DEVINFO(DevType).GetInputConfigStyle(FeatSet, devVer)
             ' Only BoardLevel and ByChannel are handled. Any other style leaves the table
             ' untouched.
-            If (InputConfigStyle <> InputConfigStyles.BoardLevel And InputConfigStyle <> InputConfigStyles.ByChannel) Then
+            If (InputConfigStyle <> InputConfigStyles.SingleConfig And InputConfigStyle <> InputConfigStyles.MultiConfig) Then
                 Return True    'Not a supported device at this time. Just return
             End If
 
@@ -301,7 +301,7 @@ Partial Public Class BaseAccess
             InputBaseConfigs = New Dictionary(Of Integer, Integer)
 
             Select Case InputConfigStyle
-                Case InputConfigStyles.BoardLevel
+                Case InputConfigStyles.SingleConfig
                     If (InConfig = False) Then
                         InputConfig = CurInputConfig
                     Else
@@ -315,7 +315,7 @@ Partial Public Class BaseAccess
                     ' BoardLevel devices keep all their inputs under base index 0.
                     InputBaseIndices.Add(0)
                     InputBaseConfigs.Add(0, InputConfig)
-                Case InputConfigStyles.ByChannel
+                Case InputConfigStyles.MultiConfig
                     ' A MultiBaseIndex of 0 or more syncs just that channel. Otherwise every
                     ' channel record is processed.
                     If (MultiBaseIndex >= 0) Then
@@ -374,7 +374,7 @@ Partial Public Class BaseAccess
                                 End If
                                 ' VolumeControl needs the VolumeUpDown feature for this feature
                                 ' set and version.
-                                If (ConfigValid And InputConfig = InputConfigs.VolumeControl) Then    'new selection must only apply to supported base indicies
+                                If (ConfigValid And InputConfig = InputConfigs.VolumeUpDown) Then    'new selection must only apply to supported base indicies
                                     If (Not DEVINFO(DevType).Inputs_VolumeUpDown.HasFeature(FeatSet, devVer)) Then
                                         ConfigValid = False
                                     End If
@@ -392,7 +392,7 @@ Partial Public Class BaseAccess
                                 ' only in BoardLevel style, is the box's input count rewritten to
                                 ' match the configuration. If that fails, the whole sync fails.
                                 If (InputIsSingle And Not InConfig) Then
-                                    If (InputConfigStyle = InputConfigStyles.BoardLevel) Then
+                                    If (InputConfigStyle = InputConfigStyles.SingleConfig) Then
                                         If (TB_IN_Count <> CurInputs) Then    'reset number of inputs for I/O board
                                             If (Boxes_SetNumInputs(MacNum, TB_IN_Count)) Then
                                                 CurInputs = TB_IN_Count
@@ -443,7 +443,7 @@ Partial Public Class BaseAccess
                                             ' NotDef, or when the input lies past the
                                             ' terminal-block count. With TB_IN_Count = 2 and
                                             ' CurInputs = 4, inputs 2 and 3 are reset.
-                                            If (InputConfig = InputConfigs.NotDef) Then
+                                            If (InputConfig = InputConfigs.Unknown) Then
                                                 UseDefaultFunc = True
                                             ElseIf (InputNum >= TB_IN_Count) Then    ' added just in case multiple channels are selected
                                                 UseDefaultFunc = True
@@ -454,7 +454,7 @@ Partial Public Class BaseAccess
                                             ' A defaulted row is always written, even if its
                                             ' values happened to match already.
                                             NeedsSave = True    ' make sure this gets saved in all cases
-                                            If (InputConfigStyle = InputConfigStyles.ByChannel) Then
+                                            If (InputConfigStyle = InputConfigStyles.MultiConfig) Then
                                                 ' ByChannel rows map to their base index, BoardLevel
                                                 ' rows to their input number. Either falls back to 0
                                                 ' when past the channel count. With CurChannels = 2
@@ -470,7 +470,7 @@ Partial Public Class BaseAccess
                                             Else
                                                 dr("function") = StndFuncDefault
                                             End If
-                                            dr("type") = CInt(InputTypes.Contact)
+                                            dr("type") = CInt(InputTypes.Normal)
                                             dr("DestCode") = ""
                                             dr("SyslogMsg") = ""
                                             dr("ValAuto") = ""
@@ -478,7 +478,7 @@ Partial Public Class BaseAccess
                                             dr("SIPAuto") = ""
                                             dr("SIPSec") = ""
                                             dr("Led") = 0
-                                            dr("ToolFlag") = InputConfigs.NotDef
+                                            dr("ToolFlag") = InputConfigs.Unknown
                                             dr("AccessLevel") = 2  '.Trans
                                             dr("Supervised") = False
                                             dr("AutoLink") = False
@@ -517,7 +517,7 @@ Partial Public Class BaseAccess
                                         Or Input_Type = InputTypes.Pwr_Loss) AndAlso Input_Type <> InputTypes.NotUsed Then
 
                                             Select Case Input_Type
-                                                Case InputTypes.Contact
+                                                Case InputTypes.Normal
                                                     ' A contact function not in the device's standard
                                                     ' list, or set to Disabled, falls back to the
                                                     ' default. Types without a case keep their stored
@@ -525,7 +525,7 @@ Partial Public Class BaseAccess
                                                     If (Not DeviceInfo.GetStndInputFunctions(DevType, Input_Type, FeatSet).Contains(Func)) Then
                                                         Func = StndFuncDefault
                                                     Else
-                                                        If (Func = InputFuncsEx.Disabled) Then Func = StndFuncDefault
+                                                        If (Func = InputFuncsStnd.NotActive) Then Func = StndFuncDefault
                                                     End If
 
                                                 Case InputTypes.SpecialFunc
@@ -571,7 +571,7 @@ Partial Public Class BaseAccess
                                             End If
 
                                             ' DND settings are kept only on DND inputs.
-                                            If (Func <> InputFuncsStnd.DND) Then
+                                            If (Func <> InputFuncsStnd.DoNotDisturb) Then
                                                 If (dr("DNDPriority") <> 0) Then
                                                     dr("DNDPriority") = 0
                                                     NeedsSave = True

@@ -454,7 +454,7 @@ Partial Public Class BaseAccess
                             'Add the ID to the SecureIDS table
                             Dim IDRec As New dbSecureID
                             IDRec.SecureID = SecureID
-                            IDRec.SecureType = SecureTypes.eSTPort 'This signifies that the ID is a port
+                            IDRec.SecureType = SecureTypes.Port 'This signifies that the ID is a port
                             ' SuperSource is only stored when the port is added. For an existing
                             ' port, the flag in SECUREIDS is left as it is.
                             IDRec.SuperSource = PortRec.SuperSource

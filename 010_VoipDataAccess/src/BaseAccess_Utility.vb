@@ -138,7 +138,7 @@ Partial Public Class BaseAccess
                 If ReturnVal Then
                     ' The old MAC's device-command file, version info and VM info are removed. The
                     ' new MAC is flagged further down to have its file sent.
-                    If Not FileStore_Delete(OldMac, CInt(eFileTypes.eDeviceCommand)) Then
+                    If Not FileStore_Delete(OldMac, CInt(FileStoreTypes.DeviceCommand)) Then
                         ReturnVal = False
                     End If
                 End If
@@ -210,11 +210,11 @@ Partial Public Class BaseAccess
                             CmdText &= "UseSecure=" & FixBool(BoxRec.UseSecure) & ", "
                     End Select
 
-                    CommState = CInt(DEVINFO.GetCommState(DevType, BoxRec.PlatformTag, ScanStates.ScanStarted, Nothing))
+                    CommState = CInt(DEVINFO.GetCommState(DevType, BoxRec.PlatformTag, ScanStates.StateScanFound, Nothing))
                     ' A CommStarted state is stored as Incomplete. Any other state from
                     ' GetCommState is stored unchanged.
-                    If CommState = eCommStates.CommStarted Then
-                        CommState = eCommStates.Incomplete
+                    If CommState = CommStates.Unknown Then
+                        CommState = CommStates.Indeterminate
                     End If
                     ' CommState is the last column without a trailing comma. The optional DevType
                     ' clause below adds its own leading comma, so these two must stay last and in
@@ -258,7 +258,7 @@ Partial Public Class BaseAccess
                             ' only for NetComms which have ChangeOneWay for the box
                             '---------------------------------------------------------------
                             If Me.DEVINFO.Item(DevType).OneWayMode <> OneWayModes.None Then
-                                DoSetOneWayFlag = (ItemRules.ChannelMode = ChannelModes.eCM_OneWay)
+                                DoSetOneWayFlag = (ItemRules.ChannelMode = ChannelModes.OneWay)
                                 ' Channels are updated before the box-wide flag. If the channel
                                 ' update fails, the box flag is not attempted.
                                 If Not Channels_SetOneWayFlag(NewMac, DoSetOneWayFlag, ManualSecure) Then
@@ -280,7 +280,7 @@ Partial Public Class BaseAccess
                             If Me.DEVINFO.Item(DevType).UseInputConfig.FeaturePossible() Then
                                 If Not Boxes_SetInputConfig(NewMac, CInt(ItemRules.InputConfig)) Then
                                     ReturnVal = False
-                                ElseIf ItemRules.InputConfig <> eInputConfig.eIC_None Then
+                                ElseIf ItemRules.InputConfig <> InputConfigs.Unknown Then
                                     If Not Properties_SetInputConfig(NewMac, CInt(ItemRules.InputConfig)) Then
                                         ReturnVal = False
                                     End If

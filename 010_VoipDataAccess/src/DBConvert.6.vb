@@ -10,10 +10,7 @@ Partial Public Class DBConvert : Implements IDisposable, IProgressEvent
     ''' database at exactly that version already has the fields. For example, version 148 copies the
     ''' Sup* fields, while version 147 gets the defaults.
     ''' </summary>
-    Private Const VERS_DEBUG_PORTS As Integer = 40
-    Private Const VERS_LSS_TABLES As Integer = 50
     Private Const VERS_INPUT_CONFIG_MAIN As Integer = 53
-    Private Const VERS_SERIAL_FIELDS As Integer = 62
     Private Const VERS_HYBRID_EXTRA As Integer = 73
     Private Const VERS_INPUT_SUPER_FIELDS As Integer = 148
     Private Const VERS_ICMAIN_DNS_SRV As Integer = 235

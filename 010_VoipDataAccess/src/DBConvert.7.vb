@@ -7,7 +7,6 @@ Partial Public Class DBConvert
 
     Private Const VERS_STUN_SERVER As Integer = 18  ' database version when stun server added to network
     Private Const VERS_REPLACE_REVS As Integer = 20  ' database version with new revs
-    Private Const VERS_ROUTER As Integer = 60            ' database version with router port added
     Private Const VERS_FTP_CONNECT_SECS As Integer = 72  ' when FTPConnectSeconds added to table
     Private Const VERS_DSCP_TRANSLATE As Integer = 77  ' version when TOS changed to DSCP value directly
     Private Const VERS_SSH_CONNECT_SECS As Integer = 80  ' when SSHConnectSeconds added to table
@@ -116,7 +115,7 @@ Partial Public Class DBConvert
                                     Else
                                         rowNew.Item("VPHActiveTime") = 5
                                         rowNew.Item("BaseActiveTime") = 0
-                                        rowNew.Item("CtlMode") = DeviceEnums.InputCtlModes.Normal
+                                        rowNew.Item("CtlMode") = DeviceEnums.InputCtlModes.InputPhone
                                         rowNew.Item("DeactivateMode") = DeviceEnums.InputDeactivateModes.SIP
                                     End If
                                     newTable.Rows.Add(rowNew)
@@ -460,7 +459,7 @@ Partial Public Class DBConvert
                                     Else
                                         ' Rows older than VERS_NTP_ORDER (214) are set to the
                                         ' Manual order.
-                                        rowNew.Item("NtpOrder") = DeviceEnums.NtpOrders.Manual
+                                        rowNew.Item("NtpOrder") = DeviceEnums.NtpOrders.StaticOnly
                                     End If
                                     If OldDBVersion >= VERS_NETWORK_HTTPS Then
                                         rowNew.Item("HttpsDefault") = rowOld.Item("HttpsDefault")

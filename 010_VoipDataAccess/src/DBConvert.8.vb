@@ -440,7 +440,7 @@ Partial Public Class DBConvert
 									Else
 										newRow("VPHActiveTime") = 5
 										newRow("BaseActiveTime") = 0
-										newRow("CtlMode") = DeviceEnums.RelayCtlModes.BothSites
+										newRow("CtlMode") = DeviceEnums.RelayCtlModes.InputPhone
 										newRow("DeactivateMode") = DeviceEnums.RelayDeactivateModes.ContinueActivation
 									End If
 

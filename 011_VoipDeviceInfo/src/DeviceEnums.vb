@@ -331,7 +331,6 @@ Public Module DeviceEnums
         IPOnly
         ShortHost
         AddrStyle_NoAddress
-        AddrStyle_ShortIP
     End Enum
 
     'Number states For Devices
@@ -731,6 +730,7 @@ Public Module DeviceEnums
         Unknown
         SystemAccess
         CpuInfo
+        DeviceCommand
     End Enum
 
     Public Enum VoipFiles
@@ -1030,6 +1030,7 @@ Public Module DeviceEnums
         BlockingErr
         CallerAction
         AnnounceRemote
+        Monitor
     End Enum
 
     Public Enum RelayFuncsStnd
@@ -1436,14 +1437,12 @@ Public Module DeviceEnums
         Offline_PhoneSysOnline
         BoxListsChanged
         FullyScanned
-        IsReadable
         VOXEnabled
         BoxNeedsCey
         UseChangesOnly
         CIDRinging
         StateEnabled
         RecoveredOnly
-        Flashable
         Stopped
         Operating
         OpReInitNR
@@ -1455,11 +1454,9 @@ Public Module DeviceEnums
         OpRlyShutNoReInit
         OpRlyNoReInit
         Scheduled
-        NotReInit
         AllStatesButNotInitialized
         ImportAvailable
         NotSelectedName2
-        MayAcceptUpdates
         BoxHasInput848
         ToneDetected
         AllNotCalledIn
@@ -1941,6 +1938,7 @@ Public Module DeviceEnums
         Unknown = &HFF
         InConfig
         RLYX_Keypad
+        BasedOnJP1_Jp2
     End Enum
 
     Public Enum InputTypes
@@ -2010,6 +2008,7 @@ Public Module DeviceEnums
         Filtering
         LinkUnit
         CodeToChannel
+        TimeBased
     End Enum
 
     Public Enum VlanAppTypes
@@ -2188,6 +2187,8 @@ Public Module DeviceEnums
         Low = 20
         Medium = 35
         High = 50
+        Emergency
+        Absolute
     End Enum
 
     Public Enum PropTypes
@@ -2259,4 +2260,8 @@ Public Module DeviceEnums
         Public ForceCleanup As Boolean
         Public ForceTarTime As Boolean
     End Structure
+
+    Public Enum LanSecurityModes
+        PacketOnly
+    End Enum
 End Module

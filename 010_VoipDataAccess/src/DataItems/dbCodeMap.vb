@@ -29,7 +29,7 @@ Namespace DataItems
         Private _SubIndex As Integer = NO_SUB_INDEX
         Private _IsMissing As Boolean = False
         Private _IsEmtpyItem As Boolean = False
-        Private _MapFormat As CodeMapFormats = CodeMapFormats.Undefined
+        Private _MapFormat As CodeMapFormats = CodeMapFormats.Unknown
 
         Sub New()
 
@@ -130,7 +130,7 @@ Namespace DataItems
         ''' Shallow copy. All fields are value types or strings, so the clone is independent of the
         ''' source.
         ''' </summary>
-        Public Function Clone() As dbCodeMap Implements ICloneable.Clone
+        Public Function Clone() As Object Implements ICloneable.Clone
             Return DirectCast(MemberwiseClone(), dbCodeMap)
         End Function
 
@@ -168,7 +168,7 @@ Namespace DataItems
                     buf = _DialCode
                 Else
                     Select Case _MapFormat
-                        Case CodeMapFormats.Grp
+                        Case CodeMapFormats.CtrlGroup
                             buf = _DialCode
                         Case Else
                             buf = _DialCode & "-" & _Index
@@ -193,7 +193,7 @@ Namespace DataItems
                         chk = True
                     Case CodeMapFormats.FenExt
                         chk = True
-                    Case CodeMapFormats.VirtRly
+                    Case CodeMapFormats.VirtRelay
                         chk = True
                 End Select
                 Return chk
@@ -226,10 +226,10 @@ Namespace DataItems
 
                     ' set format choice based on code format
                     Select Case _MapFormat
-                        Case CodeMapFormats.Rly
+                        Case CodeMapFormats.Relay
                             ' Index counts from 0 but is shown from 1: Index 2 gives "Relay 3".
                             Result = "Code " & _DialCode & " - Relay " & (_Index + 1)
-                        Case CodeMapFormats.VirtRly
+                        Case CodeMapFormats.VirtRelay
                             UseBoxName = True
                             Result = "Code " & _DialCode & " - Virtual Relay " & (_Index + 1)
                         Case CodeMapFormats.Plx
@@ -237,14 +237,14 @@ Namespace DataItems
                             ' The label depends on how DeviceInfo groups the stored device type.
                             ' Unrecognised types fall back to "Device".
                             Select Case DeviceInfo.GetCodeMapDevType(CType(_DevType, DeviceTypes))
-                                Case CodeMapDevTypes.Srv
+                                Case CodeMapDevTypes.Server
                                     Result = "Server " & _DialCode
                                 Case CodeMapDevTypes.Console
                                     Result = "Console " & _DialCode
                                 Case Else
                                     Result = "Device " & _DialCode
                             End Select
-                        Case CodeMapFormats.Grp
+                        Case CodeMapFormats.CtrlGroup
                             Result = "Group " & _DialCode
                         Case CodeMapFormats.PlxExt
                             UseBoxName = True

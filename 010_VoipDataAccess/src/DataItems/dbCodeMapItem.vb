@@ -1,6 +1,14 @@
 Imports VoipDeviceInfo.DeviceEnums
 
 Namespace DataItems
+    ''' <summary>
+    ''' What a code map item points at: a relay of a device, or a server.
+    ''' </summary>
+    Public Enum CodeMapItemTypes
+        Relay
+        Server
+    End Enum
+
     Public Class dbCodeMapItem
 
         Public Property RecType As CodeMapItemTypes = 0

@@ -103,7 +103,7 @@ Namespace DataItems
         ''' Shallow copy. Every field is an immutable string, so changing the clone never changes
         ''' the source.
         ''' </summary>
-        Public Function Clone() As dbContactBase Implements ICloneable.Clone
+        Public Function Clone() As Object Implements ICloneable.Clone
             Return DirectCast(MemberwiseClone(), dbContactBase)
         End Function
 

@@ -531,13 +531,13 @@ Public Class dbNetwork
             Dim retval As String = ""
 
             Select Case (AddrType)
-                Case (NetPortTypes.V1Control)
+                Case (NetPortTypes.V1CtlPort)
                     retval = _V1Mcast
-                Case (NetPortTypes.V2Control)
+                Case (NetPortTypes.V2CtlPort)
                     retval = _V2CtlMcast
-                Case (NetPortTypes.V2Audio)
+                Case (NetPortTypes.V2AudioPort)
                     retval = _V2AudioMcast
-                Case (NetPortTypes.Setup), (NetPortTypes.SecSetup), (NetPortTypes.RouterControl)
+                Case (NetPortTypes.SetupPort), (NetPortTypes.SecSetupPort), (NetPortTypes.RouterPort)
                     retval = _SetupMcast
                 Case (NetPortTypes.DebugPort), (NetPortTypes.DebugSecPort)
                     retval = _DebugMcast
@@ -561,17 +561,17 @@ Public Class dbNetwork
             Dim retval As NetPortTypes = CType(0, NetPortTypes)
 
             If (Addr = _V1Mcast) And (Port = _V1CtlPort) Then
-                retval = NetPortTypes.V1Control
+                retval = NetPortTypes.V1CtlPort
             ElseIf (Addr = _V2CtlMcast) And (Port = _V2CtlPort) Then
-                retval = NetPortTypes.V2Control
+                retval = NetPortTypes.V2CtlPort
             ElseIf (Addr = _V2AudioMcast) And (Port = _V2AudioPort) Then
-                retval = NetPortTypes.V2Audio
+                retval = NetPortTypes.V2AudioPort
             ElseIf (Addr = _SetupMcast) And (Port = _SetupPort) Then
-                retval = NetPortTypes.Setup
+                retval = NetPortTypes.SetupPort
             ElseIf (Addr = _SetupMcast) And (Port = _SecSetupPort) Then
-                retval = NetPortTypes.SecSetup
+                retval = NetPortTypes.SecSetupPort
             ElseIf (Addr = _SetupMcast) And (Port = _RouterPort) Then
-                retval = NetPortTypes.RouterControl
+                retval = NetPortTypes.RouterPort
             ElseIf (Addr = _DebugMcast) And (Port = _DebugPort) Then
                 retval = NetPortTypes.DebugPort
             ElseIf (Addr = _DebugMcast) And (Port = _DebugSecPort) Then
@@ -597,17 +597,17 @@ Public Class dbNetwork
             Dim retval As Integer = 0
 
             Select Case (AddrType)
-                Case (NetPortTypes.V1Control)
+                Case (NetPortTypes.V1CtlPort)
                     retval = _V1CtlPort
-                Case (NetPortTypes.V2Control)
+                Case (NetPortTypes.V2CtlPort)
                     retval = _V2CtlPort
-                Case (NetPortTypes.V2Audio)
+                Case (NetPortTypes.V2AudioPort)
                     retval = _V2AudioPort
-                Case (NetPortTypes.Setup)
+                Case (NetPortTypes.SetupPort)
                     retval = _SetupPort
-                Case (NetPortTypes.SecSetup)
+                Case (NetPortTypes.SecSetupPort)
                     retval = _SecSetupPort
-                Case (NetPortTypes.RouterControl)
+                Case (NetPortTypes.RouterPort)
                     retval = _RouterPort
                 Case (NetPortTypes.DebugPort)
                     retval = _DebugPort

@@ -118,6 +118,8 @@ Namespace DataSupport
             Persist = 1
             Truncate = 3
             Memory = 4
+            Wal = 5
+            NotSet = -1
         End Enum
 
     End Module
