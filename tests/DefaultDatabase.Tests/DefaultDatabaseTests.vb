@@ -16,7 +16,7 @@ Public Class DefaultDatabaseTests
     Private ReadOnly m_Access As BaseAccess
 
     Public Sub New()
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VIP102B_Default.db"), m_DbFile)
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(DefaultDatabaseTests).Assembly.Location), "VIP102B_Default.db"), m_DbFile)
         Dim Info As DeviceInfo = Nothing
         m_Access = New BaseAccess(m_DbFile, "", Info)
         Dim Connected As Boolean = m_Access.Connect()
@@ -107,7 +107,7 @@ Public Class DefaultDatabaseTests
 
     ''' <summary>010_VoipDataAccess/src, found upwards from the test's output folder.</summary>
     Private Shared Function FindSourceFolder() As String
-        Dim Dir As DirectoryInfo = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Dim Dir As DirectoryInfo = New DirectoryInfo(Path.GetDirectoryName(GetType(DefaultDatabaseTests).Assembly.Location))
         Do While Dir IsNot Nothing
             Dim Candidate As String = Path.Combine(Dir.FullName, "010_VoipDataAccess", "src")
             If Directory.Exists(Candidate) Then Return Candidate
