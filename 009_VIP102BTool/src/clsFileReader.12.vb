@@ -26,7 +26,7 @@ Partial Friend Class clsFileReader
 
 
 		Dim MacNum As String
-		Dim DevType As VoipDevices
+		Dim DevType As Integer
 		Dim FileName As String
 		Dim FullPath As String
 		Dim FS As StreamReader = Nothing

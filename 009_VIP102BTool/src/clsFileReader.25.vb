@@ -34,7 +34,7 @@ Partial Friend Class clsFileReader
             Dim MacNum As String = ReadVals.MacNum
             Dim DevType As Integer = ReadVals.DevType
             Dim VersObj As Version = ReadVals.VersObj
-            Dim FeatSet As FeatureSet = ReadVals.FeatSet
+            Dim FeatSet As VoipDeviceInfo.FeatureSet = ReadVals.FeatSet
             Dim MaxBright As Integer = DEVINFO(DevType).GetSignMaxBrightness(FeatSet)
             Dim UseBrightness As Boolean = DEVINFO(DevType).Sign_TimedBrightness.HasFeature(FeatSet, VersObj)
 

@@ -17,7 +17,7 @@ Class frmAddCodeMapItem
             Me.Icon = My.Resources.Resources.BoxGray
             ' ItemType is read only here, at load, so setting it after the form has loaded does
             ' not change the captions or m_ItemDesc.
-            If m_ItemType = CodeMapItemTypes.Relay Then
+            If m_ItemType = VoipDataAccess.DataItems.CodeMapItemTypes.Relay Then
                 Me.Text = "Add Relay"
                 lblItemNum.Text = "Relay Number:"
                 m_ItemDesc = "relay"
@@ -54,13 +54,13 @@ Class frmAddCodeMapItem
     End Property
 
     Private m_ItemDesc As String = "item"
-    Private m_ItemType As CodeMapItemTypes
-    Public Property ItemType() As CodeMapItemTypes
+    Private m_ItemType As VoipDataAccess.DataItems.CodeMapItemTypes
+    Public Property ItemType() As VoipDataAccess.DataItems.CodeMapItemTypes
         Get
             Return m_ItemType
         End Get
         Set(
-            ByVal value As CodeMapItemTypes)
+            ByVal value As VoipDataAccess.DataItems.CodeMapItemTypes)
             m_ItemType = value
         End Set
     End Property

@@ -523,7 +523,7 @@ Partial Friend Class frmChannels
                 Else
                     VerArray = New HashSet(Of String)
                     VerArray.Add(m_MacNum)
-                    If frmMaine.DefInstance.VerifyDevices(VerifyTypes.RealTimeVolume, VerArray) Then
+                    If frmMaine.DefInstance.VerifyDevices(VerifyTypes.VolumeAdjustSelected, VerArray) Then
                         If Not dbAccess.Boxes_GetItem(dbBox, m_MacNum) Then
                             MsgBox("Volume adjustments cannot be made at this time.", MsgBoxStyle.Exclamation, "Data Error")
                             Exit Sub

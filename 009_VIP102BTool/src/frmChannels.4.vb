@@ -266,7 +266,7 @@ Partial Friend Class frmChannels
             cboIdleTimeout.MaxLength = Len(CStr(60))
 
             'Multiples of 5.
-            For val = 0 To 60 Step 5
+            For val As Integer = 0 To 60 Step 5
                 cboIdleTimeout.Items.Add(val)
             Next
 

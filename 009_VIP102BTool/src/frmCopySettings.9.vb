@@ -129,7 +129,7 @@ Partial Friend Class frmCopySettings
 			dictScopeSets = New Dictionary(Of String, Dictionary(Of String, Integer))
 
 			'Get a list from the Copy Items Hashset object
-			colCopyItems = CopyItems.ToList(Of ItemsToCopy)()
+			colCopyItems = CopyItems.ToList()
 
 			'Prepare the items to be copied
 			If colCopyItems.Count > 0 Then
@@ -1210,7 +1210,7 @@ Partial Friend Class frmCopySettings
 			dictScopeSets = New Dictionary(Of String, Dictionary(Of String, Integer))
 
 			'Get a list from the Copy Items Hashset object
-			colCopyItems = CopyItems.ToList(Of ItemsToCopy)()
+			colCopyItems = CopyItems.ToList()
 
 			If colCopyItems.Count > 0 Then
 

@@ -1957,7 +1957,7 @@ Friend Class frmFirmware
       Dim dbVersObj As Version
       Dim psResult As PROGRESULTS = PROGRESULTS.FailedGeneral
       Dim objParams As DeviceParams
-      Dim objFTPRes As VoipShell.FTPResult
+      Dim objFTPRes As FTPResult
       Dim objCmdRes As VoipShell.ShellResult
       Dim objSecParams As VoipShell.SecureParams
       Dim objShellOps As VoipShell.ShellSettings

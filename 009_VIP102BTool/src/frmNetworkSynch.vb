@@ -332,7 +332,7 @@ Friend Class frmNetworkSynch
 
                                 Call bf.Initialize(dp, sp, netopts, NewPasswds,
                                                     m_Token.Token, LocalIP)
-                                Dim FtpRes As VoipShell.FTPResult = _
+                                Dim FtpRes As FTPResult = _
                                     bf.GetFilesForVerify(DevPath, True)
 
                                 bf.Dispose()

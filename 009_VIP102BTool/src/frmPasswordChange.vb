@@ -816,7 +816,7 @@ Friend Class frmPasswordChange
         Dim SecurityParams As VoipShell.SecureParams
         Dim RequireSecure As Boolean
         Dim DefinedUserPass As String, DefinedCurrentPass As String
-        Dim Result As VoipShell.FTPResult
+        Dim Result As FTPResult
         Dim Passwds As List(Of clsPasswdItem) = Nothing
         Dim DevParams As DeviceParams
 
@@ -841,7 +841,7 @@ Friend Class frmPasswordChange
                 If Len(RealPasswd) > 0 Then
 
                     '   get the folder to store device files...
-                    FilesFolder = CreateDeviceDataDir(PATH_DATA, MacNum)
+                    FilesFolder = DataFiles.CreateDeviceDataDir(PATH_DATA, MacNum)
                     ' Without a device data folder, nothing is sent and the device is reported as
                     ' failed.
                     If FilesFolder <> "" Then
@@ -856,8 +856,7 @@ Friend Class frmPasswordChange
                         myFTP.Initialize(DevParams, SecurityParams, m_NetOps, Passwds, m_Token.Token, m_LocalIP)
 
                         Result = myFTP.WritePasswordToBox( _
-                        FilesFolder, RealPasswd, _
-                        DefinedUserPass, DefinedCurrentPass)
+                        FilesFolder, RealPasswd)
 
                         ' The result is recorded whether or not it succeeded, so the tracker can
                         ' offer the unsecured retry for devices that could not be reached

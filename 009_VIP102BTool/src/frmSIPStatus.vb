@@ -303,7 +303,7 @@ Friend Class frmSIPStatus
                             If (m_Token.IsCancellationRequested = True) Then
                                 Abort = True
                             Else
-                                Dim failedDevs As List(Of clsFailureInfo) = m_SecureTracker.PromptForUnsecure()
+                                Dim failedDevs As HashSet(Of String) = m_SecureTracker.PromptForUnsecure()
                                 If (failedDevs.Count = 0) Then
                                     If (FTPRes.BadPasswd = False) Then
                                         Abort = True

@@ -101,7 +101,7 @@ Friend Class frmSNMP
                 ' VerifyData shows its own message, so the generic one appears only when none was
                 ' shown, never both.
                 If Not MsgShown Then
-                    MsgBox("The SNMP Options could not be saved at this time.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Data Error")
+                    MsgBox("The SNMP Options could not be saved at this time.", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Data Error")
                 End If
             End If
         Catch ex As Exception
@@ -413,7 +413,7 @@ Friend Class frmSNMP
             Else
                 MsgShown = True
                 Me.Cursor = Cursors.Default
-                MsgBox(Msg, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Invalid Data")
+                MsgBox(Msg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Invalid Data")
                 ' Focus is moved only to an enabled control.
                 If Not ErrCtrl Is Nothing Then
                     If ErrCtrl.Enabled Then

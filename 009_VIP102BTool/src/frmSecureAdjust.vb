@@ -1000,7 +1000,7 @@ Friend Class frmSecureAdjust
                                                     boxFTP = New clsBoxFTP(m_ShellOps)
                                                     bResults = New VoipShell.SecureParams
                                                     bResults.UseSecure = True
-                                                    devParams = New VoipDeviceInfo.DeviceParams(mac1, ipAddr, boxEnum, tmpVer)
+                                                    devParams = New DeviceParams(mac1, ipAddr, boxEnum, tmpVer)
                                                     dbPasswdItems = PASS_TRACK.GetPasswdsAsItems(DEVINFO(boxEnum).CommSettings.Passwd)
                                                     boxFTP.Initialize(devParams, bResults, netOps, dbPasswdItems, m_Token.Token, localIP)
                                                     'Launch the process...
@@ -1454,7 +1454,7 @@ Friend Class frmSecureAdjust
         Dim dgRow As DataGridViewRow
         Dim AsyncRes As AsyncResult
         Dim sResult As VoipShell.SecureResult
-        Dim fResult As VoipShell.FTPResult
+        Dim fResult As FTPResult
         Try
             'Assume nothing to do here...
             retFlag = False : codeTag = String.Empty

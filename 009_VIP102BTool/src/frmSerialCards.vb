@@ -225,7 +225,7 @@ Friend Class frmSerialCards
                     Dim MacSet As New HashSet(Of String)
 
                     MacSet.Add(Me.m_MacNum)
-                    frmMaine.DefInstance.VerifyDevices(VerifyTypes.Serial_Cards, MacSet)
+                    frmMaine.DefInstance.VerifyDevices(VerifyTypes.DetectSerial, MacSet)
                 End If
 
             Else

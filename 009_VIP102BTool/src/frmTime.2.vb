@@ -224,7 +224,7 @@ Partial Friend Class frmTime
 
                     ' A True result alone does not allow the dialog; the stored verified state is
                     ' read again below. On False nothing is shown and AllowAdjust stays False.
-                    If frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.VerifyAdjustTime, MacSet) = True Then
+                    If frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.TimeAdjust, MacSet) = True Then
 
                         ' IsVerified is only trusted after this read; a device that declined
                         ' verification gets the warning instead of the dialog.
@@ -502,7 +502,7 @@ Partial Friend Class frmTime
                         MacSet = New HashSet(Of String)
                         MacSet.Add(m_MacNum)
 
-                        If frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.VerifyTimeZone, MacSet) = True Then
+                        If frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.TimeZoneAdjust, MacSet) = True Then
 
                             dbAccess.Boxes_GetVerifiedState(m_MacNum, IsVerified)
 

@@ -121,7 +121,7 @@ Friend Class frmUPIProps
                 If DeviceInfo.IsSampleDevice(m_MacNum) Then
                     MsgBox("File upload is not available for sample devices.", MsgBoxStyle.Exclamation, "Upload Not Available")
 
-                ElseIf frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.FileDownload, New HashSet(Of String) From {m_MacNum}) = True Then
+                ElseIf frmMaine.DefInstance.VerifyDevices(DeviceEnums.VerifyTypes.UploadSelected, New HashSet(Of String) From {m_MacNum}) = True Then
                     Dim Verified As Boolean
                     ' VerifyDevices can return True without the device ending up verified, so the
                     ' stored verified state is read again before the upload dialog is shown.

@@ -8,12 +8,6 @@ Imports Nortavio.VoipDeviceInfo
 Partial Class frmVolume
     Inherits Form
 
-    ''' <summary>
-    ''' Read in frmVolume_Load, so set it before the form loads.
-    ''' </summary>
-    Public Property SingleMac As String
-    Public Property SingleChannel As Integer
-
     Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
         Try
             ' The base scaling runs first. After it, the stored factor is updated and the button

@@ -21,7 +21,7 @@ Module modDefaultVIP
     ''' </summary>
     Public Const DEF_WIFI_ACTIVE_SSID As String = "NortavioSetup"
     Public Const DEF_WIFI_ACTIVE_PASSWD As String = "Nortavio123"
-    Public Const DEF_WIFI_ACTIVE_AUTH_TYPE As VoipDeviceInfo.DeviceEnums.WiFiAuthTypes = VoipDeviceInfo.DeviceEnums.WiFiAuthTypes.PSK
+    Public Const DEF_WIFI_ACTIVE_AUTH_TYPE As VoipDeviceInfo.DeviceEnums.WiFiAuthTypes = VoipDeviceInfo.DeviceEnums.WiFiAuthTypes.WPA_WPA2_Personal
 
     '************************************************************************************
     '	modDefaultVIP/InitDefaults

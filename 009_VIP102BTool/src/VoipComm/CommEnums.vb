@@ -32,6 +32,11 @@ Namespace VoipComm
             MonitorCustom = 3
         End Enum
 
+        Public Enum BeaconMsgTypes
+            VIPDevice = 0
+            VIPTool = 1
+        End Enum
+
         Public Enum BeaconCommTypes
             ''' <summary>
             ''' Unknown is -1, so the default value 0 of this enum is Broadcast.

@@ -1,4 +1,4 @@
-Imports VIP102BTool.CommEnums
+Imports VIP102BTool.VoipComm.CommEnums
 
 Namespace VoipComm
 
