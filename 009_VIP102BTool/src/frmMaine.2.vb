@@ -41,7 +41,7 @@ Partial Friend Class frmMaine
 
             If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
                 RefreshDisplay(False, False, False, True)
-                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.BoxOrange) Then
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.AssignIPAll) Then
                     Me.Cursor = Cursors.WaitCursor
                     Dim newform As New frmAssignIP
                     newform.SetAssignByAll()
@@ -160,7 +160,7 @@ Partial Friend Class frmMaine
                     ' A single-MAC set limits verification to the selected device.
                     Dim listMacs As New HashSet(Of String)
                     listMacs.Add(sMacNum)
-                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.OWSpeaker, listMacs) Then Exit Sub
+                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.AssignIPSelected, listMacs) Then Exit Sub
 
                     Me.Cursor = Cursors.WaitCursor
 
@@ -247,7 +247,7 @@ Partial Friend Class frmMaine
                     listMacs.Add(sMacNum)
                     ' The same set is later handed to the firmware form as AllowedMacs,
                     ' restricting programming to this device.
-                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.BoxOrange_v10_1P2_FPGA_U3Up, listMacs) Then Exit Sub
+                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.FirmwareSelected, listMacs) Then Exit Sub
 
                     Me.Cursor = Cursors.WaitCursor
 
@@ -596,7 +596,7 @@ Partial Friend Class frmMaine
 
     End Sub
 
-    Private Sub mnuBoxContextReplace_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuBoxContextReplace_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuBoxContextReplace.Click
 
         Dim sMacNum As String = ""
         Dim sDevName As String = ""
@@ -677,7 +677,7 @@ Partial Friend Class frmMaine
 
                     Dim listMacs As New HashSet(Of String)
                     listMacs.Add(sMacNum)
-                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.NortelStation, listMacs) Then Exit Sub
+                    If Not VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.ShutdownDevice, listMacs) Then Exit Sub
 
                     Me.Cursor = Cursors.WaitCursor
 
@@ -870,7 +870,7 @@ Partial Friend Class frmMaine
 
                 ' The clear-DNS form opens only after the devices pass verification. A failed
                 ' verification leaves the dialog unopened.
-                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.ServerNT40) Then
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.ClearDNS) Then
                     Me.Cursor = Cursors.WaitCursor
                     Dim newform As New frmClearDNS
                     newform.ShowDialog()
@@ -882,6 +882,1295 @@ Partial Friend Class frmMaine
             Trace.WriteLine(ex.ToString)
         Finally
             Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Saves the open page, shows DialogForm and disposes it. Used by the menu items that only open
+    ''' a form working on the stored data; the display is refreshed afterwards as RefreshDisplay's
+    ''' flags ask. Returns False when the page could not be saved and the form was not shown.
+    ''' </summary>
+    Private Function ShowMenuDialog(ByVal DialogForm As Form, ByVal RebuildTree As Boolean) As Boolean
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                DialogForm.ShowDialog(Me)
+                Me.Cursor = Cursors.Default
+                RefreshDisplay(False, RebuildTree, RebuildTree, True)
+                Return True
+            End If
+            Return False
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            DialogForm.Dispose()
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    Private Sub mnuAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
+
+        Try
+            Dim newform As New frmAbout
+            newform.ShowDialog(Me)
+            newform.Dispose()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuAddSampleDevices_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAddSampleDevices.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmAddSampleDevices
+                newform.ShowDialog(Me)
+                ' The form rebuilds the tree itself after adding devices
+                If newform.AnyAdded Then SetSaveRequired(True)
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuAllConflicts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAllConflicts.Click
+
+        Dim chgsSaved As Boolean
+        Dim AnyFound As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                CheckForAllConflicts(Me, False, True, AnyFound)
+                RefreshDisplay(False, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuAssignDialCodes_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAssignDialCodes.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                Dim newform As New frmAssignDialCodes
+                newform.ShowDialog(Me)
+                Me.Cursor = Cursors.Default
+                If newform.AnyCodesAssigned Then
+                    RefreshDisplay(False, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuClearFileCache_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuClearFileCache.Click
+
+        Try
+            ShowMenuDialog(New frmClearCache, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuClose.Click
+
+        Try
+            ' Closing the snapshot leaves an empty job, after the usual offers to save
+            PerformNewFile(True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuCodeTranslation_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCodeTranslation.Click
+
+        Try
+            ShowMenuDialog(New frmCodeTranslation, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuControlGroups_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuControlGroups.Click
+
+        Try
+            ShowMenuDialog(New frmControlGroups, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuCSR_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCSR.Click
+
+        Try
+            If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.CSR_All) Then
+                ShowMenuDialog(New frmCSR, False)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuDeviceCleanup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeviceCleanup.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmDeviceCleanup
+                newform.ShowDialog(Me)
+                If newform.AnyRemoved Then
+                    SetSaveRequired(True)
+                    RefreshDisplay(True, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuDialCodeConflicts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDialCodeConflicts.Click
+
+        Dim chgsSaved As Boolean
+        Dim DoScan As Boolean
+        Dim ConflictItem As List(Of dbCodeItem) = Nothing
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                DoScan = dbAccess.DialCodes_GetAllConflicts(ConflictItem)
+                Dim newform As New frmCodeErrors() With {.ErrorType = frmCodeErrors.CodeErrorTypes.AllConflicts,
+                                                         .InvalidCodes = ConflictItem,
+                                                         .HadDetectError = (DoScan = False)}
+                Me.Cursor = Cursors.Default
+                newform.ShowDialog(Me)
+                If newform.AnyCleared Then RefreshDisplay(False, True, True, True)
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuDialCodeLength_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDialCodeLength.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmDialCodeLength
+                newform.ShowDialog(Me)
+                If newform.LengthChanged Then
+                    RefreshDisplay(False, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                If newform.FoundConflicts Then SetConflictsExist(True)
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuDialCodeLengthConflicts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDialCodeLengthConflicts.Click
+
+        Dim chgsSaved As Boolean
+        Dim DoScan As Boolean
+        Dim ConflictItem As List(Of dbCodeItem) = Nothing
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                DoScan = dbAccess.DialCodes_CheckLengths(CURRENT_CODE_LENGTH, ConflictItem)
+                Dim newform As New frmCodeErrors() With {.ErrorType = frmCodeErrors.CodeErrorTypes.CodeLengths,
+                                                         .InvalidCodes = ConflictItem,
+                                                         .HadDetectError = (DoScan = False)}
+                Me.Cursor = Cursors.Default
+                newform.ShowDialog(Me)
+                If newform.AnyCleared Then RefreshDisplay(False, True, True, True)
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuEncryption_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuEncryption.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmEncryptComms
+                newform.ShowDialog(Me)
+                If newform.AnyChanged Then
+                    RefreshDisplay(False, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+
+        Try
+            ' FormClosing offers to save before the window closes
+            Me.Close()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuExport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExport.Click
+
+        Dim chgsSaved As Boolean
+        Dim Exported As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                SFD1.Title = "Export to CSV File"
+                SFD1.Filter = "CSV Files (*.csv)|*.csv|All Files (*.*)|*.*"
+                SFD1.DefaultExt = "csv"
+                SFD1.OverwritePrompt = True
+                SFD1.FileName = ""
+                SFD1.InitialDirectory = GetFilePathFromReg(REG_KEY_SNAP_PATH, PATH_DOCS)
+                If SFD1.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
+
+                Me.Cursor = Cursors.WaitCursor
+                Dim Writer As New clsFileWriter
+                Exported = Writer.ExportToCSVFile(SFD1.FileName)
+                Me.Cursor = Cursors.Default
+
+                If Not Exported Then
+                    MsgBox("The device information could not be exported to the file.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _
+                           "Export Error")
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuFeatureDefs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFeatureDefs.Click
+
+        Try
+            ShowMenuDialog(New frmFeatureDefs With {.MacNum = String.Empty}, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuFindDevice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFindDevice.Click
+
+        Dim sMacNum As String = ""
+        Dim Node As TreeNode
+
+        Try
+
+            Dim newform As New frmFindDevice
+            newform.ShowDialog(Me)
+            sMacNum = newform.MacNum
+            newform.Dispose()
+
+            If Len(sMacNum) > 0 Then
+                Node = m_TreeNodes.GetNode(BuildBoxKey(sMacNum))
+                If Node Is Nothing Then
+                    MsgBox("The selected device was not found in the tree.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _
+                           "Device Not Found")
+                Else
+                    ' Selecting the node saves the open page and shows the device
+                    Node.EnsureVisible()
+                    treeHW.SelectedNode = Node
+                    treeHW.Focus()
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuFirmware_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFirmware.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.ProgFirmware) Then
+                    Dim newform As New frmFirmware
+                    newform.ShowDialog(Me)
+                    newform.Dispose()
+                    RefreshDisplay(False, True, True, True)
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuGroupCache_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuGroupCache.Click
+
+        Try
+            ShowMenuDialog(New frmGroupCache, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuGroupMember_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuGroupMember.Click
+
+        Try
+            ShowMenuDialog(New frmGroupMembers, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuHidePasswd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuHidePasswd.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                PASS_TRACK.HideBadPasswd = Not PASS_TRACK.HideBadPasswd
+                mnuHidePasswd.Checked = PASS_TRACK.HideBadPasswd
+                SaveBoolToReg(REG_KEY_HIDE_PASSWD, PASS_TRACK.HideBadPasswd)
+                ' Devices with an invalid password leave or join the tree
+                RefreshDisplay(False, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuIgnoreList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuIgnoreList.Click
+
+        Try
+            ShowMenuDialog(New frmIgnoreList, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuIPConflicts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuIPConflicts.Click
+
+        Dim chgsSaved As Boolean
+        Dim IPConflicts As List(Of dbIPItem) = Nothing
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                dbAccess.Boxes_GetAllIPConflicts(IPConflicts)
+                Dim newform As New frmIPConflicts() With {.ShowIPError = False, .IPConflicts = IPConflicts}
+                Me.Cursor = Cursors.Default
+                newform.ShowDialog(Me)
+                newform.Dispose()
+                RefreshDisplay(False, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuJobInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuJobInfo.Click
+
+        Try
+            Dim newform As New Contacts.frmJobSettings
+            newform.ShowDialog(Me)
+            newform.Dispose()
+            RefreshJobInfoBar()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuNetworkDiag_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNetworkDiag.Click
+
+        Try
+            ShowMenuDialog(New frmNetworkDiag, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuNetworks_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNetworks.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmNetworks
+                newform.ShowDialog(Me)
+                newform.Dispose()
+                ' The subnets give the top level of the tree
+                ClearSubnetLookup()
+                SetNetworkStatus()
+                RefreshDisplay(True, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuNetworkSettings_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNetworkSettings.Click
+
+        Try
+            ShowMenuDialog(New frmNetworkGlobal, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNew.Click
+
+        Try
+            PerformNewFile(True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOpen.Click
+
+        Try
+            PerformOpenFile(True, "")
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuOptions_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOptions.Click
+
+        Try
+            If ShowMenuDialog(New frmOptions, True) Then
+                RefreshSecureComm()
+                RefreshJobInfoBar()
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuPagingDiagnostics_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPagingDiagnostics.Click
+
+        Try
+            ShowMenuDialog(New frmPagingDiag, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuPasswdChange_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPasswdChange.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.ChangePasswd) Then
+                    Dim newform As New frmPasswordChange
+                    newform.ShowDialog(Me)
+                    newform.Dispose()
+                    RefreshDisplay(False, True, True, True)
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuPasswdRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPasswdRemove.Click
+
+        Try
+
+            If MsgBox("Remove the main tool password and every other password entered in the tool?" & vbCrLf & vbCrLf & _
+                      "Only the factory default passwords will be tried afterwards.", MsgBoxStyle.Question + MsgBoxStyle.YesNo + _
+                      MsgBoxStyle.DefaultButton2, "Remove Tool Passwords") <> MsgBoxResult.Yes Then Exit Sub
+
+            PASS_TRACK.RemoveExtraPasswdNotUsed()
+            If Not PASS_TRACK.UpdateToolPassword("", False, True) Then
+                MsgBox("The tool passwords could not be removed.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Password Error")
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuPasswdSet_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPasswdSet.Click
+
+        Try
+            PASS_TRACK.ShowPasswordForm(True, False, 0, False, Me)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuPrint_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPrint.Click
+
+        Try
+            ShowMenuDialog(New frmPrint, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuProtocolSettings_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuProtocolSettings.Click
+
+        Try
+            If ShowMenuDialog(New frmSecureDisplay, False) Then RefreshSecureComm()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuRecovery_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRecovery.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmRecovery
+                newform.ShowDialog(Me)
+                If newform.ChangesMade Then
+                    RefreshDisplay(False, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuRemoveAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRemoveAll.Click
+
+        Dim chgsSaved As Boolean
+        Dim allGood As Boolean
+        Dim sTransaction As String = ""
+
+        Try
+
+            If Not (SaveCurrentFormData(chgsSaved) Or chgsSaved) Then Exit Sub
+            If Not CheckDataBeforeContinue(False, True, False) Then Exit Sub
+
+            If MsgBox("Remove all devices from the current scan results?", MsgBoxStyle.Question + MsgBoxStyle.YesNo + _
+                      MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Critical, "Remove All Devices") <> MsgBoxResult.Yes Then Exit Sub
+
+            Me.Cursor = Cursors.WaitCursor
+            m_IgnoreClicks = True
+            CloseCurrentForm()
+
+            allGood = dbAccess.Transaction_Begin(sTransaction)
+            If allGood Then
+                If Not dbAccess.Boxes_DeleteAll(False) Then allGood = False
+                If allGood Then
+                    allGood = dbAccess.Transaction_Commit(sTransaction)
+                Else
+                    dbAccess.Transaction_Rollback(sTransaction)
+                End If
+            End If
+
+            m_UpdateRequired = False
+            m_ResetRequired = False
+            If allGood Then SetSaveRequired(True)
+            m_IgnoreClicks = False
+            RefreshDisplay(True, True, True, True)
+
+            If Not allGood Then
+                Me.Cursor = Cursors.Default
+                MsgBox("The devices could not be removed at this time.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Data Error")
+            End If
+
+        Catch ex As Exception
+            dbAccess.Transaction_Rollback(sTransaction)
+            Trace.WriteLine(ex.ToString)
+        Finally
+            m_IgnoreClicks = False
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuRemoveSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRemoveSelected.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmRemoveDevices
+                newform.ShowDialog(Me)
+                newform.Dispose()
+                RefreshDisplay(True, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuReplaceDevices_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuReplaceDevices.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                PerformReplaceDevices("")
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Runs frmReset for the devices of the calling menu item: all, the updated ones, the selected
+    ''' box, or those chosen in frmSelectDevices.
+    ''' </summary>
+    Private Sub PerformReset(ByVal VerifyType As VoipDeviceInfo.DeviceEnums.VerifyTypes, ByVal ResetMacs As HashSet(Of String))
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                If Not VerifyDevices(VerifyType, ResetMacs) Then Exit Sub
+
+                If GetBoolFromReg(REG_KEY_RESET_CONFIRM, REG_DEF_RESET_CONFIRM) Then
+                    If MsgBox("Reset the devices now?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Confirm Reset") <> MsgBoxResult.Yes Then Exit Sub
+                End If
+
+                Dim newform As New frmReset With {.ShowReplace = True}
+                Select Case VerifyType
+                    Case VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetUpdated
+                        newform.SetResetUpdated()
+                    Case VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetSelected
+                        newform.SetResetSelected(ResetMacs)
+                    Case Else
+                        newform.SetResetAll()
+                End Select
+                newform.ShowDialog(Me)
+                newform.Dispose()
+                RefreshDisplay(False, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuResetAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuResetAll.Click
+
+        Try
+            PerformReset(VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetAll, Nothing)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuResetSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuResetSelected.Click
+
+        Try
+            If SelectDevices(frmSelectDevices.SelectTypes.Reset, m_SelectResetMacs) Then
+                PerformReset(VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetSelected, m_SelectResetMacs)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuResetSingle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuResetSingle.Click
+
+        Dim sMacNum As String = ""
+        Dim sDevName As String = ""
+
+        Try
+            If GetSelectedBoxInfo(sMacNum, sDevName) Then
+                Dim listMacs As New HashSet(Of String)
+                listMacs.Add(sMacNum)
+                PerformReset(VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetSelected, listMacs)
+            Else
+                MsgBox("Select a device in the tree first.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "No Device Selected")
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuResetUpdated_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuResetUpdated.Click
+
+        Try
+            PerformReset(VoipDeviceInfo.DeviceEnums.VerifyTypes.ResetUpdated, Nothing)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSamplePage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSamplePage.Click
+
+        Try
+            ShowMenuDialog(New frmSamplePage, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSave.Click
+
+        Try
+            SaveSnapshotFromMenu(False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSaveAs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSaveAs.Click
+
+        Try
+            SaveSnapshotFromMenu(True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub SaveSnapshotFromMenu(ByVal SaveAs As Boolean)
+
+        Dim chgsSaved As Boolean
+        Dim SnapshotCancelled As Boolean
+        Dim SnapshotPath As String = ""
+        Dim ErrMsg As String
+
+        If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+            RefreshDisplay(False, False, False, True)
+            If Not PerformSaveSnapshot(SaveAs, SnapshotCancelled, SnapshotPath) AndAlso Not SnapshotCancelled Then
+                ErrMsg = "The snapshot file could not be saved."
+                If Nortavio.Common.FileControl.FileIsReadOnly(SnapshotPath) Then
+                    ErrMsg = ErrMsg & vbCrLf & "The destination file is read-only."
+                End If
+                MsgBox(ErrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Save Error")
+            End If
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Lets the user choose the devices for a scan, update or reset; the choice is kept in
+    ''' SelectedMacs for the next time. Returns False when the user cancelled.
+    ''' </summary>
+    Private Function SelectDevices(ByVal SelectType As frmSelectDevices.SelectTypes, ByRef SelectedMacs As HashSet(Of String)) As Boolean
+
+        Dim chgsSaved As Boolean
+        Dim DoContinue As Boolean
+
+        If Not (SaveCurrentFormData(chgsSaved) Or chgsSaved) Then Return False
+
+        Dim newform As New frmSelectDevices
+        newform.SelectType = SelectType
+        newform.SelectedMacs = SelectedMacs
+        newform.ShowDialog(Me)
+        DoContinue = newform.DoContinue
+        If DoContinue Then SelectedMacs = newform.SelectedMacs
+        newform.Dispose()
+
+        Return DoContinue AndAlso SelectedMacs IsNot Nothing AndAlso SelectedMacs.Count > 0
+
+    End Function
+
+    ''' <summary>
+    ''' Runs frmScan: every device when ScanMacs is Nothing, else the given ones; with ScanMissing
+    ''' the devices found that are not loaded yet.
+    ''' </summary>
+    Private Sub PerformScan(ByVal ScanMacs As HashSet(Of String), Optional ByVal ScanMissing As Boolean = False)
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                ' A full scan reloads every device, so pending updates are offered first
+                If ScanMacs Is Nothing AndAlso Not ScanMissing AndAlso Not CheckDataBeforeContinue(False, False, False) Then Exit Sub
+
+                Dim newform As New frmScan
+                If ScanMissing Then
+                    newform.SetScanMissing()
+                ElseIf ScanMacs IsNot Nothing Then
+                    newform.SetScanSelected(ScanMacs)
+                End If
+                newform.ShowDialog(Me)
+                newform.Dispose()
+
+                SetSaveRequired(True)
+                ClearSubnetLookup()
+                RefreshDisplay(False, True, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuScanAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanAll.Click
+
+        Try
+            PerformScan(Nothing)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuScanMissing_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanMissing.Click
+
+        Try
+            PerformScan(Nothing, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuScanSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanSelected.Click
+
+        Try
+            If SelectDevices(frmSelectDevices.SelectTypes.Scan, m_SelectScanMacs) Then
+                PerformScan(m_SelectScanMacs)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuScanSingle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanSingle.Click
+
+        Dim sMacNum As String = ""
+        Dim sDevName As String = ""
+
+        Try
+            If GetSelectedBoxInfo(sMacNum, sDevName) Then
+                Dim listMacs As New HashSet(Of String)
+                listMacs.Add(sMacNum)
+                PerformScan(listMacs)
+            Else
+                MsgBox("Select a device in the tree first.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "No Device Selected")
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuScope_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScope.Click
+
+        Try
+            ShowMenuDialog(New frmScope, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSecureAdjust_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSecureAdjust.Click, mnuSecureAdjustContext.Click
+
+        Try
+            If ShowMenuDialog(New frmSecureAdjust, True) Then RefreshSecureComm()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSecureComm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSecureComm.Click
+
+        Try
+            If ShowMenuDialog(New frmSecureComm, True) Then RefreshSecureComm()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSecurePermissions_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSecurePermissions.Click
+
+        Try
+            ShowMenuDialog(New frmSecurity, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSetFeatures_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSetFeatures.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Dim newform As New frmSetFeatures
+                newform.ShowDialog(Me)
+                If newform.AnyChanged Then
+                    RefreshDisplay(False, True, True, True)
+                Else
+                    RefreshDisplay(False, False, False, True)
+                End If
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuSIPConflicts_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSIPConflicts.Click
+
+        Dim chgsSaved As Boolean
+        Dim DoScan As Boolean
+        Dim SIPConflicts As List(Of dbSIPAddress) = Nothing
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                Me.Cursor = Cursors.WaitCursor
+                DoScan = dbAccess.SIPAddress_GetAllConflicts(SIPConflicts)
+                Dim newform As New frmSIPConflicts() With {.HadDetectError = (DoScan = False),
+                                                           .ConfType = frmSIPConflicts.ConfTypes.AllConflicts,
+                                                           .ConflictItems = SIPConflicts}
+                Me.Cursor = Cursors.Default
+                newform.ShowDialog(Me)
+                If newform.AnyCleared Then RefreshDisplay(False, True, True, True)
+                newform.Dispose()
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub mnuStaticCache_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStaticCache.Click
+
+        Try
+            ShowMenuDialog(New frmStaticCache, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuToolNetwork_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuToolNetwork.Click
+
+        Try
+            If ShowMenuDialog(New frmToolSettings, False) Then SetNetworkStatus()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Sends the settings of the devices of UpdateType, then refreshes the tree.
+    ''' </summary>
+    Private Sub UpdateFromMenu(ByVal UpdateType As UpdateTypes, ByVal UpdateMacs As HashSet(Of String))
+
+        Dim DoCancel As Boolean, SaveStopped As Boolean, ResetShown As Boolean
+
+        Try
+            PerformSystemUpdate(UpdateType, UpdateMacs, False, True, True, DoCancel, SaveStopped, ResetShown)
+            RefreshDisplay(False, True, True, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuUpdateAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUpdateAll.Click
+
+        Try
+            UpdateFromMenu(UpdateTypes.UpdateAll, Nothing)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuUpdateChanged_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUpdateChanged.Click
+
+        Try
+            UpdateFromMenu(UpdateTypes.UpdateChanged, Nothing)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuUpdateSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUpdateSelected.Click
+
+        Try
+            If SelectDevices(frmSelectDevices.SelectTypes.Update, m_SelectUpdateMacs) Then
+                UpdateFromMenu(UpdateTypes.UpdateSelected, m_SelectUpdateMacs)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuUpdateSingle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUpdateSingle.Click
+
+        Dim sMacNum As String = ""
+        Dim sDevName As String = ""
+
+        Try
+            If GetSelectedBoxInfo(sMacNum, sDevName) Then
+                Dim listMacs As New HashSet(Of String)
+                listMacs.Add(sMacNum)
+                UpdateFromMenu(UpdateTypes.UpdateSelected, listMacs)
+            Else
+                MsgBox("Select a device in the tree first.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "No Device Selected")
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuUploadFiles_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUploadFiles.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.UploadFiles) Then
+                    Dim newform As New frmUploadFiles
+                    newform.ShowDialog(Me)
+                    newform.Dispose()
+                    RefreshDisplay(False, False, False, True)
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuVerifyDevices_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVerifyDevices.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                ' Always shown, even when no device still needs verification
+                VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.AllTypes, Nothing, True)
+                RefreshDisplay(False, False, True, True)
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuVerifySingle_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVerifySingle.Click
+
+        Dim sMacNum As String = ""
+        Dim sDevName As String = ""
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                If GetSelectedBoxInfo(sMacNum, sDevName) Then
+                    Dim listMacs As New HashSet(Of String)
+                    listMacs.Add(sMacNum)
+                    VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.VerifySelected, listMacs, True)
+                    RefreshDisplay(False, False, True, True)
+                Else
+                    MsgBox("Select a device in the tree first.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "No Device Selected")
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuViewSyslog_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuViewSyslog.Click
+
+        Try
+            ' The viewer is a program of its own and tells the user when it cannot be started
+            LaunchSyslogViewer()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuVolumeAdjustments_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVolumeAdjustments.Click
+
+        Dim chgsSaved As Boolean
+
+        Try
+
+            If SaveCurrentFormData(chgsSaved) Or chgsSaved Then
+                RefreshDisplay(False, False, False, True)
+                If VerifyDevices(VoipDeviceInfo.DeviceEnums.VerifyTypes.VolumeAdjustAll) Then
+                    Dim newform As New frmVolume
+                    newform.ShowDialog(Me)
+                    If newform.AnyDataSaved Then
+                        RefreshDisplay(False, True, True, True)
+                    Else
+                        RefreshDisplay(False, False, False, True)
+                    End If
+                    newform.Dispose()
+                End If
+            End If
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuVolumeOffsets_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVolumeOffsets.Click
+
+        Try
+            ShowMenuDialog(New frmVolumeOffsets, False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
         End Try
 
     End Sub

@@ -686,7 +686,7 @@ Partial Friend Class frmMaine
 
                                 ' Verify all devices that require an update activity
                                 If dbAccess.Boxes_AnyRequireUpdate(False, True) Then
-                                    If VerifyDevices(VerifyTypes.Changed) = False Then
+                                    If VerifyDevices(VerifyTypes.UpdateChanged) = False Then
                                         ' Did not verify devices
                                         DoCancel = True
                                     Else
@@ -699,7 +699,7 @@ Partial Friend Class frmMaine
                                         CanResetAgain = dbAccess.Boxes_AnyRequireUpdate(True, True)
 
                                         ' Check if devices are still not verified
-                                        If dbAccess.Boxes_GetForVerification(VerifyTypes.Changed, Nothing, False, PASS_TRACK.HideBadPasswd,
+                                        If dbAccess.Boxes_GetForVerification(VerifyTypes.UpdateChanged, Nothing, False, PASS_TRACK.HideBadPasswd,
                                                                 ReplaceColl) Then
                                             If (Not ReplaceColl Is Nothing) Then
                                                 If (ReplaceColl.Count > 0) Then
@@ -792,7 +792,7 @@ Partial Friend Class frmMaine
                             ' verification already done for the update is reused.
                             If (CanResync = False) Or (dbAccess.Boxes_AnyRequireReset(True, True) = False) Then
                                 ' Only reset changes since verified
-                                If VerifyDevices(VerifyTypes.AutoResetDevices) = False Then
+                                If VerifyDevices(VerifyTypes.ResetUpdated) = False Then
                                     ' Did not verify devices
                                     DoCancel = True
                                 End If
@@ -939,5 +939,764 @@ Partial Friend Class frmMaine
         End Try
 
     End Sub
+
+    Private Const SNAPSHOT_EXT As String = "vsn"
+    Private Const SNAPSHOT_FILTER As String = "Snapshot Files (*.vsn)|*.vsn|All Files (*.*)|*.*"
+
+    ''' <summary>
+    ''' Sets up the trackers, images, status bars and the device tree, then starts TimerStartup,
+    ''' which closes the splash and offers the start screen once the window is up.
+    ''' </summary>
+    Private Sub frmMaine_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+
+        Try
+            ' Clicks are ignored until the tree and the lists are ready
+            m_IgnoreClicks = True
+
+            Me.Icon = My.Resources.BoxGray
+
+            ColorVerified = SystemColors.WindowText
+            ColorUnverified = SystemColors.GrayText
+
+            ' Keys in the order their tab pages are shown
+            m_TabKeys = New List(Of String)(New String() {TabSummary, TabHwOptions, TabProperties, TabNetwork, TabInformaCast,
+                                                          TabTime, TabSystemProps, TabSerialCards, TabTalkback, TabChannels,
+                                                          TabInputs, TabHybridInputs, TabRelays, TabVirtRelays, TabAuxInputs,
+                                                          TabFlashers, TabSchedule, TabLedCtrl, TabVideo, TabSign, TabSerialProps,
+                                                          TabStrobe, TabThreatLevels, TabSynApps, TabPolycom, TabCistera, TabGroups,
+                                                          TabSIP, TabNortel, TabRouter, TabSupervision})
+            m_TabCache = New Dictionary(Of String, TabPage)
+            m_TreeNodes = New NodeTracker(treeHW)
+            m_ListTracker = New clsListItemTracker(listHW)
+
+            m_ViewSubnets = GetBoolFromReg(REG_KEY_VIEW_SUBNETS, REG_DEF_VIEW_SUBNETS)
+            PASS_TRACK.HideBadPasswd = GetBoolFromReg(REG_KEY_HIDE_PASSWD, REG_DEF_HIDE_PASSWD)
+            mnuHidePasswd.Checked = PASS_TRACK.HideBadPasswd
+
+            BuildImageLists()
+            SetupLegend()
+            SetupMenuImages()
+            SetupStatusStrips()
+            SizeFromRegistry()
+
+            ' The search box is WPF. Where it cannot be built the form opens without it, laid out
+            ' as when its categories cannot be set.
+            Try
+                CreateSearchControl()
+                InitializeSearchControl()
+            Catch ex As Exception
+                Trace.WriteLine(ex.ToString)
+                ehSearch = Nothing
+                SCItems.Panel2MinSize = 0
+                SCItems.Panel2Collapsed = True
+            End Try
+
+            SetNetworkStatus()
+            RefreshSecureComm(True)
+            RefreshJobInfoBar()
+
+            ' Show the devices held in the database
+            SetupHWTree(True)
+            SetupDisplayForNode("")
+            RefreshUpdateRequired()
+
+            SCMain.Visible = True
+
+            ' Closes the splash and shows the start screen once the window is up
+            TimerStartup.Enabled = True
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            m_IgnoreClicks = False
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' A user close first offers to save the open page and the pending update, reset and
+    ''' snapshot; Cancel on any of them keeps the window open.
+    ''' </summary>
+    Private Sub frmMaine_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+
+        Dim Cancelled As Boolean
+
+        Try
+            If e.CloseReason = CloseReason.UserClosing Then
+                If SaveCurrentFormData(Cancelled) = False And Cancelled = False Then
+                    e.Cancel = True
+                ElseIf Not CheckDataBeforeContinue(False, False, False) Then
+                    e.Cancel = True
+                End If
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Stores the window placement for the next start and shuts the search box down.
+    ''' </summary>
+    Private Sub frmMaine_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+
+        Try
+            m_IgnoreClicks = True
+            CloseCurrentForm()
+
+            If m_FormTracker IsNot Nothing Then
+                If m_FormTracker.Initialized = True Then
+                    SaveStringToReg(REG_KEY_MAIN_WIDTH, CStr(m_FormTracker.Width))
+                    SaveStringToReg(REG_KEY_MAIN_HEIGHT, CStr(m_FormTracker.Height))
+                    SaveStringToReg(REG_KEY_MAIN_LEFT, CStr(m_FormTracker.Left))
+                    SaveStringToReg(REG_KEY_MAIN_TOP, CStr(m_FormTracker.Top))
+                    SaveStringToReg(REG_KEY_MAIN_STATE, CStr(CInt(m_FormTracker.WindowState)))
+                    m_FormTracker.HaltTracker()
+                End If
+            End If
+
+            SaveCurrentAutoScaleDimensions()
+            SaveStringToReg(REG_KEY_MAIN_SPLIT_DIST, CStr(SCMain.SplitterDistance))
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+        ' Only reached when the search box was built
+        If ehSearch IsNot Nothing Then RemoveSearchControl()
+
+    End Sub
+
+    Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
+
+        Try
+            MyBase.ScaleControl(factor, specified)
+
+            ' Keep track of the scale for the images and offsets used by the form
+            m_Scaler.AdjustCurrentFactor(factor)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelProtocols_Click(sender As Object, e As EventArgs) Handles StatusLabelProtocols.Click
+
+        Try
+            ' A right click opens the protocol menu in MouseUp instead
+            If Not ProtocolContextMenu.Visible Then
+                StatusToolTip.Hide(MainStatusStrip)
+                mnuProtocolSettings_Click(sender, e)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelProtocols_MouseHover(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseHover
+
+        Try
+            ShowStatusToolTip(StatusLabelProtocols)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelProtocols_MouseLeave(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseLeave
+
+        Try
+            StatusToolTip.Hide(MainStatusStrip)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelSecure_Click(sender As Object, e As EventArgs) Handles StatusLabelSecure.Click
+
+        Try
+            StatusToolTip.Hide(MainStatusStrip)
+            mnuSecureComm_Click(sender, e)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelSecure_MouseHover(sender As Object, e As EventArgs) Handles StatusLabelSecure.MouseHover
+
+        Try
+            ShowStatusToolTip(StatusLabelSecure)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub StatusLabelSecure_MouseLeave(sender As Object, e As EventArgs) Handles StatusLabelSecure.MouseLeave
+
+        Try
+            StatusToolTip.Hide(MainStatusStrip)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Shows the label's ToolTipText just above the status strip (the strip itself shows no item
+    ''' tooltips).
+    ''' </summary>
+    Private Sub ShowStatusToolTip(ByVal Label As ToolStripStatusLabel)
+
+        Dim Margin As Integer
+
+        If Len(Label.ToolTipText) > 0 Then
+            Margin = m_Scaler.ScaleHeightByCurrent(20)
+            StatusToolTip.Show(Label.ToolTipText, MainStatusStrip, Label.Bounds.Left, Label.Bounds.Top - Margin)
+        End If
+
+    End Sub
+
+    Private Sub cmdJobClear_Click(sender As Object, e As EventArgs) Handles cmdJobClear.Click
+
+        Dim sTrans As String = ""
+        Dim AllOK As Boolean
+
+        Try
+            If MsgBox("Clear the current job information?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2,
+                      "Clear Job Information") <> MsgBoxResult.Yes Then Exit Sub
+
+            Cursor = Cursors.WaitCursor
+            AllOK = dbAccess.Transaction_Begin(sTrans)
+            If AllOK Then
+                If Not dbAccess.JobInfo_DeleteAll() Then AllOK = False
+                If AllOK AndAlso Not dbAccess.JobContacts_DeleteAll() Then AllOK = False
+                If AllOK Then
+                    AllOK = dbAccess.Transaction_Commit(sTrans)
+                Else
+                    dbAccess.Transaction_Rollback(sTrans)
+                End If
+            End If
+
+            If AllOK Then SetSaveRequired(True)
+            RefreshJobInfoBar()
+            Cursor = Cursors.Default
+
+            If Not AllOK Then
+                MsgBox("The job information could not be cleared at this time.", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Data Error")
+            End If
+        Catch ex As Exception
+            dbAccess.Transaction_Rollback(sTrans)
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    Private Sub lblJobInfo_Click(sender As Object, e As EventArgs) Handles lblJobInfo.Click
+
+        Try
+            mnuJobInfo_Click(sender, e)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens or folds the legend below the tree; the choice is kept for the next start.
+    ''' </summary>
+    Private Sub cmdLegend_Click(sender As Object, e As EventArgs) Handles cmdLegend.Click
+
+        Try
+            ShowLegend(SCLegend.Panel2Collapsed)
+            SaveBoolToReg(REG_KEY_LEGEND_STATE, Not SCLegend.Panel2Collapsed)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub lvLegend_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lvLegend.SelectedIndexChanged
+
+        Try
+            ' The legend only explains the tree, so nothing stays selected in it
+            If lvLegend.SelectedItems.Count > 0 Then lvLegend.SelectedItems.Clear()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuExpandNode_Click(sender As Object, e As EventArgs) Handles mnuExpandNode.Click
+
+        Try
+            If treeHW.SelectedNode IsNot Nothing Then treeHW.SelectedNode.ExpandAll()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuCollapseNode_Click(sender As Object, e As EventArgs) Handles mnuCollapseNode.Click
+
+        Try
+            If treeHW.SelectedNode IsNot Nothing Then treeHW.SelectedNode.Collapse()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuCollapseChildren_Click(sender As Object, e As EventArgs) Handles mnuCollapseChildren.Click
+
+        Try
+            ' The node stays open and only its children fold up
+            If treeHW.SelectedNode IsNot Nothing Then
+                treeHW.BeginUpdate()
+                For Each ChildNode As TreeNode In treeHW.SelectedNode.Nodes
+                    ChildNode.Collapse()
+                Next
+                treeHW.SelectedNode.Expand()
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            treeHW.EndUpdate()
+        End Try
+
+    End Sub
+
+    Private Sub mnuExpandTree_Click(sender As Object, e As EventArgs) Handles mnuExpandTree.Click
+
+        Try
+            treeHW.ExpandAll()
+            If treeHW.SelectedNode IsNot Nothing Then treeHW.SelectedNode.EnsureVisible()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuCollapseTree_Click(sender As Object, e As EventArgs) Handles mnuCollapseTree.Click
+
+        Try
+            treeHW.CollapseAll()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Switches the top level of the tree between the subnets and one Miscellaneous node.
+    ''' </summary>
+    Private Sub mnuViewSubnets_Click(sender As Object, e As EventArgs) Handles mnuViewSubnets.Click
+
+        Dim Cancelled As Boolean
+
+        Try
+            If SaveCurrentFormData(Cancelled) Or Cancelled Then
+                m_ViewSubnets = Not m_ViewSubnets
+                mnuViewSubnets.Checked = m_ViewSubnets
+                SaveBoolToReg(REG_KEY_VIEW_SUBNETS, m_ViewSubnets)
+
+                ClearSubnetLookup()
+                RefreshDisplay(True, True, False, True)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub mnuRebuildTree_Click(sender As Object, e As EventArgs) Handles mnuRebuildTree.Click
+
+        Dim Cancelled As Boolean
+
+        Try
+            If SaveCurrentFormData(Cancelled) Or Cancelled Then
+                Cursor = Cursors.WaitCursor
+                ClearSubnetLookup()
+                RefreshDisplay(True, True, True, True)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            Cursor = Cursors.Default
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Clears the devices and the data they share (the auto-cleared local tool data too) for a new
+    ''' job. With CheckData, unsaved work is offered for saving first; False means nothing was
+    ''' cleared because the user cancelled, or clearing failed.
+    ''' </summary>
+    Private Function PerformNewFile(CheckData As Boolean) As Boolean
+
+        Dim Cancelled As Boolean
+        Dim AllOK As Boolean
+        Dim sTrans As String = ""
+        Dim StoreIgnore As Boolean = m_IgnoreClicks
+
+        Try
+            If CheckData Then
+                If SaveCurrentFormData(Cancelled) = False And Cancelled = False Then Return False
+                If Not CheckDataBeforeContinue(False, True, True) Then Return False
+            End If
+
+            Cursor = Cursors.WaitCursor
+            m_IgnoreClicks = True
+            CloseCurrentForm()
+
+            AllOK = dbAccess.Transaction_Begin(sTrans)
+            If AllOK Then
+                If Not dbAccess.Boxes_DeleteAll(True) Then AllOK = False
+                If Not ClearLocalToolData() Then AllOK = False
+                If AllOK Then
+                    AllOK = dbAccess.Transaction_Commit(sTrans)
+                Else
+                    dbAccess.Transaction_Rollback(sTrans)
+                End If
+            End If
+
+            ' The job starts without a snapshot file
+            m_SnapshotFile = ""
+            m_SnapshotVers = ""
+            m_SnapshotProvider = VoipDataAccess.DataCommon.DataProviders.SQLite
+            m_UpdateRequired = False
+            m_ResetRequired = False
+            SetSaveRequired(False)
+
+            ClearSubnetLookup()
+            RefreshDisplay(True, True, True, True)
+            RefreshJobInfoBar()
+            RefreshSecureComm(True)
+
+            If Not AllOK Then
+                Cursor = Cursors.Default
+                MsgBox("The current data could not be completely cleared.", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Data Error")
+            End If
+
+            Return AllOK
+        Catch ex As Exception
+            dbAccess.Transaction_Rollback(sTrans)
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            m_IgnoreClicks = StoreIgnore
+            Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Loads a snapshot file (asked for when FilePath is empty) in place of the current data: the
+    ''' file is converted into a copy of the default database, which then replaces the system
+    ''' database. With CheckData, unsaved work is offered for saving first.
+    ''' </summary>
+    Private Function PerformOpenFile(CheckData As Boolean, FilePath As String) As Boolean
+
+        Dim Cancelled As Boolean
+        Dim Loaded As Boolean
+        Dim ErrMsg As String = ""
+        Dim TmpFile As String = ""
+        Dim Provider As VoipDataAccess.DataCommon.DataProviders
+        Dim StoreIgnore As Boolean = m_IgnoreClicks
+
+        Try
+            If CheckData Then
+                If SaveCurrentFormData(Cancelled) = False And Cancelled = False Then Return False
+                If Not CheckDataBeforeContinue(False, True, True) Then Return False
+            End If
+
+            If Len(FilePath) = 0 Then
+                Using OFD As New OpenFileDialog
+                    OFD.Title = "Open Snapshot"
+                    OFD.Filter = SNAPSHOT_FILTER
+                    OFD.InitialDirectory = GetFilePathFromReg(REG_KEY_SNAP_PATH, PATH_DOCS)
+                    If OFD.ShowDialog(Me) <> DialogResult.OK Then Return False
+                    FilePath = OFD.FileName
+                End Using
+                SaveFilePathToReg(REG_KEY_SNAP_PATH, FilePath)
+            End If
+
+            Cursor = Cursors.WaitCursor
+            m_IgnoreClicks = True
+
+            Provider = GetSnapshotProvider(FilePath)
+            TmpFile = IO.Path.GetTempFileName
+
+            Using Converter As New VoipDataAccess.DBConvert(DEVINFO, ALLOW_SECURITY)
+                Loaded = Converter.ConvertDB(FilePath, Provider, TmpFile, DEFAULT_DB, DB_PASSWD,
+                                             New HashSet(Of VoipDataAccess.DBConvert.DataFlags),
+                                             Threading.CancellationToken.None, ErrMsg)
+            End Using
+
+            If Loaded Then
+                CloseCurrentForm()
+
+                ' The open connection keeps the tool-active flag; it is set again on the new file
+                dbAccess.Disconnect(False)
+                Loaded = FileControl.CopyFile(TmpFile, SYSTEM_DB)
+                If Not dbAccess.Connect() Then
+                    Loaded = False
+                    ErrMsg = "Unable to connect to the system database."
+                Else
+                    dbAccess.DBInfo_SetToolActive(True)
+                End If
+
+                If Loaded Then
+                    m_SnapshotFile = FilePath
+                    m_SnapshotProvider = Provider
+                    m_UpdateRequired = False
+                    m_ResetRequired = False
+                    SetSaveRequired(False)
+                End If
+
+                ClearSubnetLookup()
+                RefreshDisplay(True, True, True, True)
+                RefreshJobInfoBar()
+                RefreshSecureComm(True)
+            End If
+
+            If Not Loaded Then
+                Cursor = Cursors.Default
+                If Len(ErrMsg) = 0 Then ErrMsg = "The file could not be read."
+                MsgBox("The snapshot file could not be opened." & vbCrLf & vbCrLf & ErrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Open Error")
+            End If
+
+            Return Loaded
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            If Len(TmpFile) > 0 Then FileControl.RemoveFile(TmpFile)
+            m_IgnoreClicks = StoreIgnore
+            Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Writes the current data to the snapshot file: the open one, or one chosen by the user for
+    ''' Save As, a new job, or a snapshot opened from the older (Access) format. Cancelled is set
+    ''' when the user closes the file dialog; SnapshotPath returns the file written to.
+    ''' </summary>
+    Private Function PerformSaveSnapshot(SaveAs As Boolean, ByRef Cancelled As Boolean, ByRef SnapshotPath As String) As Boolean
+
+        Dim Saved As Boolean
+
+        Try
+            Cancelled = False
+            SnapshotPath = m_SnapshotFile
+
+            If SaveAs OrElse Len(SnapshotPath) = 0 OrElse m_SnapshotProvider <> VoipDataAccess.DataCommon.DataProviders.SQLite Then
+                SFD1.Title = "Save Snapshot"
+                SFD1.Filter = SNAPSHOT_FILTER
+                SFD1.DefaultExt = SNAPSHOT_EXT
+                SFD1.OverwritePrompt = True
+                SFD1.InitialDirectory = GetFilePathFromReg(REG_KEY_SNAP_PATH, PATH_DOCS)
+                SFD1.FileName = ""
+                If Len(SnapshotPath) > 0 Then SFD1.FileName = IO.Path.GetFileNameWithoutExtension(SnapshotPath)
+
+                If SFD1.ShowDialog(Me) <> DialogResult.OK Then
+                    Cancelled = True
+                    Return False
+                End If
+
+                SnapshotPath = SFD1.FileName
+                SaveFilePathToReg(REG_KEY_SNAP_PATH, SnapshotPath)
+            End If
+
+            If FileControl.FileIsReadOnly(SnapshotPath) Then Return False
+
+            Cursor = Cursors.WaitCursor
+
+            ' Closing the connection writes its journal into the database file, so the copy holds
+            ' every change
+            dbAccess.Disconnect(False)
+            Try
+                Saved = FileControl.CopyFile(SYSTEM_DB, SnapshotPath)
+            Finally
+                If Not dbAccess.Connect() Then Saved = False
+            End Try
+
+            If Saved Then
+                m_SnapshotFile = SnapshotPath
+                m_SnapshotProvider = VoipDataAccess.DataCommon.DataProviders.SQLite
+                m_SnapshotVers = WhoAmIVers.ToString
+                SetSaveRequired(False)
+            End If
+
+            Return Saved
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Snapshots written by this tool are SQLite files; any other file is an older Access one.
+    ''' </summary>
+    Private Function GetSnapshotProvider(FilePath As String) As VoipDataAccess.DataCommon.DataProviders
+
+        Dim Header(15) As Byte
+
+        Try
+            Using fs As New IO.FileStream(FilePath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+                If fs.Read(Header, 0, Header.Length) = Header.Length AndAlso
+                   System.Text.Encoding.ASCII.GetString(Header, 0, 15) = "SQLite format 3" Then
+                    Return VoipDataAccess.DataCommon.DataProviders.SQLite
+                End If
+            End Using
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+        Return VoipDataAccess.DataCommon.DataProviders.MSAccess
+
+    End Function
+
+    ''' <summary>
+    ''' Sends the stored settings to the devices of UpdateType: those with changes, all, or the
+    ''' SelectedMacs. Unless SkipChecks (the caller already saved, verified and checked
+    ''' conflicts), the open page is saved, the devices are verified, conflicts are checked and the
+    ''' user confirms. With AskReset, devices left needing a reset are offered one afterwards
+    ''' (ResetShown). DoCancel is set when the user cancelled, SaveStopped when the update did not
+    ''' complete. Returns True when the update ran to completion.
+    ''' </summary>
+    Private Function PerformSystemUpdate(UpdateType As UpdateTypes, SelectedMacs As HashSet(Of String), SkipChecks As Boolean,
+                                         ShowReplace As Boolean, AskReset As Boolean, ByRef DoCancel As Boolean,
+                                         ByRef SaveStopped As Boolean, ByRef ResetShown As Boolean) As Boolean
+
+        Dim Cancelled As Boolean
+        Dim HasConflicts As Boolean
+        Dim Updated As Boolean
+        Dim VerifyType As VerifyTypes
+
+        Try
+            DoCancel = False
+            SaveStopped = False
+            ResetShown = False
+
+            Select Case UpdateType
+                Case UpdateTypes.UpdateAll
+                    VerifyType = VerifyTypes.UpdateAll
+                Case UpdateTypes.UpdateSelected
+                    VerifyType = VerifyTypes.UpdateSelected
+                Case Else
+                    VerifyType = VerifyTypes.UpdateChanged
+            End Select
+
+            If Not SkipChecks Then
+                If SaveCurrentFormData(Cancelled) = False And Cancelled = False Then
+                    DoCancel = True
+                    Return False
+                End If
+                RefreshDisplay(False, False, False, True)
+
+                If Not VerifyDevices(VerifyType, SelectedMacs) Then
+                    DoCancel = True
+                    Return False
+                End If
+
+                If GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, REG_DEF_UPDATE_CONFLICTS) Then
+                    Cursor = Cursors.WaitCursor
+                    CheckForAllConflicts(Me, True, False, HasConflicts)
+                    Cursor = Cursors.Default
+                    If HasConflicts Then
+                        If MsgBox("Conflicts exist that should be resolved before performing an update.  Continue to update " &
+                                  "without resolving the conflicts?", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or
+                                  MsgBoxStyle.DefaultButton2, "Update Despite Conflicts") <> MsgBoxResult.Yes Then
+                            DoCancel = True
+                            Return False
+                        End If
+                    End If
+                End If
+
+                If GetBoolFromReg(REG_KEY_UPDATE_CONFIRM, REG_DEF_UPDATE_CONFIRM) Then
+                    If MsgBox("Send the settings to the devices now?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo,
+                              "Confirm Update") <> MsgBoxResult.Yes Then
+                        DoCancel = True
+                        Return False
+                    End If
+                End If
+            End If
+
+            Dim UpdateForm As New frmUpdate With {.ShowReplace = ShowReplace}
+            UpdateForm.SetUpdateType(VerifyType, SelectedMacs)
+            UpdateForm.ShowDialog()
+            DoCancel = UpdateForm.Canceled
+            Updated = UpdateForm.UpdateResult
+            UpdateForm.Dispose()
+
+            If Not Updated Then SaveStopped = True
+
+            If Updated AndAlso AskReset AndAlso dbAccess.Boxes_AnyRequireReset(True, True) Then
+                If MsgBox("Updated devices require a reset.  Reset these devices now?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo,
+                          "Reset Required") = MsgBoxResult.Yes Then
+                    ResetShown = True
+                    Dim ResetForm As New frmReset With {.ShowReplace = ShowReplace}
+                    ResetForm.SetResetUpdated()
+                    ResetForm.ShowDialog()
+                    ResetForm.Dispose()
+                End If
+            End If
+
+            Return Updated
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Opens the replacement of devices, for MacNum alone when given. Replaced devices are shown
+    ''' again and, when the form asks for it, the changed devices are updated.
+    ''' </summary>
+    Private Function PerformReplaceDevices(MacNum As String) As Boolean
+
+        Dim Replaced As Boolean
+        Dim UpdateAll As Boolean
+        Dim DoCancel As Boolean, SaveStopped As Boolean, ResetShown As Boolean
+
+        Try
+            Cursor = Cursors.Default
+
+            Dim ReplaceForm As New frmReplaceDevices
+            ReplaceForm.SingleMac = MacNum
+            ReplaceForm.ShowDialog()
+            Replaced = (ReplaceForm.ReplaceMacs IsNot Nothing AndAlso ReplaceForm.ReplaceMacs.Count > 0)
+            UpdateAll = ReplaceForm.UpdateAllChanged
+            ReplaceForm.Dispose()
+
+            If Replaced Then
+                SetSaveRequired(True)
+                RefreshDisplay(False, True, True, True)
+
+                If UpdateAll AndAlso dbAccess.Boxes_AnyRequireUpdate(False, True) Then
+                    PerformSystemUpdate(UpdateTypes.UpdateChanged, Nothing, False, True, True, DoCancel, SaveStopped, ResetShown)
+                    RefreshDisplay(False, True, True, True)
+                End If
+            End If
+
+            Return Replaced
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
 
 End Class

@@ -973,4 +973,430 @@ Partial Class frmMaine
 #End Region
 
 
+
+#Region "  tree and list helpers "
+
+    ''' <summary>
+    ''' Brings the window up to date with the database. ClearTreeFirst rebuilds the tree from
+    ''' empty (RebuildTree updates it in place), RebuildMenus refreshes the update/reset state and
+    ''' the status bars, SelectCurrent selects the current node again and reloads its page. With
+    ''' ForceNoClear the open page is kept even when its node is gone (used while a page saves).
+    ''' Thread safe.
+    ''' </summary>
+    Public Function RefreshDisplay(ByVal ClearTreeFirst As Boolean, ByVal RebuildTree As Boolean,
+                                   ByVal RebuildMenus As Boolean, ByVal SelectCurrent As Boolean,
+                                   Optional ByVal ForceNoClear As Boolean = False) As Boolean
+
+        Dim Result As Boolean = True
+        Dim StoreIgnore As Boolean
+        Dim CurTab As String = ""
+        Dim Node As TreeNode
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New RefreshDisplayDelegate(AddressOf RefreshDisplay),
+                                ClearTreeFirst, RebuildTree, RebuildMenus, SelectCurrent, ForceNoClear))
+        End If
+
+        StoreIgnore = m_IgnoreClicks
+
+        Try
+            m_IgnoreClicks = True
+
+            If MainTabControl.Visible AndAlso MainTabControl.SelectedTab IsNot Nothing Then
+                CurTab = MainTabControl.SelectedTab.Name
+            End If
+
+            If RebuildTree Or ClearTreeFirst Then
+                If Not SetupHWTree(ClearTreeFirst) Then Result = False
+            End If
+
+            If RebuildMenus Then
+                m_UpdateRequired = dbAccess.Boxes_AnyRequireUpdate(False)
+                m_ResetRequired = dbAccess.Boxes_AnyRequireReset(False)
+                RefreshSecureComm(True)
+                RefreshJobInfoBar()
+            End If
+
+            Node = m_TreeNodes.GetNode(m_CurrNodeKey)
+            If Node Is Nothing Then
+                ' The current node is gone: the window shows no selection
+                If Not ForceNoClear AndAlso (SelectCurrent Or Len(m_CurrNodeKey) > 0) Then
+                    treeHW.SelectedNode = Nothing
+                    If Not SetupDisplayForNode("") Then Result = False
+                End If
+            Else
+                If treeHW.SelectedNode IsNot Node Then treeHW.SelectedNode = Node
+                If SelectCurrent Then
+                    If Not SetupDisplayForNode(Node.Name, CurTab) Then Result = False
+                End If
+            End If
+
+        Catch ex As Exception
+            Result = False
+            Trace.WriteLine(ex.ToString)
+        Finally
+            m_IgnoreClicks = StoreIgnore
+        End Try
+
+        Return Result
+
+    End Function
+
+    ''' <summary>
+    ''' Updates the tree from the database (after another form changed device records) without
+    ''' reloading the open page. Thread safe.
+    ''' </summary>
+    Public Function RefreshDeviceDataSource() As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New RefreshDeviceDataSourceDelegate(AddressOf RefreshDeviceDataSource)))
+        End If
+
+        Try
+            Return SetupHWTree(False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' With no device in the tree, the right side shows the empty list instead of a page.
+    ''' ForceClear does this even while a node is still recorded as current.
+    ''' </summary>
+    Private Sub RefreshForNoBoxes(ByVal ForceClear As Boolean)
+
+        Try
+            If treeHW.Nodes.Count = 0 AndAlso (ForceClear OrElse m_TreeNodes.GetNode(m_CurrNodeKey) Is Nothing) Then
+                m_CurrNodeKey = ""
+                CloseCurrentForm()
+                m_ListTracker.ClearList()
+                listHW.Visible = True
+                MainTabControl.Visible = False
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Removes the box's node (and its list item), then its device and subnet nodes when they are
+    ''' left empty. Returns False when the node could not be removed cleanly, so that the caller
+    ''' rebuilds the tree instead.
+    ''' </summary>
+    Private Function RemoveBoxNode(ByVal MacNum As String) As Boolean
+
+        Dim Result As Boolean = True
+        Dim BoxKey As String
+        Dim BoxNode As TreeNode
+        Dim ParentNode As TreeNode
+        Dim NextParent As TreeNode
+
+        Try
+            BoxKey = BuildBoxKey(MacNum)
+            BoxNode = m_TreeNodes.GetNode(BoxKey)
+
+            If m_ListTracker.ContainsItem(BoxKey) Then m_ListTracker.RemoveItem(BoxKey)
+
+            If BoxNode IsNot Nothing Then
+                ' Child boxes (VM) hold their own records, so they are rebuilt by the caller
+                If BoxNode.Nodes.Count > 0 Then Return False
+
+                ParentNode = BoxNode.Parent
+                If Not m_TreeNodes.RemoveNode(BoxNode) Then Return False
+
+                ' Empty device and subnet nodes go too
+                Do While ParentNode IsNot Nothing AndAlso Not IsBoxNode(ParentNode.Name) AndAlso ParentNode.Nodes.Count = 0
+                    NextParent = ParentNode.Parent
+                    If Not m_TreeNodes.RemoveNode(ParentNode) Then
+                        Result = False
+                        Exit Do
+                    End If
+                    ParentNode = NextParent
+                Loop
+
+                If m_CurrNodeKey = BoxKey Then
+                    m_CurrNodeKey = ""
+                    CloseCurrentForm()
+                End If
+            End If
+
+            Return Result
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The box chosen for a box command: the selected list item when the list is shown, else the
+    ''' selected tree node. DevName is the name shown for it.
+    ''' </summary>
+    Private Function GetSelectedBoxInfo(ByRef MacNum As String, ByRef DevName As String) As Boolean
+
+        Try
+            MacNum = ""
+            DevName = ""
+
+            If listHW.Visible AndAlso listHW.SelectedItems.Count > 0 Then
+                If IsBoxNode(listHW.SelectedItems(0).Name) Then
+                    MacNum = ExtractBoxMac(listHW.SelectedItems(0).Name)
+                    DevName = listHW.SelectedItems(0).Text
+                End If
+            End If
+
+            If Len(MacNum) = 0 AndAlso treeHW.SelectedNode IsNot Nothing Then
+                If IsBoxNode(treeHW.SelectedNode.Name) Then
+                    MacNum = ExtractBoxMac(treeHW.SelectedNode.Name)
+                    DevName = treeHW.SelectedNode.Text
+                End If
+            End If
+
+            Return (Len(MacNum) > 0)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Opens the node of the list item that was double-clicked or entered (the count row has no
+    ''' node).
+    ''' </summary>
+    Private Sub DoListSelect()
+
+        Dim Node As TreeNode
+
+        If listHW.SelectedItems.Count > 0 Then
+            Node = m_TreeNodes.GetNode(listHW.SelectedItems(0).Name)
+            If Node IsNot Nothing Then
+                ' Selecting the node saves the open page first (BeforeSelect)
+                Node.EnsureVisible()
+                treeHW.SelectedNode = Node
+            End If
+        End If
+
+    End Sub
+
+    Private Function ExtractBoxMac(ByVal NodeKey As String) As String
+
+        If IsBoxNode(NodeKey) Then
+            Return NodeKey.Substring(BOX_PREFIX.Length)
+        Else
+            Return ""
+        End If
+
+    End Function
+
+    Private Function IsBoxNode(ByVal NodeKey As String) As Boolean
+
+        Return (Len(NodeKey) > BOX_PREFIX.Length AndAlso NodeKey.StartsWith(BOX_PREFIX, StringComparison.Ordinal))
+
+    End Function
+
+    Private Function IsDeviceNode(ByVal NodeKey As String) As Boolean
+
+        Return (Len(NodeKey) > DEVICE_PREFIX.Length AndAlso NodeKey.StartsWith(DEVICE_PREFIX, StringComparison.Ordinal))
+
+    End Function
+
+    ''' <summary>
+    ''' Subnet nodes, and the Miscellaneous node that takes the boxes of no subnet.
+    ''' </summary>
+    Private Function IsSubnetNode(ByVal NodeKey As String) As Boolean
+
+        Return (NodeKey = MISC_KEY) OrElse
+               (Len(NodeKey) > SUBNET_PREFIX.Length AndAlso NodeKey.StartsWith(SUBNET_PREFIX, StringComparison.Ordinal))
+
+    End Function
+
+    ''' <summary>
+    ''' Keys of the nodes, at any depth, that have children and are folded.
+    ''' </summary>
+    Private Function GetCollapsedNodeKeys(ByVal Nodes As TreeNodeCollection) As HashSet(Of String)
+
+        Dim Keys As New HashSet(Of String)
+
+        Try
+            For Each Node As TreeNode In Nodes
+                If Node.Nodes.Count > 0 Then
+                    If Not Node.IsExpanded Then Keys.Add(Node.Name)
+                    Keys.UnionWith(GetCollapsedNodeKeys(Node.Nodes))
+                End If
+            Next
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+        Return Keys
+
+    End Function
+
+    ''' <summary>
+    ''' Tree image for a device type; speakers that can talk back show as one-way speakers when
+    ''' OneWay is set.
+    ''' </summary>
+    Private Function GetDeviceImage(ByVal DevType As Integer, ByVal OneWay As Boolean) As Integer
+
+        Select Case CType(DevType, DeviceEnums.DeviceTypes)
+            Case DeviceEnums.DeviceTypes.DevPage, DeviceEnums.DeviceTypes.DevPageIC, DeviceEnums.DeviceTypes.DevPageAmped
+                Return PageImg
+            Case DeviceEnums.DeviceTypes.DevStation
+                Return StnImg
+            Case DeviceEnums.DeviceTypes.DevTrunk
+                Return TrunkImg
+            Case DeviceEnums.DeviceTypes.DevOWSpkr, DeviceEnums.DeviceTypes.DevOWSpkrPlus, DeviceEnums.DeviceTypes.DevOWSpkrPlusIC
+                Return OWSpkrImg
+            Case DeviceEnums.DeviceTypes.DevTBSpkr, DeviceEnums.DeviceTypes.DevSpkrPlus, DeviceEnums.DeviceTypes.DevSpkrPlusIC
+                Return If(OneWay, OWSpkrImg, TBSpkrImg)
+            Case DeviceEnums.DeviceTypes.DevTieLine
+                Return TieLineImg
+            Case DeviceEnums.DeviceTypes.DevIOUnit
+                Return IOUnitImg
+            Case DeviceEnums.DeviceTypes.DevFeatureServer, DeviceEnums.DeviceTypes.DevDistrict, DeviceEnums.DeviceTypes.DevPhoneServer,
+                 DeviceEnums.DeviceTypes.DevCCServer, DeviceEnums.DeviceTypes.DevIPHeadend, DeviceEnums.DeviceTypes.DevSiteManager
+                Return ServerImg
+            Case DeviceEnums.DeviceTypes.DevPagingServer
+                Return PagingServerImg
+            Case DeviceEnums.DeviceTypes.DevAppServer, DeviceEnums.DeviceTypes.DevAppServerPro
+                Return AppServerImg
+            Case DeviceEnums.DeviceTypes.DevSoftPage
+                Return SoftPageImg
+            Case DeviceEnums.DeviceTypes.DevNortelStn
+                Return NortelStnImg
+            Case DeviceEnums.DeviceTypes.DevNortelTrunk
+                Return NortelTrunkImg
+            Case DeviceEnums.DeviceTypes.DevCisco
+                Return CiscoImg
+            Case DeviceEnums.DeviceTypes.DevDigitalClock
+                Return DigitalClockImg
+            Case DeviceEnums.DeviceTypes.DevAnalogClock
+                Return AnalogClockImg
+            Case DeviceEnums.DeviceTypes.DevVCSHybrid
+                Return VCSSysImg
+            Case DeviceEnums.DeviceTypes.DevTBGateway
+                Return TBGatewayImg
+            Case DeviceEnums.DeviceTypes.DevVEM
+                Return VEMImg
+            Case DeviceEnums.DeviceTypes.DevELaunch
+                Return ELaunchImg
+            Case DeviceEnums.DeviceTypes.DevSign, DeviceEnums.DeviceTypes.DevSignIC
+                Return SignImg
+            Case DeviceEnums.DeviceTypes.DevRouter
+                Return RouterImg
+            Case DeviceEnums.DeviceTypes.DevClockCtrl, DeviceEnums.DeviceTypes.DevClockGW
+                Return MasterClockImg
+            Case DeviceEnums.DeviceTypes.DevMailServer
+                Return MailImg
+            Case DeviceEnums.DeviceTypes.DevEmergTower, DeviceEnums.DeviceTypes.DevEmergTowerIC
+                Return EmergTowerImg
+            Case DeviceEnums.DeviceTypes.DevVCSAdmin
+                Return VCSAdminImg
+            Case DeviceEnums.DeviceTypes.DevSignSpkr, DeviceEnums.DeviceTypes.DevSignSpkrIC, DeviceEnums.DeviceTypes.DevDualSignSpkr,
+                 DeviceEnums.DeviceTypes.DevOWSignSpkr, DeviceEnums.DeviceTypes.DevOWDualSignSpkr
+                Return SignSpkrImg
+            Case DeviceEnums.DeviceTypes.DevVideoDoor
+                Return VideoImg
+            Case DeviceEnums.DeviceTypes.DevVCSExpand
+                Return VCSExpImg
+            Case DeviceEnums.DeviceTypes.DevSerialGW
+                Return SerialImg
+            Case DeviceEnums.DeviceTypes.DevStrobe
+                Return StrobeImg
+            Case DeviceEnums.DeviceTypes.DevStnPgCtl
+                Return StnPgCtlImg
+            Case DeviceEnums.DeviceTypes.DevVAlert
+                Return VAlertImg
+            Case DeviceEnums.DeviceTypes.DevSipCtl
+                Return SipCtlImg
+            Case DeviceEnums.DeviceTypes.DevIPConsole
+                Return IPConsoleImg
+            Case DeviceEnums.DeviceTypes.DevRCA
+                Return RCAImg
+            Case DeviceEnums.DeviceTypes.DevTLI
+                Return TLIImag
+            Case Else
+                Return GenericImg
+        End Select
+
+    End Function
+
+    ''' <summary>
+    ''' Box image for the node's state, as SetupHWTree chooses it.
+    ''' </summary>
+    Private Function GetBoxImage(ByVal Info As clsNodeInfo) As Integer
+
+        Select Case Info.ScanState
+            Case 0 'DEVSCAN_NOT_STARTED
+                Return BoxFadedImg
+            Case 5 'DEVSCAN_NOT_RESPONDING
+                Return BoxYellowImg
+            Case 8 'DEVSCAN_TIMEOUT_BADPASSWD
+                Return BoxOrangeImg
+            Case 12 'DEVSCAN_BUSY_WITH_OTHER
+                Return BoxImg
+            Case 4 'DEVSCAN_WORKING
+                If Info.WasRecovered Then
+                    Return BoxRedImg
+                ElseIf Info.UpdateRequired Then
+                    Return BoxBlueImg
+                ElseIf Info.ResetRequired Then
+                    Return BoxGreenImg
+                ElseIf Info.FirmSuggest Then
+                    Return BoxPurpleImg
+                Else
+                    Return BoxImg
+                End If
+            Case Else
+                Return BoxRedImg
+        End Select
+
+    End Function
+
+    ''' <summary>
+    ''' Changes the state held for a box's tree node and list item, and their images with it.
+    ''' </summary>
+    Private Function SetBoxNodeInfo(ByVal MacNum As String, ByVal SetInfo As Action(Of clsNodeInfo)) As Boolean
+
+        Dim BoxKey As String
+        Dim tn As TreeNode
+        Dim lv As ListViewItem
+        Dim Info As clsNodeInfo
+        Dim ImageType As Integer
+
+        Try
+            If Len(MacNum) = 0 Then Return True
+            BoxKey = BuildBoxKey(MacNum)
+
+            tn = m_TreeNodes.GetNode(BoxKey)
+            If tn IsNot Nothing AndAlso tn.Tag IsNot Nothing Then
+                Info = DirectCast(tn.Tag, clsNodeInfo)
+                SetInfo(Info)
+                ImageType = GetBoxImage(Info)
+                If tn.ImageIndex <> ImageType Then tn.ImageIndex = ImageType
+                If tn.SelectedImageIndex <> ImageType Then tn.SelectedImageIndex = ImageType
+            End If
+
+            lv = m_ListTracker.GetItem(BoxKey)
+            If lv IsNot Nothing AndAlso lv.Tag IsNot Nothing Then
+                Info = DirectCast(lv.Tag, clsNodeInfo)
+                SetInfo(Info)
+                ImageType = GetBoxImage(Info)
+                If lv.ImageIndex <> ImageType Then lv.ImageIndex = ImageType
+            End If
+
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+#End Region
+
 End Class

@@ -28,7 +28,7 @@ Partial Class frmMaine
     Friend WithEvents listHW As System.Windows.Forms.ListView
     Friend WithEvents MainTabControl As System.Windows.Forms.TabControl
     Friend WithEvents SCNodes As System.Windows.Forms.SplitContainer
-    Friend WithEvents ehSearch As System.Windows.Forms.Integration.ElementHost
+    Friend WithEvents ehSearch As System.Windows.Forms.Control
     Friend WithEvents mnuViewSubnets As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuDefaultContextBar3 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents mnuBoxContextRecovery As System.Windows.Forms.ToolStripMenuItem

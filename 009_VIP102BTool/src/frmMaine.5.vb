@@ -961,4 +961,104 @@ Partial Friend Class frmMaine
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' Offers to save the changes pending on the open settings page. Returns True when nothing was
+    ''' pending or the page saved. Returns False with Cancelled set when the user chose not to save
+    ''' (the changes are dropped and, with ReloadOnDiscard, the page shows the stored values
+    ''' again), and False alone when the save failed or the user cancelled.
+    ''' </summary>
+    Private Function SaveCurrentFormData(ByRef Cancelled As Boolean, Optional ByVal ReloadOnDiscard As Boolean = True) As Boolean
+
+        Dim MsgShown As Boolean
+        Dim AutoCodeError As Boolean
+        Dim Saved As Boolean
+        Dim PageForm As Object
+
+        Try
+            Cancelled = False
+
+            If Not m_ChangesPending OrElse m_CurrentForm Is Nothing Then Return True
+
+            Select Case MsgBox("Save the changes made to the current device settings?", MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel, _
+                               "Save Changes")
+                Case MsgBoxResult.Yes
+                    Cursor = Cursors.WaitCursor
+                    ' These two pages must be applied or cancelled on the page itself; they say so
+                    If TypeOf m_CurrentForm Is frmHwOptions Then
+                        Saved = CType(m_CurrentForm, frmHwOptions).SaveData(True, MsgShown)
+                    ElseIf TypeOf m_CurrentForm Is frmSerialCards Then
+                        Saved = CType(m_CurrentForm, frmSerialCards).SaveData(True, MsgShown, AutoCodeError)
+                    Else
+                        PageForm = m_CurrentForm
+                        Saved = CBool(PageForm.SaveData(MsgShown))
+                    End If
+                    Cursor = Cursors.Default
+
+                    If Saved Then
+                        SetChangesPending(False)
+                    ElseIf Not MsgShown Then
+                        MsgBox("The changes could not be saved at this time.", MsgBoxStyle.Exclamation, "Data Error")
+                    End If
+                    Return Saved
+
+                Case MsgBoxResult.No
+                    Cancelled = True
+                    SetChangesPending(False)
+                    If ReloadOnDiscard AndAlso IsBoxNode(m_CurrNodeKey) Then SetupInfoForBox(m_CurrNodeKey)
+                    Return False
+
+                Case Else
+                    Return False
+            End Select
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        Finally
+            Cursor = Cursors.Default
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Closes and disposes the settings page shown in the tabs.
+    ''' </summary>
+    Private Function CloseCurrentForm() As Boolean
+
+        Dim OldForm As Form
+
+        Try
+            If m_CurrentForm IsNot Nothing Then
+                OldForm = m_CurrentForm
+                m_CurrentForm = Nothing
+                If OldForm.Parent IsNot Nothing Then OldForm.Parent.Controls.Remove(OldForm)
+                OldForm.Close()
+                OldForm.Dispose()
+            End If
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Type name of the settings page on show (for example "frmTime"), or "" when none is.
+    ''' </summary>
+    Public Function GetCurrentVisibleForm() As String
+
+        Try
+            If m_CurrentForm IsNot Nothing AndAlso MainTabControl.Visible Then
+                Return m_CurrentForm.GetType().Name
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+        Return ""
+
+    End Function
+
 End Class

@@ -572,4 +572,503 @@ Partial Friend Class frmMaine
 
 #End Region
 
+#Region "Status Members"
+
+    ''' <summary>
+    ''' Node images (NetImg to TLIImag) and tab images (TAB_ERROR_IMAGE, TAB_INFO_IMAGE), sized for
+    ''' the current scale. The device pictures are blank placeholders.
+    ''' </summary>
+    Private Sub BuildImageLists()
+
+        Dim NewList As ImageList
+        Dim ix As Integer
+
+        Try
+            NewList = New ImageList
+            NewList.ColorDepth = ColorDepth.Depth32Bit
+            NewList.TransparentColor = Color.Transparent
+            If m_Scaler.UseLargeImages Then
+                NewList.ImageSize = New Size(GuiScaler.LARGE_IMAGE_WIDTH, GuiScaler.LARGE_IMAGE_HEIGHT)
+                For ix = 0 To LAST_NODE_IMAGE
+                    NewList.Images.Add(My.Resources.BlankIconLarge)
+                Next
+            Else
+                NewList.ImageSize = New Size(GuiScaler.SMALL_IMAGE_WIDTH, GuiScaler.SMALL_IMAGE_HEIGHT)
+                For ix = 0 To LAST_NODE_IMAGE
+                    NewList.Images.Add(My.Resources.BlankIconSmall)
+                Next
+            End If
+            m_NodeImages = m_Scaler.ScaleImageListByCurrent(NewList, True, True)
+
+            NewList = New ImageList
+            NewList.ColorDepth = ColorDepth.Depth32Bit
+            NewList.TransparentColor = Color.Transparent
+            If m_Scaler.UseLargeImages Then
+                NewList.ImageSize = New Size(GuiScaler.LARGE_IMAGE_WIDTH, GuiScaler.LARGE_IMAGE_HEIGHT)
+                NewList.Images.Add(My.Resources.WarningLarge)       'TAB_ERROR_IMAGE
+                NewList.Images.Add(My.Resources.InfoLarge)          'TAB_INFO_IMAGE
+            Else
+                NewList.ImageSize = New Size(GuiScaler.SMALL_IMAGE_WIDTH, GuiScaler.SMALL_IMAGE_HEIGHT)
+                NewList.Images.Add(My.Resources.WarningSmall)
+                NewList.Images.Add(My.Resources.InfoSmall)
+            End If
+            m_TabImages = NewList
+
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            treeHW.ImageList = m_NodeImages
+            listHW.SmallImageList = m_NodeImages
+            lvLegend.SmallImageList = m_NodeImages
+            MainTabControl.ImageList = m_TabImages
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Fills the legend with the box images of SetupHWTree and the name colours, and shows or
+    ''' folds it as last left.
+    ''' </summary>
+    Private Sub SetupLegend()
+
+        Dim Item As ListViewItem
+
+        Try
+            lvLegend.BeginUpdate()
+            lvLegend.Items.Clear()
+            lvLegend.Items.Add("Loaded", BoxImg)
+            lvLegend.Items.Add("Update required", BoxBlueImg)
+            lvLegend.Items.Add("Reset required", BoxGreenImg)
+            lvLegend.Items.Add("Firmware update suggested", BoxPurpleImg)
+            lvLegend.Items.Add("Recovered or error", BoxRedImg)
+            lvLegend.Items.Add("Not responding", BoxYellowImg)
+            lvLegend.Items.Add("Invalid password", BoxOrangeImg)
+            lvLegend.Items.Add("Not scanned", BoxFadedImg)
+            Item = lvLegend.Items.Add("Verified", -1)
+            Item.ForeColor = ColorVerified
+            Item = lvLegend.Items.Add("Not verified", -1)
+            Item.ForeColor = ColorUnverified
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        Finally
+            lvLegend.EndUpdate()
+        End Try
+
+        ShowLegend(GetBoolFromReg(REG_KEY_LEGEND_STATE, REG_DEF_LEGEND_STATE))
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens the legend to MIN_LEGEND_HEIGHT below the tree, or folds it to its button.
+    ''' </summary>
+    Private Sub ShowLegend(ByVal Visible As Boolean)
+
+        Dim LegendHeight As Integer
+        Dim Distance As Integer
+
+        Try
+            SCLegend.Panel2Collapsed = Not Visible
+
+            If Visible Then
+                LegendHeight = m_Scaler.ScaleHeightByCurrent(MIN_LEGEND_HEIGHT)
+            Else
+                LegendHeight = cmdLegend.Height
+            End If
+
+            Distance = SCNodes.Height - SCNodes.SplitterWidth - LegendHeight
+            If Distance > SCNodes.Panel1MinSize Then SCNodes.SplitterDistance = Distance
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Marks that an update is (or is no longer) needed, for MacNum's node as well when given.
+    ''' Thread safe.
+    ''' </summary>
+    Public Function SetUpdateRequired(ByVal IsRequired As Boolean, ByVal MacNum As String) As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetUpdateRequiredDelegate(AddressOf SetUpdateRequired), IsRequired, MacNum))
+        End If
+
+        Try
+            If IsRequired Then
+                m_UpdateRequired = True
+                SetSaveRequired(True)
+            End If
+            Return SetBoxNodeInfo(MacNum, Sub(Info) Info.UpdateRequired = IsRequired)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    Public Function SetListUpdateRequired(ByVal IsRequired As Boolean, ByVal MacList As List(Of String)) As Boolean
+
+        Dim Result As Boolean = True
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetListUpdateRequiredDelegate(AddressOf SetListUpdateRequired), IsRequired, MacList))
+        End If
+
+        Try
+            If IsRequired Then
+                m_UpdateRequired = True
+                SetSaveRequired(True)
+            End If
+            If MacList IsNot Nothing Then
+                For Each MacNum As String In MacList
+                    If Not SetBoxNodeInfo(MacNum, Sub(Info) Info.UpdateRequired = IsRequired) Then Result = False
+                Next
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Result = False
+        End Try
+
+        Return Result
+
+    End Function
+
+    ''' <summary>
+    ''' Marks that a reset is (or is no longer) needed. MacNum "" changes only the overall mark.
+    ''' Thread safe.
+    ''' </summary>
+    Public Function SetResetRequired(ByVal IsRequired As Boolean, ByVal MacNum As String) As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetResetRequiredDelegate(AddressOf SetResetRequired), IsRequired, MacNum))
+        End If
+
+        Try
+            If IsRequired Or Len(MacNum) = 0 Then m_ResetRequired = IsRequired
+            Return SetBoxNodeInfo(MacNum, Sub(Info) Info.ResetRequired = IsRequired)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    Public Function SetListResetRequired(ByVal IsRequired As Boolean, ByVal MacList As List(Of String)) As Boolean
+
+        Dim Result As Boolean = True
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetListResetRequiredDelegate(AddressOf SetListResetRequired), IsRequired, MacList))
+        End If
+
+        Try
+            If IsRequired Then m_ResetRequired = True
+            If MacList IsNot Nothing Then
+                For Each MacNum As String In MacList
+                    If Not SetBoxNodeInfo(MacNum, Sub(Info) Info.ResetRequired = IsRequired) Then Result = False
+                Next
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Result = False
+        End Try
+
+        Return Result
+
+    End Function
+
+    Public Function SetFirmSuggest(ByVal FirmSuggest As Boolean, ByVal MacNum As String) As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetFirmSuggestDelegate(AddressOf SetFirmSuggest), FirmSuggest, MacNum))
+        End If
+
+        Return SetBoxNodeInfo(MacNum, Sub(Info) Info.FirmSuggest = FirmSuggest)
+
+    End Function
+
+    ''' <summary>
+    ''' Shows the box with the scan state stored for it (set to be scanned again).
+    ''' </summary>
+    Public Function SetRescanRequired(ByVal MacNum As String) As Boolean
+
+        Dim ScanState As Integer
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetRescanRequiredDelegate(AddressOf SetRescanRequired), MacNum))
+        End If
+
+        Try
+            If Not dbAccess.Boxes_GetScanState(MacNum, ScanState) Then Return False
+            SetSaveRequired(True)
+            Return SetBoxNodeInfo(MacNum, Sub(Info) Info.ScanState = ScanState)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Marks the Properties tab of the shown box when it has stored comments.
+    ''' </summary>
+    Public Function SetBoxHasComments(ByVal MacNum As String, ByVal HasComments As Boolean) As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New SetBoxHasCommentsDelegate(AddressOf SetBoxHasComments), MacNum, HasComments))
+        End If
+
+        Try
+            If ExtractBoxMac(m_CurrNodeKey) = MacNum AndAlso MainTabControl.TabPages.ContainsKey(TabProperties) Then
+                MainTabControl.TabPages(TabProperties).ImageIndex = If(HasComments, TAB_INFO_IMAGE, -1)
+            End If
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Reads from the database whether any device still needs an update or a reset, and shows the
+    ''' stored state of every box in the tree, without reloading the open page. Thread safe.
+    ''' </summary>
+    Public Function RefreshUpdateRequired() As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New RefreshUpdateRequiredDelegate(AddressOf RefreshUpdateRequired)))
+        End If
+
+        Try
+            m_UpdateRequired = dbAccess.Boxes_AnyRequireUpdate(False)
+            m_ResetRequired = dbAccess.Boxes_AnyRequireReset(False)
+            Return SetupHWTree(False)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Set by the pages while they hold unapplied edits; the search box is off meanwhile.
+    ''' </summary>
+    Public Sub SetChangesPending(ByVal ChangedState As Boolean)
+
+        Try
+            m_ChangesPending = ChangedState
+            If ehSearch IsNot Nothing Then RefreshSearchState()
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Data changed since the snapshot was last saved (or opened). Thread safe.
+    ''' </summary>
+    Public Sub SetSaveRequired(ByVal IsRequired As Boolean)
+
+        If Me.InvokeRequired Then
+            Invoke(New SetSaveRequiredDelegate(AddressOf SetSaveRequired), IsRequired)
+            Exit Sub
+        End If
+
+        m_SaveRequired = IsRequired
+
+    End Sub
+
+    ''' <summary>
+    ''' Conflicts were found (or all were cleared); the toolbar's conflicts button shows it.
+    ''' Thread safe.
+    ''' </summary>
+    Public Sub SetConflictsExist(ByVal AnyExist As Boolean)
+
+        If Me.InvokeRequired Then
+            Invoke(New SetConflictsExistDelegate(AddressOf SetConflictsExist), AnyExist)
+            Exit Sub
+        End If
+
+        Try
+            m_ConflictsExist = AnyExist
+            tsButtonConflicts.Checked = AnyExist
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' True while the window shows that conflicts exist, so callers need not look for more.
+    ''' </summary>
+    Public ReadOnly Property ShowingConflicts() As Boolean
+        Get
+            Return m_ConflictsExist
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows the address of the network interface in use. Thread safe.
+    ''' </summary>
+    Private Sub SetNetworkStatus()
+
+        Dim CurInterface As clsNetInterface
+
+        If Me.InvokeRequired Then
+            Invoke(New SetNetworkStatusDelegate(AddressOf SetNetworkStatus))
+            Exit Sub
+        End If
+
+        Try
+            CurInterface = clsNetInterface.GetCurrentInterface()
+            If CurInterface Is Nothing OrElse CurInterface.IPAddr Is Nothing Then
+                m_LastLocalIP = ""
+                StatusLabelNetwork.Text = "No Network"
+                StatusLabelNetwork.ToolTipText = "Select the network interface to use"
+            Else
+                m_LastLocalIP = CurInterface.IPAddr.ToString
+                StatusLabelNetwork.Text = m_LastLocalIP
+                StatusLabelNetwork.ToolTipText = CurInterface.MainDesc
+            End If
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub SetStatusText(ByVal NumDisplayed As Integer, ByVal NumBusy As Integer, ByVal NumHardErr As Integer)
+
+        Dim StatusText As String
+
+        Try
+            If NumDisplayed = 0 Then
+                StatusText = "Ready"
+            Else
+                StatusText = "Devices: " & CStr(NumDisplayed - NumHardErr) & "    Loaded: " & CStr(NumBusy)
+                If NumHardErr > 0 Then StatusText = StatusText & "    Hidden (invalid password): " & CStr(NumHardErr)
+            End If
+            StatusLabelMain.Text = StatusText
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+    End Sub
+
+    Public Sub RefreshSecureComm(Optional ByVal SkipSummary As Boolean = False)
+
+        RefreshSecureCommExt(SkipSummary)
+
+    End Sub
+
+    ''' <summary>
+    ''' Shows on the status bar how many devices talk securely and whether secure communication is
+    ''' required, then reloads the Summary page (it shows the same) unless SkipSummary. Thread safe.
+    ''' </summary>
+    Private Function RefreshSecureCommExt(ByVal SkipSummary As Boolean) As Boolean
+
+        Dim NumSecure As Integer
+        Dim NumOpen As Integer
+        Dim LargeImg As Boolean
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New RefreshSecureCommExtDelegate(AddressOf RefreshSecureCommExt), SkipSummary))
+        End If
+
+        Try
+            LargeImg = m_Scaler.UseLargeImages
+            NumSecure = dbAccess.Boxes_GetNumWithSecureComms(True)
+            NumOpen = dbAccess.Boxes_GetNumWithSecureComms(False)
+
+            If NumSecure = 0 AndAlso NumOpen = 0 Then
+                StatusLabelSecure.Image = If(LargeImg, My.Resources.LockGrayLarge, My.Resources.LockGraySmall)
+                StatusLabelSecure.ToolTipText = "No devices are loaded"
+            ElseIf NumOpen = 0 Then
+                StatusLabelSecure.Image = If(LargeImg, My.Resources.LockClosedLarge, My.Resources.LockClosedSmall)
+                StatusLabelSecure.ToolTipText = "All devices use secure communications"
+            Else
+                StatusLabelSecure.Image = If(LargeImg, My.Resources.LockOpenLarge, My.Resources.LockOpenSmall)
+                StatusLabelSecure.ToolTipText = CStr(NumSecure) & " of " & CStr(NumSecure + NumOpen) & " devices use secure communications"
+            End If
+
+            StatusLabelProtocols.Visible = GetBoolFromReg(REG_KEY_COMM_STATUS, REG_DEF_COMM_STATUS)
+            If USE_SECURE_COMM Then
+                StatusLabelProtocols.Image = If(LargeImg, My.Resources.ShieldGreenLarge, My.Resources.ShieldGreenSmall)
+                StatusLabelProtocols.ToolTipText = "Secure communication protocols are required"
+            Else
+                StatusLabelProtocols.Image = If(LargeImg, My.Resources.ShieldGrayLarge, My.Resources.ShieldGraySmall)
+                StatusLabelProtocols.ToolTipText = "Secure communication protocols are not required"
+            End If
+
+            If Not SkipSummary AndAlso TypeOf m_CurrentForm Is frmSummary Then
+                CType(m_CurrentForm, frmSummary).LoadData()
+            End If
+
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Shows the job name and its last upload on the job bar (when the job bar is switched on).
+    ''' </summary>
+    Private Function RefreshJobInfoBar() As Boolean
+
+        Dim JobRec As VoipDataAccess.DataItems.dbJobInfo = Nothing
+
+        If Me.InvokeRequired Then
+            Return CBool(Invoke(New RefreshJobInfoBarDelegate(AddressOf RefreshJobInfoBar)))
+        End If
+
+        Try
+            JobStatusStrip.Visible = GetBoolFromReg(REG_KEY_JOB_STATUS_BAR, REG_DEF_JOB_STATUS_BAR)
+
+            If dbAccess.JobInfo_GetItem(1, JobRec) AndAlso JobRec IsNot Nothing Then
+                lblJobInfo.Text = If(Len(JobRec.JobName) > 0, JobRec.JobName, "Job Information")
+                If Len(JobRec.LastUploadName) > 0 Then
+                    lblJobUpload.Text = " Last Upload : " & JobRec.LastUploadName & " " & JobRec.LastUploadTime
+                Else
+                    lblJobUpload.Text = " Last Upload : None"
+                End If
+                cmdJobClear.Enabled = True
+            Else
+                lblJobInfo.Text = "Job Information"
+                lblJobUpload.Text = " Last Upload : None"
+                cmdJobClear.Enabled = False
+            End If
+
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Data kept apart from the devices (phone book, audio and control groups, scope, flasher
+    ''' groups, security users) is present.
+    ''' </summary>
+    Private Function GlobalDataPresent() As Boolean
+
+        Try
+            If dbAccess.StaticCache_GetNumEntries() > 0 Then Return True
+            If dbAccess.Groups_GetNumAudio() > 0 Then Return True
+            If dbAccess.RelayGroup_GetNumGroups(False) > 0 Then Return True
+            If dbAccess.ScopeItems_GetNumRecords() > 0 Then Return True
+            If dbAccess.FlashGroups_AnyRecords() Then Return True
+            If dbAccess.SecureUsers_GetNumUsers() > 0 Then Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+
+        Return False
+
+    End Function
+
+#End Region
+
 End Class   'partial class frmMaine 

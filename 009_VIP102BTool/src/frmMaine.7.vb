@@ -123,6 +123,68 @@ Partial Friend Class frmMaine
         End Try
     End Function
 
+    Private Function RemoveTabPage(ByVal TabKey As String) As Boolean
+        Try
+            If ((Len(TabKey) > 0) AndAlso (MainTabControl.TabPages.ContainsKey(TabKey))) Then
+                Dim Page As TabPage = MainTabControl.TabPages(TabKey)
+                MainTabControl.TabPages.Remove(Page)
+            End If
+
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Removes the pages of every key after TabKey in m_TabKeys, so that a page added next stands
+    ''' in key order. An empty key removes every page; an unknown key removes none.
+    ''' </summary>
+    Private Function RemoveTabsAfterKey(ByVal TabKey As String) As Boolean
+        Try
+            Dim Success As Boolean = True
+            Dim StartIndex As Integer
+
+            If (Len(TabKey) = 0) Then
+                StartIndex = -1
+            Else
+                StartIndex = m_TabKeys.IndexOf(TabKey)
+                If (StartIndex < 0) Then Success = False
+            End If
+
+            If (Success) Then
+                Dim Idx As Integer
+
+                For Idx = (m_TabKeys.Count - 1) To StartIndex Step -1
+                    If (Idx > StartIndex) Then
+                        If (Not RemoveTabPage(m_TabKeys(Idx))) Then Success = False
+                    End If
+                Next
+            End If
+
+            Return Success
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Stores the scale the window is laid out for; a stored splitter distance is only reused at
+    ''' the same scale (SizeFromRegistry).
+    ''' </summary>
+    Private Function SaveCurrentAutoScaleDimensions() As Boolean
+        Try
+            SaveStringToReg(REG_KEY_MAIN_SCALE_WIDTH, CStr(CurrentAutoScaleDimensions.Width))
+            SaveStringToReg(REG_KEY_MAIN_SCALE_HEIGHT, CStr(CurrentAutoScaleDimensions.Height))
+            Return True
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString())
+            Return False
+        End Try
+    End Function
+
     Private Function SizeFromRegistry() As Boolean
         'Some values used to magnify the width of the device tree (treeHW)
         'as it is being converted from TreeView to TreeViewEX
@@ -283,7 +345,7 @@ Partial Friend Class frmMaine
             'If your type is changing firmware you should really be working with a single device.
             'Nicknames and IP addresses can be VERY MISLEADING, as well as inacurate, hence the 
             'single-device (exclusively) restriction.
-            If dbAccess.Boxes_GetForVerification(VerifyType, ItemMacs, (VerifyType = VerifyTypes.ChangeFirmware), PASS_TRACK.HideBadPasswd, boxList) Then
+            If dbAccess.Boxes_GetForVerification(VerifyType, ItemMacs, (VerifyType = VerifyTypes.FirmwareSelected), PASS_TRACK.HideBadPasswd, boxList) Then
                 If boxList IsNot Nothing AndAlso boxList.Count > 0 Then
                     blnShow = True
                 End If
@@ -357,7 +419,7 @@ Partial Friend Class frmMaine
         End Try
     End Function
 
-    Private Sub frmMaine_ResizeEnd(sender As Object, e As EventArgs)
+    Private Sub frmMaine_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
         Try
             ' The refresh is skipped while m_IgnoreClicks is set. Errors are ignored.
             If Not m_IgnoreClicks AndAlso ehSearch IsNot Nothing Then
@@ -374,13 +436,13 @@ Partial Friend Class frmMaine
 
         Try
             Dim cats As New List(Of SearchCategory)
-            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.DevName, "Device Name"))
-            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.MacAddress, "MAC Address"))
-            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.IPAddress, "IP Address"))
+            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.BoxName, "Device Name"))
+            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.MacNum, "MAC Address"))
+            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.IPAddr, "IP Address"))
             cats.Add(New SearchCategory(DeviceEnums.SearchCategories.DialCode, "Dial Code"))
-            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.SIPCaller, "SIP Phone Number"))
+            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.SIPPhoneNum, "SIP Phone Number"))
             cats.Add(New SearchCategory(DeviceEnums.SearchCategories.HostName, "Host Name"))
-            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.OWDesc, "Channel Description"))
+            cats.Add(New SearchCategory(DeviceEnums.SearchCategories.ChannelDesc, "Channel Description"))
 
 
             ' Returns the control's result. The list order is the order given to the control.
@@ -479,10 +541,10 @@ Partial Friend Class frmMaine
 
                     'determine category to decide which query to call
                     Select Case Category
-                        Case SearchCategories.DevName
+                        Case SearchCategories.BoxName
                             retBox = dbAccess.Boxes_SearchByCategory(SearchString, Category, SearchRecs)
 
-                        Case SearchCategories.MacAddress
+                        Case SearchCategories.MacNum
 
                             ' Over-long strings are rejected before any rewrite. FixMacForTool is
                             ' tried only when the text is not all MAC characters, and its result
@@ -501,7 +563,7 @@ Partial Friend Class frmMaine
                                 retBox = dbAccess.Boxes_SearchByCategory(SearchString, Category, SearchRecs)
                             End If
 
-                        Case SearchCategories.IPAddress
+                        Case SearchCategories.IPAddr
 
                             ' IP searches run only for strings no longer than ServerImg that pass
                             ' AllIPDigits.
@@ -523,14 +585,14 @@ Partial Friend Class frmMaine
                                 retBox = dbAccess.Channels_SearchByCategory(SearchString, Category, SearchRecs)
                             End If
 
-                        Case SearchCategories.OWDesc
+                        Case SearchCategories.ChannelDesc
                             OnlyIsSet = True
                             TranslateIndex = True
                             IndexDescPrefix = "Channel "
                             'Channels only - in the form of [Channel [space] Desc]
                             retBox = dbAccess.Channels_SearchByCategory(SearchString, Category, SearchRecs)
 
-                        Case SearchCategories.SIPCaller
+                        Case SearchCategories.SIPPhoneNum
                             OnlyIsSet = True
                             TranslateIndex = False
                             blnSIPCaller = True
@@ -561,7 +623,7 @@ Partial Friend Class frmMaine
                                 ri.ImageIndex = GetDeviceImage(sr.DevType, sr.OneWayFlag)
                                 ' For name matches the match value is already the name, so
                                 ' Description is left unset.
-                                If Category <> SearchCategories.DevName Then
+                                If Category <> SearchCategories.BoxName Then
                                     ri.Description = sr.BoxName
                                 End If
 

@@ -3,7 +3,7 @@
 Option Explicit On
 Option Strict On
 
-Imports VIP102BTool.modMain
+Imports VIP102BTool.modVIPTool
 Imports VoipDataAccess.DataItems
 Imports VoipDeviceInfo
 Imports VoipShell.ATAShell
@@ -184,9 +184,9 @@ Partial Friend Class frmMaine
 
                     ' Check why the node is not in the tree.
                     If dbAccess.Boxes_GetItem(BoxInfo, ItemKey) Then
-                        If (BoxInfo.ScanState = ScanStates.Ignored) Then
+                        If (BoxInfo.ScanState = ScanStates.StateIgnored) Then
                             ErrMsg = "The selected device has been removed or ignored."
-                        ElseIf (BoxInfo.ScanState = ScanStates.BadPasswd) AndAlso _
+                        ElseIf (BoxInfo.ScanState = ScanStates.StateBadPasswd) AndAlso _
                                             PASS_TRACK.HideBadPasswd Then
                             ErrMsg = "The selected device has an invalid password and is hidden."
                         End If
@@ -205,8 +205,8 @@ Partial Friend Class frmMaine
                     '
                     If (IndexVal >= 0) Then
                         Select Case e.CategoryID
-                            Case VoipSearch.SearchCategories.VCSLineNumbers, _
-                                 VoipSearch.SearchCategories.VCSCallerID
+                            Case DeviceEnums.SearchCategories.DialCode, _
+                                 DeviceEnums.SearchCategories.ChannelDesc
 
                                 DevType = dbAccess.Boxes_GetDeviceType(ItemKey)
                                 ' A negative device type skips the channel tab and keeps DEVINFO
@@ -229,7 +229,7 @@ Partial Friend Class frmMaine
                                     frmChannels.SetLastChannel(ItemKey, CardNum, CardPort)
                                 End If
 
-                            Case VoipSearch.SearchCategories.SIPAcctNumbers
+                            Case DeviceEnums.SearchCategories.SIPPhoneNum
 
                                 TabName = TabSIP
                                 ' The SIP account object needs to know this info,
@@ -279,6 +279,27 @@ Partial Friend Class frmMaine
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Builds the WPF search box in its host below the tree. Called from the Load under a Try:
+    ''' where WPF is absent this method cannot run and the form opens without the search box.
+    ''' </summary>
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Sub CreateSearchControl()
+        Me.ehSearch = New System.Windows.Forms.Integration.ElementHost()
+        Me.MainSearchControl = New VoipSearch.SearchControl()
+        '
+        'ehSearch
+        '
+        Me.ehSearch.AutoSize = True
+        Me.ehSearch.Dock = System.Windows.Forms.DockStyle.Top
+        Me.ehSearch.Location = New System.Drawing.Point(0, 0)
+        Me.ehSearch.Name = "ehSearch"
+        Me.ehSearch.Size = New System.Drawing.Size(248, VCSAdminImg)
+        Me.ehSearch.TabIndex = 0
+        CType(Me.ehSearch, System.Windows.Forms.Integration.ElementHost).Child = Me.MainSearchControl
+        Me.SCItems.Panel2.Controls.Add(Me.ehSearch)
     End Sub
 
     Private Function InitializeSearchControl() As Boolean
@@ -396,7 +417,7 @@ Partial Friend Class frmMaine
         Try
             If (ehSearch IsNot Nothing) Then
                 ehSearch.Visible = False
-                ehSearch.Child = Nothing
+                CType(ehSearch, System.Windows.Forms.Integration.ElementHost).Child = Nothing
                 ehSearch.Dispose()
                 ' THE PARENT MUST BE SET TO NULL AFTER DISPOSE!!!
                 ehSearch.Parent = Nothing

@@ -195,8 +195,6 @@ Partial Class frmMaine
         Me.cmdLegend = New System.Windows.Forms.Button()
         Me.lvLegend = New System.Windows.Forms.ListView()
         Me.ColLegend = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
-        Me.ehSearch = New System.Windows.Forms.Integration.ElementHost()
-        Me.MainSearchControl = New VoipSearch.SearchControl()
         Me.MainTabControl = New System.Windows.Forms.TabControl()
         Me.listHW = New System.Windows.Forms.ListView()
         Me.StatusToolTip = New System.Windows.Forms.ToolTip(Me.components)
@@ -1370,7 +1368,6 @@ Partial Class frmMaine
         '
         'SCItems.Panel2
         '
-        Me.SCItems.Panel2.Controls.Add(Me.ehSearch)
         Me.SCItems.Panel2MinSize = VCSAdminImg
         Me.SCItems.Size = New System.Drawing.Size(248, 427)
         Me.SCItems.SplitterDistance = 390
@@ -1459,16 +1456,6 @@ Partial Class frmMaine
         '
         Me.ColLegend.Text = ""
         Me.ColLegend.Width = 244
-        '
-        'ehSearch
-        '
-        Me.ehSearch.AutoSize = True
-        Me.ehSearch.Dock = System.Windows.Forms.DockStyle.Top
-        Me.ehSearch.Location = New System.Drawing.Point(0, 0)
-        Me.ehSearch.Name = "ehSearch"
-        Me.ehSearch.Size = New System.Drawing.Size(248, VCSAdminImg)
-        Me.ehSearch.TabIndex = 0
-        Me.ehSearch.Child = Me.MainSearchControl
         '
         'MainTabControl
         '

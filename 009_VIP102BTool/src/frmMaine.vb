@@ -9,7 +9,19 @@ Partial Friend Class frmMaine
     ''' Handlers have to be attached with AddHandler, and if this field is given another object,
     ''' those handlers stay attached to the old one.
     ''' </summary>
-    Friend MainSearchControl As VoipSearch.SearchControl
+    Friend Property MainSearchControl As VoipSearch.SearchControl
+        Get
+            Return CType(m_MainSearchControl, VoipSearch.SearchControl)
+        End Get
+        Set(value As VoipSearch.SearchControl)
+            m_MainSearchControl = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Typed Object so that the form loads where WPF is absent; Nothing until the search box is
+    ''' created by CreateSearchControl.
+    ''' </summary>
+    Private m_MainSearchControl As Object
     Friend WithEvents mnuSecureAdjustContext As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuCSR As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuSecurityBar6 As System.Windows.Forms.ToolStripSeparator
@@ -25,6 +37,55 @@ Partial Friend Class frmMaine
     ''' Shared like the field above; as a Boolean it starts as False.
     ''' </summary>
     Private Shared m_InitializingDefInstance As Boolean
+
+    ''' <summary>
+    ''' The application's main window. It is the same object as the My.Forms default instance, so
+    ''' the start (MainForm = DefInstance), OnCreateMainForm and every form that calls
+    ''' frmMaine.DefInstance share one window; a disposed one is replaced by a new one.
+    ''' </summary>
+    Public Shared Property DefInstance() As frmMaine
+        Get
+            If m_vb6FormDefInstance Is Nothing OrElse m_vb6FormDefInstance.IsDisposed Then
+                m_InitializingDefInstance = True
+                m_vb6FormDefInstance = My.Forms.frmMaine
+                m_InitializingDefInstance = False
+            End If
+            Return m_vb6FormDefInstance
+        End Get
+        Set(ByVal Value As frmMaine)
+            m_vb6FormDefInstance = Value
+        End Set
+    End Property
+
+    Public Sub New()
+        MyBase.New()
+
+        ' The object built for DefInstance (through My.Forms) becomes the default instance.
+        If m_vb6FormDefInstance Is Nothing AndAlso m_InitializingDefInstance Then
+            m_vb6FormDefInstance = Me
+        End If
+
+        ' Both are used while InitializeComponent scales the form (ScaleControl).
+        m_Scaler = New GuiScaler
+        m_RenderLock = New Object
+
+        InitializeComponent()
+
+        DEFAULT_TAB_PADDING = MainTabControl.Padding
+    End Sub
+
+    'Form overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(ByVal Disposing As Boolean)
+        Try
+            If Disposing Then
+                If components IsNot Nothing Then
+                    components.Dispose()
+                End If
+            End If
+        Finally
+            MyBase.Dispose(Disposing)
+        End Try
+    End Sub
 
 #End Region
 
@@ -218,6 +279,7 @@ Partial Friend Class frmMaine
     Private m_UpdateRequired As Boolean
     Private m_ResetRequired As Boolean
     Private m_SaveRequired As Boolean
+    Private m_ConflictsExist As Boolean
     Private m_SnapshotFile As String
     Private m_SnapshotVers As String
     ''' <summary>
