@@ -1,0 +1,199 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmUploadFiles
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.lblMsg = New System.Windows.Forms.Label()
+        Me.lblType = New System.Windows.Forms.Label()
+        Me.cboType = New System.Windows.Forms.ComboBox()
+        Me.lblFile = New System.Windows.Forms.Label()
+        Me.txtFile = New System.Windows.Forms.TextBox()
+        Me.cmdBrowse = New System.Windows.Forms.Button()
+        Me.lv1 = New System.Windows.Forms.ListView()
+        Me.chName = New System.Windows.Forms.ColumnHeader()
+        Me.chMac = New System.Windows.Forms.ColumnHeader()
+        Me.chAddr = New System.Windows.Forms.ColumnHeader()
+        Me.chStatus = New System.Windows.Forms.ColumnHeader()
+        Me.cmdUpload = New System.Windows.Forms.Button()
+        Me.cmdStop = New System.Windows.Forms.Button()
+        Me.cmdClose = New System.Windows.Forms.Button()
+        Me.OFD1 = New System.Windows.Forms.OpenFileDialog()
+        Me.SuspendLayout()
+        '
+        'lblMsg
+        '
+        Me.lblMsg.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.lblMsg.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblMsg.Location = New System.Drawing.Point(12, 12)
+        Me.lblMsg.Name = "lblMsg"
+        Me.lblMsg.Padding = New System.Windows.Forms.Padding(15, 0, 15, 0)
+        Me.lblMsg.Size = New System.Drawing.Size(596, 48)
+        Me.lblMsg.TabIndex = 0
+        Me.lblMsg.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'lblType
+        '
+        Me.lblType.Location = New System.Drawing.Point(12, 72)
+        Me.lblType.Name = "lblType"
+        Me.lblType.Size = New System.Drawing.Size(70, 17)
+        Me.lblType.TabIndex = 1
+        Me.lblType.Text = "File Type:"
+        '
+        'cboType
+        '
+        Me.cboType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboType.FormattingEnabled = True
+        Me.cboType.Location = New System.Drawing.Point(90, 69)
+        Me.cboType.Name = "cboType"
+        Me.cboType.Size = New System.Drawing.Size(230, 21)
+        Me.cboType.TabIndex = 2
+        '
+        'lblFile
+        '
+        Me.lblFile.Location = New System.Drawing.Point(12, 102)
+        Me.lblFile.Name = "lblFile"
+        Me.lblFile.Size = New System.Drawing.Size(70, 17)
+        Me.lblFile.TabIndex = 3
+        Me.lblFile.Text = "File:"
+        '
+        'txtFile
+        '
+        Me.txtFile.Location = New System.Drawing.Point(90, 99)
+        Me.txtFile.Name = "txtFile"
+        Me.txtFile.ReadOnly = True
+        Me.txtFile.Size = New System.Drawing.Size(437, 20)
+        Me.txtFile.TabIndex = 4
+        '
+        'cmdBrowse
+        '
+        Me.cmdBrowse.Location = New System.Drawing.Point(533, 97)
+        Me.cmdBrowse.Name = "cmdBrowse"
+        Me.cmdBrowse.Size = New System.Drawing.Size(75, 23)
+        Me.cmdBrowse.TabIndex = 5
+        Me.cmdBrowse.Text = "&Browse..."
+        Me.cmdBrowse.UseVisualStyleBackColor = True
+        '
+        'lv1
+        '
+        Me.lv1.CheckBoxes = True
+        Me.lv1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.chName, Me.chMac, Me.chAddr, Me.chStatus})
+        Me.lv1.FullRowSelect = True
+        Me.lv1.HideSelection = False
+        Me.lv1.Location = New System.Drawing.Point(12, 130)
+        Me.lv1.Name = "lv1"
+        Me.lv1.Size = New System.Drawing.Size(596, 250)
+        Me.lv1.TabIndex = 6
+        Me.lv1.UseCompatibleStateImageBehavior = False
+        Me.lv1.View = System.Windows.Forms.View.Details
+        '
+        'chName
+        '
+        Me.chName.Text = "Name"
+        Me.chName.Width = 160
+        '
+        'chMac
+        '
+        Me.chMac.Text = "MAC Address"
+        Me.chMac.Width = 120
+        '
+        'chAddr
+        '
+        Me.chAddr.Text = "IP Address"
+        Me.chAddr.Width = 100
+        '
+        'chStatus
+        '
+        Me.chStatus.Text = "Status"
+        Me.chStatus.Width = 210
+        '
+        'cmdUpload
+        '
+        Me.cmdUpload.Location = New System.Drawing.Point(12, 392)
+        Me.cmdUpload.Name = "cmdUpload"
+        Me.cmdUpload.Size = New System.Drawing.Size(75, 23)
+        Me.cmdUpload.TabIndex = 7
+        Me.cmdUpload.Text = "&Upload"
+        Me.cmdUpload.UseVisualStyleBackColor = True
+        '
+        'cmdStop
+        '
+        Me.cmdStop.Location = New System.Drawing.Point(12, 392)
+        Me.cmdStop.Name = "cmdStop"
+        Me.cmdStop.Size = New System.Drawing.Size(75, 23)
+        Me.cmdStop.TabIndex = 8
+        Me.cmdStop.Text = "&Stop"
+        Me.cmdStop.UseVisualStyleBackColor = True
+        Me.cmdStop.Visible = False
+        '
+        'cmdClose
+        '
+        Me.cmdClose.Location = New System.Drawing.Point(533, 392)
+        Me.cmdClose.Name = "cmdClose"
+        Me.cmdClose.Size = New System.Drawing.Size(75, 23)
+        Me.cmdClose.TabIndex = 9
+        Me.cmdClose.Text = "&Close"
+        Me.cmdClose.UseVisualStyleBackColor = True
+        '
+        'OFD1
+        '
+        '
+        'frmUploadFiles
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(621, 427)
+        Me.Controls.Add(Me.lblMsg)
+        Me.Controls.Add(Me.lblType)
+        Me.Controls.Add(Me.cboType)
+        Me.Controls.Add(Me.lblFile)
+        Me.Controls.Add(Me.txtFile)
+        Me.Controls.Add(Me.cmdBrowse)
+        Me.Controls.Add(Me.lv1)
+        Me.Controls.Add(Me.cmdUpload)
+        Me.Controls.Add(Me.cmdStop)
+        Me.Controls.Add(Me.cmdClose)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "frmUploadFiles"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Upload Device Files"
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lblMsg As System.Windows.Forms.Label
+    Friend WithEvents lblType As System.Windows.Forms.Label
+    Friend WithEvents cboType As System.Windows.Forms.ComboBox
+    Friend WithEvents lblFile As System.Windows.Forms.Label
+    Friend WithEvents txtFile As System.Windows.Forms.TextBox
+    Friend WithEvents cmdBrowse As System.Windows.Forms.Button
+    Friend WithEvents lv1 As System.Windows.Forms.ListView
+    Friend WithEvents chName As System.Windows.Forms.ColumnHeader
+    Friend WithEvents chMac As System.Windows.Forms.ColumnHeader
+    Friend WithEvents chAddr As System.Windows.Forms.ColumnHeader
+    Friend WithEvents chStatus As System.Windows.Forms.ColumnHeader
+    Friend WithEvents cmdUpload As System.Windows.Forms.Button
+    Friend WithEvents cmdStop As System.Windows.Forms.Button
+    Friend WithEvents cmdClose As System.Windows.Forms.Button
+    Friend WithEvents OFD1 As System.Windows.Forms.OpenFileDialog
+End Class
