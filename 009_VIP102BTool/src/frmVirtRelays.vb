@@ -471,7 +471,7 @@ Friend Class frmVirtRelays
                         frmRefMsg.Dispose()
                         ChangeRequiresRefUpdate = True
 
-                        If Result = frmCodeReferences.ReferenceResult.Abort Then
+                        If Result = frmCodeReferences.ReferenceResult.CancelCodeChange Then
                             Success = False
                             ' The user cancelled, so MsgShown is set. This keeps ApplyChanges from
                             ' adding its generic save-failed message.
