@@ -208,17 +208,17 @@ Friend Class DataFiles
             ' "chan{0}.ini" with 3 gives "chan3.ini". Several entries have no extension and must
             ' stay that way.
             Select Case FileNum
-                Case DeviceEnums.VoipFiles.No_File
+                Case DeviceEnums.VoipFiles.Unknown
                     FileName = ""
                 Case DeviceEnums.VoipFiles.Factory
                     FileName = "factory.ini"
-                Case DeviceEnums.VoipFiles.DeviceData
+                Case DeviceEnums.VoipFiles.ToolData
                     FileName = "tooldata.ini"
-                Case DeviceEnums.VoipFiles.Channels
+                Case DeviceEnums.VoipFiles.Channel
                     FileName = "chan{0}.ini"
-                Case DeviceEnums.VoipFiles.Inputs
+                Case DeviceEnums.VoipFiles.Input
                     FileName = "input{0}.ini"
-                Case DeviceEnums.VoipFiles.Relays
+                Case DeviceEnums.VoipFiles.Relay
                     FileName = "relay{0}.ini"
                 Case DeviceEnums.VoipFiles.Groups
                     FileName = "groups.ini"
@@ -228,33 +228,33 @@ Friend Class DataFiles
                     FileName = "network.ini"
                 Case DeviceEnums.VoipFiles.System
                     FileName = "system.ini"
-                Case DeviceEnums.VoipFiles.Ringing
+                Case DeviceEnums.VoipFiles.CIDRinging
                     FileName = "ringing.ini"
-                Case DeviceEnums.VoipFiles.Translate
+                Case DeviceEnums.VoipFiles.CodeTrans
                     FileName = "translate.ini"
                 Case DeviceEnums.VoipFiles.Comments
                     FileName = "comments.ini"
-                Case DeviceEnums.VoipFiles.VIP848
+                Case DeviceEnums.VoipFiles.Dev848
                     FileName = "vip848.ini"
-                Case DeviceEnums.VoipFiles.VIP848_System
+                Case DeviceEnums.VoipFiles.Sys848
                     FileName = "vip848_sys.ini"
-                Case DeviceEnums.VoipFiles.VIP848_Groups
+                Case DeviceEnums.VoipFiles.Group848
                     FileName = "vip848_groups.ini"
                 Case DeviceEnums.VoipFiles.SIP
                     FileName = "sip{0}.ini"
-                Case DeviceEnums.VoipFiles.DTMF
+                Case DeviceEnums.VoipFiles.GroupDTMF
                     FileName = "groupdtmf.ini"
-                Case DeviceEnums.VoipFiles.Names
+                Case DeviceEnums.VoipFiles.GroupNames
                     FileName = "groupnames.ini"
                 Case DeviceEnums.VoipFiles.Password
                     FileName = "password.ini"
-                Case DeviceEnums.VoipFiles.Codes
+                Case DeviceEnums.VoipFiles.CodeList
                     FileName = "codelist.ini"
-                Case DeviceEnums.VoipFiles.Schedules
+                Case DeviceEnums.VoipFiles.SchedInfo
                     FileName = "schedinfo.ini"
                 Case DeviceEnums.VoipFiles.TimeZones
                     FileName = "timezones.ini"
-                Case DeviceEnums.VoipFiles.GroupMembers
+                Case DeviceEnums.VoipFiles.GroupMems
                     FileName = "groupmems.ini"
                 Case DeviceEnums.VoipFiles.BoxList
                     FileName = "boxlist.ini"
@@ -262,9 +262,9 @@ Friend Class DataFiles
                     FileName = "nortel.ini"
                 Case DeviceEnums.VoipFiles.NortelMaps
                     FileName = "nortelmaps.ini"
-                Case DeviceEnums.VoipFiles.SipTrunks
+                Case DeviceEnums.VoipFiles.SIPTrunk
                     FileName = "siptrunk.ini"
-                Case DeviceEnums.VoipFiles.SipDevices
+                Case DeviceEnums.VoipFiles.SIPList
                     FileName = "sipaddresslist.ini"
                 Case DeviceEnums.VoipFiles.Users
                     FileName = "users.ini"
@@ -272,31 +272,31 @@ Friend Class DataFiles
                     FileName = "securegroups.ini"
                 Case DeviceEnums.VoipFiles.Failover
                     FileName = "failover.ini"
-                Case DeviceEnums.VoipFiles.Scope
+                Case DeviceEnums.VoipFiles.ScopeDefs
                     FileName = "scopedefs.ini"
                 Case DeviceEnums.VoipFiles.GroupScope
                     FileName = "groupscope.ini"
-                Case DeviceEnums.VoipFiles.PhysicalInputs
+                Case DeviceEnums.VoipFiles.RouterInputs
                     FileName = "inputlist.ini"
-                Case DeviceEnums.VoipFiles.PhysicalOutputs
+                Case DeviceEnums.VoipFiles.RouterOutputs
                     FileName = "outputlist.ini"
-                Case DeviceEnums.VoipFiles.VEM
+                Case DeviceEnums.VoipFiles.LSS_VEM
                     FileName = "vem.ini"
-                Case DeviceEnums.VoipFiles.RGM
+                Case DeviceEnums.VoipFiles.LSS_RGM
                     FileName = "rgm.ini"
-                Case DeviceEnums.VoipFiles.Accessory
+                Case DeviceEnums.VoipFiles.LSS_Accessory
                     FileName = "accessory.ini"
-                Case DeviceEnums.VoipFiles.LssInputs
+                Case DeviceEnums.VoipFiles.LSS_Inputs
                     FileName = "lssinputs.ini"
-                Case DeviceEnums.VoipFiles.LssRelays
+                Case DeviceEnums.VoipFiles.LSS_Relays
                     FileName = "lssrelays.ini"
-                Case DeviceEnums.VoipFiles.LssAudioInputs
+                Case DeviceEnums.VoipFiles.LSS_AudioInputs
                     FileName = "lssaudioinputs.ini"
-                Case DeviceEnums.VoipFiles.LssAudioOutputs
+                Case DeviceEnums.VoipFiles.LSS_AudioOutputs
                     FileName = "lssaudiooutputs.ini"
-                Case DeviceEnums.VoipFiles.NACs
+                Case DeviceEnums.VoipFiles.LSS_Nacs
                     FileName = "nacs.ini"
-                Case DeviceEnums.VoipFiles.ZoneAnnunciator
+                Case DeviceEnums.VoipFiles.LSS_ZoneAnnunciators
                     FileName = "zoneannunciators.ini"
                 Case DeviceEnums.VoipFiles.SpiCards
                     FileName = "spicards.ini"
@@ -306,17 +306,17 @@ Friend Class DataFiles
                     FileName = "spichannels.ini"
                 Case DeviceEnums.VoipFiles.SpiInputs
                     FileName = "spiinputs.ini"
-                Case DeviceEnums.VoipFiles.VcsH
+                Case DeviceEnums.VoipFiles.HybridProps
                     FileName = "vcsh.ini"
-                Case DeviceEnums.VoipFiles.CPUInputs
+                Case DeviceEnums.VoipFiles.HybridInputs
                     FileName = "cpuinputs.ini"
-                Case DeviceEnums.VoipFiles.CPURelays
+                Case DeviceEnums.VoipFiles.HybridRelays
                     FileName = "cpurelays.ini"
-                Case DeviceEnums.VoipFiles.VIP806_Extender
+                Case DeviceEnums.VoipFiles.AdminProps
                     FileName = "vip806.ini"
                 Case DeviceEnums.VoipFiles.Flashers
                     FileName = "flashers.ini"
-                Case DeviceEnums.VoipFiles.LEDs
+                Case DeviceEnums.VoipFiles.LedCtrl
                     FileName = "leds.ini"
                 Case DeviceEnums.VoipFiles.VirtRelays
                     FileName = "virtrelays.ini"
@@ -324,7 +324,7 @@ Friend Class DataFiles
                     FileName = "videoDef.ini"
                 Case DeviceEnums.VoipFiles.VideoCfg
                     FileName = "videoCfg.ini"
-                Case DeviceEnums.VoipFiles.Serial
+                Case DeviceEnums.VoipFiles.SerialProps
                     FileName = "serial{0}.ini"
                 Case DeviceEnums.VoipFiles.Strobe
                     FileName = "strobe.ini"
@@ -332,21 +332,21 @@ Friend Class DataFiles
                     FileName = "polycom.ini"
                 Case DeviceEnums.VoipFiles.Clock
                     FileName = "clock.ini"
-                Case DeviceEnums.VoipFiles.ViprunstpVer
+                Case DeviceEnums.VoipFiles.VipRunStp
                     FileName = "viprunstp.ver"
-                Case DeviceEnums.VoipFiles.GenSubnet
+                Case DeviceEnums.VoipFiles.SubnetMask
                     FileName = "subnet"
-                Case DeviceEnums.VoipFiles.GenRouter
+                Case DeviceEnums.VoipFiles.Gateway
                     FileName = "router"
-                Case DeviceEnums.VoipFiles.GenDNS1
+                Case DeviceEnums.VoipFiles.DNS1
                     FileName = "dns1"
-                Case DeviceEnums.VoipFiles.GenDNS2
+                Case DeviceEnums.VoipFiles.DNS2
                     FileName = "dns2"
-                Case DeviceEnums.VoipFiles.GenVersion
+                Case DeviceEnums.VoipFiles.VersionInfo
                     FileName = "versioninfo"
-                Case DeviceEnums.VoipFiles.VCSTowerInfo
+                Case DeviceEnums.VoipFiles.Cistera
                     FileName = "cistera.ini"
-                Case DeviceEnums.VoipFiles.EngineerInfo
+                Case DeviceEnums.VoipFiles.EngrInfo
                     FileName = "engrinfo.txt"
                 Case DeviceEnums.VoipFiles.BeaconString
                     FileName = "beaconstring.ini"
@@ -356,43 +356,43 @@ Friend Class DataFiles
                     FileName = "scandata.ini"
                 Case DeviceEnums.VoipFiles.RecoveryData
                     FileName = "recoverydata.ini"
-                Case DeviceEnums.VoipFiles.AuxInputData
+                Case DeviceEnums.VoipFiles.AuxInputs
                     FileName = "auxinputs.ini"
                 Case DeviceEnums.VoipFiles.InformaCast
                     FileName = "informacast.ini"
-                Case DeviceEnums.VoipFiles.ServerCfg
+                Case DeviceEnums.VoipFiles.ICServerCfg
                     FileName = "serverCfg.ini"
                 Case DeviceEnums.VoipFiles.Features
                     FileName = "features.ini"
                 Case DeviceEnums.VoipFiles.Synapps
                     FileName = "synapps.ini"
-                Case DeviceEnums.VoipFiles.SignIni
+                Case DeviceEnums.VoipFiles.Sign
                     FileName = "sign.ini"
-                Case DeviceEnums.VoipFiles.SacIni
+                Case DeviceEnums.VoipFiles.SystemAccess
                     FileName = "sac.ini"
-                Case DeviceEnums.VoipFiles.Cpu6_Rca_Remote
+                Case DeviceEnums.VoipFiles.RCAProps
                     FileName = "cpu6_rca_remote.ini"
-                ' Cpu6_Inputs maps to inputs.ini, a different file from the indexed input{0}.ini
-                ' used by Inputs.
-                Case DeviceEnums.VoipFiles.Cpu6_Inputs
+                ' ComboInputs maps to inputs.ini, a different file from the indexed input{0}.ini
+                ' used by Input.
+                Case DeviceEnums.VoipFiles.ComboInputs
                     FileName = "inputs.ini"
                 Case DeviceEnums.VoipFiles.Snmp
                     FileName = "snmp.ini"
-                Case DeviceEnums.VoipFiles.TLI_Ini
+                Case DeviceEnums.VoipFiles.ThreatLevels
                     FileName = "tli.ini"
-                Case DeviceEnums.VoipFiles.Registration
+                Case DeviceEnums.VoipFiles.SIPRegStatus
                     FileName = "registration{0}.txt"    '*** Indexed off Output index value
                 Case DeviceEnums.VoipFiles.Countdown
                     FileName = "countdown.ini"
                 Case DeviceEnums.VoipFiles.Mqtt
                     FileName = "mqtt.ini"
-                Case DeviceEnums.VoipFiles.HW_Settings
+                Case DeviceEnums.VoipFiles.HWSettings
                     FileName = "hwsettings"
-                Case DeviceEnums.VoipFiles._9970
+                Case DeviceEnums.VoipFiles.UPIProps
                     FileName = "9970.ini"
-                Case DeviceEnums.VoipFiles.WebSettings
+                Case DeviceEnums.VoipFiles.WebInterface
                     FileName = "web.ini"
-                Case DeviceEnums.VoipFiles.VCCG
+                Case DeviceEnums.VoipFiles.ClockGW
                     FileName = "vccg.ini"
                 Case DeviceEnums.VoipFiles.DevSuper
                     FileName = "devsuper.ini"
@@ -406,31 +406,31 @@ Friend Class DataFiles
                     FileName = "valnetinfo.ini"
                 Case DeviceEnums.VoipFiles.VmInfo
                     FileName = "vminfo.ini"
-                Case DeviceEnums.VoipFiles.SipDTMF
+                Case DeviceEnums.VoipFiles.SIPGroupDTMF
                     FileName = "sipgroupdtmf.ini"
-                Case DeviceEnums.VoipFiles.EncoderInfo
+                Case DeviceEnums.VoipFiles.EncryptInfo
                     FileName = "encinfo.txt"
                 Case DeviceEnums.VoipFiles.UsedCodes
                     FileName = "usedcodes.ini"
                 Case DeviceEnums.VoipFiles.RelaySchedule
                     FileName = "relaySchedule.ini"
-                Case DeviceEnums.VoipFiles.Lockdown
+                Case DeviceEnums.VoipFiles.LockdownList
                     FileName = "lockdown.ini"
-                Case DeviceEnums.VoipFiles.InetConf
+                Case DeviceEnums.VoipFiles.Inetd
                     FileName = "inetd.conf"
-                Case DeviceEnums.VoipFiles.CsrConf
+                Case DeviceEnums.VoipFiles.CSR_Gen
                     FileName = "csr_gen.ini"
-                Case DeviceEnums.VoipFiles.CsrFile
+                Case DeviceEnums.VoipFiles.DeviceCSR
                     FileName = "devicecert.csr"
-                Case DeviceEnums.VoipFiles.PhysicalHardware
+                Case DeviceEnums.VoipFiles.VPH
                     FileName = "vph.ini"
                 Case DeviceEnums.VoipFiles.SIPIntercom
                     FileName = "sipintercom.ini"
                 Case DeviceEnums.VoipFiles.SshVersion
                     FileName = "ssh_version"
-                Case DeviceEnums.VoipFiles.ExtSuper
+                Case DeviceEnums.VoipFiles.ExtSuperList
                     FileName = "extsuperlist.ini"
-                ' No_File and unrecognized values both give "", so callers cannot tell them apart;
+                ' Unknown and unrecognized values both give "", so callers cannot tell them apart;
                 ' "" means there is no file to use.
                 Case Else
                     '*** Not a recognized file - return nothing
@@ -455,12 +455,12 @@ Friend Class DataFiles
         ' empty names with both flags False, so an empty DestName marks an unsupported type.
         Dim Settings As New UploadFileSettings
         Select Case FileType
-            Case DeviceEnums.UploadFileTypes.Audio_911
+            Case DeviceEnums.UploadFileTypes.IncompleteMsg
                 Settings.DestName = If(HasULawFiles, "911.ulaw", "911.raw")
                 Settings.StorageDir = StorageDir
                 Settings.KeepUpload = True
                 Settings.ResetRequired = False
-            Case DeviceEnums.UploadFileTypes.Audio_Paging
+            Case DeviceEnums.UploadFileTypes.CustomPageAlert
                 Settings.DestName = "pagealert.wav"
                 Settings.StorageDir = StorageDir
                 Settings.KeepUpload = False
@@ -476,13 +476,13 @@ Friend Class DataFiles
 
     '** Simple function to return the proper TOC file entry given the file type description
     Public Shared Function GetManagedFilesTOC(ByVal FileType As DeviceEnums.ManagedFileTypes) As DeviceEnums.VoipFiles
-        ' Only the two certificate types have a TOC entry. Everything else maps to No_File, for
+        ' Only the two certificate types have a TOC entry. Everything else maps to Unknown, for
         ' which GetFileName returns "".
         Select Case FileType
-            Case DeviceEnums.ManagedFileTypes.CaCert_TOC : Return DeviceEnums.VoipFiles.CaCert
-            Case DeviceEnums.ManagedFileTypes.DeviceCert_TOC : Return DeviceEnums.VoipFiles.DevCert
+            Case DeviceEnums.ManagedFileTypes.CACert : Return DeviceEnums.VoipFiles.CaCert
+            Case DeviceEnums.ManagedFileTypes.DevCert : Return DeviceEnums.VoipFiles.DevCert
             Case Else
-                Return DeviceEnums.VoipFiles.No_File
+                Return DeviceEnums.VoipFiles.Unknown
         End Select
     End Function
 

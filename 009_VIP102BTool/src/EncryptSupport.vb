@@ -34,15 +34,15 @@ Friend Module EncryptSupport
 
             result = True
 
-            If (dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.InstalledKey, EncryptItem)) Then
+            If (dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.DynamicBoot, EncryptItem)) Then
                 'Box has EncryptRecTypes.InstalledKey item
                 'Now it has left the box.
-                EncryptItem.RecType = DeviceEnums.EncryptRecTypes.Unknown
+                EncryptItem.RecType = DeviceEnums.EncryptRecTypes.CommServer
                 If (Not dbAccess.EncryptComms_AddEdit(EncryptItem)) Then
                     'failed to store record type move out.
                     result = False
                 Else
-                    If (Not dbAccess.EncryptComms_Delete(MacNum, DeviceEnums.EncryptRecTypes.InstalledKey, EncryptCacheDeleted)) Then
+                    If (Not dbAccess.EncryptComms_Delete(MacNum, DeviceEnums.EncryptRecTypes.DynamicBoot, EncryptCacheDeleted)) Then
                         'failed to clear record type move out.
                         result = False
                     Else

@@ -792,7 +792,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Read the Features File
             Dim MissingFile As Boolean
             Dim FileReader As clsFileReader
-            Dim FeatureFile As String = DataFiles.GetFileName(VoipFiles.FEATURES_BOX) '77
+            Dim FeatureFile As String = DataFiles.GetFileName(VoipFiles.Features) '77
             Dim FeaturesPath As String = LocalDir & FeatureFile
 
             If DEVINFO(m_DevType).IgnoresFeatFile Then
@@ -919,16 +919,16 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 ' The first entry in FilesToGet is the required one; the rest are optional.
                 If DEVINFO(m_DevType).UseValNetInfo Then
-                    WorkFileName = DataFiles.GetFileName(VoipFiles.NETWORK_RUNTIME) '96
+                    WorkFileName = DataFiles.GetFileName(VoipFiles.ValNetInfo) '96
                     FilesToGet.Add(WorkFileName)
                 Else
-                    WorkFileName = DataFiles.GetFileName(VoipFiles.IFACE_DYNAMIC) '63
+                    WorkFileName = DataFiles.GetFileName(VoipFiles.SubnetMask) '63
                     FilesToGet.Add(WorkFileName)
-                    WorkFileName = DataFiles.GetFileName(VoipFiles.IFACE_AUTO) '64
+                    WorkFileName = DataFiles.GetFileName(VoipFiles.Gateway) '64
                     FilesToGet.Add(WorkFileName)
-                    WorkFileName = DataFiles.GetFileName(VoipFiles.RESOLV) '65
+                    WorkFileName = DataFiles.GetFileName(VoipFiles.DNS1) '65
                     FilesToGet.Add(WorkFileName)
-                    WorkFileName = DataFiles.GetFileName(VoipFiles.HOSTNAME_RUNTIME) '66
+                    WorkFileName = DataFiles.GetFileName(VoipFiles.DNS2) '66
                     FilesToGet.Add(WorkFileName)
                 End If
 
@@ -1036,7 +1036,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                                 LineList.Add("ftp stream tcp nowait root ftpd")
 
                             Case ShellProtocols.Secure
-                                If DEVINFO.GetCommState(m_DevType, PlatformTag, ScanStates.SecIntegrity, Nothing) = CommStates.Advanced Then 'Advanced Comm
+                                If DEVINFO.GetCommState(m_DevType, PlatformTag, ScanStates.StateLoaded, Nothing) = CommStates.AlwaysSecure Then 'Advanced Comm
 
                                     SecTester = New SecureTest(m_LocalIP)
 
@@ -2052,7 +2052,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 ' This first read only logs the services as they were before the change. The pass
                 ' or fail test uses the second read, taken after the script.
-                DaemonFile = DataFiles.GetFileName(VoipFiles.INETCONFIG) '103
+                DaemonFile = DataFiles.GetFileName(VoipFiles.Inetd) '103
                 DaemonPath = LocalDir & DaemonFile
 
                 If PerformGetFile(DaemonPath, DaemonFile, MissingFile) Then
@@ -2121,7 +2121,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     If ChangeActiveDirectory(m_EtcDir) Then
 
-                        DaemonFile = DataFiles.GetFileName(VoipFiles.INETCONFIG) '103
+                        DaemonFile = DataFiles.GetFileName(VoipFiles.Inetd) '103
                         DaemonPath = LocalDir & DaemonFile
 
                         If PerformGetFile(DaemonPath, DaemonFile, MissingFile) Then
@@ -2260,7 +2260,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Get File Names and Paths
             'File Names
-            Dim DNSFile As String = DataFiles.GetFileName(VoipFiles.NETWORK_STORE) '8
+            Dim DNSFile As String = DataFiles.GetFileName(VoipFiles.Network) '8
             'File Paths
             Dim DNSPath As String = LocalDir & DNSFile
 
@@ -2410,8 +2410,8 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If GetPre Then
                 'File Names
-                IniName = DataFiles.GetFileName(VoipFiles.CERTINI) 'Certificate Information Script
-                CSRName = DataFiles.GetFileName(VoipFiles.CERT_REQ) 'Certificate Request Mail Archive
+                IniName = DataFiles.GetFileName(VoipFiles.CSR_Gen) 'Certificate Information Script
+                CSRName = DataFiles.GetFileName(VoipFiles.DeviceCSR) 'Certificate Request Mail Archive
                 'File Paths
                 If m_TempDir.EndsWith("/") Then
                     ScriptPath = m_TempDir & IniName
@@ -2591,7 +2591,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 'Get the Network File
                 If Not GetPre Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_BOX) '2
+                    WorkFile = DataFiles.GetFileName(VoipFiles.ToolData) '2
                     WorkPath = LocalDir & WorkFile
                     'This file may or may not exist on any given unit, depending on manufacturer, type of device
                     'and whether or not it is configured to use fixed IP addressing
@@ -2604,14 +2604,14 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 End If 'GetPre
 
                 If Not GetPre Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_STORE) '8
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Network) '8
                     WorkPath = LocalDir & WorkFile
                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                 End If 'GetPre
 
                 If Not GetPre Then
                     If DEVINFO(m_DevType).HasSacFile Then 'Serial Adapter Cards
-                        WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_CONFIG) '80
+                        WorkFile = DataFiles.GetFileName(VoipFiles.SystemAccess) '80
                         WorkPath = LocalDir & WorkFile
                         If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                             If Not MissingFile Then GetPre = True       'Check if we should really try to get this file
@@ -2677,7 +2677,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 'Get the Active Cards File
-                FileName = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DETECTED) '46
+                FileName = DataFiles.GetFileName(VoipFiles.SPIActive) '46
                 FilePath = LocalDir & FileName
 
                 If Not ChangeActiveDirectory(m_TempDir) Then
@@ -2864,7 +2864,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the beacon.conf file and read the beacon string.  This field is also totally optional.
             If Not GetPre Then
 
-                WorkFile = DataFiles.GetFileName(VoipFiles.BEACON_CONFIG) '70
+                WorkFile = DataFiles.GetFileName(VoipFiles.BeaconString) '70
                 WorkPath = LocalDir & WorkFile
 
                 'Get the file
@@ -2892,7 +2892,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then 'Recovery.cfg
 
-                WorkFile = DataFiles.GetFileName(VoipFiles.RECOVERY_STORE) '73
+                WorkFile = DataFiles.GetFileName(VoipFiles.RecoveryData) '73
                 WorkPath = LocalDir & WorkFile
 
                 If PerformGetFile(WorkPath, WorkFile, MissingFile) Then
@@ -2953,7 +2953,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 'Get the SIP Registration Status File
-                FileName = DataFiles.GetFileName(VoipFiles.SIP_REG_STATUS) '85
+                FileName = DataFiles.GetFileName(VoipFiles.SIPRegStatus) '85
                 FileName = String.Format(FileName, ChanIndex)
                 FilePath = LocalDir & FileName
 
@@ -3051,7 +3051,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 'Get the Network File
                 If Not GetPre Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_BOX) '2
+                    WorkFile = DataFiles.GetFileName(VoipFiles.ToolData) '2
                     WorkPath = LocalDir & WorkFile
                     'This file may or may not exist on any given unit, depending on manufacturer, type of device
                     'and whether or not it is configured to use fixed IP addressing
@@ -3063,7 +3063,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 'Get the Network Storage File
                 If Not GetPre Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_STORE) '8
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Network) '8
                     WorkPath = LocalDir & WorkFile
                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                 End If 'GetPre
@@ -3079,7 +3079,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     If GetDefaults Then
 
-                        WorkFile = DataFiles.GetFileName(VoipFiles.STORAGE_BOX) '9
+                        WorkFile = DataFiles.GetFileName(VoipFiles.System) '9
                         WorkPath = LocalDir & WorkFile
 
                         'This file type should always transfer successfully
@@ -3091,7 +3091,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 'Get the Serial Adapter Cards File
                 If Not GetPre Then
                     If DEVINFO(m_DevType).HasSacFile Then 'Serial Adapter Cards
-                        WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_CONFIG) '80
+                        WorkFile = DataFiles.GetFileName(VoipFiles.SystemAccess) '80
                         WorkPath = LocalDir & WorkFile
 
                         ' With defaults, any local serial adapter file is deleted and nothing is
@@ -3121,7 +3121,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Video Source File
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasVideo Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.VIDEO_SRC_CONFIG) '57
+                            WorkFile = DataFiles.GetFileName(VoipFiles.VideoCfg) '57
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3130,7 +3130,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the IC Main file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).IC_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.INFORMACAST_MAIN) '75
+                            WorkFile = DataFiles.GetFileName(VoipFiles.InformaCast) '75
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True   'Tried to get the file - Check if we failed because the file does not exist
@@ -3141,7 +3141,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Synch Apps Main file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SynApps_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SYNCHAPPS_MAIN) '78
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SynApps) '78
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True   'Tried to get the file - Check if we failed because the file does not exist
@@ -3154,21 +3154,21 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                         If HasSerCards Then    'Only get these if we are not using defaults
                             If Not GetPre Then
                                 'Get the CardsEnable file
-                                WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_ENABLE) '45
+                                WorkFile = DataFiles.GetFileName(VoipFiles.SPICards) '45
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
 
                             If Not GetPre Then
                                 'Get the Card documentation file
-                                WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DOCS) '47
+                                WorkFile = DataFiles.GetFileName(VoipFiles.SPIChannels) '47
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
 
                             If Not GetPre Then
                                 'Get the Card defs file
-                                WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DEFS) '48
+                                WorkFile = DataFiles.GetFileName(VoipFiles.SPIInputs) '48
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
@@ -3179,7 +3179,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the combo props rec file if applicable
                     If Not GetPre Then
                         If DEVINFO(m_DevType).UseHybridPropsRec Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.HybridPropsRecord) '49
+                            WorkFile = DataFiles.GetFileName(VoipFiles.HybridProps) '49
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3188,7 +3188,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Button Pad Files
                     If Not GetPre Then
                         If DEVINFO(m_DevType).PropType = PropTypes.Secondary Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.PROPAGATOR_LAYOUT) '52
+                            WorkFile = DataFiles.GetFileName(VoipFiles.AdminProps) '52
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3197,7 +3197,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Propagator + Button Pad files
                     If Not GetPre Then
                         If DEVINFO(m_DevType).PropType = PropTypes.Propagitor Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.PROPAGITOR_PRIMEX_CONFIG) '91
+                            WorkFile = DataFiles.GetFileName(VoipFiles.ClockGW) '91
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3206,7 +3206,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Strobe files
                     If Not GetPre Then
                         If DEVINFO(m_DevType).PropType = PropTypes.Strobe Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.TABLE_STROBE_LAYOUT) '81
+                            WorkFile = DataFiles.GetFileName(VoipFiles.RCAProps) '81
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3215,7 +3215,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Table + Strobe files
                     If Not GetPre Then
                         If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.TABLE_STROBE_MAIN) '89
+                            WorkFile = DataFiles.GetFileName(VoipFiles.UPIProps) '89
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3227,7 +3227,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     If Not GetPre Then
                         If Not HasSerCards And Not Use848Values Then
                             If DEVINFO(m_DevType).UseSchedInfo Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.FILE_SCHEDULE) '21
+                                WorkFile = DataFiles.GetFileName(VoipFiles.SchedInfo) '21
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             Else
@@ -3238,7 +3238,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                                     For AudioIndex As Integer = 1 To NumAudios
                                         'Zero is not defined for audio channels
                                         If Not GetPre Then
-                                            WorkFile = DataFiles.GetFileName(VoipFiles.AUDIO_BOX)
+                                            WorkFile = DataFiles.GetFileName(VoipFiles.Channel)
                                             WorkFile = String.Format(WorkFile, AudioIndex)
                                             WorkPath = LocalDir & WorkFile
                                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3257,18 +3257,18 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                             If FactoryVals.Inputs > 0 And FactoryVals.InputChannels > 0 Then
                                 ' Combined-input devices use one file, fetched only when both the
                                 ' input and input-channel counts are positive.
-                                WorkFile = DataFiles.GetFileName(VoipFiles.COMBO_INPUT_CONFIG) '82
+                                WorkFile = DataFiles.GetFileName(VoipFiles.ComboInputs) '82
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
 
-                        ElseIf FactoryVals.Inputs > 0 AndAlso DEVINFO(m_DevType).InputState <> InputStates.Unavailable Then
+                        ElseIf FactoryVals.Inputs > 0 AndAlso DEVINFO(m_DevType).InputState <> InputStates.InputsHide Then
                             'We have inputs and the device recognizes them as present
 
                             InputStyle = DEVINFO(m_DevType).InputStyle
                             Select Case InputStyle
 
-                                Case InputStyles.BoxInputs
+                                Case InputStyles.Standard
                                     'Physical inputs are not made up of two inputs
                                     NumAudios = FactoryVals.Inputs
 
@@ -3283,7 +3283,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                                     ' Missing input files are allowed.
                                     For AudioIndex As Integer = 1 To NumAudios
                                         If Not GetPre Then
-                                            WorkFile = DataFiles.GetFileName(VoipFiles.INPUT_STATIC)
+                                            WorkFile = DataFiles.GetFileName(VoipFiles.Input)
                                             WorkFile = String.Format(WorkFile, AudioIndex)
                                             WorkPath = LocalDir & WorkFile
                                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
@@ -3295,7 +3295,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                                 Case Else
                                     If DeviceInfo.IsHybridInput(InputStyle) Then
                                         'All Hybrid devices with inputs will have an input configuration file
-                                        WorkFile = DataFiles.GetFileName(VoipFiles.HybridInputConfiguration) '50
+                                        WorkFile = DataFiles.GetFileName(VoipFiles.HybridInputs) '50
                                         WorkPath = LocalDir & WorkFile
                                         If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                                     End If
@@ -3316,11 +3316,11 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                                 ' The normal relay style has one required file per relay, numbered
                                 ' from 1.
-                                Case RelayStyles.Normal
+                                Case RelayStyles.Standard
                                     'Dealing with a standard voip box
                                     For RelayIndex As Integer = 1 To FactoryVals.Relays
                                         If Not GetPre Then
-                                            WorkFile = DataFiles.GetFileName(VoipFiles.RELAY_STATIC)
+                                            WorkFile = DataFiles.GetFileName(VoipFiles.Relay)
                                             WorkFile = String.Format(WorkFile, RelayIndex)
                                             WorkPath = LocalDir & WorkFile
                                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3330,7 +3330,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                                 Case Else
                                     If DeviceInfo.IsHybridRelay(RelayStyle) Then
                                         'All Hybrid devices with relays will have a relay configuration file
-                                        WorkFile = DataFiles.GetFileName(VoipFiles.HybridRelayConfiguration) '51
+                                        WorkFile = DataFiles.GetFileName(VoipFiles.HybridRelays) '51
                                         WorkPath = LocalDir & WorkFile
                                         If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                                     End If
@@ -3342,7 +3342,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Aux Input File if present
                     If Not GetPre Then
                         If FactoryVals.AuxInputs > 0 Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.AUX_INPUT_CONFIG) '74
+                            WorkFile = DataFiles.GetFileName(VoipFiles.AuxInputs) '74
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3353,7 +3353,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Virtual Relay file if present - We should only get this if we know the box has at least one
                     If Not GetPre Then
                         If FactoryVals.VirtRelays > 0 Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.VIRTUAL_RELAY_CONFIG) '55
+                            WorkFile = DataFiles.GetFileName(VoipFiles.VirtRelays) '55
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3364,7 +3364,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Flasher Configuration file if applicable
                     If Not GetPre Then
                         If FactoryVals.Flashers > 0 Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.FLASHER_CONFIG) '53
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Flashers) '53
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3375,7 +3375,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the LED Configuration File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).LedCtrl.HasFeature(m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.LED_CONFIG) '54
+                            WorkFile = DataFiles.GetFileName(VoipFiles.LedCtrl) '54
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If 'Has LED Config File
@@ -3384,7 +3384,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Initialize the contact closure cache if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasGroupCache Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.CONTACT_CLOSURE_CACHE) '6
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Groups) '6
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3395,7 +3395,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Initialize the page group cache
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasGroupCache Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.INPUT_GROUP_DYNAM) '18
+                            WorkFile = DataFiles.GetFileName(VoipFiles.GroupNames) '18
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3409,7 +3409,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                             If Not GetPre Then
                                 'Initialize the scope definitions
-                                WorkFile = DataFiles.GetFileName(VoipFiles.SCOPE_STATIC) '32
+                                WorkFile = DataFiles.GetFileName(VoipFiles.ScopeDefs) '32
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                     If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3419,7 +3419,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                             If Not GetPre Then
                                 'Initialize the VoIP console cache if needed
                                 If DEVINFO(m_DevType).HasGroupCache Then
-                                    WorkFile = DataFiles.GetFileName(VoipFiles.VOIP_CACHE_STORE) '33
+                                    WorkFile = DataFiles.GetFileName(VoipFiles.GroupScope) '33
                                     WorkPath = LocalDir & WorkFile
                                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                         If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3433,7 +3433,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Initialize the IP Endpoint Definitions from the dynamic cache file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasUsedCache Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.IP_ENDPOINT_USED) '100
+                            WorkFile = DataFiles.GetFileName(VoipFiles.UsedCodes) '100
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3445,7 +3445,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Online Phone Book contents if it exists on this model
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasStaticCache Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.PHONE_BOOK_STATIC) '7
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Cache) '7
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3456,7 +3456,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Direct Cid Ringing File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasCIDRinging Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.CID_RINGING) '10
+                            WorkFile = DataFiles.GetFileName(VoipFiles.CIDRinging) '10
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3465,7 +3465,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Code Translation Mapping File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).CodeTranslation.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.CODE_TRANSLATION) '11
+                            WorkFile = DataFiles.GetFileName(VoipFiles.CodeTrans) '11
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3475,7 +3475,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'Get the General Purpose Control File if present
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.GENERAL_CONTROL) '12
+                        WorkFile = DataFiles.GetFileName(VoipFiles.Comments) '12
                         WorkPath = LocalDir & WorkFile
                         If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                             If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3485,7 +3485,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Speed Dial Control Files if present
                     If Not GetPre Then
                         If Use848Values Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SPEED_DIAL_STATIC) '13
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Dev848) '13
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3493,7 +3493,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     If Not GetPre Then
                         If Use848Values Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.EXTENDED_CID) '14
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Sys848) '14
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
 
@@ -3503,7 +3503,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Control Group File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasControlGroups Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.CONTROL_GROUP) '15
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Group848) '15
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3521,7 +3521,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                             For AudioIndex As Integer = 1 To NumSIPAudios
                                 'Zero is not defined for audio channels
                                 If Not GetPre Then
-                                    WorkFile = DataFiles.GetFileName(VoipFiles.SIP_CHANNEL)
+                                    WorkFile = DataFiles.GetFileName(VoipFiles.SIP)
                                     WorkFile = String.Format(WorkFile, AudioIndex)
                                     WorkPath = LocalDir & WorkFile
                                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3533,7 +3533,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the SIP Trunk File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SIPModeTrunk.HasFeature(FeatSet, m_VersObj) Then 'One Endpoint - Trunk
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SIP_MODE_TRUNK) '27
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SIPTrunk) '27
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If 'HasSIPModeTrunk
@@ -3542,7 +3542,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Engineer level debug access file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).UseEngineerDebug(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.ENGINEER_DEBUG) '71
+                            WorkFile = DataFiles.GetFileName(VoipFiles.EngineerDebug) '71
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3555,7 +3555,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                         'Initialize the GroupAutoDTMF definitions
                         If DEVINFO(m_DevType).HasGroupAutoDTMF(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_AUTO_DTMF) '17
+                            WorkFile = DataFiles.GetFileName(VoipFiles.GroupDTMF) '17
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True
@@ -3569,7 +3569,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                         'Initialize the GroupAutoSIP definitions
                         If DEVINFO(m_DevType).HasGroupAutoSIP(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_AUTO_SIP) '98
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SIPGroupDTMF) '98
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True
@@ -3582,7 +3582,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'This list contains both the digitrax codes and the audio table
                     If Not GetPre Then
                         If DEVINFO(m_DevType).CodeList.HasFeature(FeatSet, m_VersObj) Then  'AudioTable File
-                            WorkFile = DataFiles.GetFileName(VoipFiles.AUDIO_TABLE) '20
+                            WorkFile = DataFiles.GetFileName(VoipFiles.CodeList) '20
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3593,7 +3593,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'We should only get the alternate time file if we are using it
                     If Not GetPre Then
                         If DEVINFO(m_DevType).TimeLevel = TimeLevels.Advanced Then 'AlternateTime File
-                            WorkFile = DataFiles.GetFileName(VoipFiles.ALTERNATE_TIME) '22
+                            WorkFile = DataFiles.GetFileName(VoipFiles.TimeZones) '22
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3602,7 +3602,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Group Member file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).GroupMemList.HasFeature(m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_MEMBERS) '23
+                            WorkFile = DataFiles.GetFileName(VoipFiles.GroupMems) '23
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3611,7 +3611,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Box List if the feature is present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).BoxList.HasFeature(m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.BOX_LIST_STATIC) '24
+                            WorkFile = DataFiles.GetFileName(VoipFiles.BoxList) '24
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If
@@ -3622,13 +3622,13 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasNortel Then
                             If Not GetPre Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.EXTENSION_LIST) '25
+                                WorkFile = DataFiles.GetFileName(VoipFiles.Nortel) '25
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
 
                             If Not GetPre Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.EXTENSION_LABELS) '26
+                                WorkFile = DataFiles.GetFileName(VoipFiles.NortelMaps) '26
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                     If Not MissingFile Then GetPre = True
@@ -3640,7 +3640,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Sip Address List file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SIPAddressList.HasFeature(m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SIP_ADDRESS_LIST) '28
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SIPList) '28
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                         End If 'HasNextGen
@@ -3649,7 +3649,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Lockdown List file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).LockdownList.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.LOCKDOWN_LIST) '102
+                            WorkFile = DataFiles.GetFileName(VoipFiles.LockdownList) '102
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3660,7 +3660,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Extend Super Group List file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).ExtSuperList.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.FUTURE_SUPER) '109
+                            WorkFile = DataFiles.GetFileName(VoipFiles.ExtSuperList) '109
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3673,14 +3673,14 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                         If DEVINFO(m_DevType).RouterVals Then
                             'Get the Dialing Rules
                             If Not GetPre Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.ROUTER_RULES) '34
+                                WorkFile = DataFiles.GetFileName(VoipFiles.RouterInputs) '34
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
 
                             'Get the Routing Types
                             If Not GetPre Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.ROUTE_TYPES) '35
+                                WorkFile = DataFiles.GetFileName(VoipFiles.RouterOutputs) '35
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
                             End If
@@ -3693,7 +3693,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                             If FactoryVals.SerialPorts > 0 Then
                                 For PortIndex As Integer = 1 To FactoryVals.SerialPorts
                                     If Not GetPre Then
-                                        WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_PROP_STATIC)
+                                        WorkFile = DataFiles.GetFileName(VoipFiles.SerialProps)
                                         WorkFile = String.Format(WorkFile, PortIndex)
                                         WorkPath = LocalDir & WorkFile
                                         If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
@@ -3711,7 +3711,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the MultiProps File
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasStrobeProps Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.MULTI_CONFIG) '59
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Strobe) '59
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 'This file should be present on all multiprops boxes
@@ -3723,7 +3723,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Polycom file if applicable
                     If Not GetPre Then
                         If DEVINFO(m_DevType).Polycom.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.POLYCOM_CONFIG) '60
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Polycom) '60
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3734,7 +3734,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Cistera File if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasCistera(m_VersObj, FactoryVals.Channels) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.CISTERA_MAC_IPS) '68
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Cistera) '68
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3745,7 +3745,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Clock File for Tool Managed Cards if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).ClockInfo Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SAC_CLOCK) '61
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Clock) '61
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3756,7 +3756,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Sign file if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).Sign_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SIGN_MAIN) '79
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Sign) '79
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3767,7 +3767,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Sign CD file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SignCD_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SIGN_MODULES) '86
+                            WorkFile = DataFiles.GetFileName(VoipFiles.Countdown) '86
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3778,7 +3778,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the SNMP file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SNMP_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SNMP_MAIN) '83
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SNMP) '83
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3789,7 +3789,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Threat Level file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).GetThreatLevelCount(FeatSet) > 0 Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.THREAT_LEVEL) '84
+                            WorkFile = DataFiles.GetFileName(VoipFiles.ThreatLevels) '84
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3800,7 +3800,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the mqtt file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).MQTT_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.MQTT_MAIN) '87
+                            WorkFile = DataFiles.GetFileName(VoipFiles.MQTT) '87
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3811,7 +3811,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the devsuper file if applicable
                     If Not GetPre Then
                         If DEVINFO(m_DevType).DevSuper_Main.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.DEVSUPER_MAIN) '92
+                            WorkFile = DataFiles.GetFileName(VoipFiles.DevSuper) '92
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3822,7 +3822,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the device HTML file if applicable
                     If Not GetPre Then
                         If DEVINFO(m_DevType).AllowWebInterface(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.DEVICE_WEB_FILE) '90
+                            WorkFile = DataFiles.GetFileName(VoipFiles.WebInterface) '90
                             WorkPath = LocalDir & WorkFile
                             'Get this file, but do not stop the process if it is missing from the box
                             If PerformGetFile(WorkPath, WorkFile, MissingFile) = False Then
@@ -3837,7 +3837,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Relay Scheduling files if present
                     If Not GetPre Then
                         If DEVINFO(m_DevType).RelaySchedule.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.RELAY_OPENCLOSE) '101
+                            WorkFile = DataFiles.GetFileName(VoipFiles.RelaySchedule) '101
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3848,7 +3848,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the Voice Paging Hub cache file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).AllowVPH(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_CACHE_VPH_DYNAM) '106
+                            WorkFile = DataFiles.GetFileName(VoipFiles.VPH) '106
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3859,7 +3859,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     'Get the SIP intercom forwarding cache file
                     If Not GetPre Then
                         If DEVINFO(m_DevType).SIPIntercomFwd.HasFeature(FeatSet, m_VersObj) Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_CACHE_INTERCOM_DYNAM) '107
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SIPIntercom) '107
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                                 If Not MissingFile Then GetPre = True  'Tried to get the file - Check if we failed because the file does not exist
@@ -3919,7 +3919,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 ' later step changes to its own directory first, because the step before it may
                 ' have left the session elsewhere.
                 If DEVINFO(m_DevType).HasEngrInfo Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.ENGINEER_INFO) '69
+                    WorkFile = DataFiles.GetFileName(VoipFiles.EngrInfo) '69
                     WorkPath = LocalDir & WorkFile
                     ' The engineer info result is ignored; neither a missing file nor a failed get
                     ' stops the scan.
@@ -3930,7 +3930,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Failover module file if applicable
             If GetPre Then
                 If DEVINFO(m_DevType).HasFailover Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.FAILOVER_CONFIG) '31
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Failover) '31
                     WorkPath = LocalDir & WorkFile
                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                         If Not MissingFile Then GetPre = False  'Tried to get the file - Check if we failed because the file does not exist
@@ -3941,7 +3941,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Verify Module file if present
             If GetPre Then
                 If DEVINFO(m_DevType).HasVMInfo Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.VMODULE_SETTINGS) '97
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VMInfo) '97
                     WorkPath = LocalDir & WorkFile
                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then
                         If Not MissingFile Then GetPre = False  'Tried to get the file - Check if we failed because the file does not exist
@@ -3952,7 +3952,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Video trigger file if present
             If GetPre Then
                 If DEVINFO(m_DevType).HasVideo Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.VIDEO_TRIGGER) '56
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VideoDef) '56
                     WorkPath = LocalDir & WorkFile
                     If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = False
                 End If
@@ -3961,7 +3961,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the DevCert file if applicable
             If GetPre Then
                 If DEVINFO(m_DevType).DevCert_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.DEVCERT_MAIN) '94
+                    WorkFile = DataFiles.GetFileName(VoipFiles.DevCert) '94
                     ' Any failed download, whether the file is missing or not, is replaced by a
                     ' blank local file. Only failing to create that blank file fails the scan.
                     WorkPath = LocalDir & WorkFile
@@ -3974,7 +3974,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Get the Clear text Command file if in the transfer list
             If GetPre Then
-                WorkFile = DataFiles.GetFileName(VoipFiles.SEC_COMMS_CMDS) '99
+                WorkFile = DataFiles.GetFileName(VoipFiles.EncryptInfo) '99
                 WorkPath = LocalDir & WorkFile
                 ' Devices without encrypted comms must not keep a local command file, so it is
                 ' deleted. For the rest it is fetched from temp and is optional.
@@ -3997,7 +3997,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                 'We need to get these files if present
                 If DEVINFO(m_DevType).HasSerialCards Then 'Serial Adapter Cards
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DETECTED) '46
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SPIActive) '46
                     WorkPath = LocalDir & WorkFile
 
                     If Not ChangeActiveDirectory(m_TempDir) Then
@@ -4015,7 +4015,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Version Info Module File if present
             If GetPre Then
                 If DEVINFO(m_DevType).VersionInfo.HasFeature(m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.UPLOAD_VERSION) '67
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VersionInfo) '67
                     WorkPath = LocalDir & WorkFile
                     If Not ChangeActiveDirectory(m_TempDir) Then
                         FileControl.RemoveFile(WorkPath)
@@ -4030,7 +4030,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Propagitor + Primex tables if present
             If GetPre Then
                 If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.PROPAGITOR_PRIMEX_MAP) '88
+                    WorkFile = DataFiles.GetFileName(VoipFiles.HWSettings) '88
                     WorkPath = LocalDir & WorkFile
                     'Make sure that this file does not exist in the local directory and if it does, delete it.
                     FileControl.RemoveFile(WorkPath)
@@ -4059,7 +4059,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Get the Informacast Runtime files for this particular device if installed
             If GetPre Then
 
-                WorkFile = DataFiles.GetFileName(VoipFiles.INFORMACAST_RUNTIME) '76
+                WorkFile = DataFiles.GetFileName(VoipFiles.ICServerCfg) '76
                 WorkPath = LocalDir & WorkFile
 
                 'Make sure the file does not exist yet in the local directory
@@ -4086,7 +4086,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 ' This is decided by whether the feature is possible for the device type, not by
                 ' the device's version.
                 If DEVINFO(m_DevType).TimePosixByRev.FeaturePossible Then 'Save Posix System Time by Rev:2
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SYSTEM_TIME) '62
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VipRunStp) '62
                     WorkPath = LocalDir & WorkFile
                     If Not ChangeActiveDirectory(m_VariableDir) Then
                         FileControl.RemoveFile(WorkPath)
@@ -4105,7 +4105,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Get the inetd configuration file if a communication check is allowed
             If GetPre Then
-                WorkFile = DataFiles.GetFileName(VoipFiles.INETCONFIG) '103
+                WorkFile = DataFiles.GetFileName(VoipFiles.Inetd) '103
                 ' When no comm check is allowed the local file is removed, and TryCreateDummyInetD
                 ' below may then write a generated one.
                 WorkPath = LocalDir & WorkFile
@@ -4177,7 +4177,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             If Not GetPre Then
                 ' Any invalid parameter sets ResultCode to UPLOAD_FAILED below, for download
                 ' commands as well.
-                If mfParams.ManagedFileType = ManagedFileTypes.Undefined Or
+                If mfParams.ManagedFileType = ManagedFileTypes.None Or
                     mfParams.CmdType = ManagedFileCmds.Undefined Then
                     GetPre = True
                 ElseIf String.IsNullOrWhiteSpace(mfParams.Script) Or
@@ -4599,7 +4599,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Put the Recovery File first if it is present in the working directory
             If Not GetPre Then
-                WorkFile = DataFiles.GetFileName(VoipFiles.RECOVERY_STORE) '73
+                WorkFile = DataFiles.GetFileName(VoipFiles.RecoveryData) '73
                 WorkPath = LocalDir & WorkFile
 
                 ' The recovery file is optional and goes first; if there is no local copy it is
@@ -4611,7 +4611,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then 'Network File
 
-                WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_BOX) '2
+                WorkFile = DataFiles.GetFileName(VoipFiles.ToolData) '2
                 WorkPath = LocalDir & WorkFile
 
                 If Not PerformPutFile(WorkPath, WorkFile) Then
@@ -4622,7 +4622,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).IC_Main.HasFeature(FeatSet, m_VersObj) Then 'Informacast Main Config File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.INFORMACAST_MAIN) '75
+                    WorkFile = DataFiles.GetFileName(VoipFiles.InformaCast) '75
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4630,7 +4630,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).SynApps_Main.HasFeature(FeatSet, m_VersObj) Then 'SynApps Main Config File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SYNCHAPPS_MAIN) '78
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SynApps) '78
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4638,7 +4638,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If HasSerCards Then 'Cards File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_ENABLE) '45
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SPICards) '45
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4646,7 +4646,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If HasSerCards Then 'Cards File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DOCS) '47
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SPIChannels) '47
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4654,7 +4654,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If HasSerCards Then 'Cards File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_DEFS) '48
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SPIInputs) '48
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4662,7 +4662,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).UseHybridPropsRec Then 'Propagator + Props Files
-                    WorkFile = DataFiles.GetFileName(VoipFiles.HybridPropsRecord) '49
+                    WorkFile = DataFiles.GetFileName(VoipFiles.HybridProps) '49
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4671,7 +4671,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Internal Propagator
             If Not GetPre Then
                 If DEVINFO(m_DevType).PropType = PropTypes.Secondary Then 'Propagator Layout File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.PROPAGATOR_LAYOUT) '52
+                    WorkFile = DataFiles.GetFileName(VoipFiles.AdminProps) '52
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4680,7 +4680,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'External Propagator + Button Pad
             If Not GetPre Then
                 If DEVINFO(m_DevType).PropType = PropTypes.Propagitor Then 'Propagator + Button Pad File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.PROPAGITOR_PRIMEX_CONFIG) '91
+                    WorkFile = DataFiles.GetFileName(VoipFiles.ClockGW) '91
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4689,7 +4689,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Table + Strobe (Multi-Props)
             If Not GetPre Then
                 If DEVINFO(m_DevType).PropType = PropTypes.Strobe Then 'Table + Strobe File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.TABLE_STROBE_LAYOUT) '81
+                    WorkFile = DataFiles.GetFileName(VoipFiles.RCAProps) '81
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4698,7 +4698,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Table + Strobe (V2.2 Touch Screen)
             If Not GetPre Then
                 If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then 'Table + Strobe File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.TABLE_STROBE_MAIN) '89
+                    WorkFile = DataFiles.GetFileName(VoipFiles.UPIProps) '89
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4709,7 +4709,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             If Not GetPre Then
                 If Not HasSerCards And Not Use848Values Then
                     If DEVINFO(m_DevType).UseSchedInfo Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.FILE_SCHEDULE) '21
+                        WorkFile = DataFiles.GetFileName(VoipFiles.SchedInfo) '21
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     Else
@@ -4719,7 +4719,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                             For AudioIndex = 1 To BoxChannels
                                 'Zero is not defined for audio channels
                                 If Not GetPre Then
-                                    WorkFile = DataFiles.GetFileName(VoipFiles.AUDIO_BOX)
+                                    WorkFile = DataFiles.GetFileName(VoipFiles.Channel)
                                     WorkFile = String.Format(WorkFile, AudioIndex)
                                     WorkPath = LocalDir & WorkFile
                                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4735,17 +4735,17 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             If Not GetPre Then
                 If DEVINFO(m_DevType).ComboInputConfig.HasFeature(FeatSet, m_VersObj) Then
                     If BoxInputs > 0 And BoxInputChannels > 0 Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.COMBO_INPUT_CONFIG) '82
+                        WorkFile = DataFiles.GetFileName(VoipFiles.ComboInputs) '82
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
-                ElseIf BoxInputs > 0 AndAlso DEVINFO(m_DevType).InputState <> InputStates.Unavailable Then
+                ElseIf BoxInputs > 0 AndAlso DEVINFO(m_DevType).InputState <> InputStates.InputsHide Then
                     'We have inputs and are not using cards for joining channels
                     InputStyle = DEVINFO(m_DevType).InputStyle
 
                     Select Case InputStyle
 
-                        Case InputStyles.BoxInputs
+                        Case InputStyles.Standard
                             'Physical input points are not made up of two inputs
 
                             NumInputs = BoxInputs 'Set a default number of inputs to transfer
@@ -4760,7 +4760,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                             For BoxIndex As Integer = 1 To NumInputs
                                 If Not GetPre Then
-                                    WorkFile = DataFiles.GetFileName(VoipFiles.INPUT_STATIC)
+                                    WorkFile = DataFiles.GetFileName(VoipFiles.Input)
                                     WorkFile = String.Format(WorkFile, BoxIndex)
                                     WorkPath = LocalDir & WorkFile
                                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4769,7 +4769,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                         Case Else
                             If DeviceInfo.IsHybridInput(InputStyle) Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.HybridInputConfiguration) '50
+                                WorkFile = DataFiles.GetFileName(VoipFiles.HybridInputs) '50
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                             End If
@@ -4790,11 +4790,11 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     Select Case RelayStyle
 
-                        Case RelayStyles.Normal
+                        Case RelayStyles.Standard
                             'Dealing with a standard voip box
                             For BoxIndex As Integer = 1 To BoxRelays
                                 If Not GetPre Then
-                                    WorkFile = DataFiles.GetFileName(VoipFiles.RELAY_STATIC)
+                                    WorkFile = DataFiles.GetFileName(VoipFiles.Relay)
                                     WorkFile = String.Format(WorkFile, BoxIndex)
                                     WorkPath = LocalDir & WorkFile
                                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4803,7 +4803,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                         Case Else
                             If DeviceInfo.IsHybridRelay(RelayStyle) Then
-                                WorkFile = DataFiles.GetFileName(VoipFiles.HybridRelayConfiguration) '51
+                                WorkFile = DataFiles.GetFileName(VoipFiles.HybridRelays) '51
                                 WorkPath = LocalDir & WorkFile
                                 If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                             End If
@@ -4815,7 +4815,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Aux Input File if applicable
             If Not GetPre Then
                 If BoxAuxInputs > 0 Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.AUX_INPUT_CONFIG) '74
+                    WorkFile = DataFiles.GetFileName(VoipFiles.AuxInputs) '74
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4825,7 +4825,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'at least one
             If Not GetPre Then
                 If BoxVRelays > 0 Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.VIRTUAL_RELAY_CONFIG) '55
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VirtRelays) '55
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4833,7 +4833,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If BoxFlashers > 0 Then 'Uses Flashers
-                    WorkFile = DataFiles.GetFileName(VoipFiles.FLASHER_CONFIG) '53
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Flashers) '53
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4841,7 +4841,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).LedCtrl.HasFeature(m_VersObj) Then 'Has LED Config File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.LED_CONFIG) '54
+                    WorkFile = DataFiles.GetFileName(VoipFiles.LedCtrl) '54
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4849,7 +4849,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasGroupCache Then 'Has a ContactClosure Cache
-                    WorkFile = DataFiles.GetFileName(VoipFiles.CONTACT_CLOSURE_CACHE) '6
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Groups) '6
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4857,7 +4857,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasGroupCache Then 'Group Cache File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.INPUT_GROUP_DYNAM) '18
+                    WorkFile = DataFiles.GetFileName(VoipFiles.GroupNames) '18
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4867,14 +4867,14 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 If DEVINFO(m_DevType).ScopeDefs.HasFeature(m_VersObj) Then 'Calling Scopes
 
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.SCOPE_STATIC) '32
+                        WorkFile = DataFiles.GetFileName(VoipFiles.ScopeDefs) '32
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
 
                     If Not GetPre Then
                         If DEVINFO(m_DevType).HasGroupCache Then 'VoipConsole Cache
-                            WorkFile = DataFiles.GetFileName(VoipFiles.VOIP_CACHE_STORE) '33
+                            WorkFile = DataFiles.GetFileName(VoipFiles.GroupScope) '33
                             WorkPath = LocalDir & WorkFile
                             If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                         End If 'HasGroupCache
@@ -4886,7 +4886,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the IP Endpoint Defintion Cache file to the configured box
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasUsedCache Then 'Has Import Definitions Cache
-                    WorkFile = DataFiles.GetFileName(VoipFiles.IP_ENDPOINT_USED) '100
+                    WorkFile = DataFiles.GetFileName(VoipFiles.UsedCodes) '100
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4894,7 +4894,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasStaticCache Then 'Online Phone Book File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.PHONE_BOOK_STATIC) '7
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Cache) '7
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4902,7 +4902,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Write the Network Storage file
             If Not GetPre Then
-                WorkFile = DataFiles.GetFileName(VoipFiles.NETWORK_STORE) '8
+                WorkFile = DataFiles.GetFileName(VoipFiles.Network) '8
                 WorkPath = LocalDir & WorkFile
                 If Not PerformPutFile(WorkPath, WorkFile) Then
                     GetPre = True
@@ -4918,14 +4918,14 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             End If 'GetPre
 
             If Not GetPre Then
-                WorkFile = DataFiles.GetFileName(VoipFiles.STORAGE_BOX) '9
+                WorkFile = DataFiles.GetFileName(VoipFiles.System) '9
                 WorkPath = LocalDir & WorkFile
                 If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
             End If 'GetPre
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasCIDRinging Then 'Direct CID Ringing File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.CID_RINGING) '10
+                    WorkFile = DataFiles.GetFileName(VoipFiles.CIDRinging) '10
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4933,21 +4933,21 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).CodeTranslation.HasFeature(FeatSet, m_VersObj) Then 'Code Translation Mapping File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.CODE_TRANSLATION) '11
+                    WorkFile = DataFiles.GetFileName(VoipFiles.CodeTrans) '11
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
             End If 'GetPre
 
             If Not GetPre Then 'Control File
-                WorkFile = DataFiles.GetFileName(VoipFiles.GENERAL_CONTROL) '12
+                WorkFile = DataFiles.GetFileName(VoipFiles.Comments) '12
                 WorkPath = LocalDir & WorkFile
                 If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
             End If 'GetPre
 
             If Not GetPre Then
                 If Use848Values Then 'SpeedDial File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SPEED_DIAL_STATIC) '13
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Dev848) '13
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4955,7 +4955,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If Use848Values Then 'ExtendedCID File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.EXTENDED_CID) '14
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Sys848) '14
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4963,7 +4963,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasControlGroups Then 'ControlGroup File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.CONTROL_GROUP) '15
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Group848) '15
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4978,7 +4978,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     For BoxIndex As Integer = 1 To NumSIPSockets
                         'Zero is not defined for audio channels
                         If Not GetPre Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SIP_CHANNEL)
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SIP)
                             WorkFile = String.Format(WorkFile, BoxIndex)
                             WorkPath = LocalDir & WorkFile
                             If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4989,7 +4989,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasGroupAutoDTMF(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_AUTO_DTMF) '17
+                    WorkFile = DataFiles.GetFileName(VoipFiles.GroupDTMF) '17
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -4997,7 +4997,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasGroupAutoSIP(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_AUTO_SIP) '98
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SIPGroupDTMF) '98
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5005,7 +5005,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).BoxList.HasFeature(m_VersObj) Then 'Box List File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.BOX_LIST_STATIC) '24
+                    WorkFile = DataFiles.GetFileName(VoipFiles.BoxList) '24
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5014,7 +5014,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'VoIP Audio Table - Digitrax and All MultiAudios
             If Not GetPre Then
                 If DEVINFO(m_DevType).CodeList.HasFeature(FeatSet, m_VersObj) Then  'AudioTable File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.AUDIO_TABLE) '20
+                    WorkFile = DataFiles.GetFileName(VoipFiles.CodeList) '20
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5022,7 +5022,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).GroupMemList.HasFeature(m_VersObj) Then 'Group Member File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_MEMBERS) '23
+                    WorkFile = DataFiles.GetFileName(VoipFiles.GroupMems) '23
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5032,13 +5032,13 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasNortel Then
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.EXTENSION_LIST) '25
+                        WorkFile = DataFiles.GetFileName(VoipFiles.Nortel) '25
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
 
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.EXTENSION_LABELS) '26
+                        WorkFile = DataFiles.GetFileName(VoipFiles.NortelMaps) '26
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
@@ -5048,7 +5048,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).SIPModeTrunk.HasFeature(FeatSet, m_VersObj) Then 'One Endpoint - Trunk
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SIP_MODE_TRUNK) '27
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SIPTrunk) '27
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5057,7 +5057,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the SIP Address List file if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).SIPAddressList.HasFeature(m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SIP_ADDRESS_LIST) '28
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SIPList) '28
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5066,7 +5066,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Lockdown List file if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).LockdownList.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.LOCKDOWN_LIST) '102
+                    WorkFile = DataFiles.GetFileName(VoipFiles.LockdownList) '102
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5075,7 +5075,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'EXT-SUP Group List File
             If Not GetPre Then
                 If DEVINFO(m_DevType).ExtSuperList.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.FUTURE_SUPER) '109
+                    WorkFile = DataFiles.GetFileName(VoipFiles.ExtSuperList) '109
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5085,13 +5085,13 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             If Not GetPre Then
                 If DEVINFO(m_DevType).RouterVals Then
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.ROUTER_RULES) '34
+                        WorkFile = DataFiles.GetFileName(VoipFiles.RouterInputs) '34
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
 
                     If Not GetPre Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.ROUTE_TYPES) '35
+                        WorkFile = DataFiles.GetFileName(VoipFiles.RouterOutputs) '35
                         WorkPath = LocalDir & WorkFile
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                     End If
@@ -5100,7 +5100,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasVideo Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.VIDEO_SRC_CONFIG) '57
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VideoCfg) '57
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5110,7 +5110,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 If DEVINFO(m_DevType).HasSerialProps AndAlso BoxSerPorts > 0 Then
                     For BoxIndex As Integer = 1 To BoxSerPorts
                         If Not GetPre Then
-                            WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_PROP_STATIC) '58
+                            WorkFile = DataFiles.GetFileName(VoipFiles.SerialProps) '58
                             WorkFile = String.Format(WorkFile, BoxIndex)
                             WorkPath = LocalDir & WorkFile
                             If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -5121,7 +5121,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasStrobeProps Then 'MultiProps File
-                    WorkFile = DataFiles.GetFileName(VoipFiles.MULTI_CONFIG) '59
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Strobe) '59
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5129,7 +5129,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).Polycom.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.POLYCOM_CONFIG) '60
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Polycom) '60
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5138,7 +5138,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Cistera File to the Box if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).HasCistera(m_VersObj, BoxChannels) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.CISTERA_MAC_IPS) '68
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Cistera) '68
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5147,7 +5147,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the ClockInfo File if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).ClockInfo Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SAC_CLOCK) '61
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Clock) '61
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5156,7 +5156,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Sign file if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).Sign_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SIGN_MAIN) '79
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Sign) '79
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5165,7 +5165,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Sign CD file if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).SignCD_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SIGN_MODULES) '86
+                    WorkFile = DataFiles.GetFileName(VoipFiles.Countdown) '86
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5174,7 +5174,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the SNMP file
             If Not GetPre Then
                 If DEVINFO(m_DevType).SNMP_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SNMP_MAIN) '83
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SNMP) '83
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5183,7 +5183,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Threat Level file if present
             If Not GetPre Then
                 If DEVINFO(m_DevType).GetThreatLevelCount(FeatSet) > 0 Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.THREAT_LEVEL) '84
+                    WorkFile = DataFiles.GetFileName(VoipFiles.ThreatLevels) '84
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5192,7 +5192,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the  mqtt file
             If Not GetPre Then
                 If DEVINFO(m_DevType).MQTT_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.MQTT_MAIN) '87
+                    WorkFile = DataFiles.GetFileName(VoipFiles.MQTT) '87
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5201,7 +5201,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the DevSuper file
             If Not GetPre Then
                 If DEVINFO(m_DevType).DevSuper_Main.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.DEVSUPER_MAIN) '92
+                    WorkFile = DataFiles.GetFileName(VoipFiles.DevSuper) '92
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5210,7 +5210,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             'Put the Endpoint web support file - if it is present in the working directory
             If Not GetPre Then
                 If DEVINFO(m_DevType).AllowWebInterface(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.DEVICE_WEB_FILE) '90
+                    WorkFile = DataFiles.GetFileName(VoipFiles.WebInterface) '90
                     WorkPath = LocalDir & WorkFile
                     If System.IO.File.Exists(WorkPath) Then
                         If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -5220,7 +5220,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).RelaySchedule.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.RELAY_OPENCLOSE) '101
+                    WorkFile = DataFiles.GetFileName(VoipFiles.RelaySchedule) '101
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5228,7 +5228,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).AllowVPH(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_CACHE_VPH_DYNAM) '106
+                    WorkFile = DataFiles.GetFileName(VoipFiles.VPH) '106
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5236,7 +5236,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             If Not GetPre Then
                 If DEVINFO(m_DevType).SIPIntercomFwd.HasFeature(FeatSet, m_VersObj) Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.GROUP_CACHE_INTERCOM_DYNAM) '107
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SIPIntercom) '107
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
                 End If
@@ -5252,7 +5252,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 IsOrigSacFile = (FileStoreSet IsNot Nothing AndAlso FileStoreSet.Contains(FileStoreTypes.Dry_Contacts))
 
                 If IsOrigSacFile Then
-                    WorkFile = DataFiles.GetFileName(VoipFiles.SERIAL_ADAPT_CONFIG) '80
+                    WorkFile = DataFiles.GetFileName(VoipFiles.SystemAccess) '80
                     WorkPath = LocalDir & WorkFile
                     ' The dry contacts file is sent only when Dry_Contacts is in FileStoreSet and
                     ' the file exists locally.
@@ -5746,7 +5746,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 If Not GetPre Then
                     'Change to the temp directory
                     If ChangeActiveDirectory(m_TempDir) Then
-                        WorkFile = DataFiles.GetFileName(VoipFiles.PASSWD_RB) '19
+                        WorkFile = DataFiles.GetFileName(VoipFiles.Password) '19
                         'Upload the new password
                         If SendStringToFile(NewPassword, m_EncryptPasswd, WorkFile) Then
                             m_Result.Success = True

@@ -1121,7 +1121,7 @@ Class clsCleanDevice
             If (DEVINFO(DevType).DevSuper_IPMode.HasFeature(FeatSet, VersObj) = True) Then
                 ValidIPMode = True
             Else
-                If (dbAccess.DevSuperItems_DeleteType(MacNum, DeviceEnums.DevSuperModes.SUP_IPMODE, Changed) = False) Then
+                If (dbAccess.DevSuperItems_DeleteType(MacNum, DeviceEnums.DevSuperModes.IPAddress, Changed) = False) Then
                     CleanDevSuper = False
 
                 ElseIf (Changed = True) Then
@@ -1133,7 +1133,7 @@ Class clsCleanDevice
             If (DEVINFO(DevType).DevSuper_CodeMode.HasFeature(FeatSet, VersObj) = True) Then
                 ValidCodeMode = True
             Else
-                If (dbAccess.DevSuperItems_DeleteType(MacNum, DeviceEnums.DevSuperModes.SUP_CODE, Changed) = False) Then
+                If (dbAccess.DevSuperItems_DeleteType(MacNum, DeviceEnums.DevSuperModes.DialCode, Changed) = False) Then
                     CleanDevSuper = False
 
                 ElseIf (Changed = True) Then
@@ -1479,7 +1479,7 @@ Class clsCleanDevice
             ' All hybrid input records go if the type ignores property values, has no input
             ' state, or has an input style that is not hybrid. Any one condition is enough.
             If ((DEVINFO(DevType).IgnoresPropVals = True) Or
-                (DEVINFO(DevType).InputState = DeviceEnums.InputStates.INPUT_STATE_NONE) Or
+                (DEVINFO(DevType).InputState = DeviceEnums.InputStates.InputsHide) Or
                 (DeviceInfo.IsHybridInput(HybridInputMode) = False)) Then
                 ClearAll = True
             End If
@@ -1848,7 +1848,7 @@ Class clsCleanDevice
                     If (UseCombo = False) Then
                         ' When combo config is allowed, inputs are kept even on a type whose
                         ' input state is none.
-                        If (DEVINFO(DevType).InputState = DeviceEnums.InputStates.INPUT_STATE_NONE) Then
+                        If (DEVINFO(DevType).InputState = DeviceEnums.InputStates.InputsHide) Then
                             DeleteAll = True
                         End If
                     End If
@@ -1956,7 +1956,7 @@ Class clsCleanDevice
                 ' A standard input state without combo config takes one bulk reset with
                 ' DefInputFunc. Every other combination goes through the itemised resets in
                 ' the Else branch, including the SIP, validity-delay and ignore-boot checks.
-                If ((DEVINFO(DevType).InputState = DeviceEnums.InputStates.INPUT_STATE_STANDARD) And (UseInputComboConfig = False)) Then
+                If ((DEVINFO(DevType).InputState = DeviceEnums.InputStates.InputsUsed) And (UseInputComboConfig = False)) Then
                     'Fix old serial data when needed
                     If (dbAccess.Inputs_ResetStndVals(MacNum, DefInputFunc, Changed) = False) Then
                         RetVal = False
@@ -1969,7 +1969,7 @@ Class clsCleanDevice
                     'PERFORM INDIVIDUAL CLEANUP FOR STANDARD INPUT TYPES
                     'RESET INPUT SPECIFIC HUNT GROUP CONFIG SETTINGS IF DEVICE DOES NOT SUPPORT 
                     'MULTIPLE LIMITED GROUPS (BASIC VERSIONS ONLY)
-                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.INPUTTYPE_BASIC) Then
+                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) Then
                         If (DEVINFO(DevType).InputGroupSelect.HasFeature(VersObj) = False) Then
                             'RESET HUNT GROUPS TO NO SELECTION
                             If (dbAccess.Inputs_ResetStndVals(MacNum, DefInputFunc, 12, Changed) = False) Then
@@ -1981,7 +1981,7 @@ Class clsCleanDevice
                         End If
                     End If
 
-                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.INPUTTYPE_BASIC) Then
+                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) Then
                         'RESET STRIKE OVERRIDE SETTING IF STRIKE OVERRIDE IS NOT SUPPORTED
                         If (DEVINFO(DevType).InputLockdown.HasFeature(FeatSet, VersObj) = False) Then
                             If (dbAccess.Inputs_ResetStndVals(MacNum, DefInputFunc, 15, Changed) = False) Then
@@ -1993,7 +1993,7 @@ Class clsCleanDevice
                         End If
                     End If
 
-                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.INPUTTYPE_BASIC) Then
+                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) Then
                         'RESET DND OVERRIDE SETTING IF DND OVERRIDE IS NOT SUPPORTED
                         If (DEVINFO(DevType).InputDND.HasFeature(FeatSet, VersObj) = False) Then
                             If (dbAccess.Inputs_ResetStndVals(MacNum, DefInputFunc, 21, Changed) = False) Then
@@ -2005,7 +2005,7 @@ Class clsCleanDevice
                         End If
                     End If
 
-                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.INPUTTYPE_BASIC) Then
+                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) Then
                         'RESET SITE MANAGER OVERRIDE SETTING IF SITE MANAGER IS NOT SUPPORTED
                         If (DEVINFO(DevType).InputSiteManager.HasFeature(FeatSet, VersObj) = False) Then
                             If (dbAccess.Inputs_ResetStndVals(MacNum, DefInputFunc, 22, Changed) = False) Then
@@ -2018,7 +2018,7 @@ Class clsCleanDevice
                     End If
 
                     'RESET UNSUPPORTED SYNAPP ASSIGNMENT VALUES
-                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.INPUTTYPE_BASIC) Then
+                    If (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) Then
                         If (DEVINFO(DevType).SynApps_Main.HasFeature(FeatSet, VersObj) = False) Then
                             ' Without any SynApps support, value 19 is reset with
                             ' DefInputFunc. With SynApps present but no input support, 255 is
@@ -2700,7 +2700,7 @@ Class clsCleanDevice
             End If
             ' The codec list built above is shared by the hybrid and reader resets. It is
             ' built on every call, even for types that use neither.
-            If DEVINFO(DevType).PropType = DeviceEnums.PropTypes.Prop_Reader Then
+            If DEVINFO(DevType).PropType = DeviceEnums.PropTypes.Admin Then
                 If (dbAccess.AdminProps_ResetBadCodec(MacNum, CodecList, Changed) = False) Then
                     RetVal = False
 
@@ -2818,7 +2818,7 @@ Class clsCleanDevice
                 ' Supervision items are all removed when relays are fixed-function or the
                 ' limited function list lacks function 8. Otherwise only items for relays
                 ' beyond NumRelays go.
-                If (DEVINFO(DevType).RelayStyle <> DeviceEnums.RelayStyles.Generic) Then
+                If (DEVINFO(DevType).RelayStyle <> DeviceEnums.RelayStyles.Standard) Then
                     'If device has fixed function relays remove any supervisor settings
                     RemoveRelayMonGroups = True
                 ElseIf RelayFuncList.Contains(8) = False Then
@@ -3265,7 +3265,7 @@ Class clsCleanDevice
             ' other than SIP_LEVEL_UNSUPPORTED. Failing either test removes all SIP data for
             ' the box.
             If ((DEVINFO(DevType).SIPSettings.HasFeature(VersObj) = True) AndAlso
-                (DEVINFO(DevType).SIPLevel <> DeviceEnums.SIPLevels.SIP_LEVEL_UNSUPPORTED)) Then
+                (DEVINFO(DevType).SIPLevel <> DeviceEnums.SIPLevels.None)) Then
                 CheckForFix = True
             End If
 
@@ -3297,7 +3297,7 @@ Class clsCleanDevice
                     CleanAddress = True
                 End If
 
-                If (DEVINFO(DevType).SIPLevel <> DeviceEnums.SIPLevels.SIP_LEVEL_COMPLEX) Then
+                If (DEVINFO(DevType).SIPLevel <> DeviceEnums.SIPLevels.Advanced) Then
                     'DELETE ALL SIP AUDIO GROUP CONFIGURATION RECORDS FOR A SIP GATEWAY WHEN NOT SUPPORTED
                     CleanAudioGroups = True
                 End If
@@ -3429,7 +3429,7 @@ Class clsCleanDevice
                 End If
 
                 'RESET PREANNOUNCE ASSIGMENT IF NOT ALLOWED
-                If (DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.SIP_LEVEL_BASIC) Then
+                If (DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.Basic) Then
                     If (DEVINFO(DevType).SIPPreAnnBasic.HasFeature(VersObj) = False) Then
                         If (dbAccess.SIPExtensions_ResetPreAnnounce(MacNum, Changed) = False) Then
                             RetVal = False
@@ -3597,7 +3597,7 @@ Class clsCleanDevice
                 ' Only basic-level SIP gets the itemised channel resets that follow. Any other
                 ' level has its complex settings converted to basic values in a single call
                 ' instead.
-                If (DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.SIP_LEVEL_BASIC) Then
+                If (DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.Basic) Then
                     If (DEVINFO(DevType).SIPVOXSilence.HasFeature(VersObj) = False) Then
                         If (dbAccess.SIPChannels_ResetVoxSilence(MacNum, Changed) = False) Then
                             RetVal = False
@@ -3607,7 +3607,7 @@ Class clsCleanDevice
                         End If
                     End If
 
-                    If (DEVINFO(DevType).PropType = DeviceEnums.PropTypes.Prop_UPI) Then
+                    If (DEVINFO(DevType).PropType = DeviceEnums.PropTypes.UPI) Then
                         ' The UPI interface mode is read only for UPI property types. Every
                         ' other type passes OFF when deciding whether auto destinations are
                         ' used.
@@ -3751,7 +3751,7 @@ Class clsCleanDevice
 
             If (CleanTransport = True) Then
                 'REMOVE SIP TRANSPORT VALUE FOR ALL DEVICE CHANNELS
-                If (dbAccess.Properties_SetSIPTransport(MacNum, DeviceEnums.SIPTransports.SIP_TRANSPORT_OBSOLETE, Changed) = False) Then
+                If (dbAccess.Properties_SetSIPTransport(MacNum, DeviceEnums.SIPTransports.Unknown, Changed) = False) Then
                     RetVal = False
 
                 ElseIf (Changed = True) Then
@@ -4162,7 +4162,7 @@ Class clsCleanDevice
 
             ' Only UPI property types are checked. Other types return True unchanged through
             ' the function name.
-            If (DEVINFO(DevType).PropType = DeviceEnums.PropTypes.Prop_UPI) Then
+            If (DEVINFO(DevType).PropType = DeviceEnums.PropTypes.UPI) Then
                 If (DEVINFO(DevType).FXOOutOrig.HasFeature(FeatSet, VersObj) = False) Then
                     If (dbAccess.UPIProps_ResetFXOOutOrig(MacNum, ChangedVal) = False) Then
                         CleanUPIProps = False

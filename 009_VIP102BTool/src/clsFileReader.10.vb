@@ -47,10 +47,10 @@ Partial Friend Class clsFileReader
         Exit Try
       End If
       If ForDetected Then
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.BoxCardSerials)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.SPIActive)
         FileName = GetFullPath(ReadVals, FileName, False)
       Else
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.BoxCardModes)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.SPICards)
         FileName = GetFullPath(ReadVals, FileName)
       End If
       If System.IO.File.Exists(FileName) = False Then
@@ -178,7 +178,7 @@ Partial Friend Class clsFileReader
       ' overrides it.
       ReadMultiCodeLength = True
       DialCodeLength = 0
-      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.boxprops)
+      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.System)
       FileName = GetFullPath(ReadVals, FileName)
       ' There is no existence check here, so a failed read of the properties file returns False.
       If ReadCompleteFile(FileName, strErr) = False Then
@@ -222,7 +222,7 @@ Partial Friend Class clsFileReader
         GetHostData = False
       End If
       If GetBoxName Or GetHostData Then
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.boxprops)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.System)
         FileName = Me.GetFullPath(ReadVals, FileName, False)
         If Me.ReadCompleteFile(FileName, strErr) = False Then
           Success = False
@@ -239,7 +239,7 @@ Partial Friend Class clsFileReader
       ' Both reads can run in one call. strErr is reused, and a failure in either returns False
       ' while values from the other read are kept.
       If GetBoxName = False Or GetHostData = False Then
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.boxprops)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.System)
         FileName = Me.GetFullPath(ReadVals, FileName, True)
         If Me.ReadCompleteFile(FileName, strErr) = False Then
           Success = False
@@ -296,7 +296,7 @@ Partial Friend Class clsFileReader
       'Get original page props from the unit
       If Success Then
         If DEVINFO(DestType).OverrideOrigPage.HasFeature(Feats, Vers) Then
-          FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.OrigPageProps)
+          FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.EngineerDebug)
           FileName = GetFullPath(ReadVals, FileName)
           If System.IO.File.Exists(FileName) Then
             ' The read result is ignored. On failure OrigPageText stays empty and the later
@@ -305,7 +305,7 @@ Partial Friend Class clsFileReader
           End If
         End If
 
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.boxprops)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.System)
         FileName = GetFullPath(ReadVals, FileName)
         ' If this file can't be read, Exit Try jumps past Return Success, so the function returns
         ' its default of False while PropsRec still holds only the InitDefaults values and the
@@ -558,7 +558,7 @@ Partial Friend Class clsFileReader
 
         'Get the input config
         PropsRec.InputConfig = 255
-        If DEVINFO(DestType).GetInputConfigStyle(Feats, Vers) = VoipDeviceInfo.DeviceEnums.InputConfigStyles.Traditional Then
+        If DEVINFO(DestType).GetInputConfigStyle(Feats, Vers) = VoipDeviceInfo.DeviceEnums.InputConfigStyles.SingleConfig Then
           ' A ReadVals.InputConfig of 254 means read it from the files. Any other value is used as
           ' is and skips all the lookups below.
           If ReadVals.InputConfig <> 254 Then
@@ -581,7 +581,7 @@ Partial Friend Class clsFileReader
               End If
               If ReadVals.MissingOnly = False And ReadVals.UseDefaults = False Then
                 'Here, try to get it from the old default settings file
-                FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.devsettings)
+                FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Input)
                 ' The settings file name is a format pattern, filled with 1 before the path is
                 ' built.
                 strProp = GetFullPath(ReadVals, String.Format(FileName, 1))
@@ -631,7 +631,7 @@ Partial Friend Class clsFileReader
 
       'Now get info from the sched.xml file if applicable
       If Success AndAlso DEVINFO(DestType).UseSchedInfo Then
-        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.sched)
+        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.SchedInfo)
         FileName = Me.GetFullPath(ReadVals, FileName)
         If Me.ReadCompleteFile(FileName, PageProps) = False Then
           Success = False
@@ -662,7 +662,7 @@ Partial Friend Class clsFileReader
       Call InitDefaults(OffRec)
       DestMac = ReadVals.MacNum
       OffRec.MacNum = DestMac
-      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.boxprops)
+      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.System)
       FileName = GetFullPath(ReadVals, FileName)
       ' A failed read returns False without touching NeedsUpdate.
       If Me.ReadCompleteFile(FileName, strErr) = False Then
@@ -731,9 +731,9 @@ Partial Friend Class clsFileReader
       Dim tmp As String
       Dim DestMac As String = ReadVals.MacNum
       EncryptRec = New dbEncryptComms
-      Call InitDefaults(EncryptRec, DestMac, VoipDeviceInfo.DeviceEnums.EncryptRecTypes.Box)
+      Call InitDefaults(EncryptRec, DestMac, VoipDeviceInfo.DeviceEnums.EncryptRecTypes.EncryptVoip)
 
-      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.VSCService)
+      FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.EncryptInfo)
       FileName = Me.GetFullPath(ReadVals, FileName, False)
       ' A missing file returns True with the InitDefaults record for this MAC.
       If System.IO.File.Exists(FileName) = True Then

@@ -48,7 +48,7 @@ Partial Friend Class clsFileReader
             NetRec = New dbNetwork() : NetRec.MacNum = MacNum
             VlanRec = New dbVLAN() : InitDefaults(VlanRec) : VlanRec.MacNum = MacNum
             WiFiRec = New dbWiFi() : InitDefaults(WiFiRec, HasWiFi) : WiFiRec.MacNum = MacNum
-            EncryptRec = New dbEncryptComms() : InitDefaults(EncryptRec, MacNum, DeviceEnums.EncryptRecTypes.VoipUnit)
+            EncryptRec = New dbEncryptComms() : InitDefaults(EncryptRec, MacNum, DeviceEnums.EncryptRecTypes.Edit)
             IGMPRec = New dbIGMP() : InitDefaults(IGMPRec) : IGMPRec.MacNum = MacNum
             ServerRecs = New List(Of dbTimeServer)
             '++ Now extract any and all available values from the property files.
@@ -62,7 +62,7 @@ Partial Friend Class clsFileReader
             '--
             For Index = 1 To NumFiles
                 '-- First load the *.cfg file
-                FullPath = DataFiles.GetFileName(VoipFiles.v1dev)
+                FullPath = DataFiles.GetFileName(VoipFiles.Network)
                 ' The second pass passes True to GetFullPath and reads the same file name a second
                 ' time. Only values whose block allows that pass take their final value from it.
                 If Index = 1 Then FullPath = Me.GetFullPath(ReadVals, FullPath, False) Else FullPath = Me.GetFullPath(ReadVals, FullPath, True)
@@ -278,7 +278,7 @@ Partial Friend Class clsFileReader
                             ' A missing secondaryport is flagged only on devices whose
                             ' SetupPortType is Supported. A missing routerport, below, is flagged
                             ' only on devices where it is NotSupported.
-                            If (DEVINFO(DevType).SetupPortType = SetupPortTypes.Supported) Then ReadVals.NeedsUpdate = True
+                            If (DEVINFO(DevType).SetupPortType = SetupPortTypes.Secondary) Then ReadVals.NeedsUpdate = True
                         End If
                     End If
                     '--
@@ -323,7 +323,7 @@ Partial Friend Class clsFileReader
                             NetRec.RouterPort = CInt(Val(ItemVal))
                         Else
                             NetRec.RouterPort = 0
-                            If (DEVINFO(DevType).SetupPortType = SetupPortTypes.NotSupported) Then ReadVals.NeedsUpdate = True
+                            If (DEVINFO(DevType).SetupPortType = SetupPortTypes.Router) Then ReadVals.NeedsUpdate = True
                         End If
                     End If
                     '--
@@ -560,7 +560,7 @@ Partial Friend Class clsFileReader
             IOCodeRec = New dbCodeMisc(ReadVals.MacNum, CodeMiscTypes.GPIOUnit, 5)
             '--
             '++ Obtain a reference to the *.properties file
-            FullPath = DataFiles.GetFileName(VoipFiles.v2iod_misc)
+            FullPath = DataFiles.GetFileName(VoipFiles.AdminProps)
             FullPath = Me.GetFullPath(ReadVals, FullPath)
             '--
             If (File.Exists(FullPath) = False) Then

@@ -81,7 +81,7 @@ Partial Friend Class clsFileReader
 			' is ignored and ServerRecs is returned empty.
 			bDBRecExists = modVIPTool.dbAccess.TimeServers_Exists(MacNum)
 
-			FileName = DataFiles.GetFileName(VoipFiles.IO_RelayMisc)
+			FileName = DataFiles.GetFileName(VoipFiles.ClockGW)
 			FullPath = GetFullPath(ReadVals, FileName)
 
 			' If file doen not exist, then return False.

@@ -39,7 +39,7 @@ Partial Class clsFileReader
             InitDefaults(PropsRec, DevType)
             PropsRec.MacNum = ReadVals.MacNum
 
-            FilePath = DataFiles.GetFileName(VoipFiles.vaHybrid)
+            FilePath = DataFiles.GetFileName(VoipFiles.HybridProps)
             FilePath = GetFullPath(ReadVals, FilePath)
 
             If Not File.Exists(FilePath) Then
@@ -179,7 +179,7 @@ Partial Class clsFileReader
             InitDefaults(PropsRec)
             PropsRec.MacNum = ReadVals.MacNum
 
-            FilePath = DataFiles.GetFileName(VoipFiles.vaRCA)
+            FilePath = DataFiles.GetFileName(VoipFiles.RCAProps)
             FilePath = GetFullPath(ReadVals, FilePath)
 
             If Not File.Exists(FilePath) Then
@@ -257,7 +257,7 @@ Partial Class clsFileReader
             ChannelRecs = New Dictionary(Of Integer, dbChannel)
             MacNum = ReadVals.MacNum
             DevType = ReadVals.DevType
-            FilePath = DataFiles.GetFileName(VoipFiles.vaSerial)
+            FilePath = DataFiles.GetFileName(VoipFiles.SPIChannels)
             FilePath = GetFullPath(ReadVals, FilePath)
 
             If Not File.Exists(FilePath) Then

@@ -44,7 +44,7 @@ Partial Friend Class clsFileReader
             DefInpFunc = DEVINFO(DevType).InputFuncDefault
             SupportsAutoLink = DEVINFO(DevType).CanDetachInputs.HasFeature(VersObj)
 
-            FileName = DataFiles.GetFileName(eFileID.InputNums)
+            FileName = DataFiles.GetFileName(eFileID.SPIInputs)
             FileName = GetFullPath(ReadVals, FileName)
             If Not File.Exists(FileName) Then
                 FileOK = False
@@ -260,7 +260,7 @@ Partial Friend Class clsFileReader
                 For J = 0 To ChannelCount - 1
                     FileData = "" : CalcDefault = False
                     ChannelNum = ChannelNums(J)
-                    FileName = DataFiles.GetFileName(eFileID.ChannelStnd)
+                    FileName = DataFiles.GetFileName(eFileID.Channel)
                     ' Channel numbers are 0-based here and in the record, 1-based in the file
                     ' name: channel 0 reads file 1.
                     FileName = GetFullPath(ReadVals, String.Format(FileName, ChannelNum + 1))
@@ -270,7 +270,7 @@ Partial Friend Class clsFileReader
                         ' AdjustDefaultValue.
                         If ReadVals.UseDefaults Then
                             CalcDefault = True
-                            FileName = DataFiles.GetFileName(eFileID.ChannelStnd)
+                            FileName = DataFiles.GetFileName(eFileID.Channel)
                             FileName = GetFullPath(ReadVals, String.Format(FileName, 1))
                         Else
                             ' The read below is still attempted on the missing path.
@@ -457,7 +457,7 @@ Partial Friend Class clsFileReader
                             End If
                         End If
                         Select Case DEVINFO(DevType).OneWayMode
-                            Case OneWayModes.Selectable
+                            Case OneWayModes.Dual
                                 ' Even on selectable devices, oneway is read only when this
                                 ' version allows the toggle; otherwise the stored value is ignored
                                 ' and the flag is off.
@@ -467,7 +467,7 @@ Partial Friend Class clsFileReader
                                 Else
                                     NewChannel.OneWayFlag = False
                                 End If
-                            Case OneWayModes.ChanAlwaysOneWay
+                            Case OneWayModes.FixedOW
                                 NewChannel.OneWayFlag = True
                             Case Else
                                 NewChannel.OneWayFlag = False
@@ -656,7 +656,7 @@ Partial Friend Class clsFileReader
         Try
             ChannelRecs = New List(Of VoipDataAccess.DataItems.dbChannel)
             DevType = ReadVals.DevType
-            FileName = DataFiles.GetFileName(eFileID.ScheduleSenders)
+            FileName = DataFiles.GetFileName(eFileID.SchedInfo)
             FileName = GetFullPath(ReadVals, FileName)
             If Not ReadCompleteFile(FileName, FileData) Then
                 FileOK = False
@@ -695,7 +695,7 @@ Partial Friend Class clsFileReader
         Try
             ChannelRecs = New List(Of VoipDataAccess.DataItems.dbChannel)
             DevType = ReadVals.DevType
-            FileName = DataFiles.GetFileName(eFileID.LocalChan)
+            FileName = DataFiles.GetFileName(eFileID.Dev848)
             FileName = GetFullPath(ReadVals, FileName)
             If Not ReadCompleteFile(FileName, FileData) Then
                 FileOK = False

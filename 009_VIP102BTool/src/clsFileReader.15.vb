@@ -374,7 +374,7 @@ Partial Friend Class clsFileReader
 			End If
 
 			' First the input configuration
-			NameVals = DataFiles.GetFileName(DeviceEnums.VoipFiles.InputConfig)	   ' "inputconfig.txt"
+			NameVals = DataFiles.GetFileName(DeviceEnums.VoipFiles.System)
 			NameVals = GetFullPath(ReadVals, NameVals)
 			' If the input config file can't be read, the result is False with an empty list.
 			If Not ReadCompleteFile(NameVals, OldStyleValues) Then
@@ -437,7 +437,7 @@ Partial Friend Class clsFileReader
 								' The input file number is 1-based. For example, channel 2 with 8
 								' inputs per channel reads input 17.
 								OutNum = (i * InputsPerChannel) + 1		 ' Get flags from first bank input of this channel
-								inputFileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.NumInput)
+								inputFileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.Input)
 								inputFileName = GetFullPath(ReadVals, String.Format(inputFileName, OutNum))
 								If File.Exists(inputFileName) Then
 									' A read failure marks the result False, but the loop keeps

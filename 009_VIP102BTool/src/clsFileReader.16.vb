@@ -100,7 +100,7 @@ Partial Friend Class clsFileReader
 
                             KeyCode = ""
                             BoxLoaded = False
-                            BaseName = DataFiles.GetFileName(VoipFiles.InputConfig)
+                            BaseName = DataFiles.GetFileName(VoipFiles.Input)
 
                             FileName = GetFullPath(ReadVals, String.Format(BaseName, FileInputNum))
                             If Not File.Exists(FileName) Then 'try alternate specification
@@ -131,7 +131,7 @@ Partial Friend Class clsFileReader
                                 ' the box index as channel. The file's channel key is read only
                                 ' otherwise. Missing or non-numeric values read through Val come
                                 ' back as 0.
-                                If BoxLoaded Or (DEVINFO(DevType).InputState = InputStates.United) Then
+                                If BoxLoaded Or (DEVINFO(DevType).InputState = InputStates.IgnoreMain) Then
                                     ChanValue = BoxNum
                                 Else
                                     ChanValue = CInt(Val(GetItemValue(KeyCode, "channel")))
@@ -156,7 +156,7 @@ Partial Friend Class clsFileReader
                                 ' On united devices any function other than the default is
                                 ' replaced and the update flag is raised, here regardless of
                                 ' MissingOnly or SynchData.
-                                If (DEVINFO(DevType).InputState = InputStates.United) AndAlso (InputFuncIndex <> DefFuncVal) Then
+                                If (DEVINFO(DevType).InputState = InputStates.IgnoreMain) AndAlso (InputFuncIndex <> DefFuncVal) Then
                                     InputFuncIndex = DefFuncVal
                                     ReadVals.NeedsUpdate = True
                                 End If
@@ -465,9 +465,9 @@ Partial Friend Class clsFileReader
                                     ' never carries into the next input.
                                     ItemVal = ItemValue
                                     Select Case InputStyle
-                                        Case InputStyles.H6 : CheckParm = (RecInput.InputFunction <> 0)
-                                        Case InputStyles.V4 : CheckParm = (RecInput.InputFunction <> 0)
-                                        Case InputStyles.V5 : CheckParm = (RecInput.InputFunction <> 0)
+                                        Case InputStyles.HybridCPU : CheckParm = (RecInput.InputFunction <> 0)
+                                        Case InputStyles.HybridAdmin : CheckParm = (RecInput.InputFunction <> 0)
+                                        Case InputStyles.ClockGW : CheckParm = (RecInput.InputFunction <> 0)
                                         Case Else : CheckParm = False
                                     End Select
 
@@ -475,7 +475,7 @@ Partial Friend Class clsFileReader
 
                             If CheckParm AndAlso ItemVal.Length > 0 Then
                                 Select Case InputStyle
-                                    Case InputStyles.H6
+                                    Case InputStyles.HybridCPU
                                         Select Case RecInput.InputFunction
                                             Case VoipInputFunctions.Speakerphone
                                                 If AllDigits(ItemVal) Then RecInput.GroupID = ItemVal
@@ -484,7 +484,7 @@ Partial Friend Class clsFileReader
                                                 If AllDigits(ItemVal) Then RecInput.SetSysTime = ItemVal
 
                                         End Select
-                                    Case InputStyles.V4
+                                    Case InputStyles.HybridAdmin
                                         Select Case RecInput.InputFunction
                                             Case VoipInputFunctions.LocalRelay, VoipInputFunctions.RemoteRelay
                                                 If AllDigits(ItemVal) Then RecInput.GroupID = ItemVal
@@ -495,7 +495,7 @@ Partial Friend Class clsFileReader
                                                 If AllDigits(ItemVal) Then RecInput.RelayNum = CInt(ItemVal)
 
                                         End Select
-                                    Case InputStyles.V5
+                                    Case InputStyles.ClockGW
                                         Select Case RecInput.InputFunction
                                             Case VoipInputFunctions.LocalRelay
                                                 If AllDigits(ItemVal) Then RecInput.RelayNum = CInt(ItemVal)
@@ -728,7 +728,7 @@ Partial Friend Class clsFileReader
                 TempRead = ""
                 AltFileName = False
                 RelayNum = RelayNums(I)
-                FileName = DataFiles.GetFileName(VoipFiles.RelayConfig)
+                FileName = DataFiles.GetFileName(VoipFiles.Relay)
                 ' Relay files are numbered from 1, so relay 0 reads file 1.
                 FileName = GetFullPath(ReadVals, String.Format(FileName, (RelayNum + 1)))
                 ' In defaults mode a missing file falls back to file 1. Otherwise the result is
@@ -737,7 +737,7 @@ Partial Friend Class clsFileReader
                     If IsDefaults Then
                         'if using defaults to generate file, use relay 0
                         AltFileName = True
-                        FileName = DataFiles.GetFileName(VoipFiles.RelayConfig)
+                        FileName = DataFiles.GetFileName(VoipFiles.Relay)
                         FileName = GetFullPath(ReadVals, String.Format(FileName, 1))
                     Else
                         RetVal = False

@@ -60,7 +60,7 @@ Partial Friend Class clsFileReader
                 Token = "desc"
                 DescLen = Token.Length
 
-                FilePath = DataFiles.GetFileName(VoipFiles.RelayInfo)
+                FilePath = DataFiles.GetFileName(VoipFiles.HybridRelays)
                 FilePath = GetFullPath(ReadVals, FilePath)
                 ' A missing relay file returns False with an empty list. Unlike the other readers,
                 ' no default records are made in this case.
@@ -300,7 +300,7 @@ Partial Friend Class clsFileReader
             CodeRec.MacNum = MacNum
             RelayRecs = New List(Of dbVirtRelay)
 
-            FilePath = DataFiles.GetFileName(VoipFiles.VirtDefs)
+            FilePath = DataFiles.GetFileName(VoipFiles.VirtRelays)
             FilePath = GetFullPath(ReadVals, FilePath)
             ' A missing file is not an error here. The result stays True and every requested relay
             ' still gets a record below.
@@ -511,7 +511,7 @@ Partial Friend Class clsFileReader
                 AudioFlash = DeviceInfo.CanFlashAudio(FlashStyle)
                 UseFlashGroups = DEVINFO(ItemNum).FlashGroups.HasFeature(Ver)
 
-                FilePath = DataFiles.GetFileName(VoipFiles.FlashDefs)
+                FilePath = DataFiles.GetFileName(VoipFiles.Flashers)
                 FilePath = GetFullPath(ReadVals, FilePath)
                 If System.IO.File.Exists(FilePath) Then
                     cFile = File.OpenText(FilePath)

@@ -56,7 +56,7 @@ Partial Friend Class clsFileReader
             Separator(0) = ControlChars.NullChar
 
             If blnRet Then
-                sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.VIP25DataMulticast)
+                sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Groups)
 
                 ' Create a new file name from the old name and the template path.
                 sFileName = GetFullPath(ReadVals, sFileName)
@@ -161,7 +161,7 @@ Partial Friend Class clsFileReader
                     ' Names and scopes can only attach to existing group records, so their files
                     ' are skipped when no group was read.
                     If GroupRecs.Count > 0 Then
-                        sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.MulticastNames)
+                        sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.GroupNames)
 
                         ' Create a new file name from the old name and the template path.
                         sFileName = GetFullPath(ReadVals, sFileName)
@@ -195,7 +195,7 @@ Partial Friend Class clsFileReader
                         End If
 
                         If HasScope Then
-                            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.MulticastScope)
+                            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.GroupScope)
 
                             ' Create a new file name from the old name and the template path.
                             sFileName = GetFullPath(ReadVals, sFileName)
@@ -270,7 +270,7 @@ Partial Friend Class clsFileReader
             ReadMultiUsedCodes = True
             Codes = New HashSet(Of String)()
 
-            Dim sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CurrentCodes)
+            Dim sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.UsedCodes)
             sFileName = GetFullPath(ReadVals, sFileName)
 
             If File.Exists(sFileName) Then
@@ -326,7 +326,7 @@ Partial Friend Class clsFileReader
 
             mac = ReadVals.MacNum
 
-            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.StaticCache)
+            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Cache)
 
             ' Create a new file name from the old name and the template path.
             sFileName = GetFullPath(ReadVals, sFileName)
@@ -407,7 +407,7 @@ Partial Friend Class clsFileReader
 
             mac = ReadVals.MacNum
 
-            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CID2Ringing)
+            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CIDRinging)
             ' Create a new file name from the old name and the template path.
             sFileName = GetFullPath(ReadVals, sFileName)
 
@@ -496,7 +496,7 @@ Partial Friend Class clsFileReader
 
             mac = ReadVals.MacNum
 
-            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CodeTranslations)
+            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CodeTrans)
             ' Create a new file name from the old name and the template path.
             sFileName = GetFullPath(ReadVals, sFileName)
 
@@ -628,7 +628,7 @@ Partial Friend Class clsFileReader
 
             mac = ReadVals.MacNum
 
-            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.CtrlGroup)
+            sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Group848)
 
             ' Create a new file name from the old name and the template path.
             sFileName = GetFullPath(ReadVals, sFileName)
@@ -750,7 +750,7 @@ Partial Friend Class clsFileReader
             ' Each listed number yields one record even when none of its keys are present, and a
             ' repeated number yields a repeated record.
             If InputCount > 0 Then
-                sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Inputs848)
+                sFileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Dev848)
 
                 ' Create a new file name from the old name and the template path.
                 sFileName = GetFullPath(ReadVals, sFileName)

@@ -26,8 +26,8 @@ Partial Friend Class clsFileReader
             ' With no relay numbers the file is never opened and the method returns True with an
             ' empty list.
             If NumOfRelays > 0 Then
-                ' Relay settings are read from the TriggerTypes file, not the network file.
-                FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.TriggerTypes)
+                ' Relay settings are read from the Dev848 file, not the Sys848 network file.
+                FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Dev848)
                 FileName = GetFullPath(ReadVals, FileName)
 
                 If Not ReadCompleteFile(FileName, FileVals) Then
@@ -169,7 +169,7 @@ Partial Friend Class clsFileReader
     End Function
 
     ''' <summary>
-    ''' Reads the syslog settings from the TriggerTypes file into a new record.
+    ''' Reads the syslog settings from the Dev848 file into a new record.
     ''' </summary>
     Private Function ReadMulti848Syslog(ByRef ReadVals As clsReadVals, ByRef SysRec As VoipDataAccess.DataItems.dbSyslog) As Boolean
         Dim FileName As String
@@ -179,7 +179,7 @@ Partial Friend Class clsFileReader
         Try
             ok = True
             SysRec = New VoipDataAccess.DataItems.dbSyslog
-            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.TriggerTypes)
+            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Dev848)
             FileName = GetFullPath(ReadVals, FileName)
             If Not ReadCompleteFile(FileName, FileVals) Then
                 ok = False
@@ -208,7 +208,7 @@ Partial Friend Class clsFileReader
     End Function
 
     ''' <summary>
-    ''' Reads the advanced network options from the VoipNetwork file into a new record.
+    ''' Reads the advanced network options from the Sys848 file into a new record.
     ''' </summary>
     Private Function ReadMultiAdvNetwork(ByRef ReadVals As clsReadVals, ByRef NetRec As VoipDataAccess.DataItems.dbAdvNetwork) As Boolean
         Dim FileName As String
@@ -218,7 +218,7 @@ Partial Friend Class clsFileReader
         Try
             ok = True
             NetRec = New VoipDataAccess.DataItems.dbAdvNetwork
-            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.VoipNetwork)
+            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Sys848)
             FileName = GetFullPath(ReadVals, FileName)
             If Not ReadCompleteFile(FileName, FileVals) Then
                 ok = False
@@ -256,7 +256,7 @@ Partial Friend Class clsFileReader
         Try
             ok = True
             BroadRecs = New List(Of VoipDataAccess.DataItems.dbBroadSubnet)
-            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.VoipNetwork)
+            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.Sys848)
             FileName = GetFullPath(ReadVals, FileName)
             If Not ReadCompleteFile(FileName, FileVals) Then
                 ok = False

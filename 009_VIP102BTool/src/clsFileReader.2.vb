@@ -34,7 +34,7 @@ Partial Friend Class clsFileReader
 			' FeatSet is ByRef and replaced here, so anything the caller passed in is discarded,
 			' even when the file is missing or reading fails.
 			FeatSet = New FeatureSet(MacNum)
-			FileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.SettingsDb)
+			FileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.Features)
 			' The settings file name comes from DataFiles and is looked for only in the given
 			' folder.
 			FileName = IO.Path.Combine(FilePath, FileName)

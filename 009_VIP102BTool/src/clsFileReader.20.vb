@@ -118,7 +118,7 @@ Partial Friend Class clsFileReader
 
                 ' GeneralStr stays empty when the device lacks this feature or the file is absent.
                 ' Every later lookup in GeneralStr then finds nothing, and the defaults remain.
-                FileName = DataFiles.GetFileName(VoipFiles.TXTEng)
+                FileName = DataFiles.GetFileName(VoipFiles.EngineerDebug)
                 FileName = GetFullPath(ReadVals, FileName)
                 If System.IO.File.Exists(FileName) Then
 
@@ -162,7 +162,7 @@ Partial Friend Class clsFileReader
 
                 'Otherwise, read the channel file
                 FileStr = ""
-                FileName = DataFiles.GetFileName(VoipFiles.ChanConfig)
+                FileName = DataFiles.GetFileName(VoipFiles.SIP)
                 FileName = GetFullPath(ReadVals, String.Format(FileName, I))
                 ' When UseDefaults is set, a missing channel file is replaced by channel 1's file.
                 ' DefaultUsed then makes the phone number and ports below get adjusted for this
@@ -171,7 +171,7 @@ Partial Friend Class clsFileReader
                     'Do not give error if missing, use the first channel as default
                     If ReadVals.UseDefaults Then
                         DefaultUsed = True
-                        FileName = DataFiles.GetFileName(VoipFiles.ChanConfig)
+                        FileName = DataFiles.GetFileName(VoipFiles.SIP)
                         FileName = GetFullPath(ReadVals, String.Format(FileName, 1))
                     Else
                         Succeeded = False

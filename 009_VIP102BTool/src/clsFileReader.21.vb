@@ -60,10 +60,10 @@ Partial Friend Class clsFileReader
                     FileName = String.Empty
                     If TestNum = 1 Then
                         If HasAutoDTMF Then
-                            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.AutoDTMF)
+                            FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.GroupDTMF)
                         End If
                     ElseIf HasAutoSIP Then
-                        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.AutoSIP)
+                        FileName = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.SIPGroupDTMF)
                     End If
                     If Not String.IsNullOrWhiteSpace(FileName) Then
                         FileName = GetFullPath(ReadVals, FileName)
@@ -491,7 +491,7 @@ Partial Friend Class clsFileReader
 
             BoardMac = ReadVals.MacNum
 
-            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.TimeZone)
+            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.TimeZones)
             tstr = GetFullPath(ReadVals, tstr)
 
             ' A missing file returns False with an empty list.
@@ -592,7 +592,7 @@ Partial Friend Class clsFileReader
             ListRecs = New List(Of dbGroupMember)
 
 
-            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.GroupMem)
+            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.GroupMems)
             tstr = GetFullPath(ReadVals, tstr)
 
 
@@ -994,7 +994,7 @@ Partial Friend Class clsFileReader
 
             BoardMac = ReadVals.MacNum
 
-            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.NrtlMaps)
+            tstr = DataFiles.GetFileName(VoipDeviceInfo.DeviceEnums.VoipFiles.NortelMaps)
             tstr = GetFullPath(ReadVals, tstr)
 
             ' A missing map file is not a failure. The result stays True with an empty list.

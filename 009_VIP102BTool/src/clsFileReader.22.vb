@@ -59,7 +59,7 @@ Partial Friend Class clsFileReader
             ServerRecs = New List(Of dbSIPServer)
 
             'SIPTRUNK.txt
-            FileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPTRUNK_txt)
+            FileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPTrunk)
             FileName = GetFullPath(ReadVals, FileName)
 
             If Not File.Exists(FileName) Then
@@ -107,7 +107,7 @@ Partial Friend Class clsFileReader
             If DEVINFO(DevType).SIPEngConvert.HasFeature(VersObj) Then
 
                 'SIPEng.txt
-                SIPEngFileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPEng_txt)
+                SIPEngFileName = DataFiles.GetFileName(DeviceEnums.VoipFiles.EngineerDebug)
                 SIPEngFileName = GetFullPath(ReadVals, SIPEngFileName)
 
                 If Me.ReadCompleteFile(SIPEngFileName, SIPEngFileData) Then

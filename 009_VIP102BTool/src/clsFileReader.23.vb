@@ -35,7 +35,7 @@ Partial Friend Class clsFileReader
             ListRecs = New List(Of dbSIPAddressList)
 
             'get the base file name
-            sBaseFileName = DataFiles.GetFileName(VoipFiles.SIPAddrList)
+            sBaseFileName = DataFiles.GetFileName(VoipFiles.SIPList)
 
             'and the full path of the file
             sFileName = GetFullPath(ReadVals, sBaseFileName)
@@ -468,7 +468,7 @@ Partial Friend Class clsFileReader
             VideoRec = New dbVideoSupport(sMacAddr)
 
             'get the base file name
-            sBaseFileName = DataFiles.GetFileName(VoipFiles.VideoDefIni)
+            sBaseFileName = DataFiles.GetFileName(VoipFiles.VideoDef)
 
             'and the full path of the file
             sFileName = GetFullPath(ReadVals, sBaseFileName, False)
@@ -558,13 +558,13 @@ Partial Friend Class clsFileReader
                                         Case "level_values"
                                             oParamType = VideoParamTypes.Level
                                         Case "targetbitrate_values"
-                                            oParamType = VideoParamTypes.TargetBitRate
+                                            oParamType = VideoParamTypes.BitRate
                                         Case "ratecontrol_values"
                                             oParamType = VideoParamTypes.RateControl
                                         Case Else
-                                            oParamType = VideoParamTypes.Invalid
+                                            oParamType = VideoParamTypes.None
                                     End Select
-                                    If oParamType <> VideoParamTypes.Invalid Then
+                                    If oParamType <> VideoParamTypes.None Then
                                         'can have multiple, comma-separated value/description combinations
                                         lOrderNum = 1
                                         sSplits = Nothing
@@ -656,7 +656,7 @@ Partial Friend Class clsFileReader
                                     sBaseName = String.Empty
 
                                     'get phone system parameters that would be is int values
-                                    oParamType = VideoParamTypes.Invalid
+                                    oParamType = VideoParamTypes.None
                                     Select Case sName
                                         Case "videoresolution"
                                             oParamType = VideoParamTypes.Resolution
@@ -674,14 +674,14 @@ Partial Friend Class clsFileReader
                                                         Case "level"
                                                             oParamType = VideoParamTypes.Level
                                                         Case "targetbitrate"
-                                                            oParamType = VideoParamTypes.TargetBitRate
+                                                            oParamType = VideoParamTypes.BitRate
                                                         Case "ratecontrol"
                                                             oParamType = VideoParamTypes.RateControl
                                                     End Select
                                                 End If
                                             End If
                                     End Select
-                                    If oParamType <> VideoParamTypes.Invalid Then
+                                    If oParamType <> VideoParamTypes.None Then
                                         If blnIsInt Then
                                             blnValid = IsIntString(sValue)
                                         Else
@@ -769,7 +769,7 @@ Partial Friend Class clsFileReader
             ConfigRecs = New List(Of dbVideoConfig)
 
             'get the base file name
-            sBaseFileName = DataFiles.GetFileName(VoipFiles.VideoIni)
+            sBaseFileName = DataFiles.GetFileName(VoipFiles.VideoCfg)
 
             'and the full path of the file
             sFileName = GetFullPath(ReadVals, sBaseFileName)
@@ -821,7 +821,7 @@ Partial Friend Class clsFileReader
                                     sBaseName = String.Empty
 
                                     'get phone system parameters that would be is int values
-                                    oParamType = VideoParamTypes.Invalid
+                                    oParamType = VideoParamTypes.None
                                     Select Case sName
                                         Case "videoresolution"
                                             oParamType = VideoParamTypes.Resolution
@@ -836,14 +836,14 @@ Partial Friend Class clsFileReader
                                                         Case "level"
                                                             oParamType = VideoParamTypes.Level
                                                         Case "targetbitrate"
-                                                            oParamType = VideoParamTypes.TargetBitRate
+                                                            oParamType = VideoParamTypes.BitRate
                                                         Case "ratecontrol"
                                                             oParamType = VideoParamTypes.RateControl
                                                     End Select
                                                 End If
                                             End If
                                     End Select
-                                    If oParamType <> VideoParamTypes.Invalid Then
+                                    If oParamType <> VideoParamTypes.None Then
                                         If blnIsInt Then
                                             blnValid = IsIntString(sValue)
                                         Else

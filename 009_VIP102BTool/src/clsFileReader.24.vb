@@ -38,7 +38,7 @@ Partial Friend Class clsFileReader
                     Rec.PortNum = PortNum
                     ItemVal = String.Empty
 
-                    Dim FileName As String = DataFiles.GetFileName(VoipFiles.VF_SerialProps)
+                    Dim FileName As String = DataFiles.GetFileName(VoipFiles.SerialProps)
                     ' Port numbers are zero-based while the file name pattern is one-based, so
                     ' PortNum 0 reads the file formatted with 1 and PortNum 3 reads the one
                     ' formatted with 4.
@@ -139,7 +139,7 @@ Partial Friend Class clsFileReader
             DevType = ReadVals.DevType
             VersObj = ReadVals.VersObj
 
-            Dim FileToRead As String = DataFiles.GetFileName(VoipFiles.VF_Strobe)
+            Dim FileToRead As String = DataFiles.GetFileName(VoipFiles.Strobe)
             FileToRead = GetFullPath(ReadVals, FileToRead)
 
             ' There is no File.Exists check here, unlike the other readers, so a missing strobe
@@ -208,7 +208,7 @@ Partial Friend Class clsFileReader
             InitDefaults(Rec)
             Rec.MacNum = ReadVals.MacNum
 
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.VF_Polycom)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.Polycom)
             FileToRead = GetFullPath(ReadVals, FileName)
             Dim PolyFound As Boolean
             ' A missing file returns True with defaults and does not flag an update.
@@ -276,7 +276,7 @@ Partial Friend Class clsFileReader
             InitDefaults(Rec)
             Rec.MacNum = ReadVals.MacNum
 
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.VF_Cistera)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.Cistera)
             FileToRead = GetFullPath(ReadVals, FileName)
             Dim CistFound As Boolean
             If File.Exists(FileToRead) Then
@@ -344,7 +344,7 @@ Partial Friend Class clsFileReader
             InitDefaults(Rec)
             Rec.MacNum = ReadVals.MacNum
 
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.VF_ClockInfo)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.Clock)
             FileToRead = GetFullPath(ReadVals, FileName)
             Dim FoundIt As Boolean
             If File.Exists(FileToRead) Then
@@ -689,7 +689,7 @@ Partial Friend Class clsFileReader
             Dim ServerDict As New Dictionary(Of Integer, dbSynAppsServer)
             Dim FoundServer As dbSynAppsServer = Nothing
 
-            Dim FileToRead As String = DataFiles.GetFileName(VoipFiles.VF_dialapps)
+            Dim FileToRead As String = DataFiles.GetFileName(VoipFiles.SynApps)
             FileToRead = GetFullPath(ReadVals, FileToRead)
 
             If File.Exists(FileToRead) Then

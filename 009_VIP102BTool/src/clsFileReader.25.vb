@@ -60,7 +60,7 @@ Partial Friend Class clsFileReader
             ' this new empty set.
             If LoadedHours Is Nothing Then LoadedHours = New HashSet(Of Integer)
 
-            Dim Fname As String = DataFiles.GetFileName(VoipFiles.SignBrightnessINI)
+            Dim Fname As String = DataFiles.GetFileName(VoipFiles.Sign)
 
             Fname = Me.GetFullPath(ReadVals, Fname)
 
@@ -239,7 +239,7 @@ Partial Friend Class clsFileReader
             'Required record identifier
             Rec.MacNum = MacNum
 
-            Dim Fname As String = DataFiles.GetFileName(VoipFiles.CountDownINI)
+            Dim Fname As String = DataFiles.GetFileName(VoipFiles.Countdown)
 
             Fname = Me.GetFullPath(ReadVals, Fname)
 
@@ -350,7 +350,7 @@ Partial Friend Class clsFileReader
 
             Rec.MacNum = MacNum
 
-            Dim Fname As String = DataFiles.GetFileName(VoipFiles.SNMPConfigINI)
+            Dim Fname As String = DataFiles.GetFileName(VoipFiles.SNMP)
 
             Fname = Me.GetFullPath(ReadVals, Fname)
 
@@ -477,7 +477,7 @@ Partial Friend Class clsFileReader
                 Const STLI As String = "g"
                 Dim vIndex As String
 
-                Dim Fname As String = DataFiles.GetFileName(VoipFiles.ThreatLevelsINI)
+                Dim Fname As String = DataFiles.GetFileName(VoipFiles.ThreatLevels)
 
                 Fname = Me.GetFullPath(ReadVals, Fname)
 

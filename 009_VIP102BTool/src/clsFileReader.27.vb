@@ -341,7 +341,7 @@ Partial Friend Class clsFileReader
 
             MacNum = ReadVals.MacNum
 
-            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.Scheduler)
+            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.RelaySchedule)
             StrSave = GetFullPath(ReadVals, StrSave)
             If IO.File.Exists(StrSave) Then
 
@@ -529,7 +529,7 @@ Partial Friend Class clsFileReader
             CIDRec.MacNum = ReadVals.MacNum
             CIDRec.Channel = 0
 
-            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.VoipPhone)
+            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.VPH)
             StrSave = GetFullPath(ReadVals, StrSave)
 
             If IO.File.Exists(StrSave) Then
@@ -628,7 +628,7 @@ Partial Friend Class clsFileReader
 
             MacNum = ReadVals.MacNum
 
-            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPDialCodes)
+            StrSave = DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPIntercom)
 
             StrSave = GetFullPath(ReadVals, StrSave)
             If IO.File.Exists(StrSave) Then

@@ -217,7 +217,7 @@ Partial Friend Class clsFileReader
             Dim Value As String, ndx As Integer, Key As String
             KnownDaemons = New HashSet(Of String)
 
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.InetDaemonsVsc)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.Inetd)
             FileName = Path.Combine(FilePath, FileName)
 
             If File.Exists(FileName) Then
@@ -293,7 +293,7 @@ Partial Friend Class clsFileReader
         Dim FactoryStr As String = ""
 
         Try
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.FactoryVsc)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.Factory)
             FileName = Path.Combine(FilePath, FileName)
             Dim FoundItem As Boolean
 

@@ -154,7 +154,7 @@ Partial Friend Class clsFileReader
                 If Not ReadInetDaemons(FilePath, DaemonList) Then
                     Success = False
                 Else
-                    CommSatus = DEVINFO.GetCommState(ReadVals.DevType, ReadVals.PlatformTag, ScanStates.Factory, DaemonList)
+                    CommSatus = DEVINFO.GetCommState(ReadVals.DevType, ReadVals.PlatformTag, ScanStates.StateLoaded, DaemonList)
                     If Not dbAccess.Boxes_SetCommState(MacNum, CommSatus) Then Success = False
                 End If
             End If

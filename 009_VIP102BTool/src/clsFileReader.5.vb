@@ -529,7 +529,7 @@ Partial Friend Class clsFileReader
                             GoodDB = NetRec.Clone
                             If GoodDB IsNot Nothing Then
                                 GoodTypes = New List(Of NetAddrTypes)
-                                GoodTypes.Add(NetAddrTypes.AudMulti_V1)
+                                GoodTypes.Add(NetAddrTypes.V1Ctl)
                                 GoodTypes.Add(NetAddrTypes.Setup)
                                 GoodTypes.Add(NetAddrTypes.Debug)
 
@@ -556,8 +556,8 @@ Partial Friend Class clsFileReader
                             GoodDB = NetRec.Clone
                             If GoodDB IsNot Nothing Then
                                 GoodTypes = New List(Of NetAddrTypes)
-                                GoodTypes.Add(NetAddrTypes.Control_V2)
-                                GoodTypes.Add(NetAddrTypes.Audio_V2)
+                                GoodTypes.Add(NetAddrTypes.V2Ctl)
+                                GoodTypes.Add(NetAddrTypes.V2Audio)
                                 If dbAccess.Network_GetActiveGlobal(GoodDB, GoodTypes) Then
                                     ' verify no conflicts
                                     If GoodDB.AllMulticastUnique AndAlso GoodDB.AllPortsUnique Then
@@ -622,7 +622,7 @@ Partial Friend Class clsFileReader
 
                             ' The record is marked as intercom keys before it is compared and
                             ' saved.
-                            EncryptRec.RecType = EncryptRecTypes.IntercomKeys
+                            EncryptRec.RecType = EncryptRecTypes.Edit
 
                             If bHasEncryption Then
                                 ' get any saved info
@@ -644,11 +644,11 @@ Partial Friend Class clsFileReader
                             ' its type changed, so it carries the file's key.
                             If ReadVals.UseDefaults Then
                                 IntercomEncrypt = New dbEncryptComms
-                                InitDefaults(IntercomEncrypt, sMacNum, EncryptRecTypes.IntercomDefault)
+                                InitDefaults(IntercomEncrypt, sMacNum, EncryptRecTypes.File)
                             Else
                                 ' copy into default
                                 IntercomEncrypt = EncryptRec.Clone
-                                IntercomEncrypt.RecType = EncryptRecTypes.IntercomDefault
+                                IntercomEncrypt.RecType = EncryptRecTypes.File
                             End If
 
                             ' The default record is written on encryption-capable devices. On
@@ -764,23 +764,23 @@ Partial Friend Class clsFileReader
                             Case 2 ' subnet mask
                                 sItemVal = "MASK"
                                 sDefault = "0.0.0.0"
-                                sFile = DataFiles.GetFileName(VoipFiles.DHCPMask)
+                                sFile = DataFiles.GetFileName(VoipFiles.SubnetMask)
 
 
                             ' Gateway and the DNS entries have no default, so they become
                             ' empty when no runtime value is found.
                             Case 3 ' gateway
                                 sItemVal = "GATEWAY"
-                                sFile = DataFiles.GetFileName(VoipFiles.DHCPGateway)
+                                sFile = DataFiles.GetFileName(VoipFiles.Gateway)
 
                             Case 4 ' DNS1
                                 sItemVal = "DNS1"
-                                sFile = DataFiles.GetFileName(VoipFiles.DHCPDNS1)
+                                sFile = DataFiles.GetFileName(VoipFiles.DNS1)
 
 
                             Case 5 ' DNS2
                                 sItemVal = "DNS2"
-                                sFile = DataFiles.GetFileName(VoipFiles.DHCPDNS2)
+                                sFile = DataFiles.GetFileName(VoipFiles.DNS2)
 
                         End Select
 

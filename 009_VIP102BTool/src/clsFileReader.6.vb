@@ -788,8 +788,8 @@ Partial Friend Class clsFileReader
             'and Stnd input config, no fixed bi-direction
             If InCount > 0 And ChanCount > 0 _
             And Not ComboInputs _
-            AndAlso DEVINFO(DevType).InputStyle = InputStyles.Stnd _
-            AndAlso DEVINFO(DevType).InputState <> InputStates.FFor Then
+            AndAlso DEVINFO(DevType).InputStyle = InputStyles.Standard _
+            AndAlso DEVINFO(DevType).InputState <> InputStates.IgnoreMain Then
 
                 'make space for Inputs
                 ReDim chanFlags(ChanCount - 1)
@@ -967,7 +967,7 @@ Partial Friend Class clsFileReader
 
                 SetConfig = DEVINFO(DevType).InputStyle
                 If IsHybridInput(SetConfig) _
-                AndAlso DEVINFO(DevType).InputState <> InputStates.FFor Then
+                AndAlso DEVINFO(DevType).InputState <> InputStates.IgnoreMain Then
 
                     'create list for loaded numbers
                     LoadedNums = New HashSet(Of Integer)
@@ -1143,7 +1143,7 @@ Partial Friend Class clsFileReader
 
                 RelayStyle = DEVINFO(DevType).RelayStyle
                 IsHybrid = IsHybridRelay(RelayStyle)
-                IsStndStyle = (RelayStyle = RelayStyles.Stnd)
+                IsStndStyle = (RelayStyle = RelayStyles.Standard)
 
                 If IsStndStyle Or IsHybrid Then
                     'create list for loaded numbers

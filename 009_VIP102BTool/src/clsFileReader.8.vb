@@ -227,7 +227,7 @@ Partial Friend Class clsFileReader
                 'Should we check on the database first?
                 If .SIPModeTrunk.HasFeature(FeatSet, VersObj) Then
 
-                    If .SIPLevel = SIPLevels.A Then LevelA = True
+                    If .SIPLevel = SIPLevels.Advanced Then LevelA = True
                     HasReg = .SIPControl.HasFeature(VersObj)
 
                     If ReadVals.MissingOnly Then
@@ -1109,7 +1109,7 @@ Partial Friend Class clsFileReader
             ' The SSH version above is read with no feature check; the version file is read only
             ' when the feature applies.
             If DEVINFO(DevType).VersionInfo.HasFeature(VersObj) Then
-                FilePath = DataFiles.GetFileName(VoipFiles.VersionJson)
+                FilePath = DataFiles.GetFileName(VoipFiles.VersionInfo)
                 FilePath = GetFullPath(ReadVals, FilePath, False)
                 If IO.File.Exists(FilePath) AndAlso ReadCompleteFile(FilePath, StrBuf) Then
                     ' A missing, unreadable or blank file leaves VersionData unset, but the record
@@ -1158,7 +1158,7 @@ Partial Friend Class clsFileReader
             If DEVINFO(DevType).HasSacFile = False Then Return True
 
             'Find file and read it, must be at least one variable for it to work
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.StartupAlarms)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.SystemAccess)
             FileName = GetFullPath(ReadVals, FileName)
             If IO.File.Exists(FileName) Then
                 Dim FileData() As Byte = IO.File.ReadAllBytes(FileName)
@@ -1205,7 +1205,7 @@ Partial Friend Class clsFileReader
             If DEVINFO(DevType).HasCpuInfo = False Then Return True
 
             'Find file and read it, must be at least one variable for it to work
-            Dim FileName As String = DataFiles.GetFileName(VoipFiles.CpuInfoJson)
+            Dim FileName As String = DataFiles.GetFileName(VoipFiles.CpuInfo)
             FileName = GetFullPath(ReadVals, FileName, False)
             If IO.File.Exists(FileName) Then
                 Dim FileData() As Byte = IO.File.ReadAllBytes(FileName)
@@ -1278,7 +1278,7 @@ Partial Friend Class clsFileReader
                 ' Both features must apply. Otherwise, or when the file is missing or blank, the
                 ' record is still saved with CfgData unset.
                 If DEVINFO(DevType).IC_Main.HasFeature(FeatSet, VersObj) AndAlso DEVINFO(DevType).IC_Manual.HasFeature(FeatSet, VersObj) Then
-                    FileName = DataFiles.GetFileName(VoipFiles.ICData)
+                    FileName = DataFiles.GetFileName(VoipFiles.ICServerCfg)
                     FileName = GetFullPath(ReadVals, FileName, False)
                     If IO.File.Exists(FileName) AndAlso ReadCompleteFile(FileName, StrBuf) AndAlso String.IsNullOrWhiteSpace(StrBuf) = False Then
                         Rec.CfgData = StrBuf
@@ -1346,9 +1346,9 @@ Partial Friend Class clsFileReader
 
             'Now we try to read the file(s)
             If FirstCheck Then
-                FileName1 = DataFiles.GetFileName(VoipFiles.InformaCastConf)
+                FileName1 = DataFiles.GetFileName(VoipFiles.InformaCast)
                 FileName1 = GetFullPath(ReadVals, FileName1)
-                FileName2 = DataFiles.GetFileName(VoipFiles.Audio_ICMenu)
+                FileName2 = DataFiles.GetFileName(VoipFiles.EngineerDebug)
                 FileName2 = GetFullPath(ReadVals, FileName2)
                 If ReadMultiInformaCast(MacNum, FileName1, FileName2, DevType, FeatSet, VersObj, DBMain, DBServers) = False Then
                     OK = False

@@ -378,7 +378,7 @@ Partial Friend Class clsFileReader
             If ReadVals.MissingOnly Then Return True
             ' Hardware settings are read only on a full read and only for UPIProps devices. Rec is
             ' cleared first so callers see Nothing on every early return.
-            If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPIProps Then
+            If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPI Then
                 Return True
             End If
 
@@ -415,7 +415,7 @@ Partial Friend Class clsFileReader
 
             ' Only UPIProps devices have this record. For other devices the read counts as success
             ' with nothing stored.
-            If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPIProps Then
+            If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPI Then
                 Return True
             End If
 
@@ -900,7 +900,7 @@ Partial Friend Class clsFileReader
             TimeRev = ""
             result = True
 
-            FileName = DataFiles.GetFileName(VoipFiles.TimeRev)
+            FileName = DataFiles.GetFileName(VoipFiles.VipRunStp)
             FileName = GetFullPath(ReadVals, FileName, False)
 
             Dim FoundIt As Boolean = False

@@ -359,7 +359,7 @@ Partial Friend Class clsFileReader
       RetVal = True
       DHCPFlag = False
 
-      FullPath = DataFiles.GetFileName(VoipFiles.sysIPCfg)
+      FullPath = DataFiles.GetFileName(VoipFiles.Network)
       FullPath = FilePath & FullPath
 
       If Not ReadCompleteFile(FullPath, FileText) Then
@@ -384,7 +384,7 @@ Partial Friend Class clsFileReader
       Dim Retval As Boolean = True
       BeaconString = String.Empty
 
-      FileName = DataFiles.GetFileName(VoipFiles.usrCustomBeacon)
+      FileName = DataFiles.GetFileName(VoipFiles.BeaconString)
       FileName = IO.Path.Combine(FilePath, FileName)
       ' Only the first line of the file is used, and a missing file still returns True with an
       ' empty string.
@@ -548,7 +548,7 @@ Partial Friend Class clsFileReader
       Dim Retval As Boolean = True
       StatusInfo = String.Empty
 
-      FileName = DataFiles.GetFileName(VoipFiles.psLinePhoneSipRegRes)
+      FileName = DataFiles.GetFileName(VoipFiles.SIPRegStatus)
       ' The file name is a format template; channels are zero-based here but numbered from 1 in
       ' the file name, so channel 0 reads file 1.
       FileName = String.Format(FileName, ChannelNum + 1)

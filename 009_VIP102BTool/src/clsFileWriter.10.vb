@@ -23,7 +23,7 @@ Partial Friend Class clsFileWriter
     Dim RowData As List(Of dbRouterOutput) = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_routeroutput)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.RouterOutputs)
 
       If dbAccess.RouterOutputs_GetAll(MacNum, RowData) Then
         ' The file is created whenever the read succeeds, so an empty result set still leaves an
@@ -77,7 +77,7 @@ Partial Friend Class clsFileWriter
     Dim rows As List(Of dbVideoConfig) = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_videoconfig)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.VideoCfg)
 
       ' Both reads must succeed; otherwise no file is created and False is returned.
       If dbAccess.VideoMain_GetItem(MacNum, rowVMain) AndAlso dbAccess.VideoConfig_GetItems(MacNum, rows) Then
@@ -159,7 +159,7 @@ Partial Friend Class clsFileWriter
         ' port number, so port 1 reads row 0 and writes the name formatted with 1.
         Dim fileIndex = idxRow - 1
 
-        filnam = DataFiles.GetFileName(VoipFiles.file_serialprops)
+        filnam = DataFiles.GetFileName(VoipFiles.SerialProps)
         filnam = FilePath & String.Format(filnam, idxRow)
 
         ' A failed read for one port makes the whole result False, but the loop still writes the
@@ -210,7 +210,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbStrobe = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_strobe)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Strobe)
 
       If dbAccess.Strobe_GetItem(MacNum, row) Then
         TxtWriter = CreateTextFile(filnam)
@@ -272,7 +272,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbPolycom = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_polycom)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Polycom)
 
       If dbAccess.Polycom_GetItem(MacNum, row) Then
         TxtWriter = CreateTextFile(filnam)
@@ -311,7 +311,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbCistera = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_cistera)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Cistera)
 
       If dbAccess.Cistera_GetItem(MacNum, row) Then
 
@@ -361,7 +361,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbClockInfo = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_clock)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Clock)
 
       If dbAccess.ClockInfo_GetItem(MacNum, row) Then
         TxtWriter = CreateTextFile(filnam)
@@ -406,7 +406,7 @@ Partial Friend Class clsFileWriter
     Dim rowServers As List(Of dbICServer) = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_informacast)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.InformaCast)
 
       ' result starts True and only these two failed reads clear it before the file is created;
       ' the single Return at the end covers success, failed reads and exceptions.
@@ -529,7 +529,7 @@ Partial Friend Class clsFileWriter
     Dim rowServer As List(Of dbSynAppsServer) = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_synapps)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.SynApps)
 
       If dbAccess.SynAppsMain_GetItem(MacNum, row) AndAlso dbAccess.SynAppsServers_GetAll(MacNum, rowServer) Then
         If rowServer Is Nothing Then
@@ -594,7 +594,7 @@ Partial Friend Class clsFileWriter
     Dim idHour As Integer
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_sign_display)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Sign)
 
 
       ' The feature check is done once up front and decides the timed brightness block below.
@@ -681,7 +681,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbCountdown = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_countdown)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.Countdown)
 
       If dbAccess.Countdown_GetItem(MacNum, row) Then
         TxtWriter = CreateTextFile(filnam)
@@ -736,7 +736,7 @@ Partial Friend Class clsFileWriter
     Dim row As dbSNMP = Nothing
 
     Try
-      filnam = FilePath & DataFiles.GetFileName(VoipFiles.file_snmp)
+      filnam = FilePath & DataFiles.GetFileName(VoipFiles.SNMP)
 
       If dbAccess.SNMP_GetItem(MacNum, row) Then
         TxtWriter = CreateTextFile(filnam)

@@ -126,7 +126,7 @@ Partial Friend Class clsFileWriter
 
         Try
             Success = False
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.MQTTConfig)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.MQTT)
             If (modVIPTool.dbAccess.MQTT_GetItem(MacNum, obj)) Then
                 outFile = CreateTextFile(FileName)
                 outFile.WriteLine("enabled=" & BoolToString(obj.MQTTEnabled))
@@ -235,7 +235,7 @@ Partial Friend Class clsFileWriter
         Try
             Success = False
             ' Get “Device Supervision” data
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.DevSup)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.DevSuper)
             If (modVIPTool.dbAccess.DevSuperProps_GetItem(MacNum, obj)) Then
                 If (modVIPTool.dbAccess.DevSuperItems_GetWithNames(MacNum, obj.SuperMode, Entry, NumEntries)) Then
                     ' Write file
@@ -314,7 +314,7 @@ Partial Friend Class clsFileWriter
             Success = False
             RelayStyle = DEVINFO.Item(DevType).RelayStyle
 
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.RelaySched)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.RelaySchedule)
 
             ' Gather info
             If (Not dbAccess.RelaySchedule_GetAll(MacNum, objList)) Then Exit Try
@@ -424,7 +424,7 @@ Partial Friend Class clsFileWriter
 
             If (GotStuff) Then
                 ' Compose file name
-                FileName = FilePath & DataFiles.GetFileName(VoipFiles.VoipPhone)
+                FileName = FilePath & DataFiles.GetFileName(VoipFiles.VPH)
 
                 outFile = CreateTextFile(FileName)
                 ' From Channel 1
@@ -521,7 +521,7 @@ Partial Friend Class clsFileWriter
             ' in Finally.
             FilePass = True
             FileSuccess = False
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.SacFile)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.SystemAccess)
             If (DEVINFO.Item(DevType).HasSacFile) Then
                 If (dbAccess.FileStore_GetItem(MacNum, 1, obj)) Then
                     ' During an update the file is sent only if SendFile is set. Otherwise it
@@ -578,7 +578,7 @@ Partial Friend Class clsFileWriter
         Try
             Success = True
             ' Open File
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.SecureUsers)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.Users)
             ' The file is opened before the security check. This is why a disabled setting
             ' still produces an empty file.
             outFile = CreateTextFile(FileName)
@@ -607,13 +607,13 @@ Partial Friend Class clsFileWriter
                             sb.Append(objs(n).PinNum)
 
                             Select Case UserType
-                                Case UserTypes.NoAccess
+                                Case UserTypes.PinOnly
                                     WriteThis = True
-                                Case UserTypes.SecurePasscodes
+                                Case UserTypes.PinPasswd
                                     WriteThis = True
                                     sb.Append(",")
                                     sb.Append(objs(n).Passwd)
-                                Case UserTypes.SecureHOTP
+                                Case UserTypes.HotpTime
                                     WriteThis = True
                                     sb.Append(",")
                                     sb.Append(objs(n).HotpToken)

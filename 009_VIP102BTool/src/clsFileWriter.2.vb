@@ -207,7 +207,7 @@ Partial Friend Class clsFileWriter
                             EncryptGroup = String.Empty
 
                             '--- Get the encryption key
-                            If dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.Group, KeyRec) Then
+                            If dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.EncryptVoip, KeyRec) Then
                                 If KeyRec.IsEncrypted Then
                                     ' Only an encrypted group key contributes a value, and its hex
                                     ' form from GetGroupHexFromKey is what ends up in encgroup.
@@ -491,7 +491,7 @@ Partial Friend Class clsFileWriter
             RetVal = False
 
             '--- Get file name for serial cards and get the data
-            FileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.SerialCards)
+            FileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.SPICards)
             ' If the lookup fails, no file is created and any earlier file at this path stays as
             ' it was. If it succeeds, the file is rewritten even when the list is empty, giving an
             ' empty file.
@@ -677,7 +677,7 @@ Partial Friend Class clsFileWriter
             SupportsIODialCode = DEVINFO(DevType).IODialCode.HasFeature(VersObj)
 
             '--- Get file name for clock gateway and get the data
-            FileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.ClockGateway)
+            FileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.ClockGW)
 
             '--- Get the clock/gateway record
             If dbAccess.ClockGateway_GetItem(MacNum, ClockGWRec) = False Then

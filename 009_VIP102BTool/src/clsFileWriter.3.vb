@@ -120,7 +120,7 @@ Partial Friend Class clsFileWriter
             WriteSerialChannels = False
 
             ' Declarations
-            FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.Channels)
+            FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.SPIChannels)
 
             ' Get data
             If (dbAccess.Channels_GetAll(MacNum, Channels) = True) Then
@@ -194,7 +194,7 @@ Partial Friend Class clsFileWriter
             WriteSerialInputs = True
 
             ' Declarations
-            FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.Inputs)
+            FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.SPIInputs)
             UseHG = DEVINFO(DevType).UseHuntGroups
             DefFunc = DEVINFO(DevType).InputFuncDefault
             ' This feature check uses only the version, with no feature set.
@@ -376,12 +376,12 @@ Partial Friend Class clsFileWriter
 
                 ' Determine if we need to use the Alt configuration
                 If (DEVINFO(DevType).ComboInputConfig.HasFeature(FeatSet, VersObj) = False) AndAlso
-               (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.OneConfig) AndAlso
-               (DEVINFO(DevType).InputState <> DeviceEnums.InputStates.NoInputs) Then
+               (DEVINFO(DevType).InputStyle = DeviceEnums.InputStyles.Standard) AndAlso
+               (DEVINFO(DevType).InputState <> DeviceEnums.InputStates.InputsHide) Then
                     ' Need to check for feature
                     ' Added 01/31/2020 for Paging Adapter project
                     If (DEVINFO(DevType).AltInputConfig.HasFeature(FeatSet, VersObj) = True) AndAlso
-                  ((InpCfgStyle = DeviceEnums.InputConfigStyles.Post21) AndAlso (BoxData.InputConfig = 254)) Then
+                  ((InpCfgStyle = DeviceEnums.InputConfigStyles.MultiConfig) AndAlso (BoxData.InputConfig = 254)) Then
                         ' Need to use a variable list
                         UseInpCfg = True
                         UseAlt = True
@@ -442,7 +442,7 @@ Partial Friend Class clsFileWriter
                (Props IsNot Nothing) And
                     (VolOff IsNot Nothing)) Then
                     ' Declarations
-                    FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.SystemData)
+                    FullPath = FilePath + DataFiles.GetFileName(DeviceEnums.VoipFiles.System)
 
                     ' Create text file
                     FileOut = CreateTextFile(FullPath)
@@ -531,7 +531,7 @@ Partial Friend Class clsFileWriter
                     ' Added 01/31/2020 for Paging Adapter project
                     If (BoxData.InputConfig = 254) Then
                         ' Handle different input configuration styles
-                        If (InpCfgStyle = DeviceEnums.InputConfigStyles.Hutton) Then
+                        If (InpCfgStyle = DeviceEnums.InputConfigStyles.SingleConfig) Then
                             ' Hutton style writes the single stored property value instead of one
                             ' line per channel.
                             FileOut.WriteLine("inputconfiguration" & "=" & Props.InputConfig)

@@ -93,7 +93,7 @@ Partial Friend Class clsFileWriter
                             ' 1-based numbers. For example, the third pass reads channel 2 and
                             ' writes the file formatted with 3.
                             chan = cnt1 - 1
-                            Filename = DataFiles.GetFileName(VoipFiles.Sound_Chan_N)
+                            Filename = DataFiles.GetFileName(VoipFiles.Channel)
                             Filename = FilePath & String.Format(Filename, cnt1)
                             If ChanOK AndAlso Not dbAccess.Channels_GetItem(ChanObj, MacNum, chan) Then
                                 ChanOK = False
@@ -187,11 +187,11 @@ Partial Friend Class clsFileWriter
                                 ' not allow the toggle. OneWayGlobal picks the box-wide flag over
                                 ' the channel's own flag.
                                 Select Case DEVINFO(DevType).OneWayMode
-                                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.ALWAYS_ON
+                                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.FixedOW
                                         TextOut.WriteLine("oneway=1")
-                                    Case OneWayModes.ALWAYS_OFF
+                                    Case OneWayModes.FixedTB
                                         TextOut.WriteLine("oneway=0")
-                                    Case OneWayModes.USER_SELECT
+                                    Case OneWayModes.Dual
                                         If DEVINFO(DevType).AllowOneWayToggle(VersObj) Then
                                             If DEVINFO(DevType).OneWayGlobal Then
                                                 TextOut.WriteLine("oneway=" & BoolToString(boxobj.OneWayFlag))
@@ -289,7 +289,7 @@ Partial Friend Class clsFileWriter
                                 End If
 
                                 HasOneWaySetting = False
-                                If DEVINFO(DevType).HasVolume(FeatSet, VersObj, VolumeTypes.Page) Then
+                                If DEVINFO(DevType).HasVolume(FeatSet, VersObj, VolumeTypes.PageVol) Then
                                     HasOneWaySetting = True
                                 ElseIf DEVINFO(DevType).DualVolumeControl.HasFeature(FeatSet, VersObj) Then
                                     HasOneWaySetting = True
@@ -450,7 +450,7 @@ Partial Friend Class clsFileWriter
         Try
 
             SuccessFlag = False
-            Filename = FilePath & DataFiles.GetFileName(VoipFiles.gpio_inputopts)
+            Filename = FilePath & DataFiles.GetFileName(VoipFiles.SchedInfo)
 
             ' AndAlso skips the channel lookup when the properties lookup fails. The final null
             ' checks guard against a lookup that reports success but returns Nothing.
@@ -548,7 +548,7 @@ Partial Friend Class clsFileWriter
                     NumChanMaps = NumInputChannels - 1
                     NumInputMaps = NumInputs - 1
 
-                    FilePathname = FilePath & DataFiles.GetFileName(VoipFiles.gpio_inputs)
+                    FilePathname = FilePath & DataFiles.GetFileName(VoipFiles.ComboInputs)
 
                     TextOut = CreateTextFile(FilePathname)
 

@@ -93,7 +93,7 @@ Partial Friend Class clsFileWriter
 
                             ' The Simple style writes only the channel, type and function lines
                             ' here. The function-specific lines below still apply to it.
-                            If InputStyle <> InputConfigStyles.Simple Then
+                            If InputStyle <> InputConfigStyles.FixedInputs Then
                                 FSWriter.WriteLine("vauto=" & dbInput.ValAuto)
                                 FSWriter.WriteLine("vsec=" & dbInput.ValSec)
                                 FSWriter.WriteLine("sauto=" & dbInput.SIPAuto)
@@ -246,7 +246,7 @@ Partial Friend Class clsFileWriter
                 End If
 
                 If WriteData = True Then
-                    Dim FN As String = DataFiles.GetFileName(VoipFiles.HybridInput)
+                    Dim FN As String = DataFiles.GetFileName(VoipFiles.HybridInputs)
                     Dim FS As String = FilePath & FN
                     FSWriter = CreateTextFile(FS)
 
@@ -276,7 +276,7 @@ Partial Friend Class clsFileWriter
                         'Define the parm based on input style and function
                         'Note this logic came from the 1015!
                         Select Case InputStyle
-                            Case InputStyles.FourFunctions
+                            Case InputStyles.HybridCPU
                                 Select Case dbInput.InputFunction
                                     Case VoipInputFuncs.SetSystemTime
                                         ' The time parameter here depends only on the firmware
@@ -286,14 +286,14 @@ Partial Friend Class clsFileWriter
                                         HasGroupParm = True
                                 End Select
                             ' In this style SetSystemTime takes a group parameter, not a time.
-                            Case InputStyles.Octad
+                            Case InputStyles.HybridAdmin
                                 Select Case dbInput.InputFunction
                                     Case VoipInputFuncs.OpenCloseRelay, VoipInputFuncs.SetSystemTime
                                         HasGroupParm = True
                                     Case VoipInputFuncs.PulsedRelay
                                         HasRelayParm = True
                                 End Select
-                            Case InputStyles.UnivInput
+                            Case InputStyles.ClockGW
                                 Select Case dbInput.InputFunction
                                     Case VoipInputFuncs.OpenCloseRelay
                                         HasRelayParm = True
@@ -374,7 +374,7 @@ Partial Friend Class clsFileWriter
 
                 If WriteData = True Then
 
-                    Dim FN As String = DataFiles.GetFileName(VoipFiles.AuxInput)
+                    Dim FN As String = DataFiles.GetFileName(VoipFiles.AuxInputs)
                     Dim FS As String = FilePath & FN
 
                     FSWriter = CreateTextFile(FS)
@@ -664,7 +664,7 @@ Partial Friend Class clsFileWriter
 
                     ClockTypes = DEVINFO.GetRelayClockTypes(DevType, VersObj)
 
-                    Dim FN As String = DataFiles.GetFileName(VoipFiles.HybridRelay)
+                    Dim FN As String = DataFiles.GetFileName(VoipFiles.HybridRelays)
                     Dim FS As String = FilePath & FN
                     FSWriter = CreateTextFile(FS)
 
@@ -772,7 +772,7 @@ Partial Friend Class clsFileWriter
 
                 Else
 
-                    Dim FN As String = DataFiles.GetFileName(VoipFiles.VirtRelay)
+                    Dim FN As String = DataFiles.GetFileName(VoipFiles.VirtRelays)
                     Dim FS As String = FilePath & FN
 
                     FSWriter = CreateTextFile(FS)
@@ -858,7 +858,7 @@ Partial Friend Class clsFileWriter
                     Dim FlashStyle As FlashStyles = DEVINFO(DevType).FlashStyle
                     Dim HasFlashOnCalls As Boolean = DEVINFO(DevType).FlashOnCalls.HasFeature(FeatSet, VersObj)
 
-                    Dim FN As String = DataFiles.GetFileName(VoipFiles.Flasher)
+                    Dim FN As String = DataFiles.GetFileName(VoipFiles.Flashers)
                     Dim FS As String = FilePath & FN
                     FSWriter = CreateTextFile(FS)
 

@@ -124,11 +124,11 @@ Partial Friend Class clsFileWriter
             'perhaps Manager record is not available
             '==================================================================================
             If bWorking Then
-                If modVIPTool.dbAccess.EncryptComms_Exists(MacNum, DeviceEnums.EncryptRecTypes.Manager) Then
-                    If Not modVIPTool.dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.Manager, encryprec) Then bWorking = False
+                If modVIPTool.dbAccess.EncryptComms_Exists(MacNum, DeviceEnums.EncryptRecTypes.EncryptVoip) Then
+                    If Not modVIPTool.dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.EncryptVoip, encryprec) Then bWorking = False
                 Else
                     encryprec = New VoipDataAccess.DataItems.dbEncryptComms()
-                    InitDefaults(encryprec, MacNum, DeviceEnums.EncryptRecTypes.Manager)
+                    InitDefaults(encryprec, MacNum, DeviceEnums.EncryptRecTypes.EncryptVoip)
                 End If
             End If
 
@@ -244,7 +244,7 @@ Partial Friend Class clsFileWriter
                     fw.WriteLine("debugmcast=" & sTmp)
                 End If
 
-                If DEVINFO(DevType).SetupPortType = DeviceEnums.SetupPortTypes.VIP_V3 Then
+                If DEVINFO(DevType).SetupPortType = DeviceEnums.SetupPortTypes.Router Then
                     nTmp = netrec.RouterPort
                     If nTmp = 0 Then nTmp = 4197
                     fw.WriteLine("routerport=" & nTmp)
@@ -529,14 +529,14 @@ Partial Friend Class clsFileWriter
             CanMCast = DEVINFO(DevType).GroupMulticast.HasFeature(VersObj)
             CanMem = DEVINFO(DevType).GroupMembers.HasFeature(VersObj)
 
-            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupData)
+            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.Groups)
             swGrp = CreateTextFile(sFileName)
 
-            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupName)
+            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupNames)
             swName = CreateTextFile(sFileName)
 
             If CanScope Then
-                sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.ScopeGrp)
+                sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupScope)
                 swScope = CreateTextFile(sFileName)
             End If
 
@@ -828,7 +828,7 @@ Partial Friend Class clsFileWriter
             '========================================================
             ChSize = DEVINFO(DevType).GetChannelSizeInfo(VersObj)
 
-            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.StaticCache)
+            sFileName = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.Cache)
             sw = CreateTextFile(sFileName)
 
             'load the static cache data

@@ -184,7 +184,7 @@ Partial Friend Class clsFileWriter
             LimitCG = DEVINFO(DevType).LimitCtrlGroups
 
             'Get the file name
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.ControlGroups)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.Group848)
 
             'Open the file for output
             FileWriter = CreateTextFile(FileName)
@@ -331,7 +331,7 @@ Partial Friend Class clsFileWriter
             'Initialize to success
             FileCreated = True
 
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.Control848)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.Dev848)
 
             fw = CreateTextFile(FileName)           'Open a file for output
 
@@ -903,7 +903,7 @@ Partial Friend Class clsFileWriter
             FileCreated = True
 
             'Get the file name
-            FileName = FilePath & DataFiles.GetFileName(VoipFiles.AdvNetwork)
+            FileName = FilePath & DataFiles.GetFileName(VoipFiles.Sys848)
 
             'Get all local Advanced Network data records. There should only be one record for this mac address
             If FileCreated Then

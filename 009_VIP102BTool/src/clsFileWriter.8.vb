@@ -115,7 +115,7 @@ Partial Friend Class clsFileWriter
             BoxHasSIPVols = DEVINFO(DevType).SIPVolumes.HasFeature(FeatSet, VersObj)
             BoxHasFeatKeys = DEVINFO(DevType).UseLocalRelayTone(FeatSet, VersObj)
 
-            If DEVINFO(DevType).PropType = PropTypes.UPIProps Then
+            If DEVINFO(DevType).PropType = PropTypes.UPI Then
                 SIPOptMode = CType(dbAccess.UPIProps_GetIFMode(MacNum), VoipDeviceInfo.DeviceEnums.UPIPageModes)
             Else
                 ' For non-UPI devices, Nothing gives the enum its zero value, and that zero is
@@ -129,7 +129,7 @@ Partial Friend Class clsFileWriter
 
             ' Only SIPLev2 devices read and write channel page lists. Every other level gets
             ' numpage=0.
-            If DEVINFO(DevType).SIPLevel = SIPLevels.SIPLev2 Then
+            If DEVINFO(DevType).SIPLevel = SIPLevels.Advanced Then
                 'channel pages
                 BoxHasColdStartDelay = True
             Else
@@ -151,7 +151,7 @@ Partial Friend Class clsFileWriter
                 ' i is the zero-based database index for channel chanNum. For example, channel 1
                 ' reads index 0 but writes the file formatted with 1.
                 i = chanNum - 1
-                FName = DataFiles.GetFileName(VoipFiles.SipCfg)
+                FName = DataFiles.GetFileName(VoipFiles.SIP)
                 FName = FilePath + String.Format(FName, chanNum)
 
                 '#### GET THE DATABASE RECORDS ####
@@ -490,10 +490,10 @@ Partial Friend Class clsFileWriter
             If ForSIP Then
                 ' The file is created before the records are read, so a failed or empty query
                 ' still leaves a file with no entries.
-                FName = DataFiles.GetFileName(VoipFiles.SipGpDTMF)
+                FName = DataFiles.GetFileName(VoipFiles.SIPGroupDTMF)
                 FName = FilePath & FName
             Else
-                FName = DataFiles.GetFileName(VoipFiles.DTMFGpDTMF)
+                FName = DataFiles.GetFileName(VoipFiles.GroupDTMF)
                 FName = FilePath & FName
             End If
 

@@ -35,7 +35,7 @@ Partial Friend Class clsFileWriter
             FirmSuggest = False
             ChanInfo = DEVINFO(DevType).GetChannelSizeInfo(VersObj)
 
-            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupMemList)
+            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.GroupMems)
 
             '  create the output file
             sw = CreateTextFile(Former)
@@ -485,7 +485,7 @@ Partial Friend Class clsFileWriter
             VolFeat = DEVINFO(DevType).SIPVolumes.HasFeature(FeatSet, VersObj)
             ' On AutoTedia devices only extension 1 is loaded and written as autodestination keys,
             ' and the per-extension [SIPEXT] sections below are skipped.
-            If DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.AutoTedia Then
+            If DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.Basic Then
                 DualDest = True
             End If
 
@@ -797,7 +797,7 @@ Partial Friend Class clsFileWriter
             FirmSuggest = False
             ChanInfo = DEVINFO(DevType).GetChannelSizeInfo(VersObj)
 
-            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPAddressList)
+            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.SIPList)
 
             sw = CreateTextFile(Former)
             sw.WriteLine("[Version=0]")
@@ -911,7 +911,7 @@ Partial Friend Class clsFileWriter
 
         Try
             OK = False
-            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.RouterInputSettings)
+            Former = FilePath & DataFiles.GetFileName(DeviceEnums.VoipFiles.RouterInputs)
 
             '  if there is anything to write then write it
             If dbAccess.RouterInputs_GetAll(MacNum, RtrList) Then

@@ -416,7 +416,7 @@ Partial Friend Class clsFileWriter
                     End If
 
                     'Check for Admn Mode properties
-                    If DEVINFO(intDevType).PropType = PropTypes.AdminMode Then
+                    If DEVINFO(intDevType).PropType = PropTypes.Admin Then
                         If Not WriteAdminProps(MacNum, FilePath, intDevType, FeatureRec, ver) Then
                             blnError = True
                         End If
@@ -520,9 +520,9 @@ Partial Friend Class clsFileWriter
                                              BoxRec.Channels, BoxRec.InputChannels, BoxRec.Inputs) Then
                             blnError = True
                         End If
-                    ElseIf DEVINFO(intDevType).InputState <> InputStates.NoInputs Then
+                    ElseIf DEVINFO(intDevType).InputState <> InputStates.InputsHide Then
                         enmInputStyle = DEVINFO(intDevType).InputStyle
-                        If enmInputStyle = InputStyles.Traditional Then
+                        If enmInputStyle = InputStyles.Standard Then
                             If Not WriteStndInputs(MacNum, FilePath, intDevType, FeatureRec,
                                                 ver, BoxRec.InputChannels, BoxRec.Inputs, GroupList) Then
                                 blnError = True
@@ -539,7 +539,7 @@ Partial Friend Class clsFileWriter
                     'Save the outputs file
                     enmRelayStyle = DEVINFO(intDevType).RelayStyle
                     ' Relay styles that are neither traditional nor hybrid write no outputs file.
-                    If enmRelayStyle = RelayStyles.Traditional Then
+                    If enmRelayStyle = RelayStyles.Standard Then
                         If Not WriteStndRelays(MacNum, FilePath, intDevType, FeatureRec, ver) Then
                             blnError = True
                         End If

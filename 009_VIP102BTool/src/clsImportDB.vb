@@ -2221,7 +2221,7 @@ Friend Class clsImportDB
                         If (OldDBVersion >= VERS_INPUT_CONFIG) Then
                             dbRowNew("InputConfig") = dbRowOld("InputConfig")
                         Else
-                            dbRowNew("InputConfig") = DeviceEnums.InputConfigs.NA
+                            dbRowNew("InputConfig") = DeviceEnums.InputConfigs.Unknown
                         End If
 
                         If (OldDBVersion >= VERS_PLATFORM_TAG) Then
@@ -3823,7 +3823,7 @@ Friend Class clsImportDB
                             dbRowNew("Led") = 0
                             ' Uses the same NA value that ImportBoxes gives BOXES.InputConfig for
                             ' formats before VERS_INPUT_CONFIG.
-                            dbRowNew("ToolFlag") = DeviceEnums.InputConfigs.NA
+                            dbRowNew("ToolFlag") = DeviceEnums.InputConfigs.Unknown
                         End If
 
                         If (OldDBVersion >= VERS_SERIAL_FIELDS) Then

@@ -193,9 +193,9 @@ Friend Class clsRouter
 
 			' Control is not routable, even though GetDefaultRouterPort gives it a port.
 			Select Case AddrType
-				Case NetPortTypes.Audio, NetPortTypes.Video, _
-					NetPortTypes.Text, NetPortTypes.MultiCast1, NetPortTypes.MultiCast2, _
-					NetPortTypes.MultiCast3
+				Case NetPortTypes.V2CtlPort, NetPortTypes.V2AudioPort, _
+					NetPortTypes.SetupPort, NetPortTypes.SecSetupPort, NetPortTypes.DebugPort, _
+					NetPortTypes.DebugSecPort
 					Res = True
 
 				Case Else
@@ -218,25 +218,25 @@ Friend Class clsRouter
 			Res = 0
 
 			Select Case AddrType
-				Case NetPortTypes.Control
+				Case NetPortTypes.V1CtlPort
 					Res = 5096
 
-				Case NetPortTypes.Audio
+				Case NetPortTypes.V2CtlPort
 					Res = 5099
 
-				Case NetPortTypes.Video
+				Case NetPortTypes.V2AudioPort
 					Res = 5098
 
-				Case NetPortTypes.Text
+				Case NetPortTypes.SetupPort
 					Res = 5097
 
-				Case NetPortTypes.MultiCast1
+				Case NetPortTypes.SecSetupPort
 					Res = 5120
 
-				Case NetPortTypes.MultiCast2
+				Case NetPortTypes.DebugPort
 					Res = 5121
 
-				Case NetPortTypes.MultiCast3
+				Case NetPortTypes.DebugSecPort
 					Res = 5122
 
 				' A return of 0 means the type has no default route port.

@@ -856,7 +856,7 @@ Partial Friend Class frmAddSampleDevices
                                         BoxRec.Model = Item.Model
                                         BoxRec.DevType = J
                                         BoxRec.OrigType = J
-                                        If (DEVINFO(J).OneWayMode = OneWayModes.OneWayCapable) Then
+                                        If (DEVINFO(J).OneWayMode = OneWayModes.FixedOW) Then
                                             BoxRec.OneWayFlag = True
                                         Else
                                             BoxRec.OneWayFlag = False

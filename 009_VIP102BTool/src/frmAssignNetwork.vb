@@ -543,8 +543,8 @@ Friend Class frmAssignNetwork
 
 			'These settings might be modified
 			ModNetAddrs = New List(Of DeviceEnums.NetAddrTypes)
-			ModNetAddrs.Add(DeviceEnums.NetAddrTypes.v2AudioAddr)
-			ModNetAddrs.Add(DeviceEnums.NetAddrTypes.v2CtlAddr)
+			ModNetAddrs.Add(DeviceEnums.NetAddrTypes.V2Audio)
+			ModNetAddrs.Add(DeviceEnums.NetAddrTypes.V2Ctl)
 
 			ModNetPorts = New List(Of DeviceEnums.NetPortTypes)
 			ModNetPorts.Add(DeviceEnums.NetPortTypes.v2AudioPort)
@@ -1477,8 +1477,8 @@ Friend Class frmAssignNetwork
 			addrParams.ExcludePortTypes.Add(DeviceEnums.NetPortTypes.v2AudioPort)
 
 			addrParams.ExcludeAddrTypes = New List(Of DeviceEnums.NetAddrTypes)
-			addrParams.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.v2CtlAddr)
-			addrParams.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.v2AudioAddr)
+			addrParams.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.V2Ctl)
+			addrParams.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.V2Audio)
 
 			'Check all of the box settings
 			If errString = "" Then

@@ -1636,7 +1636,7 @@ CleanUp:
 				RetVal.ErrorMsg = "File Cache Error"
 				GoTo CleanUp
 			End If
-			CSRInFile = DataFiles.GetFileName(DeviceEnums.VoipFiles.CSRParam)
+			CSRInFile = DataFiles.GetFileName(DeviceEnums.VoipFiles.CSR_Gen)
 			CSRGenFile = IO.Path.Combine(TempPath, CSRInFile)
 
 			CSRBaseFile = Item.BuildFileName()

@@ -6,7 +6,7 @@ Partial Friend Class frmChannels
         Try
             ' Space on KeyUp gives the keyboard the same path as a left mouse click.
             If e.KeyCode = Keys.Space Then
-                HandleChannelModeClicked(sender, VoipDeviceInfo.DeviceEnums.ChannelModes.LineOut)
+                HandleChannelModeClicked(sender, VoipDeviceInfo.DeviceEnums.ChannelModes.LineLevel)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -18,7 +18,7 @@ Partial Friend Class frmChannels
 
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                HandleChannelModeClicked(sender, VoipDeviceInfo.DeviceEnums.ChannelModes.LineOut)
+                HandleChannelModeClicked(sender, VoipDeviceInfo.DeviceEnums.ChannelModes.LineLevel)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

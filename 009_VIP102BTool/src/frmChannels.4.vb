@@ -576,17 +576,17 @@ Partial Friend Class frmChannels
 
             'Custom filling the lists.
             cboAccessLevel.Items.Clear()
-            cboAccessLevel.Items.Add(New clsItemForList(0, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.PublicAccess)))
-            cboAccessLevel.Items.Add(New clsItemForList(5, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Recording)))
-            cboAccessLevel.Items.Add(New clsItemForList(2, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.StandardAccess)))
-            cboAccessLevel.Items.Add(New clsItemForList(6, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.ADMINAccess)))
+            cboAccessLevel.Items.Add(New clsItemForList(0, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Normal)))
+            cboAccessLevel.Items.Add(New clsItemForList(5, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Emergency)))
+            cboAccessLevel.Items.Add(New clsItemForList(2, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.NormalEmerg)))
+            cboAccessLevel.Items.Add(New clsItemForList(6, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Ignore)))
             cboAccessLevel.SelectedIndex = 0
 
             cboAccessNight.Items.Clear()
-            cboAccessNight.Items.Add(New clsItemForList(0, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.PublicAccess)))
-            cboAccessNight.Items.Add(New clsItemForList(5, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Recording)))
-            cboAccessNight.Items.Add(New clsItemForList(2, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.StandardAccess)))
-            cboAccessNight.Items.Add(New clsItemForList(6, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.ADMINAccess)))
+            cboAccessNight.Items.Add(New clsItemForList(0, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Normal)))
+            cboAccessNight.Items.Add(New clsItemForList(5, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Emergency)))
+            cboAccessNight.Items.Add(New clsItemForList(2, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.NormalEmerg)))
+            cboAccessNight.Items.Add(New clsItemForList(6, VoipDeviceInfo.DeviceInfo.GetAccessLevelDesc(VoipDeviceInfo.DeviceEnums.AccessLevels.Ignore)))
             cboAccessNight.SelectedIndex = 0
 
             'Default for gain are -48 min; 28 max. Set to 0.
@@ -613,7 +613,7 @@ Partial Friend Class frmChannels
 
             'The tool tips on the VOX.
             Dim VoxMsg As String, VOXFuncName As String
-            VOXFuncName = VoipDeviceInfo.DeviceInfo.GetInputFunctionDesc(VoipDeviceInfo.DeviceEnums.InputStyles.VOX, 0)
+            VOXFuncName = VoipDeviceInfo.DeviceInfo.GetInputFunctionDesc(VoipDeviceInfo.DeviceEnums.InputStyles.Standard, 0)
             VoxMsg = "When using VOX, inputs mapped to this channel configured for " & vbNewLine & VOXFuncName & " should be disabled."
             ToolTip1.SetToolTip(pbVOXInfo, VoxMsg)
             ' 10000 ms is 10 seconds.

@@ -118,9 +118,9 @@ Partial Friend Class frmChannels
                         ' supports it.
                         m_AllowStealthMode = False
                         If DEVINFO(DispPage).AllowLineOutToggle(m_FeatSet, HVer) Then
-                            NewMode = ChannelModes.LineOutMode
+                            NewMode = ChannelModes.LineLevel
                         Else
-                            NewMode = ChannelModes.OneWayMode
+                            NewMode = ChannelModes.OneWay
                         End If
                     End If
                 End If
@@ -131,7 +131,7 @@ Partial Friend Class frmChannels
                     If Not (ChannelRec Is Nothing) Then
                         If ChannelRec.LineOutFlag Then
                             m_HideTB = True
-                            NewMode = ChannelModes.LineOutMode
+                            NewMode = ChannelModes.LineLevel
                         End If
                     End If
                 End If
@@ -139,7 +139,7 @@ Partial Friend Class frmChannels
 
             If NewMode = 0 Then
                 Select Case DEVINFO(DispPage).OneWayMode
-                    Case OneWayModes.ThruFlag
+                    Case OneWayModes.Dual
                         If DEVINFO(DispPage).AllowOneWayToggle(HVer) Then
 
                             ' The one-way flag is stored on the box when it is global and on the
@@ -156,26 +156,26 @@ Partial Friend Class frmChannels
 
                             If s Then
                                 m_HideTB = True
-                                NewMode = ChannelModes.OneWayMode
+                                NewMode = ChannelModes.OneWay
                             End If
                         End If
 
                     ' ThruMode always forces one-way, whatever the flags say. m_HideTB is not set
                     ' here, so controls gated on it stay visible.
-                    Case OneWayModes.ThruMode
+                    Case OneWayModes.FixedOW
                         s = True
-                        NewMode = ChannelModes.OneWayMode
+                        NewMode = ChannelModes.OneWay
                 End Select
 
             End If
 
             Select Case NewMode
-                Case ChannelModes.OneWayMode
+                Case ChannelModes.OneWay
                     rbTalkback.Checked = False
                     rbLineOut.Checked = False
                     rbOneWay.Checked = True
 
-                Case ChannelModes.LineOutMode
+                Case ChannelModes.LineLevel
                     rbTalkback.Checked = False
                     rbOneWay.Checked = False
                     rbLineOut.Checked = True

@@ -268,7 +268,7 @@ Partial Friend Class frmChannels
 
                 Dim TempVol As Int32 = 0
 
-                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.Record)) Then
+                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.RecVol)) Then
 
                     TempVol = ChannelRec.RecVol
 
@@ -285,7 +285,7 @@ Partial Friend Class frmChannels
 
                 If (Not m_HasVPH) Then
 
-                    If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.Transmit)) Then
+                    If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.XmtVol)) Then
 
                         TempVol = ChannelRec.XmtVol
 
@@ -298,7 +298,7 @@ Partial Friend Class frmChannels
 
                 End If
 
-                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.PageRecord)) Then
+                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.PageVol)) Then
 
                     TempVol = ChannelRec.PageVol
 
@@ -309,7 +309,7 @@ Partial Friend Class frmChannels
 
                 End If
 
-                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.ExtRecord)) Then
+                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.ExtRecVol)) Then
 
                     TempVol = ChannelRec.ExtRecVol
 
@@ -320,7 +320,7 @@ Partial Friend Class frmChannels
 
                 End If
 
-                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.ExtTransmit)) Then
+                If (DEVINFO(BoxType).HasVolume(m_FeatSet, BoxVersion, VolumeTypes.ExtXmtVol)) Then
 
                     TempVol = ChannelRec.ExtXmtVol
 
@@ -759,8 +759,8 @@ Partial Friend Class frmChannels
 
             Me.Cursor = Cursors.WaitCursor
 
-            ModeIsBest = (ChannelMode = ChannelModes.Bidirection)
-            ModeIsSend = (ChannelMode = ChannelModes.Transmit)
+            ModeIsBest = (ChannelMode = ChannelModes.Talkback)
+            ModeIsSend = (ChannelMode = ChannelModes.OneWay)
 
             ' Page-only channels and calls with no valid channel are refused without any database
             ' access.
@@ -789,8 +789,8 @@ Partial Friend Class frmChannels
 
                             ' The damage warning is shown only when going from transmit to simplex
                             ' on a device that allows the line-out toggle.
-                            If (ChannelMode = ChannelModes.Simplex) Then
-                                If (m_ChannelMode = ChannelModes.Transmit) Then
+                            If (ChannelMode = ChannelModes.LineLevel) Then
+                                If (m_ChannelMode = ChannelModes.OneWay) Then
 
                                     ' Restores the normal cursor so the dialog is not shown under
                                     ' a wait cursor.
@@ -885,8 +885,8 @@ Partial Friend Class frmChannels
 
                                             Dim TempVolList As New Dictionary(Of VolumeTypes, Int32)
 
-                                            TempVolList.Add(VolumeTypes.Transmit, REDUCED_TB_VOLUME)
-                                            TempVolList.Add(VolumeTypes.PageRecord, REDUCED_TB_VOLUME)
+                                            TempVolList.Add(VolumeTypes.XmtVol, REDUCED_TB_VOLUME)
+                                            TempVolList.Add(VolumeTypes.PageVol, REDUCED_TB_VOLUME)
 
                                             If (Not dbAccess.Channels_SetVolumes(MacNum, m_ChannelNum, TempVolList)) Then
                                                 PerformModeSwitch = False

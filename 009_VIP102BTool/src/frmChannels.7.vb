@@ -149,13 +149,13 @@ Partial Friend Class frmChannels
                 ' OneWayFlag is only initialised for a channel that is not yet stored. Existing
                 ' channels keep their stored flag.
                 Select Case DEVINFO(DevType).OneWayMode
-                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.Channel
+                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.ChannelSpecific
                         ' do nothing for now, handled in verify data
-                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.Box
+                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.Dual
                         If DEVINFO.SupportsOneWayGlobal(DevType, BoxFw) Then
                             channelInfo.OneWayFlag = boxInfo.OneWayFlag
                         End If
-                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.Always
+                    Case VoipDeviceInfo.DeviceEnums.OneWayModes.FixedOW
                         channelInfo.OneWayFlag = True
                 End Select
             End If
@@ -233,7 +233,7 @@ Partial Friend Class frmChannels
                         GoTo LabelVOXChecksDone
                     End If
 
-                    If Not DeviceInfo.GetStndInputFunctions(DevType, InputTypes.BinarySW, m_FeatSet).Contains(InputFuncs.Paging) Then
+                    If Not DeviceInfo.GetStndInputFunctions(DevType, InputTypes.Normal, m_FeatSet).Contains(InputFuncs.Paging) Then
                         GoTo LabelVOXChecksDone
                     End If
 
@@ -410,7 +410,7 @@ LabelVOXChecksDone:
                 ' Volumes are compared before assignment so that VolChange is set only on a real
                 ' change. VolChange triggers a final commit of the volume state after the
                 ' transaction.
-                If (m_HideTB = False) AndAlso (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.Receive) = True) Then
+                If (m_HideTB = False) AndAlso (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.RecVol) = True) Then
                     If (channelInfo.RecVol() <> tbRecVol.Value) Then
                         channelInfo.RecVol() = tbRecVol.Value
                         VolChange = True
@@ -424,7 +424,7 @@ LabelVOXChecksDone:
                         VolChange = True
                     End If
                 Else
-                    If (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.Transmit) = True) Then
+                    If (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.XmtVol) = True) Then
                         If (channelInfo.XmtVol() <> tbXmtVol.Value) Then
                             channelInfo.XmtVol() = tbXmtVol.Value
                             VolChange = True
@@ -433,7 +433,7 @@ LabelVOXChecksDone:
                 End If
 
                 ' handle page vol
-                If DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.Page) Then
+                If DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.PageVol) Then
                     If (channelInfo.PageVol <> tbPageVol.Value) Then
                         channelInfo.PageVol = tbPageVol.Value
                         VolChange = True
@@ -447,13 +447,13 @@ LabelVOXChecksDone:
                 End If
 
                 ' handle ext rec vol, ext xmt vol
-                If (m_HideTB = False) AndAlso (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.ExternalReceive) = True) Then
+                If (m_HideTB = False) AndAlso (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.ExtRecVol) = True) Then
                     If (channelInfo.ExtRecVol() <> tbExtRecVol.Value) Then
                         channelInfo.ExtRecVol() = tbExtRecVol.Value
                         VolChange = True
                     End If
                 End If
-                If (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.ExternalTransmit) = True) Then
+                If (DEVINFO(DevType).HasVolume(m_FeatSet, BoxFw, VolumeTypes.ExtXmtVol) = True) Then
                     If (channelInfo.ExtXmtVol() <> tbExtXmtVol.Value) Then
                         channelInfo.ExtXmtVol() = tbExtXmtVol.Value
                         VolChange = True

@@ -510,7 +510,7 @@ Partial Friend Class frmChannels
                         ' Cards of type None or FourPhase, or of a type the device info doesn't
                         ' list, count as having no stations and are left out of the list.
                         If CardType <> VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None And _
-                           CardType <> VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.FourPhase And _
+                           CardType <> VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.Unknown And _
                            DEVINFO(DevType).CardInfo IsNot Nothing Then
                             CardItem = DEVINFO(DevType).CardInfo.GetItem(CardType)
                             If CardItem IsNot Nothing Then

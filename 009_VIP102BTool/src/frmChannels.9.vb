@@ -567,7 +567,7 @@ Partial Friend Class frmChannels
 
         Try
             If (DevType >= 0) Then
-                If DEVINFO(DevType).HasChannelVOX AndAlso (DEVINFO(DevType).InputStyle = InputStyles.Audio) Then
+                If DEVINFO(DevType).HasChannelVOX AndAlso (DEVINFO(DevType).InputStyle = InputStyles.Standard) Then
                     If (DeviceInfo.EnforceVoxAudioToggle(m_ConfigStyle) AndAlso chkVOX.Checked) Then
                         Result = True
                     End If
@@ -591,7 +591,7 @@ Partial Friend Class frmChannels
 
         Try
             If (DevType >= 0) Then
-                If DEVINFO(DevType).HasChannelVOX AndAlso (DEVINFO(DevType).InputStyle = InputStyles.Audio) Then
+                If DEVINFO(DevType).HasChannelVOX AndAlso (DEVINFO(DevType).InputStyle = InputStyles.Standard) Then
                     If (DeviceInfo.EnforceVoxAudioToggle(m_ConfigStyle) AndAlso (chkVOX.Checked = False)) Then
                         Result = True
                     End If

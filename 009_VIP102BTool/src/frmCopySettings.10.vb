@@ -40,7 +40,7 @@ Partial Friend Class frmCopySettings
             Dim CopyItemList As List(Of ItemsToCopy) = CopyItems.ToList()
             If CopyItemList.Count > 0 Then
                 For Each CopyItem As ItemsToCopy In CopyItemList
-                    If CopyItem = ItemsToCopy.GeneralSettings Then
+                    If CopyItem = ItemsToCopy.TBSettings Then
                         CopyGenSet = True
                         UpdateReq = True
                     End If
@@ -212,7 +212,7 @@ Partial Friend Class frmCopySettings
                     ' FlasherOptions maps to the use-groups setting and ItemOptions to flash on
                     ' calls.
                     Select Case CopyItem
-                        Case ItemsToCopy.FlasherOptions
+                        Case ItemsToCopy.FlasherUseGroups
                             CopyItemOpt = True
                             CopyUseGroups = True
                         Case ItemsToCopy.FlasherAudio
@@ -221,7 +221,7 @@ Partial Friend Class frmCopySettings
                         Case ItemsToCopy.FlasherText
                             CopyItemOpt = True
                             CopyText = True
-                        Case ItemsToCopy.ItemOptions
+                        Case ItemsToCopy.FlasherOnCalls
                             CopyItemOpt = True
                             CopyOnCalls = True
                     End Select
@@ -524,16 +524,16 @@ Partial Friend Class frmCopySettings
                     Select Case CopyItem
                         ' ConfigBoardSettings maps to the number of flashers. Every item here sets
                         ' CopyConfigs, which gates all source reads.
-                        Case ItemsToCopy.ConfigBoardSettings
+                        Case ItemsToCopy.HwOptionFlasher
                             CopyConfigs = True
                             CopyNumFlashers = True
-                        Case ItemsToCopy.PolycomEnabled
+                        Case ItemsToCopy.HwOptionPolycom
                             CopyConfigs = True
                             CopyPolyEnabled = True
-                        Case ItemsToCopy.CisteraEnabled
+                        Case ItemsToCopy.HwOptionCistera
                             CopyConfigs = True
                             CopyCistEnabled = True
-                        Case ItemsToCopy.SynAppsEnabled
+                        Case ItemsToCopy.HwOptionSynApps
                             CopyConfigs = True
                             CopySynAppsEnabled = True
                     End Select
@@ -825,7 +825,7 @@ Partial Friend Class frmCopySettings
             If CopyItemList.Count > 0 Then
                 For Each CopyItem As ItemsToCopy In CopyItemList
                     Select Case CopyItem
-                        Case ItemsToCopy.LedControl
+                        Case ItemsToCopy.LedCtrl
                             CopyLedControl = True
                     End Select
                 Next CopyItem

@@ -71,19 +71,19 @@ Partial Friend Class frmCopySettings
 				For Each oProp As ItemsToCopy In oPropsToCopy
 					Select Case oProp
 
-						Case ItemsToCopy.VideoPort
+						Case ItemsToCopy.VideoPhoneSys
 							bCleanNeeded = True
 							bCopyVideoPort = True
 
-						Case ItemsToCopy.VideoIp
+						Case ItemsToCopy.VideoDVR
 							bCleanNeeded = True
 							bCopyVideoip = True
 
-						Case ItemsToCopy.VideoConfig
+						Case ItemsToCopy.VideoAdvanced
 							bCleanNeeded = True
 							bCopyVideoConfig = True
 
-						Case ItemsToCopy.VideoConfigClear
+						Case ItemsToCopy.VideoDefaults
 							bCleanNeeded = True
 							bConfigOnly = True
 
@@ -170,7 +170,7 @@ Partial Friend Class frmCopySettings
 											If bCopyVideoPort AndAlso objCopyVideoMain.PhoneSystem <> objSrcVideoMain.PhoneSystem Then
 
 												' Certain versions of the VIP-102B device do not accept certain phone system values
-												If dbAccess.VideoParams_IsValid(sDestMac, DeviceEnums.VideoParamTypes.PhoneCodec, objSrcVideoMain.PhoneSystem) Then
+												If dbAccess.VideoParams_IsValid(sDestMac, DeviceEnums.VideoParamTypes.PhoneSystem, objSrcVideoMain.PhoneSystem) Then
 													objCopyVideoMain.PhoneSystem = objSrcVideoMain.PhoneSystem
 													bVideoChanged = True
 												Else
@@ -217,12 +217,12 @@ Partial Friend Class frmCopySettings
 												' that information for each table inside of a case statement.
 												Select Case oVidRow.ParamType
 
-													Case VideoParamTypes.CaptureBrightness, VideoParamTypes.CaptureSaturation
+													Case VideoParamTypes.SIPStream
 
 														' These parameters can simply be copied to any device
 														bCopyRow = True
 
-													Case VideoParamTypes.CaptureFps, VideoParamTypes.CaptureRes, VideoParamTypes.DecodeVideoOutput, VideoParamTypes.CaptureDayNight
+													Case VideoParamTypes.Resolution, VideoParamTypes.Profile, VideoParamTypes.Level, VideoParamTypes.BitRate, VideoParamTypes.RateControl
 
 														' We do have to check if the value is supported on the device
 														If dbAccess.VideoParams_IsValid(sDestMac, oVidRow.ParamType, oVidRow.ItemValue) Then
@@ -380,7 +380,7 @@ Partial Friend Class frmCopySettings
 				For Each oProp As ItemsToCopy In oPropsToCopy
 					Select Case oProp
 
-						Case ItemsToCopy.MuteTimeout, ItemsToCopy.ColorStacking, ItemsToCopy.JitterSize, ItemsToCopy.JitterTestInterval, ItemsToCopy.Rs485Control, ItemsToCopy.Rs485Logic, ItemsToCopy.Rs485Baud, ItemsToCopy.Rs485Parity
+						Case ItemsToCopy.SerialConnectTimeout, ItemsToCopy.SerialTcpPorts, ItemsToCopy.SerialMaxConnect, ItemsToCopy.SerialStopBits, ItemsToCopy.SerialFlowCtrl, ItemsToCopy.SerialDataBits, ItemsToCopy.SerialBaudRate, ItemsToCopy.SerialParity
 							bNeedSrcCopy = True
 							bCopyMain = True
 
@@ -765,11 +765,11 @@ Partial Friend Class frmCopySettings
 
 					Select Case oProp
 
-						Case ItemsToCopy.PolycomAddress
+						Case ItemsToCopy.PolycomAddrPort
 							bNeedSrcCopy = True
 							bCopyMain = True
 
-						Case ItemsToCopy.PolycomGroupMembers
+						Case ItemsToCopy.PolycomGroups
 							bNeedSrcCopy = True
 							bCopyGroupMembers = True
 

@@ -49,10 +49,10 @@ Partial Friend Class frmCopySettings
             If (CopyCistItems.Count > 0) Then
                 For Each Item In CopyCistItems
                     Select Case Item
-                        Case DeviceEnums.ItemsToCopy.Cistera_Address
+                        Case DeviceEnums.ItemsToCopy.CisteraAddrPort
                             CopyCist = True
                             HasAddress = True
-                        Case DeviceEnums.ItemsToCopy.Cistera_Volume
+                        Case DeviceEnums.ItemsToCopy.CisteraVolume
                             CopyCist = True
                             HasVolume = True
                     End Select
@@ -255,7 +255,7 @@ Partial Friend Class frmCopySettings
             If CopyItems.Count > 0 Then
                 CopyAllSettings = True
 
-                If (CopyItems.Contains(DeviceEnums.ItemsToCopy.IC_ExtServer)) Then
+                If (CopyItems.Contains(DeviceEnums.ItemsToCopy.IC_Servers)) Then
                     CopyIcExtServers = True
                 End If
                 For Each CopyItem In CopyItems
@@ -365,9 +365,9 @@ Partial Friend Class frmCopySettings
                                     ' ICMain_CopySettings sees the set. Skipping this would let
                                     ' one target's decision carry into the next.
                                     If (DevChgdIcExtServers) Then
-                                        CopyItemsList.Add(DeviceEnums.ItemsToCopy.IC_ExtServer)
+                                        CopyItemsList.Add(DeviceEnums.ItemsToCopy.IC_Servers)
                                     Else
-                                        CopyItemsList.Remove(DeviceEnums.ItemsToCopy.IC_ExtServer)
+                                        CopyItemsList.Remove(DeviceEnums.ItemsToCopy.IC_Servers)
                                     End If
                                 End If
 
@@ -383,7 +383,7 @@ Partial Friend Class frmCopySettings
                                         If (Not CopyFail) Then
                                             RowChanged = False
                                             FoundSnmpTraps = False
-                                            If (CopyIcExtServers And DevChgdIcExtServers AndAlso CopyItemsList.Contains(DeviceEnums.ItemsToCopy.IC_ExtServer)) Then
+                                            If (CopyIcExtServers And DevChgdIcExtServers AndAlso CopyItemsList.Contains(DeviceEnums.ItemsToCopy.IC_Servers)) Then
                                                 'Check for changes
                                                 If (dbAccess.ICServers_GetAll(lclMacNum, DevIcExtServerList) = False) Then
                                                     CopyFail = True
@@ -562,7 +562,7 @@ Partial Friend Class frmCopySettings
             If (CopyItems.Count > 0) Then
                 CopyAllSettings = True
 
-                If (CopyItems.Contains(DeviceEnums.ItemsToCopy.SynApps_ExtServer)) Then
+                If (CopyItems.Contains(DeviceEnums.ItemsToCopy.SynAppsServers)) Then
                     CopyExtServers = True
                 End If
             End If
@@ -819,11 +819,11 @@ Partial Friend Class frmCopySettings
             If (StringList.Count > 0) Then
                 For Each TempItem In StringList
                     Select Case TempItem
-                        Case DeviceEnums.ItemsToCopy.SignCD_Remaining
+                        Case DeviceEnums.ItemsToCopy.SignCountdown
                             CopySignSettings = True
                             CopyCountdown = True
 
-                        Case DeviceEnums.ItemsToCopy.Sign_Brightness
+                        Case DeviceEnums.ItemsToCopy.SignBrightTiming
                             CopySignSettings = True
                             CopySignBrightness = True
 
@@ -844,7 +844,7 @@ Partial Friend Class frmCopySettings
                         ' timed brightness on, IgnoreLight and EcoMode are cleared. If the source
                         ' lacks timed brightness, it is forced off. With timed brightness off and
                         ' no light sensor, IgnoreLight is forced on and EcoMode off.
-                        If (CopyItems.Contains(DeviceEnums.ItemsToCopy.Sign_RemBrightCtrl)) Then
+                        If (CopyItems.Contains(DeviceEnums.ItemsToCopy.SignBrightMode)) Then
                             'Single Tone Item
                             'now I can fix the timed brightness and remote button dis/en-abling
                             If (DEVINFO(m_DevType).Sign_TimedBrightness.HasFeature(m_FeatSet, m_VersObj)) Then

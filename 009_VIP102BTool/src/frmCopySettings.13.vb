@@ -103,10 +103,10 @@ Partial Friend Class frmCopySettings
                     ' drive the sign record copy. Every other item, including ActiveTime and
                     ' Format24Hour, drives the property-table copy. Any item at all sets VipFeat.
                     Select Case CopyItem
-                        Case ItemsToCopy.TimeOptions
+                        Case ItemsToCopy.NetTimeServer
                             VipFeat = True
                             UseTimeFuncs = True
-                        Case ItemsToCopy.NtpProperties, ItemsToCopy.NtpCorrect
+                        Case ItemsToCopy.SignClockColor, ItemsToCopy.SignClockFormat
                             VipFeat = True
                             FmtChanged = True
                         Case Else
@@ -245,7 +245,7 @@ Partial Friend Class frmCopySettings
                         InitMin = 45
                         InitInt = 1
                         If Not InitNtpType = NtpCorrectTypes.None Then
-                            If DEVINFO(m_DevType).PropType = PropTypes.ClockGateway Then
+                            If DEVINFO(m_DevType).PropType = PropTypes.ClockGW Then
                                 If Not dbAccess.ClockGateway_GetItem(m_MacNum, CurClkGwyRec) Then
                                     Failed = True
                                     CurClkGwyRec = Nothing
@@ -306,7 +306,7 @@ Partial Friend Class frmCopySettings
 
                 'get clock gateway record if not already loaded
                 If TimeProps AndAlso Not Failed AndAlso CurClkGwyRec Is Nothing Then
-                    If DEVINFO(m_DevType).PropType = PropTypes.ClockGateway AndAlso
+                    If DEVINFO(m_DevType).PropType = PropTypes.ClockGW AndAlso
                     Not dbAccess.ClockGateway_GetItem(m_MacNum, CurClkGwyRec) Then
                         Failed = True
                         CurClkGwyRec = Nothing
@@ -402,25 +402,25 @@ Partial Friend Class frmCopySettings
 
                                             'set copy to active if indicated
                                             If Not UseServerTime AndAlso
-                                            CopyItems.Contains(ItemsToCopy.ActiveTime) Then
+                                            CopyItems.Contains(ItemsToCopy.PropTimeSettings) Then
                                                 ' ActiveTime is copied only when both the source and
                                                 ' the destination are at TimeLevels.Base.
                                                 If DEVINFO(m_DevType).TimeLevel = TimeLevels.Base And
                                                     DEVINFO(NextVipType).TimeLevel = TimeLevels.Base Then
-                                                    UseOptSrcFeats.Add(ItemsToCopy.ActiveTime)
+                                                    UseOptSrcFeats.Add(ItemsToCopy.PropTimeSettings)
                                                 End If
                                             End If
 
                                             'see if copy format 24 hour
-                                            If CopyItems.Contains(ItemsToCopy.Format24Hour) Then
+                                            If CopyItems.Contains(ItemsToCopy.PropFmt24Hour) Then
                                                 ' Format24Hour goes through the property table only
                                                 ' when the destination lacks Sign_Main or lacks
                                                 ' Sign_ClockFormat.
                                                 If DEVINFO(NextVipType).Fmt24Hour.HasFeature(NextVipVers) Then
                                                     If Not DEVINFO(NextVipType).Sign_Main.HasFeature(VipFeats, NextVipVers) Then
-                                                        UseOptSrcFeats.Add(ItemsToCopy.Format24Hour)
+                                                        UseOptSrcFeats.Add(ItemsToCopy.PropFmt24Hour)
                                                     ElseIf Not DEVINFO(NextVipType).Sign_ClockFormat.HasFeature(VipFeats, NextVipVers) Then
-                                                        UseOptSrcFeats.Add(ItemsToCopy.Format24Hour)
+                                                        UseOptSrcFeats.Add(ItemsToCopy.PropFmt24Hour)
                                                     End If
                                                 End If
                                             End If
@@ -442,7 +442,7 @@ Partial Friend Class frmCopySettings
 
                                                     'see if we need to update clock gateway table.
                                                     If NOSet And CurClkGwyRec IsNot Nothing AndAlso
-                                                    DEVINFO(NextVipType).PropType = PropTypes.ClockGateway Then
+                                                    DEVINFO(NextVipType).PropType = PropTypes.ClockGW Then
                                                         UpdateNow = False
                                                         ' The shared source record is re-keyed to each
                                                         ' destination before the write. Because of this,
@@ -478,7 +478,7 @@ Partial Friend Class frmCopySettings
                                             Else
                                                 Dim CopyAddrStyle As AddrStyles = DEVINFO(NextVipType).GetAddrStyle(NextVipVers)
                                                 If CopyAddrStyle <> AddrStyles.IPOnly AndAlso
-                                                    (Not LongHostName Or Not (CopyAddrStyle = AddrStyles.IPandLowLvlHost)) Then
+                                                    (Not LongHostName Or Not (CopyAddrStyle = AddrStyles.ShortHost)) Then
                                                     CopyAllowed = True
                                                 End If
                                             End If
@@ -571,7 +571,7 @@ Partial Friend Class frmCopySettings
                                                 If GotNtpCorrect AndAlso
                                                 Not NewNtpType = NtpCorrectTypes.None Then
                                                     UpdateNow = False
-                                                    If DEVINFO(NextVipType).PropType = PropTypes.ClockGateway Then
+                                                    If DEVINFO(NextVipType).PropType = PropTypes.ClockGW Then
                                                         ' The hour, minute and interval are copied only when
                                                         ' the source and destination use the same correction
                                                         ' type. Otherwise only the on/off flag is written.
@@ -761,10 +761,10 @@ Partial Friend Class frmCopySettings
                 ' ThreatGroup is the sole item, and then only the groups are copied.
                 PrimaryTLI = True
                 GroupTLI = True
-                If CopyItems.Contains(ItemsToCopy.ThreatClearGroup) Then
+                If CopyItems.Contains(ItemsToCopy.TLI_ClearGroup) Then
                     LoadThreatsOK = True
                 End If
-                If CopyItems.Contains(ItemsToCopy.ThreatGroup) Then
+                If CopyItems.Contains(ItemsToCopy.TLI_ActGroups) Then
                     LoadGroupsOK = True
                     If CopyItems.Count = 1 Then
                         GroupTLI = False

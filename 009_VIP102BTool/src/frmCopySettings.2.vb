@@ -67,7 +67,7 @@ Partial Friend Class frmCopySettings
 
 				'check if trying to copy from both the perms at the same time
 				'this is not allowed, because one will get overwritten by the other
-				If iVals.Contains(DeviceEnums.ItemsToCopy.SrcPermissions) And iVals.Contains(DeviceEnums.ItemsToCopy.DestPermissions) Then
+				If iVals.Contains(DeviceEnums.ItemsToCopy.ChnlSourcePermissions) And iVals.Contains(DeviceEnums.ItemsToCopy.ChnlDestPermissions) Then
 					blnOkToRun = False
 					MsgBox("Source and Destination Permissions cannot be copied at the same time.", MsgBoxStyle.Exclamation, "Invalid Selections")
 				End If
@@ -75,7 +75,7 @@ Partial Friend Class frmCopySettings
 
 			' The password is asked for only when the web password is among the copied items.
 			' After one success it is not asked again on this form.
-			If blnOkToRun AndAlso iVals.Contains(ItemsToCopy.WEB_PASSWORD) Then
+			If blnOkToRun AndAlso iVals.Contains(ItemsToCopy.WebPassHash) Then
 				If Not ConfirmWebPassHash() Then
 					blnOkToRun = False
 				End If
@@ -201,7 +201,7 @@ Partial Friend Class frmCopySettings
 						' Permission items and the device password are left out of select-all, so
 						' they must be checked one by one. This also keeps select-all from
 						' tripping the source/destination permission check.
-						Case ItemsToCopy.Permissions, ItemsToCopy.DestPermissions, ItemsToCopy.SrcPermissions, ItemsToCopy.DevicePassword
+						Case ItemsToCopy.ChnlSourceSettings, ItemsToCopy.ChnlDestPermissions, ItemsToCopy.ChnlSourcePermissions, ItemsToCopy.WebPassHash
 							'do nothing
 						Case Else
 							clbFrom.SetItemCheckState(i, CheckState.Checked)
@@ -331,12 +331,12 @@ Partial Friend Class frmCopySettings
 				Return
 			ElseIf e.NewValue = CheckState.Checked Then
 				Select Case DirectCast(clbFrom.Items(e.Index), clsItemForList).ItemVal
-					Case DeviceEnums.ItemsToCopy.DestPermissions
+					Case DeviceEnums.ItemsToCopy.ChnlDestPermissions
 						If m_DestPermIndex >= 0 Then
 							clbFrom.SetItemCheckState(m_DestPermIndex, CheckState.Unchecked)
 						End If
 
-					Case DeviceEnums.ItemsToCopy.SrcPermissions
+					Case DeviceEnums.ItemsToCopy.ChnlSourcePermissions
 						If m_SrcPermIndex >= 0 Then
 							clbFrom.SetItemCheckState(m_SrcPermIndex, CheckState.Unchecked)
 						End If
@@ -490,7 +490,7 @@ Partial Friend Class frmCopySettings
 							oneWayMode = DEVINFO(iNum).OneWayMode
 							If AvailTypes.Contains(iNum) Then
 								strDesc = devlist(i).Description
-								If oneWayMode = OneWayModes.OneWayGlobal And _
+								If oneWayMode = OneWayModes.Dual And _
 								 DEVINFO.SupportsOneWayGlobal(iNum) Then
 									' A device using OneWayGlobal gets two entries: pass 1 is the
 									' normal type and pass 2 is the one-way variant. OneWayLines
@@ -503,10 +503,10 @@ Partial Friend Class frmCopySettings
 								'also, must apply one-way to input family members
 								For iFeat = 1 To iEnd
 									Select Case oneWayMode
-										Case OneWayModes.OneWayGlobal
+										Case OneWayModes.Dual
 											blnOneWayMode = (iFeat = 2)
 
-										Case OneWayModes.OneWayLines
+										Case OneWayModes.FixedOW
 											blnOneWayMode = True
 
 										Case Else

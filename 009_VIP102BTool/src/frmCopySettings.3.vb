@@ -188,7 +188,7 @@ Partial Friend Class frmCopySettings
                                     legalDest = True
                                     ' A one-way box in global one-way mode is dropped only when
                                     ' its firmware supports global one-way.
-                                    If oneWayFlag = True AndAlso DEVINFO(dType).OneWayMode = OneWayModes.OneWay_Global Then
+                                    If oneWayFlag = True AndAlso DEVINFO(dType).OneWayMode = OneWayModes.Dual Then
                                         If DEVINFO.SupportsOneWayGlobal(dType, devVersion) = True Then
                                             legalDest = False
                                         End If
@@ -202,26 +202,26 @@ Partial Friend Class frmCopySettings
                                     ' this option loop, not the device loop.
                                     For Each hwOption As HW_Options In cList
                                         Select Case hwOption
-                                            Case HW_Options.OutStrobe
-                                                If copyItemSet.Contains(ItemsToCopy.VCS_Strobe) = True Then
+                                            Case HW_Options.Flasher
+                                                If copyItemSet.Contains(ItemsToCopy.HwOptionFlasher) = True Then
                                                     legalDest = True
                                                     Exit For
                                                 End If
 
-                                            Case HW_Options.AutoForward
-                                                If copyItemSet.Contains(ItemsToCopy.VCS_AutoFwd) = True Then
+                                            Case HW_Options.Polycom
+                                                If copyItemSet.Contains(ItemsToCopy.HwOptionPolycom) = True Then
                                                     legalDest = True
                                                     Exit For
                                                 End If
 
-                                            Case HW_Options.SirenTone
-                                                If copyItemSet.Contains(ItemsToCopy.VCS_SirenTone) = True Then
+                                            Case HW_Options.Cistera
+                                                If copyItemSet.Contains(ItemsToCopy.HwOptionCistera) = True Then
                                                     legalDest = True
                                                     Exit For
                                                 End If
 
-                                            Case HW_Options.AutoAttendant
-                                                If copyItemSet.Contains(ItemsToCopy.VCS_AutoAttendant) = True Then
+                                            Case HW_Options.SynApps
+                                                If copyItemSet.Contains(ItemsToCopy.HwOptionSynApps) = True Then
                                                     legalDest = True
                                                     Exit For
                                                 End If
@@ -310,13 +310,13 @@ Partial Friend Class frmCopySettings
 
                                         timeRev = DEVINFO(dType).Sign_ClockFormat.HasFeature(boxFeatures, devVersion)
 
-                                        If legalDest = False AndAlso copyItemSet.Contains(ItemsToCopy.Sign_SetClockFmt) Then
+                                        If legalDest = False AndAlso copyItemSet.Contains(ItemsToCopy.SignClockFormat) Then
                                             If timeRev = True Then
                                                 legalDest = True
                                             End If
                                         End If
 
-                                        If legalDest = False AndAlso copyItemSet.Contains(ItemsToCopy.Sign_SetClockColor) Then
+                                        If legalDest = False AndAlso copyItemSet.Contains(ItemsToCopy.SignClockColor) Then
                                             If DEVINFO(dType).Sign_ClockColor.HasFeature(boxFeatures, devVersion) = True Then
                                                 legalDest = True
                                             End If
@@ -328,7 +328,7 @@ Partial Friend Class frmCopySettings
                                     ' feature is judged only by Sign_SetClockFmt, so copying just
                                     ' System_Set24HrFormat never qualifies it.
                                     If legalDest = False And timeRev = False Then
-                                        If copyItemSet.Contains(ItemsToCopy.System_Set24HrFormat) Then
+                                        If copyItemSet.Contains(ItemsToCopy.PropFmt24Hour) Then
                                             If DEVINFO(dType).Fmt24Hour.HasFeature(devVersion) = True Then
                                                 legalDest = True
                                             End If
@@ -371,19 +371,19 @@ Partial Friend Class frmCopySettings
                                     ElseIf DEVINFO(dType).Sign_FixedBrightness.HasFeature(boxFeatures, devVersion) = True Then
                                         legalDest = True
                                     Else
-                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.SignTB_ShowClock) Then
+                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.SignCountdown) Then
                                             If DEVINFO(dType).SignCD_Main.HasFeature(boxFeatures, devVersion) Then
                                                 legalDest = True
                                             End If
                                         End If
 
-                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.Sign_FixedMsgColor) Then
+                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.SignTextColor) Then
                                             If DEVINFO(dType).HasSignTextColor(boxFeatures, devVersion) = True Then
                                                 legalDest = True
                                             End If
                                         End If
 
-                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.Sign_Language) Then
+                                        If legalDest = False And copyItemSet.Contains(ItemsToCopy.SignLanguage) Then
                                             If DEVINFO(dType).Sign_Language.HasFeature(boxFeatures, devVersion) = True Then
                                                 legalDest = True
                                             End If
@@ -657,15 +657,15 @@ Partial Friend Class frmCopySettings
                                     ' The destination's config style must be in the same family as
                                     ' the source's. Both must be ByConfig/ByIter, or both must be
                                     ' Config_Unit. A mixed pair never makes a legal input.
-                                    If (confStyle = InputConfigStyles.Config_ByConfig Or
-                                        confStyle = InputConfigStyles.Config_ByIter) Then
+                                    If (confStyle = InputConfigStyles.SingleConfig Or
+                                        confStyle = InputConfigStyles.MultiConfig) Then
 
-                                        If m_FromConfigStyle = InputConfigStyles.Config_ByConfig Or
-                                           m_FromConfigStyle = InputConfigStyles.Config_ByIter Then
+                                        If m_FromConfigStyle = InputConfigStyles.SingleConfig Or
+                                           m_FromConfigStyle = InputConfigStyles.MultiConfig Then
 
                                             inputType = CType(0, InputTypes)
 
-                                            If confStyle = InputConfigStyles.Config_ByConfig Then
+                                            If confStyle = InputConfigStyles.SingleConfig Then
                                                 ' The resolved config is cached per MAC in icData.
                                                 ' This includes the &HFF written on a failed
                                                 ' Properties lookup, so a failed box is not queried
@@ -686,7 +686,7 @@ Partial Friend Class frmCopySettings
                                                     End If
                                                 End If
 
-                                            ElseIf confStyle = InputConfigStyles.Config_ByIter Then
+                                            ElseIf confStyle = InputConfigStyles.MultiConfig Then
                                                 boxInputConfig = &HFF
 
                                                 ' The per-port config list is cached only when the
@@ -738,13 +738,13 @@ Partial Friend Class frmCopySettings
 
                                             ' Only serial and dry inputs can receive the copied
                                             ' settings.
-                                            If inputType = InputTypes.Input_Serial Or inputType = InputTypes.Input_DryInput Then
+                                            If inputType = InputTypes.Emergency Or inputType = InputTypes.Normal Then
                                                 legalInput = True
                                             End If
                                         End If
 
-                                    ElseIf confStyle = InputConfigStyles.Config_Unit And
-                                           m_FromConfigStyle = InputConfigStyles.Config_Unit Then
+                                    ElseIf confStyle = InputConfigStyles.FixedInputs And
+                                           m_FromConfigStyle = InputConfigStyles.FixedInputs Then
 
                                         ' For Config_Unit, a device without serial cards always
                                         ' qualifies. A device with serial cards but no CardInfo
@@ -834,7 +834,7 @@ Partial Friend Class frmCopySettings
 
                                         ' Only ByIter devices include baseIP in the port string.
                                         ' Other styles pass -1.
-                                        If confStyle = InputConfigStyles.Config_ByIter Then
+                                        If confStyle = InputConfigStyles.MultiConfig Then
                                             portList = DEVINFO.GetPortIndexString(dType, itemNum, baseIP)
                                         Else
                                             portList = DEVINFO.GetPortIndexString(dType, itemNum, -1)

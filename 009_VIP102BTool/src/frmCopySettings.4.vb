@@ -84,7 +84,7 @@ Partial Friend Class frmCopySettings
             eSIPLevel = DEVINFO(m_DevType).SIPLevel
             ' The UPI page mode is read only for UPI-series devices; every other type gets mode 0.
             ' It is used only by UseSIPAutoDest in the SIP level One branch.
-            eUPIPageMode = If(DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.UPI_Series, dbAccess.UPIProps_GetIFMode(Me.m_MacNum), CType(0, DeviceEnums.UPIPageModes))
+            eUPIPageMode = If(DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.UPI, dbAccess.UPIProps_GetIFMode(Me.m_MacNum), CType(0, DeviceEnums.UPIPageModes))
 
             sBoxName = dbAccess.Boxes_GetName(m_MacNum)
 
@@ -102,7 +102,7 @@ Partial Friend Class frmCopySettings
                 Case CopyTypes.CopyInputSingle
                     ' Assigned-style inputs are numbered relative to m_BaseIndex; every other
                     ' style passes -1.
-                    If m_FromConfigStyle = DeviceEnums.InputConfigStyles.Assigned Then
+                    If m_FromConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig Then
                         sIDName &= " : Input " & DEVINFO.GetPortIndexString(m_DevType, m_ItemNum, m_BaseIndex)
                     Else
                         sIDName &= " : Input " & DEVINFO.GetPortIndexString(m_DevType, m_ItemNum, -1)
@@ -294,7 +294,7 @@ Partial Friend Class frmCopySettings
 
                     If DEVINFO(m_DevType).HasSyslog Then clbFrom.Items.Add(New clsItemForList(23, "Syslog Settings"))
 
-                    If (DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.Vector_IP _
+                    If (DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.Hybrid _
                         ) Then clbFrom.Items.Add(New clsItemForList(83, "Application Server Info"))
 
                     If DEVINFO(m_DevType).Use848Values Then
@@ -545,7 +545,7 @@ Partial Friend Class frmCopySettings
                         ' and 202.
                         bGlobalPageVol = DEVINFO(m_DevType).GlobalPageVol.HasFeature(m_FeatSet, m_VersObj)
 
-                        If (Not bSetFixedOutput) AndAlso DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.Input) Then
+                        If (Not bSetFixedOutput) AndAlso DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.RecVol) Then
                             If bGlobalPageVol Then
                                 clbFrom.Items.Add(New clsItemForList(7, "Call Input Volume"))
                             Else
@@ -554,7 +554,7 @@ Partial Friend Class frmCopySettings
                         End If
 
                         If m_FromHasVPH OrElse _
-                        DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.Output) Then
+                        DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.XmtVol) Then
                             If m_FromHasVPH Then
                                 If bGlobalPageVol Then
                                     clbFrom.Items.Add(New clsItemForList(202, "Call Output Volume"))
@@ -569,12 +569,12 @@ Partial Friend Class frmCopySettings
                                 End If
                             End If
                         End If
-                        If DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.PageOutput) _
+                        If DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.PageVol) _
                         Then clbFrom.Items.Add(New clsItemForList(162, "Page Output Volume"))
 
-                        If (Not bSetFixedOutput) AndAlso DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.ExtInput) _
+                        If (Not bSetFixedOutput) AndAlso DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.ExtRecVol) _
                         Then clbFrom.Items.Add(New clsItemForList(166, "External Input Volume"))
-                        If DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.ExtOutput) _
+                        If DEVINFO(m_DevType).HasVolume(m_FeatSet, m_VersObj, DeviceEnums.VolumeTypes.ExtXmtVol) _
                         Then clbFrom.Items.Add(New clsItemForList(167, "External Output Volume"))
 
                         If (Not bSetLineOutput) AndAlso DEVINFO(m_DevType).AllowStealthMode(m_FeatSet, m_VersObj) _
@@ -729,7 +729,7 @@ Partial Friend Class frmCopySettings
                     eInType = DeviceInfo.GetInputType(m_DevType, m_FromConfigStyle, m_InputConfig, m_ItemNum)
 
                     ' A None input type fails the fill without reading the input.
-                    If (eInType = DeviceEnums.InputTypes.None) Then
+                    If (eInType = DeviceEnums.InputTypes.Unknown) Then
                         bRetVal = False
                     ElseIf Not dbAccess.Inputs_GetItem(dbInp, Me.m_MacNum, m_BaseIndex, m_ItemNum) Then
                         bRetVal = False
@@ -768,7 +768,7 @@ Partial Friend Class frmCopySettings
                             If bUsingInputID Then
 
                                 'other items are added based on type
-                                If (eInType = DeviceEnums.InputTypes.NonSerialInput) Then
+                                If (eInType = DeviceEnums.InputTypes.Normal) Then
                                     clbFrom.Items.Add(New clsItemForList(56, "Input Function"))
                                 End If
 
@@ -881,14 +881,14 @@ Partial Friend Class frmCopySettings
                         If Not dbAccess.Properties_GetItem(dbProps, Me.m_MacNum) Then
                             bRetVal = False
                         ElseIf [Enum].IsDefined(GetType(DeviceEnums.SIPTransports), dbProps.SIPTransport) Then
-                            If dbProps.SIPTransport = DeviceEnums.SIPTransports.TLS Then
+                            If dbProps.SIPTransport = DeviceEnums.SIPTransports.TlsInTlsOut Then
                                 bForceGM = DEVINFO(m_DevType).SIP_TLSTransport.HasFeature(m_FeatSet, m_VersObj)
                             Else
                                 bForceGM = True
                             End If
                             If (bForceGM) Then
                                 clbFrom.Items.Add(New clsItemForList(143, "SIP Transport"))
-                                If dbProps.SIPTransport = DeviceEnums.SIPTransports.TLS Then
+                                If dbProps.SIPTransport = DeviceEnums.SIPTransports.TlsInTlsOut Then
                                     clbFrom.Items.Add(New clsItemForList(165, "Validate Certificate"))
                                 End If
                             End If
@@ -927,7 +927,7 @@ Partial Friend Class frmCopySettings
                             clbFrom.Items.Add(New clsItemForList(103, "Busy Message"))
 
                             'special case for SIP trunk vs. non-trunk settings
-                            If (Not bShowTrunkNumGroup) Or (eSIPLevel = DeviceEnums.SIPLevels.One) Then
+                            If (Not bShowTrunkNumGroup) Or (eSIPLevel = DeviceEnums.SIPLevels.Basic) Then
                                 clbFrom.Items.Add(New clsItemForList(104, "Call Fwd Busy"))
                             End If
                         End If
@@ -954,7 +954,7 @@ Partial Friend Class frmCopySettings
                         clbFrom.Items.Add(New clsItemForList(47, "SIP Port"))
 
                         'special case for SIP trunk vs. non-trunk settings
-                        If ((Not bShowTrunkNumGroup) Or (eSIPLevel = DeviceEnums.SIPLevels.One)) AndAlso _
+                        If ((Not bShowTrunkNumGroup) Or (eSIPLevel = DeviceEnums.SIPLevels.Basic)) AndAlso _
                         DEVINFO(m_DevType).SIPCtrlTimers.HasFeature(m_VersObj) Then
                             clbFrom.Items.Add(New clsItemForList(48, "Idle Timeout"))
                             clbFrom.Items.Add(New clsItemForList(49, "Max Call Timer"))
@@ -969,7 +969,7 @@ Partial Friend Class frmCopySettings
                         End If
 
                         Select Case eSIPLevel
-                            Case DeviceEnums.SIPLevels.One
+                            Case DeviceEnums.SIPLevels.Basic
 
                                 If DEVINFO(m_DevType).HasVideo Then
                                     clbFrom.Items.Add(New clsItemForList(80, "RTP Video Payload"))
@@ -1037,7 +1037,7 @@ Partial Friend Class frmCopySettings
                                     clbFrom.Items.Add(New clsItemForList(194, "DTMF Control Keys"))
                                 End If
 
-                            Case DeviceEnums.SIPLevels.Two
+                            Case DeviceEnums.SIPLevels.Advanced
                                 If Not bShowTrunkNumGroup Then 'only for transfer with an in-ic item source
                                     clbFrom.Items.Add(New clsItemForList(52, "Night Ring"))
                                     ' A failed extension read clears the return value and leaves
@@ -1069,7 +1069,7 @@ Partial Friend Class frmCopySettings
 
                     ' Extensions are listed only at SIP level Two. At any other level the list
                     ' stays empty and the return value stays True.
-                    If eSIPLevel = DeviceEnums.SIPLevels.Two Then
+                    If eSIPLevel = DeviceEnums.SIPLevels.Advanced Then
                         If Not dbAccess.SIPExtensions_GetItem(dbSIPExt, m_MacNum, 9999, m_ItemNum) Then
                             bRetVal = False
                         Else
@@ -1150,16 +1150,16 @@ Partial Friend Class frmCopySettings
                                 Select Case nItem
                                     Case 1
                                         sIDName = "Flasher Option"
-                                        eItem = DeviceEnums.ItemsToCopy.CopyFlasher
+                                        eItem = DeviceEnums.ItemsToCopy.HwOptionFlasher
                                     Case 2
                                         sIDName = "Polycom Option"
-                                        eItem = DeviceEnums.ItemsToCopy.CopyPolycom
+                                        eItem = DeviceEnums.ItemsToCopy.HwOptionPolycom
                                     Case 3
                                         sIDName = "Cistera Option"
-                                        eItem = DeviceEnums.ItemsToCopy.CopyCistera
+                                        eItem = DeviceEnums.ItemsToCopy.HwOptionCistera
                                     Case 4
                                         sIDName = String.Format("{0} Option", "Revolution")
-                                        eItem = DeviceEnums.ItemsToCopy.CopySynApps
+                                        eItem = DeviceEnums.ItemsToCopy.HwOptionSynApps
                                 End Select
 
                                 If (eItem <> 0) And (sIDName.Length > 0) Then clbFrom.Items.Add(New clsItemForList(eItem, sIDName))
@@ -1292,7 +1292,7 @@ Partial Friend Class frmCopySettings
                                 ' allows.
                                 If [Enum].IsDefined(GetType(DeviceEnums.SignColors), dbSign.TextColor) AndAlso _
                                 m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_SignColorList).Contains(dbSign.TextColor) _
-                                Then HSList.Add(DeviceEnums.ItemsToCopy.SignSecColor)
+                                Then HSList.Add(DeviceEnums.ItemsToCopy.SignTextColor)
                             End If
 
                             If DEVINFO(m_DevType).Sign_Language.HasFeature(m_FeatSet, m_VersObj) AndAlso _
@@ -1303,33 +1303,33 @@ Partial Friend Class frmCopySettings
                             If DEVINFO(m_DevType).Sign_TimedBrightness.HasFeature(m_FeatSet, m_VersObj) Then
                                 HSList.Add(DeviceEnums.ItemsToCopy.SignBrightMode)
                                 If dbSign.TimedBrightness() Then
-                                    HSList.Add(DeviceEnums.ItemsToCopy.SignTimeBright)
+                                    HSList.Add(DeviceEnums.ItemsToCopy.SignBrightTiming)
                                 End If
                             End If
 
                             ' Timed brightness excludes the light sensor and fixed brightness
                             ' items.
-                            If Not HSList.Contains(DeviceEnums.ItemsToCopy.SignTimeBright) Then
+                            If Not HSList.Contains(DeviceEnums.ItemsToCopy.SignBrightTiming) Then
                                 If DEVINFO(m_DevType).Sign_LightSensor.HasFeature(m_FeatSet, m_VersObj) Then
                                     HSList.Add(DeviceEnums.ItemsToCopy.SignBrightMode)
                                     If Not dbSign.IgnoreLight() Then
-                                        HSList.Add(DeviceEnums.ItemsToCopy.SignBrightness)
-                                        HSList.Add(DeviceEnums.ItemsToCopy.SignLightSense)
+                                        HSList.Add(DeviceEnums.ItemsToCopy.SignBrightLevels)
+                                        HSList.Add(DeviceEnums.ItemsToCopy.SignRawVals)
                                         If (DEVINFO(m_DevType).Sign_EcoMode.HasFeature(m_FeatSet, m_VersObj)) Then _
                                         HSList.Add(DeviceEnums.ItemsToCopy.SignEcoMode)
                                     End If
                                 End If
 
-                                If DEVINFO(m_DevType).Sign_FixedBrightness.HasFeature(m_FeatSet, m_VersObj) Then HSList.Add(DeviceEnums.ItemsToCopy.SignBrightness)
+                                If DEVINFO(m_DevType).Sign_FixedBrightness.HasFeature(m_FeatSet, m_VersObj) Then HSList.Add(DeviceEnums.ItemsToCopy.SignBrightLevels)
                             End If
 
-                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignSecColor) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignSecColor, "Secondary Text Color"))
+                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignTextColor) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignTextColor, "Secondary Text Color"))
                             If HSList.Contains(DeviceEnums.ItemsToCopy.SignLanguage) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignLanguage, "Sign Language"))
 
                             If HSList.Contains(DeviceEnums.ItemsToCopy.SignBrightMode) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignBrightMode, "Brightness Mode"))
-                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignTimeBright) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignTimeBright, "Brightness Timings"))
-                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignBrightness) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignBrightness, "Brightness Levels"))
-                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignLightSense) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignLightSense, "Sensor Levels"))
+                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignBrightTiming) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignBrightTiming, "Brightness Timings"))
+                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignBrightLevels) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignBrightLevels, "Brightness Levels"))
+                            If HSList.Contains(DeviceEnums.ItemsToCopy.SignRawVals) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignRawVals, "Sensor Levels"))
                             If HSList.Contains(DeviceEnums.ItemsToCopy.SignEcoMode) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignEcoMode, "Eco Mode"))
 
                             If DEVINFO(m_DevType).SignCD_Main.HasFeature(m_FeatSet, m_VersObj) Then clbFrom.Items.Add(New clsItemForList(DeviceEnums.ItemsToCopy.SignCountDown, "Countdown Settings"))

@@ -90,29 +90,29 @@ Partial Friend Class frmCopySettings
                 For Each item In CopyTypes
 
                     Select Case item
-                        Case ItemsToCopy.SecureSourceSettings
+                        Case ItemsToCopy.ChnlSourceSettings
 
                             needChannels = True
                             needPorts = True
 
-                        Case ItemsToCopy.SecureSourceContacts
+                        Case ItemsToCopy.ChnlSourcePermissions
 
                             needChannels = True
                             needSecPort = True
 
-                        Case ItemsToCopy.SecureDestSettings
+                        Case ItemsToCopy.ChnlDestPermissions
 
                             needChannels = True
                             needSecChan = True
 
-                        Case ItemsToCopy.SecureAcceptInsecure
+                        Case ItemsToCopy.ChnlDestInsecure
 
                             needChannels = True
                             needAcceptInsecure = True
 
-                        Case ItemsToCopy.InputFuncConfig, _
-                             ItemsToCopy.InputBTNFunctions, _
-                             ItemsToCopy.CloseLoopButtons, _
+                        Case ItemsToCopy.AutoAnsVoiceAnn, _
+                             ItemsToCopy.InputAccessLevels, _
+                             ItemsToCopy.InputSuperLocal, _
                              ItemsToCopy.InputMixMinusOptions, _
                              ItemsToCopy.MicLevelAdjust
 
@@ -122,7 +122,7 @@ Partial Friend Class frmCopySettings
                             ' to Inputs_CopySettings.
                             CopyList.Add(item)
 
-                        Case ItemsToCopy.VoipChanOneWayAudio
+                        Case ItemsToCopy.ChnlMode
 
                             needChannels = True
                             'Channel oneway is used to translate to input dest feature values
@@ -130,12 +130,12 @@ Partial Friend Class frmCopySettings
                             'be same for them to sync.
                             needAudioPage = True
 
-                        Case ItemsToCopy.VoipPhoneGroup
+                        Case ItemsToCopy.ChnlGroupMems
 
                             needChannels = True
                             needGroupMem = True
 
-                        Case ItemsToCopy.VoipExtIVRGroups
+                        Case ItemsToCopy.HuntGroupDest
 
                             needChannels = True
                             needHuntGroups = True
@@ -171,12 +171,12 @@ Partial Friend Class frmCopySettings
                             needChanFunc = True
                             needAudioPatterns4_6 = True
 
-                        Case ItemsToCopy.VoipPhoneConfig, _
-                             ItemsToCopy.VoipPhoneAudio, _
-                             ItemsToCopy.VoipSpeedDial, _
-                             ItemsToCopy.VoipFlashSettings, _
-                             ItemsToCopy.VoipPhoneButtons, _
-                             ItemsToCopy.VoipPhoneDisplay
+                        Case ItemsToCopy.VPHIdleTimeout, _
+                             ItemsToCopy.VPHXmtVol, _
+                             ItemsToCopy.VPHPassCode, _
+                             ItemsToCopy.VPHKeyTimeouts, _
+                             ItemsToCopy.VPHCtrlKeys, _
+                             ItemsToCopy.VPHCallTimer
 
                             needChannels = True
                             needVPH = True
@@ -211,7 +211,7 @@ Partial Friend Class frmCopySettings
                             ' m_OneWayFlag, otherwise from the source channel. Channel mode always
                             ' writes True, and any other mode writes False.
                             Select Case DEVINFO(m_DevType).OneWayMode
-                                Case OneWayModes.Box
+                                Case OneWayModes.Dual
 
                                     If (DEVINFO(m_DevType).OneWayGlobal) Then
 
@@ -222,7 +222,7 @@ Partial Friend Class frmCopySettings
                                         any1wayChange = SrcChan.OneWayFlag
                                     End If
 
-                                Case OneWayModes.Channel
+                                Case OneWayModes.ChannelSpecific
 
                                     any1wayChange = True
 
@@ -662,7 +662,7 @@ Partial Friend Class frmCopySettings
                                                     ' must also both have been set by the channel copy.
                                                     If DEVINFO(xType).HasChannelVOX And EnforceVoxAudioToggle(copyInputStyle) Then
 
-                                                        If (DEVINFO(xType).InputStyle = InputStyles.Single) Then
+                                                        If (DEVINFO(xType).InputStyle = InputStyles.Standard) Then
 
                                                             If needStndDisable AndAlso Not dbAccess.Inputs_DisableStndFunction(devMac, xItem, 0, copyInputStyle) Then
                                                                 ok = False

@@ -511,12 +511,12 @@ Partial Friend Class frmCopySettings
 
             Dim CopyGroupSelectParam As New Dictionary(Of Integer, List(Of String))
 
-            If CopyItems.Contains(ItemsToCopy.InputConfig) Then
+            If CopyItems.Contains(ItemsToCopy.InputConfigFull) Then
                 CopyInputItems = True
                 CopyRestoreItemConfig = True
-                CopyRestoreItemList.Add(ItemsToCopy.InputConfig)
+                CopyRestoreItemList.Add(ItemsToCopy.InputConfigFull)
             End If
-            If CopyItems.Contains(ItemsToCopy.InputSupDetails) Then
+            If CopyItems.Contains(ItemsToCopy.InputSuperBase) Then
                 CopyInputItems = True
                 CopyRestoreItemSupDetails = True
             End If
@@ -670,9 +670,9 @@ Partial Friend Class frmCopySettings
                                 ' Config copy is limited to InputSupervision devices with a
                                 ' StandardPlus_V1 or StandardPlus_V2 config style; all others
                                 ' fail.
-                                If DestInputStyle <> InputStyles.InputSupervision Then
+                                If DestInputStyle <> InputStyles.Standard Then
                                     ContinueCopy = False
-                                ElseIf DestConfigStyle <> InputConfigStyles.StandardPlus_V1 And DestConfigStyle <> InputConfigStyles.StandardPlus_V2 Then
+                                ElseIf DestConfigStyle <> InputConfigStyles.SingleConfig And DestConfigStyle <> InputConfigStyles.MultiConfig Then
                                     ContinueCopy = False
                                 End If
 
@@ -695,7 +695,7 @@ Partial Friend Class frmCopySettings
                                             If NumInputs > DestBox.Inputs Then
                                                 ContinueCopy = False
                                                 If OnlyInOneDest Then
-                                                    If Not DestIoConfigSupported And (DestConfigStyle = InputConfigStyles.StandardPlus_V1) Then
+                                                    If Not DestIoConfigSupported And (DestConfigStyle = InputConfigStyles.SingleConfig) Then
                                                         ContinueCopy = True
                                                     End If
                                                 End If
@@ -708,7 +708,7 @@ Partial Friend Class frmCopySettings
                                         ' this destination.
                                         If ContinueCopy Then
                                             Select Case DestConfigStyle
-                                                Case InputConfigStyles.StandardPlus_V1
+                                                Case InputConfigStyles.SingleConfig
                                                     If dbAccess.Properties_GetItem(DestPropInfo, DestMacNum) = False Then
                                                         ContinueCopy = False
                                                         DestItemConfig = CType(255, InputConfigs)
@@ -716,7 +716,7 @@ Partial Friend Class frmCopySettings
                                                         DestItemConfig = CType(DestPropInfo.InputConfig, InputConfigs)
 
                                                     End If
-                                                Case InputConfigStyles.StandardPlus_V2
+                                                Case InputConfigStyles.MultiConfig
                                                     If dbAccess.InputChannels_GetItem(DestIoChanInfo, DestMacNum, DestBaseIndex) = False Then
                                                         ContinueCopy = False
                                                         DestItemConfig = CType(255, InputConfigs)
@@ -742,12 +742,12 @@ Partial Friend Class frmCopySettings
 
                                                     If InputConfig <> 255 AndAlso Not SupportedList.Contains(InputConfig) Then
                                                         ContinueCopy = False
-                                                    ElseIf InputConfig = InputConfigs.BiDirectional_3Wire_VolumeUpDown Then
+                                                    ElseIf InputConfig = InputConfigs.VolumeUpDown Then
                                                         If Not DEVINFO(DestDevType).Inputs_VolumeUpDown.HasFeature(DestFeatureSet, DestVersObj) Then
                                                             ContinueCopy = False
                                                         End If
-                                                    ElseIf InputConfig = InputConfigs.BiDirectional_3Wire_CountDwn Then
-                                                        If DestConfigStyle <> InputConfigStyles.StandardPlus_V2 Then
+                                                    ElseIf InputConfig = InputConfigs.CountdownTimer Then
+                                                        If DestConfigStyle <> InputConfigStyles.MultiConfig Then
                                                             ContinueCopy = False
                                                         ElseIf Not DEVINFO(DestDevType).SignCD_Main.HasFeature(DestFeatureSet, DestVersObj) Then
                                                             ContinueCopy = False
@@ -807,7 +807,7 @@ Partial Friend Class frmCopySettings
                                         ' config itself rewritten. This is what lets them pass the
                                         ' input count check above.
                                         If ContinueCopy AndAlso CopyRestoreItemConfig AndAlso OnlyInOneDest Then
-                                            If Not DestIoConfigSupported AndAlso (DestConfigStyle = InputConfigStyles.StandardPlus_V1) Then
+                                            If Not DestIoConfigSupported AndAlso (DestConfigStyle = InputConfigStyles.SingleConfig) Then
                                                 If InputConfig <> DestBox.InputConfig Then
                                                     If dbAccess.Boxes_SetInputConfig(DestMacNum, InputConfig) = False Then
                                                         ContinueCopy = False
@@ -822,7 +822,7 @@ Partial Friend Class frmCopySettings
                                         ' DestPropInfo is always loaded for V1 here, since a
                                         ' failed read stopped the copy. The properties write
                                         ' counts as a hardware change only for boxes holding 254.
-                                        If ContinueCopy AndAlso CopyRestoreItemConfig AndAlso DestConfigStyle = InputConfigStyles.StandardPlus_V1 Then
+                                        If ContinueCopy AndAlso CopyRestoreItemConfig AndAlso DestConfigStyle = InputConfigStyles.SingleConfig Then
                                             If InputConfig <> DestPropInfo.InputConfig Then
                                                 If dbAccess.Properties_SetInputConfig(DestMacNum, InputConfig) = False Then
                                                     ContinueCopy = False
@@ -895,7 +895,7 @@ Partial Friend Class frmCopySettings
                                                 If ContinueCopy Then
                                                     ' For V2, a changed config also moves the
                                                     ' destination's inputs to the new channel number.
-                                                    If CopyHWChanged And (DestConfigStyle = InputConfigStyles.StandardPlus_V2) Then
+                                                    If CopyHWChanged And (DestConfigStyle = InputConfigStyles.MultiConfig) Then
                                                         'if config is both copied and restored, changed the chan number now
                                                         If dbAccess.Inputs_SetMultiChannels(DestMacNum, DestBaseIndex, DestIoChanInfo.Channel) = False Then
                                                             ContinueCopy = False
@@ -914,7 +914,7 @@ Partial Friend Class frmCopySettings
                                             ' change. V2 passes the base index; V1 passes -1.
                                             If CopyHWChanged Then
                                                 CopyDev = False
-                                                Dim CfgBaseIndex As Integer = If(DestConfigStyle = InputConfigStyles.StandardPlus_V2, DestBaseIndex, -1)
+                                                Dim CfgBaseIndex As Integer = If(DestConfigStyle = InputConfigStyles.MultiConfig, DestBaseIndex, -1)
                                                 If dbAccess.Inputs_SynchConfiguration(DestMacNum, DestFeatureSet, CfgBaseIndex, CopyDev) = False Then
                                                     ContinueCopy = False
                                                 ElseIf CopyDev Then
@@ -990,7 +990,7 @@ Partial Friend Class frmCopySettings
                                             ' resynchronized on every config copy, whether or not
                                             ' anything changed, and neither sets DestChanged.
                                             If ContinueCopy Then
-                                                Dim CfgBaseIndex As Integer = If(DestConfigStyle = InputConfigStyles.StandardPlus_V2, DestBaseIndex, -1)
+                                                Dim CfgBaseIndex As Integer = If(DestConfigStyle = InputConfigStyles.MultiConfig, DestBaseIndex, -1)
 
                                                 If dbAccess.ExtSuperList_Synchronize(DestMacNum, CfgBaseIndex) = False Then
                                                     ContinueCopy = False

@@ -152,66 +152,66 @@ Partial Friend Class frmCopySettings
             If CopyList.Count > 0 Then
                 For Each CopyItem As ItemsToCopy In CopyList
                     Select Case CopyItem
-                        Case ItemsToCopy.SIPExtIP
+                        Case ItemsToCopy.NetSIPExternIP
                             GotCtlNet = True
                             ControlExtIP = True
-                        Case ItemsToCopy.StunSvr
+                        Case ItemsToCopy.NetStunServer
                             GotCtlNet = True
                             ControlStunSvr = True
-                        Case ItemsToCopy.SysLogDPrimary
+                        Case ItemsToCopy.NetSyslog
                             GotCtlNet = True
                             ControlSyslog = True
-                        Case ItemsToCopy.LocalSubnets
+                        Case ItemsToCopy.NetAdvanced
                             GotCtlNet = True
                             ControlLocalSubnet = True
-                        Case ItemsToCopy.Bonjour
+                        Case ItemsToCopy.NetBeacon
                             GotCtlNet = True
                             ControlBeacon = True
-                        Case ItemsToCopy.IpAddrMode
+                        Case ItemsToCopy.NetDHCP
                             GotCtlNet = True
                             ControlStatic = True
                             FeatList.Add(FeatureTypes.DhcpMode)
-                        Case ItemsToCopy.VipVlan
+                        Case ItemsToCopy.NetVLAN
                             GotCtlNet = True
                             ControlVlan = True
-                        Case ItemsToCopy.WiFi, ItemsToCopy.AccessPoint
+                        Case ItemsToCopy.WiFi_Main, ItemsToCopy.WiFi_AP
                             GotCtlNet = True
                             ControlWiFi = True
-                        Case ItemsToCopy.VipIgmp
+                        Case ItemsToCopy.NetIGMP
                             GotCtlNet = True
                             ControlIgmp = True
-                        Case ItemsToCopy.DhcpTimeout
+                        Case ItemsToCopy.NetDHCPTimeout
                             GotCtlNet = True
                             ControlDhcp = True
-                        Case ItemsToCopy.SubnetMask
+                        Case ItemsToCopy.NetMask
                             GotCtlNet = True
                             ControlNetmask = True
-                        Case ItemsToCopy.Gateway
+                        Case ItemsToCopy.NetGateway
                             GotCtlNet = True
                             ControlPrimaryGW = True
-                        Case ItemsToCopy.DNS
+                        Case ItemsToCopy.NetDNS
                             GotCtlNet = True
                             ControlDns = True
-                        Case ItemsToCopy.RCACtl
+                        Case ItemsToCopy.NetLocalAudioCtl
                             GotCtlNet = True
                             ControlMcast = True
-                            If DEVINFO(m_DevType).PropType = PropTypes.RcaPaging Then
+                            If DEVINFO(m_DevType).PropType = PropTypes.RCA Then
                                 ControlRcactl = True
                             End If
-                        Case ItemsToCopy.VipTos
+                        Case ItemsToCopy.NetTOS
                             GotCtlNet = True
                             ControlTos = True
-                        Case ItemsToCopy.AppSvr
+                        Case ItemsToCopy.AppServerInfo
                             GotCtlNet = True
                             ControlAppSvr = True
-                        Case ItemsToCopy.SNMP, ItemsToCopy.SNMPCommunity, ItemsToCopy.SNMPTrap, _
-                                ItemsToCopy.SNMPv3User, ItemsToCopy.SNMPSysInfo
+                        Case ItemsToCopy.SNMP_Enabled, ItemsToCopy.SNMP_Community, ItemsToCopy.SNMP_Port, _
+                                ItemsToCopy.SNMP_Location, ItemsToCopy.SNMP_Contact
                             GotCtlNet = True
                             ControlSNMP = True
                         Case ItemsToCopy.MQTT
                             GotCtlNet = True
                             ControlMQTT = True
-                        Case ItemsToCopy.LLMNR
+                        Case ItemsToCopy.NetLLMNR
                             GotCtlNet = True
                             ControlLLMNR = True
                             FeatList.Add(FeatureTypes.LLMNR)
@@ -284,7 +284,7 @@ Partial Friend Class frmCopySettings
                     AppSvrPort = 0
                     ' Only a SIP-only source supplies an app server. Otherwise the address stays
                     ' empty and the port zero.
-                    If ControlAppSvr AndAlso DEVINFO(m_DevType).PropType = PropTypes.SIPOnly Then
+                    If ControlAppSvr AndAlso DEVINFO(m_DevType).PropType = PropTypes.Hybrid Then
                         If SourceHybrid Is Nothing AndAlso _
                                 Not dbAccess.HybridProps_GetItem(m_MacNum, SourceHybrid) Then
                             AnyFailure = True
@@ -433,16 +433,16 @@ Partial Friend Class frmCopySettings
                 ' multicast copy incomplete.
                 If ControlMcast And SourceOK Then
                     AddrTypes.Add(NetAddrTypes.V2Audio)
-                    AddrTypes.Add(NetAddrTypes.V2Control)
-                    NetPorts.Add(NetPortTypes.TwoV2Audio)
-                    NetPorts.Add(NetPortTypes.TwoV2Control)
+                    AddrTypes.Add(NetAddrTypes.V2Ctl)
+                    NetPorts.Add(NetPortTypes.V2AudioPort)
+                    NetPorts.Add(NetPortTypes.V2CtlPort)
                     CheckParams = New AddrCheckParams
                     CheckParams.CheckRcaCtl = Not ControlRcactl
                     CheckParams.ExcludePortTypes = New List(Of NetPortTypes)
-                    CheckParams.ExcludePortTypes.Add(NetPortTypes.TwoV2Control)
-                    CheckParams.ExcludePortTypes.Add(NetPortTypes.TwoV2Audio)
+                    CheckParams.ExcludePortTypes.Add(NetPortTypes.V2CtlPort)
+                    CheckParams.ExcludePortTypes.Add(NetPortTypes.V2AudioPort)
                     CheckParams.ExcludeAddrTypes = New List(Of NetAddrTypes)
-                    CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.V2Control)
+                    CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.V2Ctl)
                     CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.V2Audio)
 
                     ' SourceNet is loaded here: ControlMcast implies GotCtlNet, and SourceOK means
@@ -571,7 +571,7 @@ Partial Friend Class frmCopySettings
                                                         ItemFailed = True
                                                     End If
                                                     If Not ItemFailed Then
-                                                        If ControlRcactl AndAlso DEVINFO(DestModel).PropType = PropTypes.RcaPaging AndAlso _
+                                                        If ControlRcactl AndAlso DEVINFO(DestModel).PropType = PropTypes.RCA AndAlso _
                                                                 Not dbAccess.RCAProps_UpdateCtlVals(DestMac, SourceRCA.RcaCtlMcast, SourceRCA.RcaCtlPort) Then
                                                             ItemFailed = True
                                                         End If
@@ -758,14 +758,14 @@ Partial Friend Class frmCopySettings
                                             ' but each copies only its own fields. Access point
                                             ' fields go only to destinations with access point
                                             ' support.
-                                            If CopyItems.Contains(ItemsToCopy.WiFi) AndAlso Not DestWiFi.MainWiFiIsEqual(SourceWiFi) Then
+                                            If CopyItems.Contains(ItemsToCopy.WiFi_Main) AndAlso Not DestWiFi.MainWiFiIsEqual(SourceWiFi) Then
                                                 WifiCopy = True
                                                 DestWiFi.IntfConfig = SourceWiFi.IntfConfig
                                                 DestWiFi.WiFiAuth = SourceWiFi.WiFiAuth
                                                 DestWiFi.WiFiSSID = SourceWiFi.WiFiSSID
                                                 DestWiFi.WiFiPasswd = SourceWiFi.WiFiPasswd
                                             End If
-                                            If CopyItems.Contains(ItemsToCopy.AccessPoint) Then
+                                            If CopyItems.Contains(ItemsToCopy.WiFi_AP) Then
                                                 If HaveAp Then
                                                     If Not DestWiFi.AccessPointIsEqual(SourceWiFi, False) Then
                                                         'SSID and password are required to start the access point
@@ -941,7 +941,7 @@ Partial Friend Class frmCopySettings
                                                             End If
                                                         Case IPHOST_TYPE.HostName
                                                             'Skip case where source has a long host the destination can't handle
-                                                            If DestAddrStyle <> AddrStyles.ShortIpOnly AndAlso _
+                                                            If DestAddrStyle <> AddrStyles.IPOnly AndAlso _
                                                                 (Not LongHostSyslog Or DestAddrStyle <> AddrStyles.ShortHost) Then
                                                                 CopyOK = True
                                                             End If
@@ -985,7 +985,7 @@ Partial Friend Class frmCopySettings
 
                                     'Do optional App Server copy, if applicable
                                     If Not ItemFailed Then
-                                        If ControlAppSvr AndAlso DEVINFO(DestModel).PropType = PropTypes.SIPOnly Then
+                                        If ControlAppSvr AndAlso DEVINFO(DestModel).PropType = PropTypes.Hybrid Then
                                             If dbAccess.HybridProps_SetAppServer(DestMac, SourceAppSvrIP, AppSvrPort) Then
                                                 ChangesMade = True
                                             Else
@@ -1003,7 +1003,7 @@ Partial Friend Class frmCopySettings
                                             'Check the address against the destination address scheme
                                             If String.IsNullOrWhiteSpace(SourceExtIP) Or SourceExtIPType = IPHOST_TYPE.IPAddr Then
                                                 CopyOK = True
-                                            ElseIf SourceExtIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.ShortIpOnly _
+                                            ElseIf SourceExtIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.IPOnly _
                                                     AndAlso (Not LongExtIP Or DestAddrStyle <> AddrStyles.ShortHost) Then
                                                 CopyOK = True
                                             End If
@@ -1024,7 +1024,7 @@ Partial Friend Class frmCopySettings
                                             'Check the address against the destination address scheme
                                             If String.IsNullOrWhiteSpace(SourceStunIP) Or SourceStunIPType = IPHOST_TYPE.IPAddr Then
                                                 CopyOK = True
-                                            ElseIf SourceStunIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.ShortIpOnly _
+                                            ElseIf SourceStunIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.IPOnly _
                                                     AndAlso (Not LongStunHost Or DestAddrStyle <> AddrStyles.ShortHost) Then
                                                 CopyOK = True
                                             End If
@@ -1079,7 +1079,7 @@ Partial Friend Class frmCopySettings
                                         ItemChanged = False
                                         If String.IsNullOrWhiteSpace(SourceMQTT.MQTTServer) Or SourceMQTTIPType = IPHOST_TYPE.IPAddr Then
                                             CopyOK = True
-                                        ElseIf SourceMQTTIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.ShortIpOnly _
+                                        ElseIf SourceMQTTIPType = IPHOST_TYPE.HostName AndAlso DestAddrStyle <> AddrStyles.IPOnly _
                                                 AndAlso (Not LongMQTTHost Or DestAddrStyle <> AddrStyles.ShortHost) Then
                                             CopyOK = True
                                         End If

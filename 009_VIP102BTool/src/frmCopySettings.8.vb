@@ -65,38 +65,38 @@ Partial Friend Class frmCopySettings
             If lstCopyCmdEnums.Count > 0 Then
                 For Each cmdEnum As DeviceEnums.ItemsToCopy In lstCopyCmdEnums
                     Select Case cmdEnum
-                        Case DeviceEnums.ItemsToCopy.CopyComments
+                        Case DeviceEnums.ItemsToCopy.PropComments
                             blnCopyWeb = True
                             blnCopyComments = True
-                        Case DeviceEnums.ItemsToCopy.CopyGroundSuper_MainPage,
-                            DeviceEnums.ItemsToCopy.CopyGroundSuper_Page2,
-                            DeviceEnums.ItemsToCopy.CopyZCIDReset,
-                            DeviceEnums.ItemsToCopy.CopyGroundSuper_Page3
+                        Case DeviceEnums.ItemsToCopy.GroundSupervise,
+                            DeviceEnums.ItemsToCopy.GroundSupCode,
+                            DeviceEnums.ItemsToCopy.GroundSupInterval,
+                            DeviceEnums.ItemsToCopy.GroundSupMsg
                             blnCopyWeb = True
                             blnCopyProps = True
                             blnCopyGroundSuper = True
-                        Case DeviceEnums.ItemsToCopy.CopyGlobalPageVol
+                        Case DeviceEnums.ItemsToCopy.GlobalPageVol
                             blnCopyWeb = True
                             blnCopyProps = True
                             blnCopyGlobalPageVol = True
-                        Case DeviceEnums.ItemsToCopy.CopySpeakerType
+                        Case DeviceEnums.ItemsToCopy.PropSpeakerType
                             blnCopyWeb = True
                             blnCopyProps = True
                             blnCopySpeakerType = True
-                        Case DeviceEnums.ItemsToCopy.CopyLinkCallButtons,
-                            DeviceEnums.ItemsToCopy.CopyLinkCallDur,
-                            DeviceEnums.ItemsToCopy.CopyHTTPSSettings,
-                            DeviceEnums.ItemsToCopy.CopyPassword
+                        Case DeviceEnums.ItemsToCopy.WebEnabled,
+                            DeviceEnums.ItemsToCopy.WebLoginDur,
+                            DeviceEnums.ItemsToCopy.WebHttps,
+                            DeviceEnums.ItemsToCopy.WebPassHash
                             blnCopyWeb = True
                             blnCopyGroupPolling = True
-                        Case DeviceEnums.ItemsToCopy.CopyCallStatusModule
+                        Case DeviceEnums.ItemsToCopy.CallStatus_Display
                             blnCopyWeb = True
                             blnCopyProps = True
                             blnCopyCallStatus = True
-                        Case DeviceEnums.ItemsToCopy.CopyStrobePriority
+                        Case DeviceEnums.ItemsToCopy.StrobePriority
                             blnCopyWeb = True
                             blnCopyStrobePri = True
-                        Case DeviceEnums.ItemsToCopy.CopyMCLoopBlocking
+                        Case DeviceEnums.ItemsToCopy.MCLoopBlocking
                             blnCopyWeb = True
                             blnCopyProps = True
                             blnCopyMCLoop = True
@@ -167,7 +167,7 @@ Partial Friend Class frmCopySettings
                     ' Web_Enabled is requested so AllowWebInterface can be judged per destination.
                     featuresList.Add(DeviceEnums.FeatureTypes.Web_Enabled)
                 End If
-                If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyOverrideOrigPage) Then featuresList.Add(DeviceEnums.FeatureTypes.OverrideOrigPage)
+                If CopyItems.Contains(DeviceEnums.ItemsToCopy.PropPageOverride) Then featuresList.Add(DeviceEnums.FeatureTypes.OverrideOrigPage)
                 If blnCopyStrobePri Then featuresList.Add(DeviceEnums.FeatureTypes.StrobePriority)
                 If blnCopyCallStatus Then
                     Dim lstListFeatures As List(Of DeviceEnums.FeatureTypes)
@@ -237,58 +237,58 @@ Partial Friend Class frmCopySettings
                                         If blnCopyProps Then
                                             ' Log level is copied only when the destination has a
                                             ' log level and uses the same style as the source.
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyLogLevel) AndAlso DEVINFO(destType).HasLogLevel AndAlso
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.PropLogLevel) AndAlso DEVINFO(destType).HasLogLevel AndAlso
                                                 DEVINFO(m_DevType).LogLevelStyle = DEVINFO(destType).LogLevelStyle) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyLogLevel) 'Copying Log Level
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropLogLevel) 'Copying Log Level
                                             End If
                                             ' Both the source and the destination must use
                                             ' schedule info.
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopySchedStartStop) AndAlso (DEVINFO(m_DevType).UseSchedInfo And DEVINFO(destType).UseSchedInfo)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopySchedStartStop) 'Copying Sched Start Stop
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.PropPageDelays) AndAlso (DEVINFO(m_DevType).UseSchedInfo And DEVINFO(destType).UseSchedInfo)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropPageDelays) 'Copying Sched Start Stop
                                             End If
                                             ' Relay control, SIP active and GM cast active are
                                             ' checked against the destination version alone,
                                             ' without the fetched features.
-                                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyConnectionSwitch) AndAlso DEVINFO(destType).RelayCtl.HasFeature(destVers) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyConnectionSwitch) 'Copying relay Pull
+                                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.PropRelayCtl) AndAlso DEVINFO(destType).RelayCtl.HasFeature(destVers) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropRelayCtl) 'Copying relay Pull
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyMCLoopBlocking) AndAlso DEVINFO(destType).AllowMCLoopBlocking(srcFeatures, destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyMCLoopBlocking) 'Copy MC Loop Blocking
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.MCLoopBlocking) AndAlso DEVINFO(destType).AllowMCLoopBlocking(srcFeatures, destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.MCLoopBlocking) 'Copy MC Loop Blocking
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyGlobalPageVol) AndAlso DEVINFO(destType).GlobalPageVol.HasFeature(srcFeatures, destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyGlobalPageVol)  'Copy Global Page Volume
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.GlobalPageVol) AndAlso DEVINFO(destType).GlobalPageVol.HasFeature(srcFeatures, destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GlobalPageVol)  'Copy Global Page Volume
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopySpeakerType) AndAlso DEVINFO(destType).SpeakerType.HasFeature(srcFeatures, destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopySpeakerType)  'Copy Output Mode and Speaker Type
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.PropSpeakerType) AndAlso DEVINFO(destType).SpeakerType.HasFeature(srcFeatures, destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropSpeakerType)  'Copy Output Mode and Speaker Type
                                             End If
-                                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyOverrideOrigPage) AndAlso DEVINFO(destType).OverrideOrigPage.HasFeature(srcFeatures, destVers) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyOverrideOrigPage) 'Override Original Page
+                                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.PropPageOverride) AndAlso DEVINFO(destType).OverrideOrigPage.HasFeature(srcFeatures, destVers) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropPageOverride) 'Override Original Page
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyCallStatusModule) AndAlso DEVINFO(destType).AllowCallStatusDisplay(srcFeatures, destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyCallStatusModule)  'Copy Call Status Module
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.CallStatus_Display) AndAlso DEVINFO(destType).AllowCallStatusDisplay(srcFeatures, destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CallStatus_Display)  'Copy Call Status Module
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPEnabled) AndAlso DEVINFO(destType).SIPActive.HasFeature(destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.SIPEnabled)  'Copying SIP Active box level
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.PropSIPActive) AndAlso DEVINFO(destType).SIPActive.HasFeature(destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropSIPActive)  'Copying SIP Active box level
                                             End If
-                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.GMCastEnabled) AndAlso DEVINFO(destType).GMCastActive.HasFeature(destVers)) Then
-                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GMCastEnabled)  'Copying GM Cast Active box level
+                                            If (CopyItems.Contains(DeviceEnums.ItemsToCopy.PropGMCastActive) AndAlso DEVINFO(destType).GMCastActive.HasFeature(destVers)) Then
+                                                hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.PropGMCastActive)  'Copying GM Cast Active box level
                                             End If
                                             ' The ground-supervision pages and the ZCID reset are
                                             ' copied only when the destination supports
                                             ' GroundSuper_Main. Each page is copied only if it was
                                             ' itself selected.
                                             If blnCopyGroundSuper AndAlso DEVINFO(destType).GroundSuper_Main.HasFeature(srcFeatures, destVers) Then
-                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyGroundSuper_MainPage) Then
-                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyGroundSuper_MainPage)
+                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.GroundSupervise) Then
+                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GroundSupervise)
                                                 End If
-                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyGroundSuper_Page2) Then
-                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyGroundSuper_Page2)
+                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.GroundSupCode) Then
+                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GroundSupCode)
                                                 End If
-                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyGroundSuper_Page3) Then
-                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyGroundSuper_Page3)
+                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.GroundSupMsg) Then
+                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GroundSupMsg)
                                                 End If
-                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyZCIDReset) Then
-                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.CopyZCIDReset)
+                                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.GroundSupInterval) Then
+                                                    hsCopyCmdEnum.Add(DeviceEnums.ItemsToCopy.GroundSupInterval)
                                                 End If
                                             End If
                                             ' Properties_CopySettings runs only when at least one
@@ -342,7 +342,7 @@ Partial Friend Class frmCopySettings
                                             ' item.
                                             If dbAccess.WebInterface_GetItem(destKey, dbOtherWebItem) Then
                                                 'copy enabled 
-                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyLinkCallButtons) AndAlso dbThisWebItem.WebEnabled <> dbOtherWebItem.WebEnabled Then
+                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.WebEnabled) AndAlso dbThisWebItem.WebEnabled <> dbOtherWebItem.WebEnabled Then
                                                     If dbAccess.WebInterface_SetEnabled(destKey, dbThisWebItem.WebEnabled) Then
                                                         blnItemChanged = True
                                                     Else
@@ -350,7 +350,7 @@ Partial Friend Class frmCopySettings
                                                     End If
                                                 End If
                                                 'copy login duration
-                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyLinkCallDur) AndAlso dbThisWebItem.WebLoginDur <> dbOtherWebItem.WebLoginDur Then
+                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.WebLoginDur) AndAlso dbThisWebItem.WebLoginDur <> dbOtherWebItem.WebLoginDur Then
                                                     If dbAccess.WebInterface_SetLoginDur(destKey, dbThisWebItem.WebLoginDur) Then
                                                         blnItemChanged = True
                                                     Else
@@ -358,7 +358,7 @@ Partial Friend Class frmCopySettings
                                                     End If
                                                 End If
                                                 'copy Hashed Password
-                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyPassword) Then
+                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.WebPassHash) Then
                                                     ' The hash is copied only when the source has a
                                                     ' non-blank hash, the destination supports hashed
                                                     ' passwords and the two hashes differ. A blank
@@ -372,7 +372,7 @@ Partial Friend Class frmCopySettings
                                                     End If
                                                 End If
                                                 'copy HTTPS
-                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.CopyHTTPSSettings) Then
+                                                If blnItemFailed = False And CopyItems.Contains(DeviceEnums.ItemsToCopy.WebHttps) Then
                                                     If DEVINFO(destType).Web_Https.HasFeature(srcFeatures, destVers) Then
                                                         Dim httpsFlag As Boolean
                                                         Dim httpsOnlyFlag As Boolean

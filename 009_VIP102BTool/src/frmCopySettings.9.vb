@@ -148,7 +148,7 @@ Partial Friend Class frmCopySettings
 
 							End If
 
-						Case ItemsToCopy.SIPChanSettings
+						Case ItemsToCopy.SIPServers
 
 							bCopySIPSettings = True
 							bCopySIPChanSettings = True
@@ -160,18 +160,18 @@ Partial Friend Class frmCopySettings
 
 							End If
 
-						Case ItemsToCopy.SIPExtSettings,
-						   ItemsToCopy.SIPExtSettings2,
-						   ItemsToCopy.SIPImpPlayout,
-						   ItemsToCopy.SIPImpCallGroups,
-						   ItemsToCopy.SIPImpRingTones,
-						   ItemsToCopy.SIPImpDND,
-						   ItemsToCopy.SIPImpSelectHarmTones
+						Case ItemsToCopy.SIPNightRing,
+						   ItemsToCopy.SIPPreAnnounce,
+						   ItemsToCopy.SIPStorePlay,
+						   ItemsToCopy.SIPAskGroup,
+						   ItemsToCopy.SIPNightRingTone,
+						   ItemsToCopy.SIPCallPriority,
+						   ItemsToCopy.SIPNightRingOffset
 
 							bCopySIPSettings = True
 							bCopySIPExt = True
 
-						Case ItemsToCopy.SIPImpStrobe
+						Case ItemsToCopy.StrobeGroup
 
 							bCopySIPSettings = True
 							bImportSIPStrobes = True
@@ -181,12 +181,12 @@ Partial Friend Class frmCopySettings
 							bCopySIPSettings = True
 							bCopySIPTransport = True
 
-						Case ItemsToCopy.SIPImpIntercom
+						Case ItemsToCopy.SIPIntercomFwd
 
 							bCopySIPSettings = True
 							bCopySIPIntercomFwd = True
 
-						Case ItemsToCopy.SIPControl, ItemsToCopy.SIPControl2, ItemsToCopy.SIPFunctionKeys
+						Case ItemsToCopy.SIPPassCode, ItemsToCopy.SIPKeyTimeouts, ItemsToCopy.SIPCtrlKeys
 
 							bCopySIPSettings = True
 							bCopySIPControl = True
@@ -341,7 +341,7 @@ Partial Friend Class frmCopySettings
 
 				If bOK Then
 
-					If CopyItems.Contains(ItemsToCopy.SIPExtSettings) Then
+					If CopyItems.Contains(ItemsToCopy.SIPNightRing) Then
 
 						' These additions go into the caller's own HashSet and reach every Copy
 						' call below. They are made only when extension settings are chosen and
@@ -363,7 +363,7 @@ Partial Friend Class frmCopySettings
 						End If
 
 						If bSourceIsKeySys = False AndAlso
-							DEVINFO(m_DevType).SIPLevel = SIPLevels.Custom Then
+							DEVINFO(m_DevType).SIPLevel = SIPLevels.Basic Then
 
 							If Not CopyItems.Contains(ItemsToCopy.SIPNightRingTone) Then
 
@@ -608,7 +608,7 @@ Partial Friend Class frmCopySettings
 
 									End If
 
-									If bOK = True AndAlso CopyItems.Contains(ItemsToCopy.SIPChanSettings) Then
+									If bOK = True AndAlso CopyItems.Contains(ItemsToCopy.SIPServers) Then
 
 										bCopyServers = True
 

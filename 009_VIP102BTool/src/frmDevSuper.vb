@@ -160,9 +160,9 @@ Friend Class frmDevSuper
   Private Sub cmdAdd_Click(sender As Object, e As EventArgs) Handles cmdAdd.Click
     Try
       Select Case m_CurrMode
-      Case DevSuperModes.IPMode
+      Case DevSuperModes.IPAddress
         Call AddExtraIPAddress()
-      Case DevSuperModes.CodeMode
+      Case DevSuperModes.DialCode
         Call AddExtraDialCode()
       End Select
 
@@ -184,9 +184,9 @@ Friend Class frmDevSuper
   Private Sub mnuRemove_Click(sender As Object, e As EventArgs) Handles mnuRemove.Click
     Try
       Select Case m_CurrMode
-      Case DevSuperModes.IPMode
+      Case DevSuperModes.IPAddress
         Call RemoveExtraIPAddress()
-      Case DevSuperModes.CodeMode
+      Case DevSuperModes.DialCode
         Call RemoveExtraDialCode()
       End Select
 
@@ -345,7 +345,7 @@ Friend Class frmDevSuper
   Private Sub txtAddItem_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtAddItem.KeyPress
     Try
       Dim KeyAscii As Integer = AscW(e.KeyChar)
-      If m_CurrMode = DevSuperModes.IPMode Then
+      If m_CurrMode = DevSuperModes.IPAddress Then
         Call Allow_IPDigits_Only(KeyAscii)
       Else
         Call Allow_Digits_Only(KeyAscii)
@@ -687,10 +687,10 @@ Friend Class frmDevSuper
               DevSuperMainSupported = True
 
               If DEVINFO(m_DevType).DevSuper_IPMode.HasFeature(m_FeatSet, m_VersObj) Then
-                SupportedModes.Add(DevSuperModes.IPMode)
+                SupportedModes.Add(DevSuperModes.IPAddress)
               End If
               If DEVINFO(m_DevType).DevSuper_CodeMode.HasFeature(m_FeatSet, m_VersObj) Then
-                SupportedModes.Add(DevSuperModes.CodeMode)
+                SupportedModes.Add(DevSuperModes.DialCode)
               End If
             End If
           End If
@@ -1193,10 +1193,10 @@ Friend Class frmDevSuper
         ValidModes = New List(Of DevSuperModes)
       End If
 
-      If Not FillAddressList(ValidModes.Contains(DevSuperModes.IPMode)) Then
+      If Not FillAddressList(ValidModes.Contains(DevSuperModes.IPAddress)) Then
         RetVal = False
       End If
-      If Not FillCodeList(ValidModes.Contains(DevSuperModes.CodeMode)) Then
+      If Not FillCodeList(ValidModes.Contains(DevSuperModes.DialCode)) Then
         RetVal = False
       End If
 
@@ -1225,9 +1225,9 @@ Friend Class frmDevSuper
       If ValidModes IsNot Nothing Then
         For Each SuperMode In ValidModes
           Select Case SuperMode
-          Case DevSuperModes.IPMode
+          Case DevSuperModes.IPAddress
             ItemText = "IP Address Supervision"
-          Case DevSuperModes.CodeMode
+          Case DevSuperModes.DialCode
             ItemText = "Dial Code Supervision"
           Case Else
             ItemText = String.Empty
@@ -1308,9 +1308,9 @@ Friend Class frmDevSuper
 
   Private Function GetCurrentList() As ListView
     Select Case m_CurrMode
-    Case DevSuperModes.IPMode
+    Case DevSuperModes.IPAddress
       Return Me.lvAddr
-    Case DevSuperModes.CodeMode
+    Case DevSuperModes.DialCode
       Return Me.lvCode
     Case Else
       Return Nothing
@@ -1319,9 +1319,9 @@ Friend Class frmDevSuper
 
   Private Function GetItemTextIndex() As Integer
     Select Case m_CurrMode
-    Case DevSuperModes.IPMode
+    Case DevSuperModes.IPAddress
       Return Me.chAddr.Index
-    Case DevSuperModes.CodeMode
+    Case DevSuperModes.DialCode
       Return Me.chCode.Index
     Case Else
       Return -1
@@ -1406,11 +1406,11 @@ Friend Class frmDevSuper
 
             For Each ListItemText In SortedList
               Select Case m_CurrMode
-              Case DevSuperModes.IPMode
+              Case DevSuperModes.IPAddress
                 If Not AddAddressItem(True, String.Empty, ListItemText, True, False) Then
                   SelectListItems = False
                 End If
-              Case DevSuperModes.CodeMode
+              Case DevSuperModes.DialCode
                 If Not AddCodeItem(True, String.Empty, ListItemText, True, False) Then
                   SelectListItems = False
                 End If
@@ -1514,7 +1514,7 @@ Friend Class frmDevSuper
       Me.lvCode.SelectedItems.Clear()
 
       Select Case m_CurrMode
-      Case DevSuperModes.IPMode
+      Case DevSuperModes.IPAddress
         Me.lvAddr.Visible = True
         Me.lvCode.Visible = False
         Me.PanelItems.Visible = True
@@ -1524,7 +1524,7 @@ Friend Class frmDevSuper
         Me.txtAddItem.MaxLength = 15
         Me.cmdAdd.Text = "Add IP"
 
-      Case DevSuperModes.CodeMode
+      Case DevSuperModes.DialCode
         Me.lvAddr.Visible = False
         Me.lvCode.Visible = True
         Me.PanelItems.Visible = True

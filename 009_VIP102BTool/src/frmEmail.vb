@@ -202,7 +202,7 @@ Friend Class frmEmail
 
             ' The allowed characters follow the device's address style: IP characters only for
             ' IPv4Network, host-name characters otherwise.
-            If m_AddrStyle = AddrStyles.IPv4Network Then
+            If m_AddrStyle = AddrStyles.IPOnly Then
                 Call Allow_IPDigits_Only(KeyAscii)
             Else
                 Call Allow_HostNameChars_Only(KeyAscii, True, False)
@@ -255,7 +255,7 @@ Friend Class frmEmail
 
             ' The style stays None when the device record cannot be read, and that value then
             ' drives the server length limit and key filter.
-            m_AddrStyle = AddrStyles.None
+            m_AddrStyle = AddrStyles.AddrStyle_NoAddress
             If Not dbAccess.Boxes_GetItem(box, m_MacNum) Then
                 InitDeviceSettings = False
             Else
@@ -561,12 +561,12 @@ Friend Class frmEmail
                             IPValid = True
                             txtEmailServer.Text = FixIP(StrTemp)
                         ElseIf IPType = IPHOST_TYPE.HostName And
-                        m_AddrStyle <> AddrStyles.IPv4Network Then
+                        m_AddrStyle <> AddrStyles.IPOnly Then
                             IPValid = True
                         End If
                     End If
                     If Not IPValid Then
-                        If m_AddrStyle = AddrStyles.IPv4Network Then
+                        If m_AddrStyle = AddrStyles.IPOnly Then
                             ErrMsg = "The Server must be a valid IP Address."
                         Else
                             ErrMsg = "The Server must be a valid IP Address or Host Name."

@@ -280,7 +280,7 @@ Friend Class frmEncryptComms
             Rec = New dbEncryptComms()
             ' For a clear run, Rec keeps only these defaults. For an apply run, the checkbox and
             ' key values overwrite them below.
-            Call modDefaultVIP.InitDefaults(Rec, String.Empty, EncryptRecTypes.Deployed)
+            Call modDefaultVIP.InitDefaults(Rec, String.Empty, EncryptRecTypes.EncryptVoip)
 
             If Not ForClear Then
                 Rec.EncryptFlag = chkEncryptFlag.Checked
@@ -547,7 +547,7 @@ Friend Class frmEncryptComms
                                     End If
 
                                     'Determine if there is an existing record
-                                    HasRecord = dbAccess.EncryptComms_Exists(Mac, EncryptRecTypes.Deployed)
+                                    HasRecord = dbAccess.EncryptComms_Exists(Mac, EncryptRecTypes.EncryptVoip)
 
                                     'Determine if the record must be changed and added 
                                     If RowChecked Then
@@ -573,7 +573,7 @@ Friend Class frmEncryptComms
                                         Else
                                             WorkRec = Rec.Clone()
                                             WorkRec.MacNum = Mac
-                                            WorkRec.RecType = EncryptRecTypes.Deployed
+                                            WorkRec.RecType = EncryptRecTypes.EncryptVoip
 
                                             If OKFlag Then
                                                 If RowChecked Then
@@ -602,7 +602,7 @@ Friend Class frmEncryptComms
                                                         WorkRec.EncryptFlag = False
                                                         WorkRec.EncryptAudio = False
                                                         WorkRec.EncryptKey = String.Empty
-                                                        If Not dbAccess.EncryptComms_Delete(Mac, EncryptRecTypes.Deployed, IsUsed) Then OKFlag = False
+                                                        If Not dbAccess.EncryptComms_Delete(Mac, EncryptRecTypes.EncryptVoip, IsUsed) Then OKFlag = False
 
                                                     End If
 
@@ -954,7 +954,7 @@ Friend Class frmEncryptComms
                         End If
 
                         'Get all of the encryption communication values
-                        If Not dbAccess.EncryptComms_GetAllType(EncryptRecTypes.Deployed, AllEncryptComm) Then
+                        If Not dbAccess.EncryptComms_GetAllType(EncryptRecTypes.EncryptVoip, AllEncryptComm) Then
                             blRet = False
                         End If
 
@@ -1239,7 +1239,7 @@ Friend Class frmEncryptComms
                         'Set defaults in the record if it does not exist
                         If (Rec Is Nothing) Then
                             Rec = New dbEncryptComms
-                            modDefaultVIP.InitDefaults(Rec, String.Empty, EncryptRecTypes.Deployed)
+                            modDefaultVIP.InitDefaults(Rec, String.Empty, EncryptRecTypes.EncryptVoip)
                         End If
 
                         'Set the encrypted image

@@ -789,7 +789,7 @@ Friend Class frmGroupsBox
                 If dbAccess.Features_GetDeviceSet(DevSet, Me.m_MacNum, fts, False) = False Then
                     RetVal = False
                 Else
-                    If (DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.UPIProps) Then
+                    If (DEVINFO(m_DevType).PropType = DeviceEnums.PropTypes.UPI) Then
                         PageDest = CType(dbAccess.HWSettings_GetPageDest(Me.m_MacNum), DeviceEnums.HW_PageDest)
                         IFMode = CType(dbAccess.UPIProps_GetIFMode(Me.m_MacNum), DeviceEnums.UPIPageModes)
                     Else

@@ -298,11 +298,11 @@ Friend Class frmHybridInputs
         FuncGroupType = GroupTypes.NotUsed
         Try
             Select Case m_InputStyle
-                Case DeviceEnums.InputStyles.nbutt
+                Case DeviceEnums.InputStyles.HybridAdmin
                     If InputFunction = 1 Or InputFunction = 2 Then
                         FuncGroupType = GroupTypes.Required
                     End If
-                Case DeviceEnums.InputStyles.omni
+                Case DeviceEnums.InputStyles.HybridCPU
                     If InputFunction = 4 Then
                         FuncGroupType = GroupTypes.Allowed
                     End If
@@ -317,12 +317,12 @@ Friend Class frmHybridInputs
         FuncUsesRelay = False
         Try
             Select Case m_InputStyle
-                Case DeviceEnums.InputStyles.nbutt
+                Case DeviceEnums.InputStyles.HybridAdmin
                     If InputFunction = 3 Then
                         Return True
                     End If
 
-                Case DeviceEnums.InputStyles.supr
+                Case DeviceEnums.InputStyles.ClockGW
                     If InputFunction = 1 Then
                         Return True
                     End If
@@ -342,12 +342,12 @@ Friend Class frmHybridInputs
         Try
             If m_SetSysTimeVal = True Then
                 Select Case m_InputStyle
-                    Case DeviceEnums.InputStyles.omni
+                    Case DeviceEnums.InputStyles.HybridCPU
                         If InputFunction = 2 Then
                             Return True
                         End If
 
-                    Case DeviceEnums.InputStyles.supr
+                    Case DeviceEnums.InputStyles.ClockGW
                         If InputFunction = 2 Then
                             Return True
                         End If
@@ -440,7 +440,7 @@ Friend Class frmHybridInputs
             ' works from a known style.
             m_DevType = 0
             m_SetSysTimeVal = False
-            m_InputStyle = DeviceEnums.InputStyles.omni
+            m_InputStyle = DeviceEnums.InputStyles.HybridCPU
 
             Me.Cursor = Cursors.WaitCursor
 
@@ -633,11 +633,11 @@ Friend Class frmHybridInputs
                 Else
                     'set a default value for the function
                     Select Case m_InputStyle
-                        Case DeviceEnums.InputStyles.nbutt
+                        Case DeviceEnums.InputStyles.HybridAdmin
                             Item.InputFunction = 0
-                        Case DeviceEnums.InputStyles.omni
+                        Case DeviceEnums.InputStyles.HybridCPU
                             Item.InputFunction = 0
-                        Case DeviceEnums.InputStyles.supr
+                        Case DeviceEnums.InputStyles.ClockGW
                             Item.InputFunction = 0
                         Case Else
                             Item.InputFunction = 0

@@ -630,14 +630,14 @@ Partial Friend Class frmInputs
         Try
             ' UnknownInput stands for no selection, so callers still get a value before the list
             ' is filled.
-            Dim nFunction As Integer = InputStyles.UnknownInput
+            Dim nFunction As Integer = InputFuncsStnd.NotActive
             If cboFunction.SelectedIndex >= 0 Then
                 nFunction = CType(cboFunction.SelectedItem, clsItemForList).ItemVal
             End If
             Return nFunction
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
-            Return InputStyles.UnknownInput
+            Return InputFuncsStnd.NotActive
         End Try
 
     End Function
@@ -794,17 +794,17 @@ Partial Friend Class frmInputs
             txtSecs.MaxLength = 2
 
             cboAccessLevel.Items.Clear()
-            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.AllPhones, DeviceInfo.GetAccessLevelDesc(AccessLevels.AllPhones)))
-            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.AdminOnly, DeviceInfo.GetAccessLevelDesc(AccessLevels.AdminOnly)))
-            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.AllButBase, DeviceInfo.GetAccessLevelDesc(AccessLevels.AllButBase)))
-            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.BaseAdminOnly, DeviceInfo.GetAccessLevelDesc(AccessLevels.BaseAdminOnly)))
+            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.Normal, DeviceInfo.GetAccessLevelDesc(AccessLevels.Normal)))
+            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.Emergency, DeviceInfo.GetAccessLevelDesc(AccessLevels.Emergency)))
+            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.NormalEmerg, DeviceInfo.GetAccessLevelDesc(AccessLevels.NormalEmerg)))
+            cboAccessLevel.Items.Add(New clsItemForList(AccessLevels.Ignore, DeviceInfo.GetAccessLevelDesc(AccessLevels.Ignore)))
             cboAccessLevel.SelectedIndex = 0
 
             cboAccessNight.Items.Clear()
-            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.AllPhones, DeviceInfo.GetAccessLevelDesc(AccessLevels.AllPhones)))
-            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.AdminOnly, DeviceInfo.GetAccessLevelDesc(AccessLevels.AdminOnly)))
-            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.AllButBase, DeviceInfo.GetAccessLevelDesc(AccessLevels.AllButBase)))
-            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.BaseAdminOnly, DeviceInfo.GetAccessLevelDesc(AccessLevels.BaseAdminOnly)))
+            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.Normal, DeviceInfo.GetAccessLevelDesc(AccessLevels.Normal)))
+            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.Emergency, DeviceInfo.GetAccessLevelDesc(AccessLevels.Emergency)))
+            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.NormalEmerg, DeviceInfo.GetAccessLevelDesc(AccessLevels.NormalEmerg)))
+            cboAccessNight.Items.Add(New clsItemForList(AccessLevels.Ignore, DeviceInfo.GetAccessLevelDesc(AccessLevels.Ignore)))
             cboAccessNight.SelectedIndex = 0
 
             cboType.Items.Clear()
@@ -901,7 +901,7 @@ Partial Friend Class frmInputs
             sWarningMsg = "The selected group does not contain any members."
             ToolTip1.SetToolTip(pbControlWarn, sWarningMsg)
             ' The function name comes from DeviceInfo rather than a fixed string.
-            Dim sFunct As String = DeviceInfo.GetInputFunctionDesc(InputStyles.ControlInput, 0)
+            Dim sFunct As String = DeviceInfo.GetInputFunctionDesc(InputStyles.Standard, 0)
             sWarningMsg = "When the input function is set to " & sFunct & ", " & vbNewLine & "VOX Activation should be disabled on the mapped channel."
             ToolTip1.SetToolTip(pbVOXInfo, sWarningMsg)
 

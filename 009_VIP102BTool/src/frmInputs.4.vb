@@ -242,7 +242,7 @@ Partial Friend Class frmInputs
                                         ' the prompt does not show a busy cursor.
                                         Me.Cursor = Cursors.Default
 
-                                        Select Case MsgBox(DEVINFO.GetInputFunctionDesc(InputStyles.IN_NORMAL, SelFunction) & " is being enabled.  Disable VOX Activation on the associated channel?", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNoCancel, "Disable VOX")
+                                        Select Case MsgBox(DEVINFO.GetInputFunctionDesc(InputStyles.Standard, SelFunction) & " is being enabled.  Disable VOX Activation on the associated channel?", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNoCancel, "Disable VOX")
                                             Case MsgBoxResult.Yes
                                                 ShowVoxMsg = True
 
@@ -361,7 +361,7 @@ Partial Friend Class frmInputs
                     UpChnlSuper = If(m_SuperStyle = SuperviseStyles.Base, chkSuperInputBase.Checked, False)
 
                     '* update supervision settings
-                    If m_ConfigStyle = InputConfigStyles.ConfigAndCard Or m_SuperStyle = SuperviseStyles.Base Then
+                    If m_ConfigStyle = InputConfigStyles.MultiConfig Or m_SuperStyle = SuperviseStyles.Base Then
                         ' A missing channel row is created with defaults, and the current config
                         ' and supervision are applied on top.
                         If Not dbAccess.InputChannels_GetItem(dbInputChnl, m_MacNum, m_BaseIndex) Then
@@ -835,7 +835,7 @@ Partial Friend Class frmInputs
                 AdjustSpace = m_InitMainTop - m_InitConfigTop
 
             Else
-                If m_ConfigStyle = InputConfigStyles.ConfigAndCard Then
+                If m_ConfigStyle = InputConfigStyles.MultiConfig Then
                     '* non-serial cards use the config panel for selecting the type of
                     '* physical inputs.  If there aren't any, then we move the main panel
                     '* up into the config panel's position
@@ -849,7 +849,7 @@ Partial Friend Class frmInputs
                         PanelConfig.Top = m_InitCardTop + PageOffset.Y
                     End If
 
-                ElseIf m_ConfigStyle = InputConfigStyles.ConfigOnly Then
+                ElseIf m_ConfigStyle = InputConfigStyles.SingleConfig Then
                     '* non-serial cards with no config use the card panel to select the
                     '* type of physical inputs or function
                     '* config and card inhabit the same space
@@ -901,7 +901,7 @@ Partial Friend Class frmInputs
             If cboCardNum.SelectedIndex >= 0 Then
                 m_LastCardNum = DirectCast(cboCardNum.SelectedItem, clsItemForList).ItemVal
                 '* BaseIndex is used when config is set by card 
-                If m_ConfigStyle = InputConfigStyles.ConfigAndCard Then
+                If m_ConfigStyle = InputConfigStyles.MultiConfig Then
                     ' Only card-based config uses the card number as BaseIndex. All other styles
                     ' use 0.
                     m_BaseIndex = m_LastCardNum

@@ -85,7 +85,7 @@ Partial Friend Class frmInputs
                         AndAlso (m_InputConfig = 254)) Then
                 m_UserDefined = True
             End If
-            If (m_ConfigStyle <> DeviceEnums.InputConfigStyles.JustStandard) Then
+            If (m_ConfigStyle <> DeviceEnums.InputConfigStyles.SingleConfig) Then
                 ' Every style other than JustStandard discards the stored value and uses 255, the
                 ' null config. The 254 check above must run before this line, or m_UserDefined
                 ' could never be set for these styles.
@@ -514,7 +514,7 @@ Partial Friend Class frmInputs
             If (Not (Me.m_HasSerialCards)) Then
 
                 'Check to see if input channel mode
-                If (Me.m_ConfigStyle = DeviceEnums.InputConfigStyles.PerChannel And NumInputChannels > 0) Then
+                If (Me.m_ConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig And NumInputChannels > 0) Then
 
                     'bx-186 - input channels each will handle whether the config combo should be show
 
@@ -560,7 +560,7 @@ Partial Friend Class frmInputs
                         nCardType = dbCard.CardType
 
                         'Is this card active
-                        If (nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.NoCard And nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.NoDetectCard) Then
+                        If (nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.None And nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.Unknown) Then
                             If (Not (DEVINFO(Me.m_DevType).CardInfo Is Nothing)) Then
                                 govCardInfo = DEVINFO(Me.m_DevType).CardInfo.GetItem(CType(nCardType, VCSDevice.VCSDeviceInfo.CardTypes))
                                 If (Not (govCardInfo Is Nothing)) Then
@@ -673,7 +673,7 @@ Partial Friend Class frmInputs
                     nCardType = dbCard.CardType
 
                     'Is this card active
-                    If (nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.NoCard And nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.NoDetectCard) Then
+                    If (nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.None And nCardType <> VCSDevice.VCSDeviceInfo.CardTypes.Unknown) Then
                         If (Not (DEVINFO(Me.m_DevType).CardInfo Is Nothing)) Then
                             govCardInfo = DEVINFO(Me.m_DevType).CardInfo.GetItem(CType(nCardType, VCSDevice.VCSDeviceInfo.CardTypes))
                             If (Not (govCardInfo Is Nothing)) Then
@@ -773,7 +773,7 @@ Partial Friend Class frmInputs
             sDesc = VoipDeviceInfo.DeviceInfo.GetInputConfigDesc(255, CStr(True))
             ' The null item (255) is always first and selected, so the combo has a valid selection
             ' even when configs are hidden or none match.
-            nItem = Me.cboInputConfig.Items.Add(New clsItemForList(DeviceEnums.InputConfigs.Null, sDesc, m_NumInputs))
+            nItem = Me.cboInputConfig.Items.Add(New clsItemForList(DeviceEnums.InputConfigs.Unknown, sDesc, m_NumInputs))
             'select it
             Me.cboInputConfig.SelectedIndex = 0
 
@@ -806,9 +806,9 @@ Partial Friend Class frmInputs
                                 ' The signal countdown config never goes into the combo. In
                                 ' per-channel style, with the feature present, it is only kept in
                                 ' m_CountdownItem for use elsewhere.
-                                If (nItem = DeviceEnums.InputConfigs.SignallCountdown) Then
+                                If (nItem = DeviceEnums.InputConfigs.CountdownTimer) Then
                                     bShow = False
-                                    If m_ConfigStyle = DeviceEnums.InputConfigStyles.PerChannel Then
+                                    If m_ConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig Then
                                         If (DEVINFO(m_DevType).SignCD_Main.HasFeature(m_FeatSet, m_VersObj)) Then
                                             m_CountdownItem = New clsItemForList(nItem, sDesc, nItems)
                                         End If

@@ -73,14 +73,14 @@ Partial Friend Class frmInputs
 						End If
 					End If
 
-					If (m_ConfigStyle = InputConfigStyles.ConfigCfgd) Then
+					If (m_ConfigStyle = InputConfigStyles.SingleConfig) Then
 						' 255 means no usable config. It falls back to one tab.
 						If (cboInputConfig.SelectedItem Is Nothing Or m_InputConfig = 255) Then
 							NumTalk = 1
 						Else
 							NumTalk = CType(CType(cboInputConfig.SelectedItem, clsItemForList).ItemTag, Integer)
 						End If
-					ElseIf (m_ConfigStyle = InputConfigStyles.ConfigFromBase) Then
+					ElseIf (m_ConfigStyle = InputConfigStyles.MultiConfig) Then
 						If (dbAccess.InputChannels_GetItem(InChanItem, m_MacNum, CardNum) = False) Then
 							NewState = False
 							' 255 is set when the stored config is missing or not in the list.
@@ -112,7 +112,7 @@ Partial Friend Class frmInputs
 					NewState = False
 				Else
 					If (TabControl1.TabCount > 0) Then
-						If (m_HasSerialCards Or m_ConfigStyle = InputConfigStyles.ConfigFromBase) Then
+						If (m_HasSerialCards Or m_ConfigStyle = InputConfigStyles.MultiConfig) Then
 							' Tab choice order: the initial port for the initial card (serial or
 							' from-base only), then the last port used on the same box and card,
 							' then the first tab.
@@ -886,7 +886,7 @@ Partial Friend Class frmInputs
 
 	Private Function StyleUsesConfig(ByVal ConfigStyle As InputConfigStyles) As Boolean
 
-		If (ConfigStyle = InputConfigStyles.ConfigCfgd Or ConfigStyle = InputConfigStyles.ConfigFromBase) Then
+		If (ConfigStyle = InputConfigStyles.SingleConfig Or ConfigStyle = InputConfigStyles.MultiConfig) Then
 			Return True
 		End If
 
@@ -896,7 +896,7 @@ Partial Friend Class frmInputs
 
 	Private Function UseChannelFromBase(ByVal ConfigStyle As InputConfigStyles) As Boolean
 
-		If (ConfigStyle = InputConfigStyles.ConfigFromBase) Then
+		If (ConfigStyle = InputConfigStyles.MultiConfig) Then
 			Return True
 		End If
 

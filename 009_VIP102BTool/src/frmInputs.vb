@@ -490,7 +490,7 @@ Partial Friend Class frmInputs
                     tForm.MacNum = m_MacNum
                     ' Supervision settings are opened by base index, not by input number.
                     tForm.ItemIndex = m_BaseIndex
-                    tForm.SuperType = SupervisionTypes.VIP102BInput
+                    tForm.SuperType = SupervisionTypes.Input
                     tForm.ShowDialog()
                     tForm.Dispose()
 
@@ -679,14 +679,14 @@ Partial Friend Class frmInputs
                                 ' The outer check requires a sample device or user-defined mode,
                                 ' so this box-level write happens only for sample devices that are
                                 ' not in user-defined mode.
-                                If (m_UserDefined = False And m_ConfigStyle = DeviceEnums.InputConfigStyles.InputBased) Then
+                                If (m_UserDefined = False And m_ConfigStyle = DeviceEnums.InputConfigStyles.SingleConfig) Then
                                     If (dbAccess.Boxes_SetInputConfig(m_MacNum, tConfigValue) = False) Then tFinalTrans = False
                                 End If
                             End If
 
                             'Perform properties operation
                             If (tFinalTrans) Then
-                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.InputBased) Then
+                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.SingleConfig) Then
                                     If (dbAccess.Properties_SetInputConfig(m_MacNum, tConfigValue)) Then
                                         ' An update flag is raised only for a real device edited
                                         ' in user-defined mode. Sample devices never need an
@@ -702,7 +702,7 @@ Partial Friend Class frmInputs
                             If (tFinalTrans) Then
                                 ' An input base record is kept for channel-based configuration, or
                                 ' when supervision is tracked per base.
-                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.ChannelBased Or m_SuperStyle = SuperviseStyles.Base) Then
+                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig Or m_SuperStyle = SuperviseStyles.Base) Then
 
                                     'Lookup to get (or create) input base
                                     If (dbAccess.InputChannels_GetItem(tInputBase, m_MacNum, m_BaseIndex)) Then
@@ -757,7 +757,7 @@ Partial Friend Class frmInputs
                                 Dim tBaseNum As Integer
                                 ' Channel-based devices are synchronized for this base only.
                                 ' Otherwise -1 is passed so the whole device is synchronized.
-                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.ChannelBased) Then tBaseNum = m_BaseIndex Else tBaseNum = -1
+                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig) Then tBaseNum = m_BaseIndex Else tBaseNum = -1
                                 If (dbAccess.Inputs_SynchConfiguration(m_MacNum, m_FeatSet, tBaseNum, tCommitFlag) = False) Then
                                     tFinalTrans = False
                                 Else
@@ -770,7 +770,7 @@ Partial Friend Class frmInputs
                                 Dim tBaseNum As Integer
 
                                 'Update the super list
-                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.ChannelBased) Then tBaseNum = m_BaseIndex Else tBaseNum = -1
+                                If (m_ConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig) Then tBaseNum = m_BaseIndex Else tBaseNum = -1
                                 If (dbAccess.ExtSuperList_Synchronize(m_MacNum, tBaseNum, tExtSuperList, tSuperFlag) = False) Then tFinalTrans = False
 
                             End If

@@ -22,7 +22,7 @@ Friend Class frmMQTT
     Private m_MacNum As String
 
     Private m_InfoChanged As Boolean
-    Private m_AddrStyle As DeviceEnums.AddrStyles = DeviceEnums.AddrStyles.URL
+    Private m_AddrStyle As DeviceEnums.AddrStyles = DeviceEnums.AddrStyles.Unlimited
 
 #End Region 'Class Level Variables
 #End Region 'Declarations
@@ -140,7 +140,7 @@ Friend Class frmMQTT
             Dim KeyAscii As Integer = AscW(e.KeyChar)
 
             ' The allowed server characters depend on the address style chosen in LoadData.
-            If m_AddrStyle = DeviceEnums.AddrStyles.IPAddr Then
+            If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                 Allow_IPDigits_Only(KeyAscii)
             Else
                 Allow_HostNameChars_Only(KeyAscii, True, False)
@@ -213,7 +213,7 @@ Friend Class frmMQTT
 
             ' The style is reset to URL first, so a failed device lookup or an unknown device type
             ' still allows host names.
-            m_AddrStyle = DeviceEnums.AddrStyles.URL
+            m_AddrStyle = DeviceEnums.AddrStyles.Unlimited
             If Not dbAccess.Boxes_GetItem(RecBox, m_MacNum) Then
                 LoadData = False
             Else
@@ -396,13 +396,13 @@ Friend Class frmMQTT
                             ' gets saved.
                             txtServer.Text = FixIP(strTemp)
 
-                        ElseIf HostType = IPHOST_TYPE.HostName And m_AddrStyle <> DeviceEnums.AddrStyles.IPAddr Then
+                        ElseIf HostType = IPHOST_TYPE.HostName And m_AddrStyle <> DeviceEnums.AddrStyles.IPOnly Then
                             ValidAddr = True
                         End If
                     End If
 
                     If Not ValidAddr Then
-                        If m_AddrStyle = DeviceEnums.AddrStyles.IPAddr Then
+                        If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                             ErrMsg = "The Server must be a valid IP Address."
                         Else
                             ErrMsg = "The Server must be a valid IP Address or Host Name."

@@ -548,9 +548,9 @@ Partial Friend Class frmMaine
                                 HasConflicts = True
                             Else
                                 Select Case TestType
-                                    Case VCSDevice.VCSDeviceInfo.CardTypes.Auto
+                                    Case VCSDevice.VCSDeviceInfo.CardTypes.None
                                         ' No need to do a test
-                                    Case VCSDevice.VCSDeviceInfo.CardTypes.Mixed
+                                    Case VCSDevice.VCSDeviceInfo.CardTypes.Unknown
                                         HasConflicts = True
                                     Case Else
                                         ' With no CardInfo for the box type, every non-Auto,

@@ -546,11 +546,11 @@ Partial Class frmMaine
                                     numOneWay = DEVINFO.OneWayMode(DevTypeID)
                                     Select Case numOneWay
 
-                                        Case DeviceEnums.OneWayModes.AlwaysOn
+                                        Case DeviceEnums.OneWayModes.FixedOW
                                             HaveIP = True
-                                        Case DeviceEnums.OneWayModes.AlwaysOff
+                                        Case DeviceEnums.OneWayModes.FixedTB
                                             HaveIP = False
-                                        Case DeviceEnums.OneWayModes.Selectable
+                                        Case DeviceEnums.OneWayModes.Dual
                                             If DEVINFO.SupportsOneWayGlobal(DevTypeID) Then
                                                 HaveIP = BoxInfo.OneWayFlag
                                             End If

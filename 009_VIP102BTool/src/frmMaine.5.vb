@@ -90,7 +90,7 @@ Partial Friend Class frmMaine
                     Case TabTime
                         SameFormType = GetType(frmTime).IsInstanceOfType(m_CurrentForm)
                     Case TabSystemProps
-                        If Boxes_PropType = DeviceEnums.PropTypes.UPIChild Then
+                        If Boxes_PropType = DeviceEnums.PropTypes.UPI Then
                             SameFormType = GetType(frmUPIProps).IsInstanceOfType(m_CurrentForm)
                         Else
                             SameFormType = GetType(frmSystemProps).IsInstanceOfType(m_CurrentForm)
@@ -342,7 +342,7 @@ Partial Friend Class frmMaine
 
                     Case TabSystemProps
                         'System Propeties
-                        If Boxes_PropType = DeviceEnums.PropTypes.UPIChild Then
+                        If Boxes_PropType = DeviceEnums.PropTypes.UPI Then
                             If SameFormType Then
                                 With CType(m_CurrentForm, frmUPIProps)
                                     .MacNum = TmpMac

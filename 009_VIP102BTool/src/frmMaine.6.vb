@@ -241,15 +241,15 @@ Partial Friend Class frmMaine
                                         If DEVINFO(DevType).HasTimeSettings(versSW) Then Visible = True
 
                                     Case TabSystemProps
-                                        If DEVINFO(DevType).PropType = PropTypes.VIP10F Then
+                                        If DEVINFO(DevType).PropType = PropTypes.Hybrid Then
                                             Visible = True
-                                        ElseIf DEVINFO(DevType).PropType = PropTypes.VIP10PC Then
+                                        ElseIf DEVINFO(DevType).PropType = PropTypes.RCA Then
                                             Visible = True      '2020-11-09: VIP-10PC now contains 10F system properties
-                                        ElseIf DEVINFO(DevType).PropType = PropTypes.VIP12_Gateway Then
+                                        ElseIf DEVINFO(DevType).PropType = PropTypes.ClockGW Then
                                             Visible = True      '2020-10-22: Gateway now contains 12 system properties
-                                        ElseIf DEVINFO(DevType).PropType = PropTypes.VIP102 Then
+                                        ElseIf DEVINFO(DevType).PropType = PropTypes.UPI Then
                                             Visible = True
-                                        ElseIf DEVINFO(DevType).PropType = PropTypes.MC Then
+                                        ElseIf DEVINFO(DevType).PropType = PropTypes.Admin Then
                                             Visible = True
                                         End If
 
@@ -271,7 +271,7 @@ Partial Friend Class frmMaine
                                         ' firmware supports it.
                                         If Visible AndAlso
                                            Box.OneWayFlag AndAlso
-                                           DEVINFO(DevType).OneWayMode = OneWayModes.Global AndAlso
+                                           DEVINFO(DevType).OneWayMode = OneWayModes.Dual AndAlso
                                            DEVINFO.SupportsOneWayGlobal(DevType, versSW) Then
                                             Visible = False
                                         End If
@@ -308,21 +308,21 @@ Partial Friend Class frmMaine
                                                 If DeviceInfo.IsHybridInput(InStyle) Then
                                                     ' there are no static configured inputs - hybrids are auto-detected on power up
                                                 Else
-                                                    If InputCfg = InputConfigStyles.I_C Then
+                                                    If InputCfg = InputConfigStyles.MultiConfig Then
                                                         'Some models configure AM/FM/ADV at the input or channel level
                                                         If DEVINFO(DevType).ComboInputConfig.HasFeature(DevSet, versSW) Then
                                                             If NumInputChans > 0 Then
                                                                 Visible = True
                                                             End If
                                                         Else 'each input and channel is always a fixed input type
-                                                            If DEVINFO(DevType).InputState = InputStates.Any Then
+                                                            If DEVINFO(DevType).InputState = InputStates.InputsUsed Then
                                                                 Visible = True
                                                             End If
 
                                                         End If
                                                     Else
                                                         'Model uses fixed input/channel combo all input/channel pairs
-                                                        If DEVINFO(DevType).InputState = InputStates.Any Then
+                                                        If DEVINFO(DevType).InputState = InputStates.InputsUsed Then
                                                             Visible = True
                                                         End If
                                                     End If
@@ -334,7 +334,7 @@ Partial Friend Class frmMaine
                                     Case TabHybridInputs
                                         ' Can the device type be configured for hybrid or simplex inputs
                                         If NumInputs > 0 AndAlso
-                                           DEVINFO(DevType).InputState = InputStates.Any Then
+                                           DEVINFO(DevType).InputState = InputStates.InputsUsed Then
                                             ' This test is the mirror of the Inputs tab's test: a
                                             ' hybrid-style model shows this tab, and any other
                                             ' model shows the Inputs tab instead. Both still need

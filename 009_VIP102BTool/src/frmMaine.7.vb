@@ -36,19 +36,19 @@ Partial Friend Class frmMaine
                     Case TabTalkback : strCapt = "Talkback"
                     Case TabChannels : strCapt = "Channels"
                     Case TabInputs
-                        If DEVINFO(DevType).InputStyle = VoipDeviceInfo.DeviceEnums.InputStyles.SwOutputs Then
+                        If DEVINFO(DevType).InputStyle = VoipDeviceInfo.DeviceEnums.InputStyles.HybridCPU Then
                             strCapt = "Switch Inputs"
                         Else
                             strCapt = "Inputs"
                         End If
                     Case TabHybridInputs
-                        If DEVINFO(DevType).InputStyle = VoipDeviceInfo.DeviceEnums.InputStyles.SwOutputs Then
+                        If DEVINFO(DevType).InputStyle = VoipDeviceInfo.DeviceEnums.InputStyles.HybridCPU Then
                             strCapt = "CPU Inputs"
                         Else
                             strCapt = "Inputs"
                         End If
                     Case TabRelays
-                        If DEVINFO(DevType).RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.HybridOutputs Then
+                        If DEVINFO(DevType).RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.HybridCPU Then
                             strCapt = "CPU Relays"
                         Else
                             strCapt = "Relays"

@@ -1167,13 +1167,13 @@ Friend Class frmNetworkBox
                 m_IgnoresHost = DEVINFO(m_DevType).IgnoresHostName
                 m_AddrStyle = DEVINFO(m_DevType).GetAddrStyle(m_VersObj)
                 m_AllowNetChange = Not DEVINFO(m_DevType).FixedNetwork
-                If DEVINFO(m_DevType).PropType = PropTypes.Node Then m_HasServerAddress = True
+                If DEVINFO(m_DevType).PropType = PropTypes.Hybrid Then m_HasServerAddress = True
 
                 SyslogAdvanced = DEVINFO(m_DevType).Use848Values
 
                 ' LegacyDualNet allows 31-character host names and 61-character domains, matching
                 ' the 63-character combined limit in VerifyData.
-                If m_AddrStyle = AddrStyles.LegacyDualNet Then
+                If m_AddrStyle = AddrStyles.ShortHost Then
                     txtHostName.MaxLength = 31
                     txtDomainName.MaxLength = 61
                 Else
@@ -2357,7 +2357,7 @@ Friend Class frmNetworkBox
                                     Next
 
                                     If ErrMsg = "" Then
-                                        If m_AddrStyle = AddrStyles.LegacyDualNet Then
+                                        If m_AddrStyle = AddrStyles.ShortHost Then
                                             ItemLen = 63
                                         Else
                                             ItemLen = 255

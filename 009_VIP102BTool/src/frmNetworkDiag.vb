@@ -442,7 +442,7 @@ Partial Friend Class frmNetworkDiag
                 If DeviceCanBeLoaded = True AndAlso m_BoxRecs.ContainsKey(strMac) = True Then
                     'If we have a record for this MAC, then follow the scan state
                     Select Case m_BoxRecs(strMac).ScanState
-                        Case ScanStates.AssignedToSystem, ScanStates.AssignedToSystem_Bad
+                        Case VoipDeviceInfo.ScanStates.StateLoaded, VoipDeviceInfo.ScanStates.StateBadPasswd
                             DeviceCanBeLoaded = False
                     End Select
                 End If
@@ -664,9 +664,9 @@ Partial Friend Class frmNetworkDiag
 
                 If m_BoxRecs.ContainsKey(BeaconItem.MacNum) Then
                     Select Case m_BoxRecs(BeaconItem.MacNum).ScanState
-                        Case ScanStates.AssignedToSystem, ScanStates.AssignedToSystem_Bad
+                        Case VoipDeviceInfo.ScanStates.StateLoaded, VoipDeviceInfo.ScanStates.StateBadPasswd
                             lngResult = IMAGE_CHECK
-                        Case ScanStates.BlockedFromSystem
+                        Case VoipDeviceInfo.ScanStates.StateIgnored
                             lngResult = IMAGE_BLANK
                         Case Else
                             lngResult = IMAGE_X

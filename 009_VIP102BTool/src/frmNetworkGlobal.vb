@@ -438,15 +438,15 @@ Partial Friend Class frmNetworkGlobal
                     NewNetRec.DebugMcast = Me.txtDebugMcast.Text
 
                     NetAddrChoices = New List(Of NetAddrTypes)
-                    NetAddrChoices.Add(NetAddrTypes.V1)
-                    NetAddrChoices.Add(NetAddrTypes.CONTROL)
+                    NetAddrChoices.Add(NetAddrTypes.V1Ctl)
+                    NetAddrChoices.Add(NetAddrTypes.Setup)
                     NetAddrChoices.Add(NetAddrTypes.DEBUG)
                     NetPortChoices = New List(Of NetPortTypes)
-                    NetPortChoices.Add(NetPortTypes.V1_CTL)
-                    NetPortChoices.Add(NetPortTypes.SETUP_PRI)
-                    NetPortChoices.Add(NetPortTypes.SETUP_SEC)
-                    NetPortChoices.Add(NetPortTypes.RTR_SETUP)
-                    NetPortChoices.Add(NetPortTypes.DEBUG_PRI)
+                    NetPortChoices.Add(NetPortTypes.V1CtlPort)
+                    NetPortChoices.Add(NetPortTypes.SetupPort)
+                    NetPortChoices.Add(NetPortTypes.SecSetupPort)
+                    NetPortChoices.Add(NetPortTypes.RouterPort)
+                    NetPortChoices.Add(NetPortTypes.DebugPort)
 
                     SaveDevList = New List(Of String)
 
@@ -480,7 +480,7 @@ Partial Friend Class frmNetworkGlobal
                                         GetDebugReset = DEVINFO(DevType).UseDebugPorts.HasFeature(DevVersObj)
                                     End If
 
-                                    GetSimpleVers = (DEVINFO(DevType).SetupPortType = SetupPortTypes.SIMPLE)
+                                    GetSimpleVers = (DEVINFO(DevType).SetupPortType = SetupPortTypes.Router)
 
                                     If m_NetRecs IsNot Nothing AndAlso m_NetRecs.ContainsKey(DevMac) Then
                                         Tmp_NetRec = m_NetRecs.Item(DevMac)
@@ -717,16 +717,16 @@ Partial Friend Class frmNetworkGlobal
             ' Every port and address kind edited on this form is listed, so the in-use checks
             ' leave those kinds out.
             CheckParams.ExcludePortTypes = New List(Of NetPortTypes)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.V1_CTL)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.SETUP_PRI)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.SETUP_SEC)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.DEBUG_SEC)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.RTR_SETUP)
-            CheckParams.ExcludePortTypes.Add(NetPortTypes.DEBUG_PRI)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.V1CtlPort)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.SetupPort)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.SecSetupPort)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.DebugSecPort)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.RouterPort)
+            CheckParams.ExcludePortTypes.Add(NetPortTypes.DebugPort)
 
             CheckParams.ExcludeAddrTypes = New List(Of NetAddrTypes)
-            CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.V1)
-            CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.CONTROL)
+            CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.V1Ctl)
+            CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.Setup)
             CheckParams.ExcludeAddrTypes.Add(NetAddrTypes.DEBUG)
 
             If ErrMsg = "" Then

@@ -200,7 +200,7 @@ Friend Class frmNetworkLocal
             If devTypeIdx < 0 Then
                 bAllOK = False
             Else
-                If DEVINFO(devTypeIdx).PropType = VoipDeviceInfo.DeviceEnums.PropTypes.RCA_UnitProps Then
+                If DEVINFO(devTypeIdx).PropType = VoipDeviceInfo.DeviceEnums.PropTypes.RCA Then
                     m_HasRCA = True
                 End If
             End If
@@ -303,8 +303,8 @@ Friend Class frmNetworkLocal
                         dbNetNew.TOSBits = DirectCast(cboTOSBits.SelectedItem, clsItemForList).ItemVal
 
                         addrTypes = New List(Of DeviceEnums.NetAddrTypes)
-                        addrTypes.Add(DeviceEnums.NetAddrTypes.VoipV2Ctl)
-                        addrTypes.Add(DeviceEnums.NetAddrTypes.VoipAudioCh01)
+                        addrTypes.Add(DeviceEnums.NetAddrTypes.V2Ctl)
+                        addrTypes.Add(DeviceEnums.NetAddrTypes.V2Audio)
 
                         If DEVINFO(devTypeIdx).RouterVals Then
                             ' The stored values are read before any update. This lets
@@ -315,8 +315,8 @@ Friend Class frmNetworkLocal
                                 bAllOK = False
                             Else
                                 portTypes = New List(Of DeviceEnums.NetPortTypes)
-                                portTypes.Add(DeviceEnums.NetPortTypes.VoipV2Ctl)
-                                portTypes.Add(DeviceEnums.NetPortTypes.VoipAudioCh01)
+                                portTypes.Add(DeviceEnums.NetPortTypes.V2CtlPort)
+                                portTypes.Add(DeviceEnums.NetPortTypes.V2AudioPort)
                             End If
                         End If
 
@@ -443,11 +443,11 @@ Friend Class frmNetworkLocal
             Dim excludeCriteria As DataSupport.AddrCheckParams = New DataSupport.AddrCheckParams()
             excludeCriteria.CheckRcaCtl = Not m_HasRCA
             excludeCriteria.ExcludePortTypes = New List(Of DeviceEnums.NetPortTypes)
-            excludeCriteria.ExcludePortTypes.Add(DeviceEnums.NetPortTypes.VoipAudioCh01)
-            excludeCriteria.ExcludePortTypes.Add(DeviceEnums.NetPortTypes.VoipV2Ctl)
+            excludeCriteria.ExcludePortTypes.Add(DeviceEnums.NetPortTypes.V2AudioPort)
+            excludeCriteria.ExcludePortTypes.Add(DeviceEnums.NetPortTypes.V2CtlPort)
             excludeCriteria.ExcludeAddrTypes = New List(Of DeviceEnums.NetAddrTypes)
-            excludeCriteria.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.VoipAudioCh01)
-            excludeCriteria.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.VoipV2Ctl)
+            excludeCriteria.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.V2Audio)
+            excludeCriteria.ExcludeAddrTypes.Add(DeviceEnums.NetAddrTypes.V2Ctl)
 
             If sMsg = "" Then
                 For Idx = 1 To iPortUnique

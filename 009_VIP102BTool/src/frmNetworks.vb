@@ -72,7 +72,7 @@ Friend Class frmNetworks
                 ' The saved value is read again by SetupList and SortGrid.
                 SaveStringToReg("SubnetSort", NewSort)
                 'changed to default sort
-                If NewSort = SubnetSortTypes.Desc Then
+                If NewSort = SubnetSortTypes.Description Then
                     dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)
                 Else
                     dg1.Sort(colSubnet, System.ComponentModel.ListSortDirection.Ascending)
@@ -480,13 +480,13 @@ Friend Class frmNetworks
 		Dim SortSel As SubnetSortTypes
 		Try
 			cboSort.Items.Clear()
-			cboSort.Items.Add(New clsItemForList(CInt(SubnetSortTypes.Subnet), "Network Address"))
-			cboSort.Items.Add(New clsItemForList(CInt(SubnetSortTypes.Desc), "Description"))
+			cboSort.Items.Add(New clsItemForList(CInt(SubnetSortTypes.NetAddress), "Network Address"))
+			cboSort.Items.Add(New clsItemForList(CInt(SubnetSortTypes.Description), "Description"))
 			cboSort.SelectedIndex = 0
 			' Val gives 0 for a missing or non-numeric stored value. If no list item matches, the
 			' selection falls back to Network Address.
-			SortSel = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.Subnet)))
-			If SelectComboByValue(cboSort, SortSel) = False Then Call SelectComboByValue(cboSort, SubnetSortTypes.Subnet)
+			SortSel = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress)))
+			If SelectComboByValue(cboSort, SortSel) = False Then Call SelectComboByValue(cboSort, SubnetSortTypes.NetAddress)
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
 		End Try
@@ -654,7 +654,7 @@ Friend Class frmNetworks
 			dg1.Rows.Clear()
             colActive.HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
             colActive.MinimumWidth = m_Scaler.ScaleWidthByCurrent(60)
-            SortType = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.Subnet)))
+            SortType = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress)))
 			If dbAccess.Subnets_GetAll(SubnetList, False, SortType) = False Then
 				Success = False
 				HasActive = False
@@ -698,7 +698,7 @@ Friend Class frmNetworks
 		Try
 			If dg1.SortedColumn Is Nothing Then
 				'initialize sort
-				If CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.Subnet))) = SubnetSortTypes.Desc Then
+				If CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress))) = SubnetSortTypes.Description Then
 					dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)
 				Else
 					dg1.Sort(colSubnet, System.ComponentModel.ListSortDirection.Ascending)

@@ -579,7 +579,7 @@ Friend Class frmPasswordChange
 
                     If OnlyInvalid Then
                         '   only show if the password is bad
-                        If DesiredBox.ScanState <> BoxScanStates.DEV_BADPASSWD Then
+                        If DesiredBox.ScanState <> ScanStates.StateBadPasswd Then
                             IsGood = False
                         End If
                     End If
@@ -1279,7 +1279,7 @@ Friend Class frmPasswordChange
                                             ' considered. Once their password equals the main tool
                                             ' password, a rescan is required so their stored state
                                             ' can recover.
-                                            If Item.ScanState = BoxScanStates.DEV_BADPASSWD Then
+                                            If Item.ScanState = ScanStates.StateBadPasswd Then
                                                 If StrComp(NewPasswd, PASS_TRACK.MainPasswd) = 0 Then
                                                     .Boxes_SetRescanRequiredByMac(Item.MacNum)
                                                     bRescanRequired = True
@@ -1364,7 +1364,7 @@ Friend Class frmPasswordChange
                         ' Devices with a bad password are left out entirely when the tracker hides
                         ' them, so they cannot be selected here.
                         If (PASS_TRACK.HideBadPasswd = False) Or _
-                            (PASS_TRACK.HideBadPasswd = True And AllBoxes(j).ScanState <> BoxScanStates.DEV_BADPASSWD) Then
+                            (PASS_TRACK.HideBadPasswd = True And AllBoxes(j).ScanState <> ScanStates.StateBadPasswd) Then
 
                             '   NOT hiding or not a bad password...
                             MacNum = AllBoxes(j).MacNum

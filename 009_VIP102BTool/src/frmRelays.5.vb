@@ -63,7 +63,7 @@ Partial Friend Class frmRelays
                 End If
 
                 Select Case m_RelayStyle
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Style848
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Type848
                         cmdDefaults.Visible = True
 
                         PanelHybrid.Visible = False
@@ -81,9 +81,9 @@ Partial Friend Class frmRelays
                         Panel848.Visible = True
                         If Load848Relay() = False Then bRet = False
 
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Barix,
-                         VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Core4,
-                         VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Rev5
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.HybridCPU,
+                         VoipDeviceInfo.DeviceEnums.RelayStyles.HybridAdmin,
+                         VoipDeviceInfo.DeviceEnums.RelayStyles.ClockGW
 
                         cmdDefaults.Visible = False
                         Panel848.Visible = False
@@ -95,7 +95,7 @@ Partial Friend Class frmRelays
                         PanelHybrid.Visible = True
                         If LoadHybridRelay() = False Then bRet = False
 
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.StyleStandard
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Standard
                         cmdDefaults.Visible = False
                         PanelHybrid.Visible = False
                         Panel848.Visible = False
@@ -819,15 +819,15 @@ Partial Friend Class frmRelays
                 Cursor = Cursors.WaitCursor
 
                 Select Case m_RelayStyle
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Style848
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Type848
                         SaveData = Save848Relay(MsgShown)
 
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Barix,
-                         VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Core4,
-                         VoipDeviceInfo.DeviceEnums.RelayStyles.StyleHybrid_Rev5
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.HybridCPU,
+                         VoipDeviceInfo.DeviceEnums.RelayStyles.HybridAdmin,
+                         VoipDeviceInfo.DeviceEnums.RelayStyles.ClockGW
                         SaveData = SaveHybridRelay(MsgShown)
 
-                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.StyleStandard
+                    Case VoipDeviceInfo.DeviceEnums.RelayStyles.Standard
                         SaveData = SaveStandardRelay(MsgShown)
                 End Select
             End If

@@ -443,7 +443,7 @@ Partial Friend Class frmRelays
 					End If
 					
 					''''Have to mess with card icon on Enterprise
-					If (success) AndAlso (m_RelayStyle = RelayStyles.Enterprise) AndAlso (currRelayRec.RelayFunction = RelayFunctions.Fault) Then
+					If (success) AndAlso (m_RelayStyle = RelayStyles.HybridCPU) AndAlso (currRelayRec.RelayFunction = RelayFunctions.Fault) Then
 						If (Not dbAccess.HybridProps_SetCardFaults(m_MacNum, True)) Then
 							success = False
 						End If
@@ -865,7 +865,7 @@ Partial Friend Class frmRelays
 				SetDeviceVariables = False
 			End If
 			
-			If (m_RelayStyle = RelayStyles.VIP848) Then
+			If (m_RelayStyle = RelayStyles.Type848) Then
 				m_Ext848Values = DEVINFO(m_DevType).Ext848Values.HasFeature(m_VersObj)
 				m_HasSIPActiveTime = DEVINFO(m_DevType).SIPControl.HasFeature(m_VersObj)
 				m_HasVPH = DEVINFO(m_DevType).AllowVPH(m_FeatSet, m_VersObj)

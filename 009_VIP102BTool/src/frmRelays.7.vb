@@ -239,7 +239,7 @@ Partial Friend Class frmRelays
             SetupPulseControls()
 
             'Warning message
-            If (m_RelayStyle = DeviceEnums.RelayStyles.Hybrid And FuncID = DeviceHybridRelayFuncs.SubOffHook) Then
+            If (m_RelayStyle = DeviceEnums.RelayStyles.HybridCPU And FuncID = DeviceHybridRelayFuncs.SubOffHook) Then
                 ' The note applies only to the Sub Off Hook function on a hybrid relay. The text
                 ' is cleared otherwise.
                 lblHybridMsg.Text = "Note: This function requires the use of Supervised Station Cards with speaker or input supervision enabled on the desired channels."

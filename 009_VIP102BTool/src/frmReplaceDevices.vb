@@ -374,7 +374,7 @@ Friend Class frmReplaceDevices
                             If ValidDeviceVersions(NewBox) Then
                                 FoundNew = True
                             End If
-                        ElseIf CurState = DeviceInfo.ScanStates.BadTool Or CurState = DeviceInfo.ScanStates.BadVers Then
+                        ElseIf CurState = DeviceEnums.ScanStates.StateToolOld Or CurState = DeviceEnums.ScanStates.StateFirmOld Then
                             CanUse = True
                         End If
 
@@ -407,7 +407,7 @@ Friend Class frmReplaceDevices
                                     i = OldBox.ScanState
                                     ' A stored record that is not yet verified passes its security
                                     ' choices on to the scanned record.
-                                    If i <> DeviceInfo.ScanStates.Verified Then
+                                    If i <> DeviceEnums.ScanStates.StateLoaded Then
                                         NewBox.UseSecure = OldBox.UseSecure
                                         NewBox.AskedUnsecure = OldBox.AskedUnsecure
                                     End If
@@ -419,9 +419,9 @@ Friend Class frmReplaceDevices
                                     If DeviceInfo.StateAllowsReplace(i) Then
                                         m_RepRecs(macStr) = NewBox
                                         Call AddReplaceItem(NewBox, FoundNew)
-                                    ElseIf i = DeviceInfo.ScanStates.NotVerified Or _
-                                        i = DeviceInfo.ScanStates.Verified Or _
-                                        i = DeviceInfo.ScanStates.Whatchanged Then
+                                    ElseIf i = DeviceEnums.ScanStates.StateScanFound Or _
+                                        i = DeviceEnums.ScanStates.StateLoaded Or _
+                                        i = DeviceEnums.ScanStates.StateRescan Then
                                         m_RepRecs(macStr) = NewBox
                                         Call AddReplaceItem(NewBox, FoundNew)
                                     End If
@@ -889,13 +889,13 @@ Friend Class frmReplaceDevices
                             ReqVersion = VersFuncs.DefaultVersion()
                         End If
 
-                        If CurState = DeviceInfo.ScanStates.BadTool Then
+                        If CurState = DeviceEnums.ScanStates.StateToolOld Then
                             BadTool = True
                         Else
                             If Not VersFuncs.MeetsVersion(WhoAmIVers, ToolVesion, False) Then BadTool = True
                         End If
 
-                        If CurState = DeviceInfo.ScanStates.BadVers Then
+                        If CurState = DeviceEnums.ScanStates.StateFirmOld Then
                             BadVers = True
                         Else
                             If Not VersFuncs.MeetsVersion(CurVersion, ReqVersion) Then BadVers = True

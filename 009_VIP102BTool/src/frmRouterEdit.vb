@@ -1098,7 +1098,7 @@ Friend Class frmRouterEdit
                             NetType = m_Router.LocalNetwork.GetNetPortType(m_OrigAddress, m_OrigPort)
                             ' The type is the device's own port type for this address and port, if
                             ' it has one. Otherwise type 0 (Manual) is chosen.
-                            If NetType <> NetPortTypes.None Then
+                            If NetType <> NetPortTypes.Unknown Then
                                 If SelectComboByValue(cboType, CInt(NetType)) Then
                                     OkayToCont = False
                                 End If

@@ -1834,7 +1834,7 @@ Friend Class frmRouterWizard
                 ' standard addresses are selected and UseLocal is on.
                 Dim StdType As NetPortTypes = CurrAddress.AddrType
 
-                If StdType <> NetPortTypes.UnknownPort Then
+                If StdType <> NetPortTypes.Unknown Then
                     MultiAddr = NetRec.GetAddress(StdType)
                     MultiPort = NetRec.GetPort(StdType)
                 End If

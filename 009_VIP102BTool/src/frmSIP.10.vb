@@ -216,7 +216,7 @@ Partial Friend Class frmSIP
 						txtRealm.Text = ""
 					Else
 						txtRealm.Text = S
-						If (ValidNetAddress(S, VoipDeviceInfo.DeviceEnums.AddrStyles.IPHost, True, AddrType)) Then
+						If (ValidNetAddress(S, VoipDeviceInfo.DeviceEnums.AddrStyles.Unlimited, True, AddrType)) Then
 							If (AddrType = IPHOST_TYPE.IPAddr) Then
 								' An IP address is rewritten through FixIP so the stored text is
 								' in one form. The same is done for the Outbound Proxy.
@@ -250,7 +250,7 @@ Partial Friend Class frmSIP
 					ProxyAddress = PrimarySrv.ServerAddress
 					' A blank or undefined Primary skips both the address and the port checks.
 					If (VoipDeviceInfo.DeviceSupport.IsDefinedAddress(ProxyAddress)) Then
-						If (Not (ValidNetAddress(ProxyAddress, VoipDeviceInfo.DeviceEnums.AddrStyles.IPHost, True, AddrType))) Then
+						If (Not (ValidNetAddress(ProxyAddress, VoipDeviceInfo.DeviceEnums.AddrStyles.Unlimited, True, AddrType))) Then
 							ErrMsg = "The Primary SIP Server must be a valid IP Address or Host Name or left blank."
 						ElseIf (Not (ValidPort(CStr(PrimarySrv.ServerPort)))) Then
 							ErrMsg = "The Primary SIP Server Port must be a valid number between " & CStr(1024) & " and " & CStr(65535) & "."
@@ -282,7 +282,7 @@ Partial Friend Class frmSIP
 									tBackup = GetServerRowValues(Row)
 									If (tBackup IsNot Nothing) Then
 										If (VoipDeviceInfo.DeviceSupport.IsDefinedAddress(tBackup.ServerAddress)) Then
-											If (Not (ValidNetAddress(tBackup.ServerAddress, VoipDeviceInfo.DeviceEnums.AddrStyles.IPHost, True, AddrType))) Then
+											If (Not (ValidNetAddress(tBackup.ServerAddress, VoipDeviceInfo.DeviceEnums.AddrStyles.Unlimited, True, AddrType))) Then
 												' Row.Index is the zero-based grid index, so the
 												' number shown may differ from the label the user
 												' sees. No focus is set for backup errors.

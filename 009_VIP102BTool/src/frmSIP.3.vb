@@ -593,7 +593,7 @@ Partial Friend Class frmSIP
                         Else
                             ' Valid IP addresses are normalized by FixIP. Host names, and text
                             ' that fails ValidNetAddress, stay as trimmed text.
-                            If ValidNetAddress(newVal, VoipDeviceInfo.DeviceEnums.AddrStyles.IPOrHostName, True, hosttype) Then
+                            If ValidNetAddress(newVal, VoipDeviceInfo.DeviceEnums.AddrStyles.Unlimited, True, hosttype) Then
                                 If hosttype = modUtility.IPHOST_TYPE.IPAddr Then
                                     newVal = FixIP(newVal)
                                 End If

@@ -274,7 +274,7 @@ Partial Friend Class frmSIP
                                             ServerAddress = ServerVals.ServerAddress
                                             ServerPort = ServerVals.ServerPort
                                             ServerPort2 = ServerVals.AltPort
-                                            If DeviceSupport.IsDefinedAddress(ServerAddress) AndAlso ValidNetAddress(ServerAddress, AddrStyles.anyStyle, True, HostType) AndAlso ValidPort(CStr(ServerPort)) Then
+                                            If DeviceSupport.IsDefinedAddress(ServerAddress) AndAlso ValidNetAddress(ServerAddress, AddrStyles.Unlimited, True, HostType) AndAlso ValidPort(CStr(ServerPort)) Then
                                                 ' The key is the upper-cased address and
                                                 ' active-transport port, so duplicates are matched
                                                 ' without regard to case. Only the active-transport

@@ -133,7 +133,7 @@ Partial Friend Class frmSIP
                 m_HasScope = DEVINFO(m_DevType).ScopeDefs.HasFeature(m_VersObj)
 
                 'Need more info for UPIPage:
-                If DEVINFO(m_DevType).PropType = PropTypes.UPIPage Then
+                If DEVINFO(m_DevType).PropType = PropTypes.UPI Then
                     ' If the UPI properties can't be read, IFMode and StoreFwd keep their zero
                     ' defaults for the channel count below.
                     If dbAccess.UPIProps_GetItem(m_MacNum, PropItem) Then
@@ -782,12 +782,12 @@ Partial Friend Class frmSIP
                 cboTransport.BeginUpdate()
                 cboTransport.Items.Clear()
 
-                cboTransport.Items.Add(New clsItemForList(SIPTransports.Both_Udp, "Accept: TCP + UDP, Originate: UDP"))
-                cboTransport.Items.Add(New clsItemForList(SIPTransports.UDPOnly, "Accept: UDP, Originate: UDP"))
-                cboTransport.Items.Add(New clsItemForList(SIPTransports.Tcp, "Accept: TCP + UDP, Originate: TCP"))
+                cboTransport.Items.Add(New clsItemForList(SIPTransports.TcpUdpInUdpOut, "Accept: TCP + UDP, Originate: UDP"))
+                cboTransport.Items.Add(New clsItemForList(SIPTransports.UdpInUdpOut, "Accept: UDP, Originate: UDP"))
+                cboTransport.Items.Add(New clsItemForList(SIPTransports.TcpUdpInTcpOut, "Accept: TCP + UDP, Originate: TCP"))
 
                 If (HasTLS) Then
-                    cboTransport.Items.Add(New clsItemForList(SIPTransports.TLS, "Accept: TLS, Originate: TLS"))
+                    cboTransport.Items.Add(New clsItemForList(SIPTransports.TlsInTlsOut, "Accept: TLS, Originate: TLS"))
                 End If
 
             Catch ex As Exception
@@ -804,14 +804,14 @@ Partial Friend Class frmSIP
         Try
             ' Devices without a transport setting, and failed property reads, fall back to the
             ' first choice and still return True.
-            m_CurrTransport = SIPTransports.Both_Udp
+            m_CurrTransport = SIPTransports.TcpUdpInUdpOut
 
             If (Not m_HasTransport) Then
-                If (Not SelectComboByValue(cboTransport, SIPTransports.Both_Udp)) Then
+                If (Not SelectComboByValue(cboTransport, SIPTransports.TcpUdpInUdpOut)) Then
                     'leave the RetVal as True
                 End If
             ElseIf (Not dbAccess.Properties_GetItem(PropItem, m_MacNum)) Then
-                If (Not SelectComboByValue(cboTransport, SIPTransports.Both_Udp)) Then
+                If (Not SelectComboByValue(cboTransport, SIPTransports.TcpUdpInUdpOut)) Then
                     'leave the RetVal as True
                 End If
             Else
@@ -879,7 +879,7 @@ Partial Friend Class frmSIP
         Dim RetVal As Boolean
 
         ' A TLS value left over is ignored unless this device lets the transport be chosen.
-        If (m_HasTransport) And (m_CurrTransport = SIPTransports.TLS) Then
+        If (m_HasTransport) And (m_CurrTransport = SIPTransports.TlsInTlsOut) Then
             RetVal = True
         Else
             RetVal = False

@@ -357,7 +357,7 @@ Friend Class frmScanUnicast
             dg1.Rows.Clear()
 
             'Fill data in Array
-            SortOrder = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.Sequence)))
+            SortOrder = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.None)))
             'We only need general info at this time
             If dbAccess.Subnets_GetAll(SubnetList, False, SortOrder) = False Then
                 IsOK = NOT_OK
@@ -683,7 +683,7 @@ Friend Class frmScanUnicast
                                 EnableState = PrimaryState
                             Case SetupPortTypes.Secondary
                                 EnableState = SecondaryState
-                            Case SetupPortTypes.UTMRouter
+                            Case SetupPortTypes.Router
                                 EnableState = RouterState
                             Case Else
                                 ' Port types other than these three count as Indeterminate, so
@@ -823,10 +823,10 @@ Friend Class frmScanUnicast
             ' An existing sort column and direction are kept when the grid is reloaded.
             If dg1.SortedColumn Is Nothing Then
                 'Get default from Reg
-                Dim stype As SubnetSortTypes = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.Sequence)))
+                Dim stype As SubnetSortTypes = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.None)))
                 ' Only Description_Sequence sorts by description. Every other registry value,
                 ' including one that Val can't parse, sorts by subnet.
-                If stype = SubnetSortTypes.Description_Sequence Then
+                If stype = SubnetSortTypes.Description Then
                     dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)
                 Else
                     'Default to Subnet

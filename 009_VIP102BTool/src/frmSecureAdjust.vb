@@ -403,7 +403,7 @@ Friend Class frmSecureAdjust
                     retImg = m_ImageSecure
                 Case DeviceEnums.CommStates.Unsecure, DeviceEnums.CommStates.AlwaysUnsecure
                     retImg = m_ImageUnsecure
-                Case DeviceEnums.CommStates.Warning
+                Case DeviceEnums.CommStates.Indeterminate
                     retImg = m_ImageWarning
                 Case Else
                     retImg = m_ImageUnknown
@@ -425,7 +425,7 @@ Friend Class frmSecureAdjust
                     retInt = 1
                 Case DeviceEnums.CommStates.AlwaysUnsecure
                     retInt = 2
-                Case DeviceEnums.CommStates.Warning
+                Case DeviceEnums.CommStates.Indeterminate
                     retInt = 3
                 Case DeviceEnums.CommStates.Secure
                     retInt = 4
@@ -475,7 +475,7 @@ Friend Class frmSecureAdjust
                     retStr = "Always Secure"
                 Case DeviceEnums.CommStates.AlwaysUnsecure
                     retStr = "Always Unsecure"
-                Case DeviceEnums.CommStates.Warning
+                Case DeviceEnums.CommStates.Indeterminate
                     retStr = "Indeterminate"
             End Select
         Catch ex As Exception
@@ -675,7 +675,7 @@ Friend Class frmSecureAdjust
                             If dbRow.WasVerified AndAlso ProperStateForChanges(devState) Then allowChg = True Else allowChg = False
                             '****************************************************************************
                             'New password logic...
-                            If (PASS_TRACK.HideBadPasswd And devState = DeviceEnums.ScanStates.IPPasswd) Then
+                            If (PASS_TRACK.HideBadPasswd And devState = DeviceEnums.ScanStates.StateBadPasswd) Then
                                 'Don't show devices that have bad passwords...
                                 hideValues = False
                                 ' With HideBadPasswd set, devices in the bad-password scan state
@@ -1095,9 +1095,9 @@ Friend Class frmSecureAdjust
         Try
             Select Case ActionType
                 Case ActionTypes.Secure, ActionTypes.Unsecure
-                    If ScanState = DeviceEnums.ScanStates.FtpTelnet Then retFlag = True
+                    If ScanState = DeviceEnums.ScanStates.StateLoaded Then retFlag = True
                 Case ActionTypes.Validate
-                    If (ScanState = DeviceEnums.ScanStates.FtpTelnet Or ScanState = DeviceEnums.ScanStates.FtpFull) Then
+                    If (ScanState = DeviceEnums.ScanStates.StateLoaded Or ScanState = DeviceEnums.ScanStates.StateGotFiles) Then
                         retFlag = True
                     End If
             End Select

@@ -1024,7 +1024,7 @@ Friend Class frmSecurity
                     'We have a change.  If there are currently no users then
                     'there is no need for a prompt.
                     '==============================================================
-                    nAutoGen = dbAccess.SecureUsers_GetNumUsers(DeviceEnums.UserTypes.Administrator)
+                    nAutoGen = dbAccess.SecureUsers_GetNumUsers(DeviceEnums.UserTypes.PinPasswd)
                     If (nAutoGen = 0) Then
                         'No users currently using passwords
                         m_PasswdLengthChanged = True
@@ -1556,7 +1556,7 @@ Friend Class frmSecurity
                             cboDefUserType.Items.Add(New clsItemForList(nType, strType))
                             ' Normal is preselected. If it is not offered, the first entry is used
                             ' instead.
-                            If (nType = DeviceEnums.UserTypes.Normal) Then
+                            If (nType = DeviceEnums.UserTypes.PinOnly) Then
                                 cboDefUserType.SelectedIndex = cboDefUserType.Items.Count - 1
                             End If
                         End If
@@ -1661,7 +1661,7 @@ Friend Class frmSecurity
             chkHideGlobal.Checked = False
             SelectComboValue(cboPinLength, 4)
             SelectComboValue(cboPasswdLength, 4)
-            SelectComboByValue(cboDefUserType, DeviceEnums.UserTypes.Normal)
+            SelectComboByValue(cboDefUserType, DeviceEnums.UserTypes.PinOnly)
             '==============================================================
             'Get the data from the database
             '==============================================================

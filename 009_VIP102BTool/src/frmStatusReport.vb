@@ -143,7 +143,7 @@ Friend Class frmStatusReport
 
             ' The style is read at each key press, so host name characters are allowed only for
             ' non-IPAddr devices.
-            If m_AddrStyle = DeviceEnums.AddrStyles.IPAddr Then
+            If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                 modUtility.Allow_IPDigits_Only(KeyAscii)
             Else
                 modUtility.Allow_HostNameChars_Only(KeyAscii, True, False)
@@ -523,7 +523,7 @@ Friend Class frmStatusReport
                             If AddrType = IPHOST_TYPE.IPAddr Then
                                 OK = True
                                 txtAudioStatusAddress.Text = FixIP(Address)
-                            ElseIf (AddrType = IPHOST_TYPE.HostName) And (m_AddrStyle <> DeviceEnums.AddrStyles.IPAddr) Then
+                            ElseIf (AddrType = IPHOST_TYPE.HostName) And (m_AddrStyle <> DeviceEnums.AddrStyles.IPOnly) Then
                                 OK = True
                                 txtAudioStatusAddress.Text = Address
                             End If
@@ -533,7 +533,7 @@ Friend Class frmStatusReport
                                 DoClear = True
                             Else
                                 ErrMsg = "The Destination for Audio Status Messages must be a valid IP Address"
-                                If m_AddrStyle <> DeviceEnums.AddrStyles.IPAddr Then ErrMsg = ErrMsg & " or Host Name"
+                                If m_AddrStyle <> DeviceEnums.AddrStyles.IPOnly Then ErrMsg = ErrMsg & " or Host Name"
                                 ErrMsg = ErrMsg & "."
                                 Box = txtAudioStatusAddress
                             End If

@@ -1484,21 +1484,21 @@ Friend Class frmSummary
 			Dim strCommState As String
 
 			Select Case CommState
-				Case DeviceEnums.CommStates.NormalStatus, DeviceEnums.CommStates.NormalDirect
+				Case DeviceEnums.CommStates.Secure, DeviceEnums.CommStates.AlwaysSecure
 					cmdProtocols.Image = If(blnUseLarge, My.Resources.ShieldGreenLarge, My.Resources.ShieldGreenSmall)
-				Case DeviceEnums.CommStates.SecureStatus, DeviceEnums.CommStates.SecureDirect
+				Case DeviceEnums.CommStates.Unsecure, DeviceEnums.CommStates.AlwaysUnsecure
 					cmdProtocols.Image = If(blnUseLarge, My.Resources.ShieldRedLarge, My.Resources.ShieldRedSmall)
-				Case DeviceEnums.CommStates.MaintenanceCode
+				Case DeviceEnums.CommStates.Indeterminate
 					cmdProtocols.Image = If(blnUseLarge, My.Resources.ShieldYellowLarge, My.Resources.ShieldYellowSmall)
 				Case Else
 					cmdProtocols.Image = If(blnUseLarge, My.Resources.ShieldGrayLarge, My.Resources.ShieldGraySmall)
 			End Select
 
 			Select Case CommState
-				Case DeviceEnums.CommStates.NormalDirect, DeviceEnums.CommStates.SecureDirect
+				Case DeviceEnums.CommStates.AlwaysSecure, DeviceEnums.CommStates.AlwaysUnsecure
 					cmdProtocols.BackColor = Color.Silver
 					cmdProtocols.UseVisualStyleBackColor = False
-				Case DeviceEnums.CommStates.NormalStatus, DeviceEnums.CommStates.SecureStatus, DeviceEnums.CommStates.MaintenanceCode
+				Case DeviceEnums.CommStates.Secure, DeviceEnums.CommStates.Unsecure, DeviceEnums.CommStates.Indeterminate
 					cmdProtocols.BackColor = Color.White
 					cmdProtocols.UseVisualStyleBackColor = False
 				Case Else

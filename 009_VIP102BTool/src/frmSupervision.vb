@@ -273,7 +273,7 @@ Friend Class frmSupervision
             LoadTimeField("0333", "0333", dtpTestTime)
             ' The test time applies only to a channel whose device has the self-supervision line
             ' feature. Every other case uses the repeat interval.
-            If m_SuperType = SupervisionTypes.atChannel Then
+            If m_SuperType = SupervisionTypes.Channel Then
                 Result = dbAccess.Boxes_GetItem(retItem, m_MacNum)
                 If Not Result Then
                     RetVal = False
@@ -290,7 +290,7 @@ Friend Class frmSupervision
                 End If
             End If
             Select Case m_SuperType
-                Case SupervisionTypes.atChannel
+                Case SupervisionTypes.Channel
                     Result = dbAccess.Channels_GetItem(retItem2, m_MacNum, m_ItemIndex)
                     If Not Result Then
                         RetVal = False
@@ -302,7 +302,7 @@ Friend Class frmSupervision
                         ' empty, but they never use self supervision.
                         TestTime = retItem2.SupTestTime
                     End If
-                Case SupervisionTypes.atInput
+                Case SupervisionTypes.Input
                     Result = dbAccess.InputChannels_GetItem(retItem4, m_MacNum, m_ItemIndex)
                     If Not Result Then
                         RetVal = False
@@ -311,7 +311,7 @@ Friend Class frmSupervision
                         txtSyslogMsg.Text = retItem4.SupLogMsg
                         IntRemain = retItem4.SupRptInterval
                     End If
-                Case SupervisionTypes.atLine
+                Case SupervisionTypes.GroundFault
                     Result = dbAccess.Properties_GetItem(retItem3, m_MacNum)
                     If Not Result Then
                         RetVal = False
@@ -457,19 +457,19 @@ Friend Class frmSupervision
 
                         If RetVal Then
                             Select Case m_SuperType
-                                Case SupervisionTypes.atChannel
+                                Case SupervisionTypes.Channel
                                     If Not dbAccess.Channels_UpdateSupervision(m_MacNum, m_ItemIndex, _
                                         dialCode, logMsg, intVal, testTime) Then
                                         RetVal = False
                                     End If
-                                Case SupervisionTypes.atInput
+                                Case SupervisionTypes.Input
                                     ' Inputs and lines have no test time, so only the interval is
                                     ' written.
                                     If Not dbAccess.InputChannels_UpdateSupervision(m_MacNum, m_ItemIndex, _
                                         dialCode, logMsg, intVal) Then
                                         RetVal = False
                                     End If
-                                Case SupervisionTypes.atLine
+                                Case SupervisionTypes.GroundFault
                                     If Not dbAccess.Properties_UpdateSupervision(m_MacNum, _
                                         dialCode, logMsg, intVal) Then
                                         RetVal = False

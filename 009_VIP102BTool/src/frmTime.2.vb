@@ -64,7 +64,7 @@ Partial Friend Class frmTime
             m_MissingOffset = -1
 
             ' Every capability starts off; only LoadData can turn a feature on for this device.
-            m_PropType = DeviceEnums.PropTypes.NormalProp
+            m_PropType = DeviceEnums.PropTypes.None
             m_TimeLevel = DeviceEnums.TimeLevels.NoTime
 
             m_ICTime = False
@@ -83,7 +83,7 @@ Partial Friend Class frmTime
             m_CheckForServer = False
 
             m_MaxBrightAllowed = 12
-            m_AddrStyle = DeviceEnums.AddrStyles.DNSString
+            m_AddrStyle = DeviceEnums.AddrStyles.Unlimited
             m_NtpCorrectType = DeviceEnums.NtpCorrectTypes.NoNtpCorrect
 
             FillDstWeeks()
@@ -153,7 +153,7 @@ Partial Friend Class frmTime
         Get
             ' True only for IPAddress; every other style, including the DNSString default, allows
             ' host names.
-            If m_AddrStyle = DeviceEnums.AddrStyles.IPAddress Then
+            If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                 Return True
             Else
                 Return False

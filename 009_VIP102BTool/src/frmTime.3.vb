@@ -352,7 +352,7 @@ Partial Class frmTime
     Private Function HasGatewayValues() As Boolean
         Try
             ' Gateway intervals apply only when the property type is Gateway.
-            Return (m_PropType = PropTypes.Gateway)
+            Return (m_PropType = PropTypes.ClockGW)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -369,188 +369,188 @@ Partial Class frmTime
             Dim info1 As ClockFormatInfo
 
             info1 = New ClockFormatInfo(ClockFormats.LargeClock12hrShort)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Large 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.WideClock12hrShort)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Wide 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.WideClock12hrLong)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Wide 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecSmall)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr w/Medium Secs"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecLarge)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr Secs/PM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr PM/Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr Secs/PM/Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrLongDateLongTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Long Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrLongTimeLongDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Time/Long Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrShortDateShortTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Short Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrShortTimeShortDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Time/Short Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClock12hrSe)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Medium 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClock12hrSh)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Medium 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SmallClock12hrSe)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device12hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Small Line 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.LargeClockMilitaryShort)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Large Military HHMM"
             m_ClockInfo.Add(info1)
 
 
             info1 = New ClockFormatInfo(ClockFormats.WideClockMilitaryShort)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Wide Military HHMM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecSmall)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military w/Medium Secs"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecLargeUmbra)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military w/Small Secs"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military Secs/Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryLongDateLongTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Long Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryLongTimeLongDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Time/Long Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryShortDateShortTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Short Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryShortTimeShortDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Time/Short Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClockMilitarySe)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Medium Military HHMM SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClockMilitarySh)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Medium Military HHMM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SmallClockMilitarySe)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceMilitary
+            info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Small Line Military HHMM SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.LargeClock24hrS)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Large 24hr HH:MM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.SplitClock24hrSecDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Split 24hr Secs/Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClock24hrSh)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Medium 24hr HH:MM"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MediumClock24hrSe)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Medium 24hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrLongDateLongTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Long Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrLongTimeLongDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Time/Long Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrShortDateShortTime)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Short Date/Time"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrShortTimeShortDate)
-            info1.ClockStyle = DeviceEnums.ClockStyles.Device24hr
+            info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Time/Short Date"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.DateOnly)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceDate
+            info1.ClockStyle = DeviceEnums.ClockStyles.Other
             info1.Description = "Date Only"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.BlankScreen)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceDate
+            info1.ClockStyle = DeviceEnums.ClockStyles.Other
             info1.Description = "Total Blank Screen"
             m_ClockInfo.Add(info1)
 
             info1 = New ClockFormatInfo(ClockFormats.RedDot)
-            info1.ClockStyle = DeviceEnums.ClockStyles.DeviceDate
+            info1.ClockStyle = DeviceEnums.ClockStyles.Other
             info1.Description = "Single Dot on Left"
             m_ClockInfo.Add(info1)
 

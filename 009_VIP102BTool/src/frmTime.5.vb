@@ -455,9 +455,9 @@ Partial Friend Class frmTime
             If ClockInfo IsNot Nothing AndAlso ClockInfo.IsSupported Then
                 ' With all clocks shown, the Default style is kept so the format is chosen from
                 ' the full list rather than from its own style.
-                If ClockStyle = DeviceEnums.ClockStyles.Default And m_ShowAllClocks Then
-                    If SelectComboByValue(Me.cboClockStyle, DeviceEnums.ClockStyles.Default) Then
-                        ClockStyle = DeviceEnums.ClockStyles.Default
+                If ClockStyle = DeviceEnums.ClockStyles.All And m_ShowAllClocks Then
+                    If SelectComboByValue(Me.cboClockStyle, DeviceEnums.ClockStyles.All) Then
+                        ClockStyle = DeviceEnums.ClockStyles.All
                     End If
                 Else
                     If SelectComboByValue(Me.cboClockStyle, CInt(ClockInfo.ClockStyle)) Then

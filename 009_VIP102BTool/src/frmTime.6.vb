@@ -24,7 +24,7 @@ Partial Friend Class frmTime
 
     Private Class ClockFormatInfo
         Public Property ClockFormat As DeviceEnums.ClockFormats
-        Public Property ClockStyle As DeviceEnums.ClockStyles = DeviceEnums.ClockStyles.NotSet
+        Public Property ClockStyle As DeviceEnums.ClockStyles = DeviceEnums.ClockStyles.All
         Public Property Description As String = ""
         Public Property IsSupported As Boolean = False
 

@@ -500,7 +500,7 @@ Partial Friend Class frmTime
 
                         Case 2
                             strStyle = "24 Hour"
-                            ClockStyle = DeviceEnums.ClockStyles.Hours24
+                            ClockStyle = DeviceEnums.ClockStyles.TwentyFour
 
                         Case 3
                             strStyle = "Military"

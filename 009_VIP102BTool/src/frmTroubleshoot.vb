@@ -291,8 +291,8 @@ Friend Class frmTroubleshoot
                                 'then allow it to use defaults to see if it works.
                                 SSValue = TempBox.ScanState
                                 Select Case SSValue
-                                    Case ScanStates.DoneConfigOK,
-                                         ScanStates.Error_BadFiles
+                                    Case ScanStates.StateVersOK,
+                                         ScanStates.StateGotFiles
                                         AllowDefaultsBool = True
                                     Case Else
                                 End Select
@@ -407,13 +407,13 @@ Friend Class frmTroubleshoot
                     SetupForScanUnknown()
                 Else
                     Select Case TempBox.ScanState
-                        Case ScanStates.DoneScanOK, ScanStates.DoneScanDefaults
+                        Case ScanStates.StateLoaded
                             'The device has been loaded, so the wizard is complete
                             SetupStep(WizSteps.FinishSuccess)
                             StatusMsg = "Scan was successful.  The device has been loaded."
                             UpdateStatusMsg(StatusMsg, GOOD_COLOR)
 
-                        Case ScanStates.Error_NoResponse
+                        Case ScanStates.StateUnknown
                             'Still cannot detect, send back to previous step
                             SetupStep(m_Step)
                             StatusMsg = "The device could not be detected during the scan."
@@ -714,8 +714,7 @@ Friend Class frmTroubleshoot
                     ' scan state shows a loaded device. Anything else re-runs the current step
                     ' with the refreshed record.
                     If (TempBox.WasRecovered = True) Then
-                        If (TempBox.ScanState = ScanStates.DoneScanOK) Or
-                           (TempBox.ScanState = ScanStates.DoneScanDefaults) Then
+                        If (TempBox.ScanState = ScanStates.StateLoaded) Then
                             DeviceRecovered = True
                         End If
                     End If
@@ -1458,7 +1457,7 @@ Friend Class frmTroubleshoot
                 Else
                     ' A conflict is taken from the scan state when it says so; otherwise the
                     ' database is searched for another device with this address.
-                    If (ScanState = ScanStates.Error_IPAddrInUse) Then
+                    If (ScanState = ScanStates.StateIPConflict) Then
                         IPAddressInUseBool = True
                     Else
                         'Check the database for devices that are using this address
@@ -1876,13 +1875,13 @@ Friend Class frmTroubleshoot
                 If (InDefaults = True) Then
                     'Check the current state to see if current files are missing
                     Select Case ScanState
-                        Case ScanStates.DoneConfigOK
+                        Case ScanStates.StateVersOK
                             InDefaultsFail = True
                             StatusMsg = "Communications with this device were successful, but " &
                                         "it appears that all configuration files were not received.  " &
                                         "This could indicate that some files on the device are missing " &
                                         "or corrupt." & vbCrLf & vbCrLf
-                        Case ScanStates.Error_BadFiles
+                        Case ScanStates.StateGotFiles
                             InDefaultsFail = True
                             StatusMsg = "Configuration files were received from this device, but errors " &
                                         "occurred while trying to read them into the system.  " &

@@ -129,7 +129,7 @@ Friend Class frmUPIProps
                     If Verified Then
                         Dim Upload As New frmUploadFiles
                         Upload.LimitMac = m_MacNum
-                        Upload.LimitType = DeviceEnums.UploadFileTypes.Audio
+                        Upload.LimitType = DeviceEnums.UploadFileTypes.CustomPageAlert
                         Upload.ShowDialog()
                         Upload.Dispose()
                     Else
@@ -493,9 +493,9 @@ Friend Class frmUPIProps
     ''' string.
     ''' </summary>
     Private Function FXOAutoDestAllowed(ByVal DestType As RPDestTypes) As Boolean
-        If DestType = RPDestTypes.FXOPageOut Then Return True
-        If DestType = RPDestTypes.SipWithFXOPageOutFallback Then Return True
-        If DestType = RPDestTypes.FXSPageOutWithSipFallback Then Return True
+        If DestType = RPDestTypes.PageInput_Only Then Return True
+        If DestType = RPDestTypes.SIP_PageInput Then Return True
+        If DestType = RPDestTypes.PageInput_SIP Then Return True
         Return False
     End Function
 
@@ -503,9 +503,9 @@ Friend Class frmUPIProps
     ''' The route types that ring the FXS page path need a ring timeout.
     ''' </summary>
     Private Function FXSRingTimeoutAllowed(ByVal DestType As RPDestTypes) As Boolean
-        If DestType = RPDestTypes.FXSPageOut Then Return True
-        If DestType = RPDestTypes.SipWithFXSPageOutFallback Then Return True
-        If DestType = RPDestTypes.FXSPageOutWithSipFallback Then Return True
+        If DestType = RPDestTypes.PageInput_Only Then Return True
+        If DestType = RPDestTypes.SIP_PageInput Then Return True
+        If DestType = RPDestTypes.PageInput_SIP Then Return True
         Return False
     End Function
 
@@ -699,10 +699,10 @@ Friend Class frmUPIProps
         Try
             cboFXSRPDest.BeginUpdate()
             cboFXSRPDest.Items.Clear()
-            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.SipOnly, "SIP Only"))
-            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.FXSPageOut, "FXS Page Input Only"))
-            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.SipWithFXSPageOutFallback, "SIP, Fallback to FXS Page Input"))
-            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.FXSPageOutWithSipFallback, "FXS Page Input, Fallback to SIP"))
+            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.SIP_Only, "SIP Only"))
+            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.PageInput_Only, "FXS Page Input Only"))
+            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.SIP_PageInput, "SIP, Fallback to FXS Page Input"))
+            cboFXSRPDest.Items.Add(New clsItemForList(RPDestTypes.PageInput_SIP, "FXS Page Input, Fallback to SIP"))
             cboFXSRPDest.SelectedIndex = 0
         Catch ex As Exception
             InitializeControls = False
@@ -714,9 +714,9 @@ Friend Class frmUPIProps
         Try
             cboFXORPDest.BeginUpdate()
             cboFXORPDest.Items.Clear()
-            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.SipOnly, "SIP Only"))
-            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.FXOPageOut, "FXO Page Input Only"))
-            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.SipWithFXOPageOutFallback, "SIP, Fallback to FXO Page Input"))
+            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.SIP_Only, "SIP Only"))
+            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.PageInput_Only, "FXO Page Input Only"))
+            cboFXORPDest.Items.Add(New clsItemForList(RPDestTypes.SIP_PageInput, "SIP, Fallback to FXO Page Input"))
             cboFXORPDest.SelectedIndex = 0
         Catch ex As Exception
             InitializeControls = False
@@ -1169,8 +1169,8 @@ Friend Class frmUPIProps
             End If
 
             If m_HasFXOOutOrig = False Then
-                NewRec.FXSRPDest = RPDestTypes.SipOnly
-                NewRec.FXORPDest = RPDestTypes.SipOnly
+                NewRec.FXSRPDest = RPDestTypes.SIP_Only
+                NewRec.FXORPDest = RPDestTypes.SIP_Only
                 NewRec.FXSRingTimeout = 30
                 NewRec.FXOAutoDest = ""
             Else

@@ -266,7 +266,7 @@ Friend Class frmUser
             End If
 
             Select Case SetType
-                Case UserTypes.MultiFactSC
+                Case UserTypes.PinPasswd
                     lblPasswd.Visible = True
                     txtPasswd.Visible = True
                     cmdGenPasswd.Visible = True
@@ -274,7 +274,7 @@ Friend Class frmUser
                     txtHotpToken.Visible = False
                     lblHotpKey.Visible = False
                     txtHotpKey.Visible = False
-                Case UserTypes.MultiFactHOTP
+                Case UserTypes.HotpTime
                     lblPasswd.Visible = False
                     txtPasswd.Visible = False
                     cmdGenPasswd.Visible = False
@@ -851,7 +851,7 @@ Friend Class frmUser
                 Else
                     'If we are modifying someone without a password, then we want
                     ' to create a new random password
-                    If m_SecureUser.UserType <> UserTypes.MultiFactSC Then
+                    If m_SecureUser.UserType <> UserTypes.PinPasswd Then
                         ' This generated password is only saved if the type is switched to
                         ' MultiFactSC; every other type stores a blank password.
                         txtPasswd.Text = dbAccess.SecureUsers_GetNewPasswd(txtPasswd.MaxLength)
@@ -927,11 +927,11 @@ Friend Class frmUser
 
                     'Blank out fields based on a certain user type
                     Select Case CurUserType
-                        Case UserTypes.MultiFactSC
+                        Case UserTypes.PinPasswd
                             NewUser.Passwd = txtPasswd.Text
                             NewUser.HotpToken = ""
                             NewUser.HotpKey = ""
-                        Case UserTypes.MultiFactHOTP
+                        Case UserTypes.HotpTime
                             NewUser.Passwd = ""
                             NewUser.HotpToken = txtHotpToken.Text
                             NewUser.HotpKey = txtHotpKey.Text
@@ -1505,7 +1505,7 @@ Friend Class frmUser
                 'Check if this user type has a password
                 WorkStr = Trim(txtPasswd.Text)
                 txtPasswd.Text = WorkStr
-                If (CurUserType = UserTypes.MultiFactSC) Then
+                If (CurUserType = UserTypes.PinPasswd) Then
                     If Len(WorkStr) <> PassLen Then
                         MsgStr = "A valid " & CStr(PassLen) & " digit password is required for this user."
                         UseControl = txtPasswd
@@ -1520,7 +1520,7 @@ Friend Class frmUser
                 'Check if this user type has an HOTP token
                 WorkStr = Trim(txtHotpToken.Text)
                 txtHotpToken.Text = WorkStr
-                If (CurUserType = UserTypes.MultiFactHOTP) Then
+                If (CurUserType = UserTypes.HotpTime) Then
                     If Len(WorkStr) = 0 Then
                         MsgStr = "A valid HOTP token is required for this user."
                         UseControl = txtHotpToken
@@ -1535,7 +1535,7 @@ Friend Class frmUser
                 'Check if this user type has an HOTP key
                 WorkStr = Trim(txtHotpKey.Text)
                 txtHotpKey.Text = WorkStr
-                If (CurUserType = UserTypes.MultiFactHOTP) Then
+                If (CurUserType = UserTypes.HotpTime) Then
                     If Len(WorkStr) = 0 Then
                         MsgStr = "A valid HOTP key is required for this user."
                         UseControl = txtHotpKey

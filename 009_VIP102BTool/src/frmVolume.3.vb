@@ -458,7 +458,7 @@ Partial Friend Class frmVolume
                 AllowVolumeType = True
 
                 'Check channel restrictions for these volume types
-                If ((VolType = VolumeTypes.Input) Or (VolType = VolumeTypes.ExtRec)) Then
+                If ((VolType = VolumeTypes.RecVol) Or (VolType = VolumeTypes.ExtRecVol)) Then
                     ' Each restriction is checked only while the type is still allowed, so once it
                     ' is refused it stays refused.
                     If (AllowVolumeType) Then
@@ -677,31 +677,31 @@ Partial Friend Class frmVolume
                         'Get the volume type for the item and assign it
                         VolType = CType(objItem.Tag, VolumeTypes)
                         Select Case VolType
-                            Case VolumeTypes.Input
+                            Case VolumeTypes.RecVol
                                 blAnyStep = True
                                 ParamsObj.InputFlag = VolUseFlags.StepVol
                                 ParamsObj.InputVol = intSteps
                                 'Save what type is being adjusted
                                 m_LastStepTypes.Add(VolType)
-                            Case VolumeTypes.Output
+                            Case VolumeTypes.XmtVol
                                 blAnyStep = True
                                 ParamsObj.OutputFlag = VolUseFlags.StepVol
                                 ParamsObj.OutputVol = intSteps
                                 'Save what type is being adjusted
                                 m_LastStepTypes.Add(VolType)
-                            Case VolumeTypes.Page
+                            Case VolumeTypes.PageVol
                                 blAnyStep = True
                                 ParamsObj.PageFlag = VolUseFlags.StepVol
                                 ParamsObj.PageVol = intSteps
                                 'Save what type is being adjusted
                                 m_LastStepTypes.Add(VolType)
-                            Case VolumeTypes.ExtRec
+                            Case VolumeTypes.ExtRecVol
                                 blAnyStep = True
                                 ParamsObj.ExtRecFlag = VolUseFlags.StepVol
                                 ParamsObj.ExtRecVol = intSteps
                                 'Save what type is being adjusted
                                 m_LastStepTypes.Add(VolType)
-                            Case VolumeTypes.ExtXmt
+                            Case VolumeTypes.ExtXmtVol
                                 blAnyStep = True
                                 ParamsObj.ExtXmtFlag = VolUseFlags.StepVol
                                 ParamsObj.ExtXmtVol = intSteps

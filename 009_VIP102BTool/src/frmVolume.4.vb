@@ -121,31 +121,31 @@ Partial Friend Class frmVolume
 
 													Else
 
-														If udCmd.InputFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.AudioInput) Then
+														If udCmd.InputFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.RecVol) Then
 															udArgs.UseVolState(clsVolStates.VolStates.AdjPending)
 															udArgs.UseInputColor(FAILURE_COLOR)
 															m_AnyFailed = True
 														End If
 
-														If udCmd.OutputFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.AudioOutput) Then
+														If udCmd.OutputFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.XmtVol) Then
 															udArgs.UseVolState(clsVolStates.VolStates.AdjPending)
 															udArgs.UseOutputColor(FAILURE_COLOR)
 															m_AnyFailed = True
 														End If
 
-														If udCmd.PageFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.PageOutput) Then
+														If udCmd.PageFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.PageVol) Then
 															udArgs.UseVolState(clsVolStates.VolStates.AdjPending)
 															udArgs.UsePageColor(FAILURE_COLOR)
 															m_AnyFailed = True
 														End If
 
-														If udCmd.ExtRecFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.ExtRecInput) Then
+														If udCmd.ExtRecFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.ExtRecVol) Then
 															udArgs.UseVolState(clsVolStates.VolStates.AdjPending)
 															udArgs.UseExtRecColor(FAILURE_COLOR)
 															m_AnyFailed = True
 														End If
 
-														If udCmd.ExtXmtFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.ExtXmtOutput) Then
+														If udCmd.ExtXmtFlag AndAlso udCmd.IsVolumeAllowed(i, VolumeTypes.ExtXmtVol) Then
 															udArgs.UseVolState(clsVolStates.VolStates.AdjPending)
 															udArgs.UseExtXmtColor(FAILURE_COLOR)
 															m_AnyFailed = True
@@ -490,10 +490,10 @@ Partial Friend Class frmVolume
 							lviVolume.SubItems.Add(dbVolume.DialCode)
 							lviVolume.SubItems.Add(dbVolume.Description)
 
-							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.AudioInput) Then
+							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.RecVol) Then
 								m_AnyInput = True
 								bHasInput = True
-								hsAllowedTypes.Add(VolumeTypes.AudioInput)
+								hsAllowedTypes.Add(VolumeTypes.RecVol)
 								lviVolume.SubItems.Add(CStr(iRecVol))
 							Else
 								' Disallowed types still get an empty cell, so later columns stay
@@ -501,37 +501,37 @@ Partial Friend Class frmVolume
 								lviVolume.SubItems.Add("")
 							End If
 
-							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.AudioOutput) Then
+							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.XmtVol) Then
 								m_AnyOutput = True
 								bHasOutput = True
-								hsAllowedTypes.Add(VolumeTypes.AudioOutput)
+								hsAllowedTypes.Add(VolumeTypes.XmtVol)
 								lviVolume.SubItems.Add(CStr(iXmtVol))
 							Else
 								lviVolume.SubItems.Add("")
 							End If
 
-							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.PageOutput) Then
+							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.PageVol) Then
 								m_AnyPage = True
 								bHasPage = True
-								hsAllowedTypes.Add(VolumeTypes.PageOutput)
+								hsAllowedTypes.Add(VolumeTypes.PageVol)
 								lviVolume.SubItems.Add(CStr(iPageVol))
 							Else
 								lviVolume.SubItems.Add("")
 							End If
 
-							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.ExtRecInput) Then
+							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.ExtRecVol) Then
 								m_AnyExtRec = True
 								bHasExtRec = True
-								hsAllowedTypes.Add(VolumeTypes.ExtRecInput)
+								hsAllowedTypes.Add(VolumeTypes.ExtRecVol)
 								lviVolume.SubItems.Add(CStr(iExtRecVol))
 							Else
 								lviVolume.SubItems.Add("")
 							End If
 
-							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.ExtXmtOutput) Then
+							If AllowVolumeType(eType, fsFeatures, udVers, iChannel, bIsOneWay, bIsLineOut, VolumeTypes.ExtXmtVol) Then
 								m_AnyExtXmt = True
 								bHasExtXmt = True
-								hsAllowedTypes.Add(VolumeTypes.ExtXmtOutput)
+								hsAllowedTypes.Add(VolumeTypes.ExtXmtVol)
 								lviVolume.SubItems.Add(CStr(iExtXmtVol))
 							Else
 								lviVolume.SubItems.Add("")
@@ -703,15 +703,15 @@ Partial Friend Class frmVolume
 						' Values not defined in VolumeTypes are skipped.
 						If [Enum].IsDefined(GetType(VolumeTypes), eType) Then
 							Select Case eType
-								Case VolumeTypes.AudioInput
+								Case VolumeTypes.RecVol
 									sItem = IIf(m_AllGlobalPage, "Call Input", "Audio Input")
-								Case VolumeTypes.AudioOutput
+								Case VolumeTypes.XmtVol
 									sItem = IIf(m_AllGlobalPage, "Call Output", "Audio Output")
-								Case VolumeTypes.PageOutput
+								Case VolumeTypes.PageVol
 									sItem = "Page Output"
-								Case VolumeTypes.ExtRecInput
+								Case VolumeTypes.ExtRecVol
 									sItem = "External Input"
-								Case VolumeTypes.ExtXmtOutput
+								Case VolumeTypes.ExtXmtVol
 									sItem = "External Output"
 							End Select
 

@@ -40,7 +40,7 @@ Partial Friend Class frmVolume
 
                 'Check each parameter type to see if we can include it
                 If cmdItem.InputFlag <> CommEnums.VolFlags.None Then
-                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.Input) Then
+                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.RecVol) Then
                         bAdd = True
                         myParams.InputFlag = cmdItem.InputFlag
                         myParams.InputVol = cmdItem.InputVol
@@ -50,7 +50,7 @@ Partial Friend Class frmVolume
                 End If
 
                 If cmdItem.OutputFlag <> CommEnums.VolFlags.None Then
-                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.Output) Then
+                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.XmtVol) Then
                         bAdd = True
                         myParams.OutputFlag = cmdItem.OutputFlag
                         myParams.OutputVol = cmdItem.OutputVol
@@ -60,7 +60,7 @@ Partial Friend Class frmVolume
                 End If
 
                 If cmdItem.PageFlag <> CommEnums.VolFlags.None Then
-                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.Page) Then
+                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.PageVol) Then
                         bAdd = True
                         myParams.PageFlag = cmdItem.PageFlag
                         myParams.PageVol = cmdItem.PageVol
@@ -70,7 +70,7 @@ Partial Friend Class frmVolume
                 End If
 
                 If cmdItem.ExtRecFlag <> CommEnums.VolFlags.None Then
-                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtRec) Then
+                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtRecVol) Then
                         bAdd = True
                         myParams.ExtRecFlag = cmdItem.ExtRecFlag
                         myParams.ExtRecVol = cmdItem.ExtRecVol
@@ -80,7 +80,7 @@ Partial Friend Class frmVolume
                 End If
 
                 If cmdItem.ExtXmtFlag <> CommEnums.VolFlags.None Then
-                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtXmt) Then
+                    If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtXmtVol) Then
                         bAdd = True
                         myParams.ExtXmtFlag = cmdItem.ExtXmtFlag
                         myParams.ExtXmtVol = cmdItem.ExtXmtVol
@@ -268,17 +268,17 @@ Partial Friend Class frmVolume
         Dim bRet As Boolean
 
         Select Case VolType
-            Case VolumeTypes.Input
+            Case VolumeTypes.RecVol
                 ' Only the text "1" counts as allowed. Empty or other text gives False, and so
                 ' does a VolType not listed here.
                 bRet = lvItem.SubItems.Item(ColAllowInput).Text = "1"
-            Case VolumeTypes.Output
+            Case VolumeTypes.XmtVol
                 bRet = lvItem.SubItems.Item(ColAllowOutput).Text = "1"
-            Case VolumeTypes.Page
+            Case VolumeTypes.PageVol
                 bRet = lvItem.SubItems.Item(ColAllowPage).Text = "1"
-            Case VolumeTypes.ExtRec
+            Case VolumeTypes.ExtRecVol
                 bRet = lvItem.SubItems.Item(ColAllowExtRec).Text = "1"
-            Case VolumeTypes.ExtXmt
+            Case VolumeTypes.ExtXmtVol
                 bRet = lvItem.SubItems.Item(ColAllowExtXmt).Text = "1"
         End Select
 
@@ -297,7 +297,7 @@ Partial Friend Class frmVolume
             Dim newVol As Integer
             Dim origVol As Integer
 
-            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.Input) Then
+            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.RecVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chInputVol.Index).Text))
                 origVol = CInt(Val(lvItem.SubItems.Item(ColInputOrig).Text))
                 If newVol <> origVol Then
@@ -305,7 +305,7 @@ Partial Friend Class frmVolume
                 End If
             End If
 
-            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.Output) Then
+            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.XmtVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chOutputVol.Index).Text))
                 origVol = CInt(Val(lvItem.SubItems.Item(ColOutputOrig).Text))
                 If newVol <> origVol Then
@@ -313,7 +313,7 @@ Partial Friend Class frmVolume
                 End If
             End If
 
-            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.Page) Then
+            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.PageVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chPageVol.Index).Text))
                 ' Column 16 is read as the page original. It lies between ColOutputOrig (15) and
                 ' ColExtRecOrig (17) and has no named constant.
@@ -323,7 +323,7 @@ Partial Friend Class frmVolume
                 End If
             End If
 
-            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.ExtRec) Then
+            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.ExtRecVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chExtRecVol.Index).Text))
                 origVol = CInt(Val(lvItem.SubItems.Item(ColExtRecOrig).Text))
                 If newVol <> origVol Then
@@ -331,7 +331,7 @@ Partial Friend Class frmVolume
                 End If
             End If
 
-            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.ExtXmt) Then
+            If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.ExtXmtVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chExtXmtVol.Index).Text))
                 origVol = CInt(Val(lvItem.SubItems.Item(ColExtXmtOrig).Text))
                 If newVol <> origVol Then

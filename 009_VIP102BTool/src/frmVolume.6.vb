@@ -92,19 +92,19 @@ Partial Friend Class frmVolume
 
                         'determine which volumes are affected by the command
                         If params.InputFlag = useflag Then
-                            inputflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.Input)
+                            inputflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.RecVol)
                         End If
                         If params.OutputFlag = useflag Then
-                            outputflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.Output)
+                            outputflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.XmtVol)
                         End If
                         If params.PageFlag = useflag Then
-                            pageflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.Page)
+                            pageflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.PageVol)
                         End If
                         If params.ExtRecFlag = useflag Then
-                            extrecflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.ExtRecord)
+                            extrecflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.ExtRecVol)
                         End If
                         If params.ExtXmtFlag = useflag Then
-                            extxmtflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.ExtTransmit)
+                            extxmtflag = ItemHasVolume(i, VoipDeviceInfo.DeviceEnums.VolumeTypes.ExtXmtVol)
                         End If
 
                         'If any volume changes will take place, add a tag command for the item

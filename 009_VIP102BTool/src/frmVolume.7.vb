@@ -84,7 +84,7 @@ Partial Friend Class frmVolume
 
                             Dim AbsVol As Boolean = (LocalActive = CmdTypes.AbsVol)
 
-                            If VCmd.InputFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.Input) Then
+                            If VCmd.InputFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.RecVol) Then
                                 'Input volume is one of those being changed that is supported by the channel.
                                 'So set the modified flag for the row.
                                 CurUpdateArgs.UseModifiedStr("1")
@@ -106,7 +106,7 @@ Partial Friend Class frmVolume
                                 End If
                             End If
 
-                            If VCmd.OutputFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.Output) Then
+                            If VCmd.OutputFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.XmtVol) Then
                                 'Output volume is one of those being changed that is supported by the channel.
                                 'So set the modified flag for the row.
                                 CurUpdateArgs.UseModifiedStr("1")
@@ -125,7 +125,7 @@ Partial Friend Class frmVolume
 
                             End If
 
-                            If VCmd.PageFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.Page) Then
+                            If VCmd.PageFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.PageVol) Then
                                 'Page volume is one of those being changed that is supported by the channel.
                                 'So set the modified flag for the row.
                                 CurUpdateArgs.UseModifiedStr("1")
@@ -146,7 +146,7 @@ Partial Friend Class frmVolume
                                 End If
                             End If
 
-                            If VCmd.ExtRecFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.ExtRec) Then
+                            If VCmd.ExtRecFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.ExtRecVol) Then
                                 'External receive volume is one of those being changed that is supported by the channel.
                                 'So set the modified flag for the row.
                                 CurUpdateArgs.UseModifiedStr("1")
@@ -166,7 +166,7 @@ Partial Friend Class frmVolume
                                 End If
                             End If
 
-                            If VCmd.ExtXmtFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.ExtXmt) Then
+                            If VCmd.ExtXmtFlag <> 0 AndAlso VCmd.IsVolumeAllowed(ChanNum, DeviceEnums.VolumeTypes.ExtXmtVol) Then
                                 'External transmit volume is one of those being changed that is supported by the channel.
                                 'So set the modified flag for the row.
                                 CurUpdateArgs.UseModifiedStr("1")
@@ -192,7 +192,7 @@ Partial Friend Class frmVolume
                             VolState = VolStates.FinalComplete
                             CurListItem = m_ListTracker.GetItem(ItemKey)
                             If Not CurListItem Is Nothing Then
-                                PageIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.Page)
+                                PageIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.PageVol)
                                 ' If the device reports a page volume but the row does not carry
                                 ' one, and the device has external volumes, a zero page volume is
                                 ' replaced by the output volume.
@@ -219,8 +219,8 @@ Partial Friend Class frmVolume
                                 ' values come from the list. Any difference from the original
                                 ' columns leaves the state at FinalCommit.
                                 If Not HasExtVols Then
-                                    ExtRecIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtRec)
-                                    ExtXmtIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtXmt)
+                                    ExtRecIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtRecVol)
+                                    ExtXmtIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtXmtVol)
 
                                     If ExtRecIncluded Then
                                         Vols.ExtRecVol = CInt(Val(CurListItem.SubItems(chExtRecVol.Index).Text))
@@ -252,7 +252,7 @@ Partial Friend Class frmVolume
                                     'Need to set the page volume to the original page volume
                                     Vols.PageVol = CInt(Val(CurListItem.SubItems(16).Text))
                                 Else
-                                    PageIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.Page)
+                                    PageIncluded = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.PageVol)
                                     'Sometimes, we might get a page volume that isn't valid
                                     'from the VM-102 with the VM-102.  If the PM-15 isn't allowed
                                     'and the page volume in the response is 0, and we are
@@ -431,11 +431,11 @@ Partial Friend Class frmVolume
                         'We'll find out which volumes have changed.
                         MacStr = CurListItem.SubItems(ColMac).Text
                         ChanNum = CInt(CurListItem.SubItems(chChannel.Index).Tag)
-                        HasInput = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.Input)
-                        HasOutput = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.Output)
-                        HasPage = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.Page)
-                        HasExtRec = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtRec)
-                        HasExtXmt = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtXmt)
+                        HasInput = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.RecVol)
+                        HasOutput = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.XmtVol)
+                        HasPage = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.PageVol)
+                        HasExtRec = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtRecVol)
+                        HasExtXmt = ItemHasVolume(CurListItem, DeviceEnums.VolumeTypes.ExtXmtVol)
                         ' DbVols is cleared for every row. Each volume type must be added at most
                         ' once, since Dictionary.Add throws on a duplicate key.
                         DbVols.Clear()
@@ -486,19 +486,19 @@ Partial Friend Class frmVolume
                             NeedsUpdate = Not AlreadyFinalized
                             If HasInput Then
                                 Vols.InputVol = CInt(Val(CurListItem.SubItems(chInputVol.Index).Text))
-                                DbVols.Add(DeviceEnums.VolumeTypes.Input, Vols.InputVol)
+                                DbVols.Add(DeviceEnums.VolumeTypes.RecVol, Vols.InputVol)
                             Else
                                 Vols.InputVol = CInt(Val(CurListItem.SubItems(ColInputOrig).Text))
                             End If
                             If HasOutput Then
                                 Vols.OutputVol = CInt(Val(CurListItem.SubItems(chOutputVol.Index).Text))
-                                DbVols.Add(DeviceEnums.VolumeTypes.Output, Vols.OutputVol)
+                                DbVols.Add(DeviceEnums.VolumeTypes.XmtVol, Vols.OutputVol)
                             Else
                                 Vols.OutputVol = CInt(Val(CurListItem.SubItems(ColOutputOrig).Text))
                             End If
                             If HasPage Then
                                 Vols.PageVol = CInt(Val(CurListItem.SubItems(chPageVol.Index).Text))
-                                DbVols.Add(DeviceEnums.VolumeTypes.Page, Vols.PageVol)
+                                DbVols.Add(DeviceEnums.VolumeTypes.PageVol, Vols.PageVol)
                             Else
                                 ' A row without its own page volume but with output saves the
                                 ' output value as its page volume. Example: output 9 writes page
@@ -508,20 +508,20 @@ Partial Friend Class frmVolume
                                     'We'll simulate a page volume with the outpt volume.
                                     HasPage = True
                                     Vols.PageVol = Vols.OutputVol
-                                    DbVols.Add(DeviceEnums.VolumeTypes.Page, Vols.PageVol)
+                                    DbVols.Add(DeviceEnums.VolumeTypes.PageVol, Vols.PageVol)
                                 End If
                             End If
 
 
                             If HasExtRec Then
                                 Vols.ExtRecVol = CInt(Val(CurListItem.SubItems(chExtRecVol.Index).Text))
-                                DbVols.Add(DeviceEnums.VolumeTypes.ExtRec, Vols.ExtRecVol)
+                                DbVols.Add(DeviceEnums.VolumeTypes.ExtRecVol, Vols.ExtRecVol)
                             Else
                                 Vols.ExtRecVol = CInt(Val(CurListItem.SubItems(ColExtRecOrig).Text))
                             End If
                             If HasExtXmt Then
                                 Vols.ExtXmtVol = CInt(Val(CurListItem.SubItems(chExtXmtVol.Index).Text))
-                                DbVols.Add(DeviceEnums.VolumeTypes.ExtXmt, Vols.ExtXmtVol)
+                                DbVols.Add(DeviceEnums.VolumeTypes.ExtXmtVol, Vols.ExtXmtVol)
                             Else
                                 Vols.ExtXmtVol = CInt(Val(CurListItem.SubItems(ColExtXmtOrig).Text))
                             End If

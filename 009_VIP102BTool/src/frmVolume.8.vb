@@ -132,11 +132,11 @@ Partial Friend Class frmVolume
                 'Exactly one item is checked, set visibility according to that device
                 m_SingleChecked = True
                 Item = lv1.CheckedItems(0)
-                InputAvail = ItemHasVolume(Item, VolumeTypes.Input)
-                OutputAvail = ItemHasVolume(Item, VolumeTypes.Output)
-                PageAvail = ItemHasVolume(Item, VolumeTypes.Page)
-                ExtRecAvail = ItemHasVolume(Item, VolumeTypes.ExtRec)
-                ExtXmtAvail = ItemHasVolume(Item, VolumeTypes.ExtXmt)
+                InputAvail = ItemHasVolume(Item, VolumeTypes.RecVol)
+                OutputAvail = ItemHasVolume(Item, VolumeTypes.XmtVol)
+                PageAvail = ItemHasVolume(Item, VolumeTypes.PageVol)
+                ExtRecAvail = ItemHasVolume(Item, VolumeTypes.ExtRecVol)
+                ExtXmtAvail = ItemHasVolume(Item, VolumeTypes.ExtXmtVol)
                 If InputAvail Then
                     ' A value outside the slider range leaves that slider unchanged, because
                     ' TrackBar.Value throws for out-of-range values. Val gives 0 for non-numeric
@@ -167,11 +167,11 @@ Partial Friend Class frmVolume
                 m_SingleChecked = False
                 For Each Item In lv1.Items
                     If Item.Checked Then
-                        If m_AnyInput AndAlso ItemHasVolume(Item, VolumeTypes.Input) Then InputAvail = True
-                        If m_AnyOutput AndAlso ItemHasVolume(Item, VolumeTypes.Output) Then OutputAvail = True
-                        If m_AnyPage AndAlso ItemHasVolume(Item, VolumeTypes.Page) Then PageAvail = True
-                        If m_AnyExtRec AndAlso ItemHasVolume(Item, VolumeTypes.ExtRec) Then ExtRecAvail = True
-                        If m_AnyExtXmt AndAlso ItemHasVolume(Item, VolumeTypes.ExtXmt) Then ExtXmtAvail = True
+                        If m_AnyInput AndAlso ItemHasVolume(Item, VolumeTypes.RecVol) Then InputAvail = True
+                        If m_AnyOutput AndAlso ItemHasVolume(Item, VolumeTypes.XmtVol) Then OutputAvail = True
+                        If m_AnyPage AndAlso ItemHasVolume(Item, VolumeTypes.PageVol) Then PageAvail = True
+                        If m_AnyExtRec AndAlso ItemHasVolume(Item, VolumeTypes.ExtRecVol) Then ExtRecAvail = True
+                        If m_AnyExtXmt AndAlso ItemHasVolume(Item, VolumeTypes.ExtXmtVol) Then ExtXmtAvail = True
                         ' Stops scanning once every type present on any device has been found on a
                         ' checked one. For example, if only Input and Page exist anywhere, the
                         ' first checked items covering both end the loop.
@@ -194,11 +194,11 @@ Partial Friend Class frmVolume
             PanelExtXmt.Visible = ExtXmtAvail
 
             'Setup new volume type list
-            If InputAvail Then VolTypeList.Add(VolumeTypes.Input)
-            If OutputAvail Then VolTypeList.Add(VolumeTypes.Output)
-            If PageAvail Then VolTypeList.Add(VolumeTypes.Page)
-            If ExtRecAvail Then VolTypeList.Add(VolumeTypes.ExtRec)
-            If ExtXmtAvail Then VolTypeList.Add(VolumeTypes.ExtXmt)
+            If InputAvail Then VolTypeList.Add(VolumeTypes.RecVol)
+            If OutputAvail Then VolTypeList.Add(VolumeTypes.XmtVol)
+            If PageAvail Then VolTypeList.Add(VolumeTypes.PageVol)
+            If ExtRecAvail Then VolTypeList.Add(VolumeTypes.ExtRecVol)
+            If ExtXmtAvail Then VolTypeList.Add(VolumeTypes.ExtXmtVol)
 
             'Fill both the 'pending' and 'active' volume type list with this new list
             If Not FillVolumeTypes(VolTypeList) Then RetVal = False
@@ -553,11 +553,11 @@ Partial Friend Class frmVolume
                         PageClrIndex = chPageVol.Index
                         ExtRecClrIndex = chExtRecVol.Index
                         ExtXmtClrIndex = chExtXmtVol.Index
-                        ShowInput = ItemHasVolume(lvItem, VolumeTypes.Input)
-                        ShowOutput = ItemHasVolume(lvItem, VolumeTypes.Output)
-                        ShowPage = ItemHasVolume(lvItem, VolumeTypes.Page)
-                        ShowExtRec = ItemHasVolume(lvItem, VolumeTypes.ExtRec)
-                        ShowExtXmt = ItemHasVolume(lvItem, VolumeTypes.ExtXmt)
+                        ShowInput = ItemHasVolume(lvItem, VolumeTypes.RecVol)
+                        ShowOutput = ItemHasVolume(lvItem, VolumeTypes.XmtVol)
+                        ShowPage = ItemHasVolume(lvItem, VolumeTypes.PageVol)
+                        ShowExtRec = ItemHasVolume(lvItem, VolumeTypes.ExtRecVol)
+                        ShowExtXmt = ItemHasVolume(lvItem, VolumeTypes.ExtXmtVol)
 
                         If UpdateArgs.SetVolState Or UpdateArgs.RefreshVolState Then
                             If UpdateArgs.RefreshVolState Then

@@ -156,9 +156,9 @@ Friend Class frmWebInterface
                 ' FormClosed.
                 .SkipMainRefresh = True
                 .SkipResetPrompt = True
-                .DevCertType = DeviceEnums.DevCertTypes.Web
+                .DevCertType = DeviceEnums.DevCertTypes.HTTPS
                 .DisplayIcon = My.Resources.CertificateIcon
-                .AddAllowedType(DeviceEnums.ManagedFileTypes.Certificate)
+                .AddAllowedType(DeviceEnums.ManagedFileTypes.DevCert)
                 .ShowDialog()
                 If .MainFullRefresh Then
                     m_MainFullRefresh = True
@@ -549,7 +549,7 @@ Friend Class frmWebInterface
             If m_HasDevCert Then
 
                 ' Get List and Fill
-                If Not dbAccess.ManagedFiles_GetAll(m_MacNum, DeviceEnums.ManagedFileTypes.Certificate, CertList) Then
+                If Not dbAccess.ManagedFiles_GetAll(m_MacNum, DeviceEnums.ManagedFileTypes.DevCert, CertList) Then
                     ReturnVal = False
                 ElseIf CertList IsNot Nothing Then
                     For Each CertItem In CertList

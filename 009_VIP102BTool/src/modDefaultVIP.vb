@@ -708,13 +708,13 @@ Module modDefaultVIP
 
             Select Case InputStyle
 
-                Case VoipDeviceInfo.DeviceEnums.InputStyles.BackupAudioInput
+                Case VoipDeviceInfo.DeviceEnums.InputStyles.HybridCPU
                     dbItem.InputFunction = 0        'Phone Redirect
 
-                Case VoipDeviceInfo.DeviceEnums.InputStyles.T6BackupAudioInput
+                Case VoipDeviceInfo.DeviceEnums.InputStyles.HybridAdmin
                     dbItem.InputFunction = 0        'Phone Redirect
 
-                Case VoipDeviceInfo.DeviceEnums.InputStyles.T8BackupAudioInput
+                Case VoipDeviceInfo.DeviceEnums.InputStyles.ClockGW
                     dbItem.InputFunction = 0        'Phone Redirect
 
                 Case Else       '(VoipDeviceInfo.DeviceEnums.InputStyles.EmergencyAudioInput)
@@ -1414,7 +1414,7 @@ Module modDefaultVIP
             dbItem.RelayTone = ""
             dbItem.DoorTime = 0
 
-            If RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.T6Pulse Or RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.T11Pulse Then
+            If RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.HybridAdmin Or RelayStyle = VoipDeviceInfo.DeviceEnums.RelayStyles.ClockGW Then
                 dbItem.ClockType = 0    '8 Hr PM-1 Hr PM-Normal                    
             Else
                 dbItem.ClockType = 0

@@ -1212,7 +1212,7 @@ Module modUtility
                     HostnameRoutine = String.Format("The {0} ", FieldDesc)
                 End If
                 If tmpResult Then
-                    MaxLength = If(AddrStyle = DeviceEnums.AddrStyles.IPV4, 31, 63) 'Host name section is limited to 63 chars for all but Ipv4. And 31 for Ipv4
+                    MaxLength = If(AddrStyle = DeviceEnums.AddrStyles.ShortHost, 31, 63) 'Host name section is limited to 63 chars for all but Ipv4. And 31 for Ipv4
                     If Len(SecName) > MaxLength Then
                         tmpResult = False
                         ErrMsg = HostnameRoutine & "cannot contain more than " & MaxLength & " characters."
@@ -1501,7 +1501,7 @@ Module modUtility
         End Try
     End Function
     Public Function ValidNetAddress(ByVal AddrStr As String, ByRef AddrType As IPHOST_TYPE) As Boolean
-        Return ValidNetAddress(AddrStr, DeviceEnums.AddrStyles.UNDEFINED, False, AddrType)
+        Return ValidNetAddress(AddrStr, DeviceEnums.AddrStyles.Unlimited, False, AddrType)
     End Function
     Public Function ValidNetAddress(ByVal AddrStr As String, ByVal AddrStyle As DeviceEnums.AddrStyles, ByRef AddrType As IPHOST_TYPE) As Boolean
         Return ValidNetAddress(AddrStr, AddrStyle, False, AddrType)
@@ -1530,7 +1530,7 @@ Module modUtility
                     End If
                 Else
                     'it is a host name
-                    MaxLength = If(AddrStyle = DeviceEnums.AddrStyles.IPV4, 63, 255) 'If IPV4 then limit is 63 overall, otherwise 255
+                    MaxLength = If(AddrStyle = DeviceEnums.AddrStyles.ShortHost, 63, 255) 'If IPV4 then limit is 63 overall, otherwise 255
                     ' UNDEFINED style, which the two shorter overloads pass, gets the
                     ' 255-character limit.
                     If Len(AddrStr) <= MaxLength Then

@@ -95,17 +95,17 @@ Module modVIPTool
         Try
             Select Case (UserType)
 
-                Case UserTypes.Normal
+                Case UserTypes.PinOnly
                     Return True
 
-                Case UserTypes.Degraded
+                Case UserTypes.PinPasswd
                     Return True
 
-                Case UserTypes.Installer
-                    If dbAccess.SecureSystem_GetDefaultUserType = UserTypes.Installer Then
+                Case UserTypes.HotpTime
+                    If dbAccess.SecureSystem_GetDefaultUserType = UserTypes.HotpTime Then
                         Return True
                     Else
-                        Return (dbAccess.SecureUsers_GetNumUsers(UserTypes.Installer) > 0)
+                        Return (dbAccess.SecureUsers_GetNumUsers(UserTypes.HotpTime) > 0)
                     End If
 
             End Select
