@@ -257,6 +257,20 @@ Public Module DeviceEnums
         SIPEAorEODisable
         SIPConnectTime
         MQTT
+        InputMixMinusOptions
+        MicLevelAdjust
+        InputButtonTranslations
+        OutputHWireSettings
+        IntercomNetworkSettings
+        ChanLinkSettings
+        InputStandardFunctons
+        CrosspointMapping
+        AudioPattern1
+        AudioPattern3
+        AudioPattern4
+        AudioPattern5
+        AudioPattern6
+        VoipPageSoureServer
     End Enum
 
     'control relay pickup/drop styles
@@ -2200,6 +2214,10 @@ Public Module DeviceEnums
         ClockGW
         LongAuxiliaryTones
         DACU2
+        Secondary
+        Propagitor
+        Strobe
+        Table_Strobe
     End Enum
 
     Public Enum SIPAddressType
