@@ -167,19 +167,19 @@ Friend Class DataFiles
         Try
 
             Select Case DevType
-                Case DeviceEnums.DeviceTypes.AMX_GateWay, DeviceEnums.DeviceTypes.VIP_RG_Analog, DeviceEnums.DeviceTypes.VIP_RG_Digital, DeviceEnums.DeviceTypes.VIP824S, DeviceEnums.DeviceTypes.VIP848, DeviceEnums.DeviceTypes.VIP900, DeviceEnums.DeviceTypes.Web_Client, DeviceEnums.DeviceTypes.VIP_AppServer, DeviceEnums.DeviceTypes.VIP_SIP_Gateway, DeviceEnums.DeviceTypes.VIP_Trunk_Gateway, DeviceEnums.DeviceTypes.VIP_Page_Gateway
+                Case DeviceEnums.DeviceTypes.DevSerialGW, DeviceEnums.DeviceTypes.DevNortelStn, DeviceEnums.DeviceTypes.DevNortelTrunk, DeviceEnums.DeviceTypes.DevAppServerPro, DeviceEnums.DeviceTypes.DevCisco, DeviceEnums.DeviceTypes.DevSiteManager, DeviceEnums.DeviceTypes.DevFeatureServer, DeviceEnums.DeviceTypes.DevAppServer, DeviceEnums.DeviceTypes.DevSipCtl, DeviceEnums.DeviceTypes.DevTrunk, DeviceEnums.DeviceTypes.DevPagingServer
                     TempPath = String.Format("{0}\AppServer", DataFiles.DEFAULTS_DIR)
 
-                Case DeviceEnums.DeviceTypes.MNet_VCS, DeviceEnums.DeviceTypes.MNet_VCS_H, DeviceEnums.DeviceTypes.VCS_Tower, DeviceEnums.DeviceTypes.MNet_Controller
+                Case DeviceEnums.DeviceTypes.DevVCSAdmin, DeviceEnums.DeviceTypes.DevVCSHybrid, DeviceEnums.DeviceTypes.DevEmergTower, DeviceEnums.DeviceTypes.DevVCSExpand
                     TempPath = String.Format("{0}\VCS", DataFiles.DEFAULTS_DIR)
 
-                Case DeviceEnums.DeviceTypes.VIP_IO_Unit
+                Case DeviceEnums.DeviceTypes.DevIOUnit
                     TempPath = String.Format("{0}\IOUnit", DataFiles.DEFAULTS_DIR)
 
-                Case DeviceEnums.DeviceTypes.VIP_NDAC, DeviceEnums.DeviceTypes.VIP_NDAC_Indoor
+                Case DeviceEnums.DeviceTypes.DevPage, DeviceEnums.DeviceTypes.DevPageAmped
                     TempPath = String.Format("{0}\VIPDevices", DataFiles.DEFAULTS_DIR)
 
-                Case DeviceEnums.DeviceTypes.VIP_MCU
+                Case DeviceEnums.DeviceTypes.DevClockCtrl
                     TempPath = String.Format("{0}\MasterClock", DataFiles.DEFAULTS_DIR)
 
                 ' Any device type not listed above, including values added to the enum later,

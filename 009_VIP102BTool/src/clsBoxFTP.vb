@@ -3592,7 +3592,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'We should only get the alternate time file if we are using it
                     If Not GetPre Then
-                        If DEVINFO(m_DevType).TimeLevel = TimeLevels.Advanced Then 'AlternateTime File
+                        If DEVINFO(m_DevType).TimeLevel = TimeLevels.NamedZones Then 'AlternateTime File
                             WorkFile = DataFiles.GetFileName(VoipFiles.TimeZones) '22
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -5249,7 +5249,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 'file must be present in the working directory and the saved content types list
                 'must contain the SAC File content type.
 
-                IsOrigSacFile = (FileStoreSet IsNot Nothing AndAlso FileStoreSet.Contains(FileStoreTypes.Dry_Contacts))
+                IsOrigSacFile = (FileStoreSet IsNot Nothing AndAlso FileStoreSet.Contains(FileStoreTypes.SystemAccess))
 
                 If IsOrigSacFile Then
                     WorkFile = DataFiles.GetFileName(VoipFiles.SystemAccess) '80

@@ -1211,7 +1211,7 @@ Class clsCleanDevice
             Dim UseOnCalls As Boolean = DEVINFO(DevType).FlashOnCalls.HasFeature(FeatSet, VersObj)
 
             'Remove flasher records from a box if they are not aupported by device
-            If ((NumFlashers <= 0) Or (SupFlash = DeviceEnums.FlashStyles.FLSH_NONE)) Then
+            If ((NumFlashers <= 0) Or (SupFlash = DeviceEnums.FlashStyles.None)) Then
                 ' Example: NumFlashers 3 on a type with FLSH_NONE still clears everything and
                 ' sets the stored count to 0. A count of 0 clears everything without writing
                 ' the count.
@@ -1418,9 +1418,9 @@ Class clsCleanDevice
                 ElseIf (ChangedBoxes IsNot Nothing) Then
                     If (ChangedBoxes.Count > 0) Then
                         ' When the returned set holds this address, the update is requested by
-                        ' device condition DEVCON_GROUP instead of by the listed boxes.
+                        ' device condition GroupMemList instead of by the listed boxes.
                         If (ChangedBoxes.Contains("00-00-00-00-00-00") = True) Then
-                            dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DEVCON_GROUP)
+                            dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMemList)
 
                         Else
                             dbAccess.Boxes_SetUpdateRequired(True, ChangedBoxes)
@@ -1594,15 +1594,15 @@ Class clsCleanDevice
                     If (RemovedFeatures IsNot Nothing) Then
                         ' When RemovedFeatures is Nothing on this path, all three flags stay
                         ' False, and only the unconditional checks below run.
-                        CleanConfigSip = RemovedFeatures.Contains(DeviceEnums.FeatureTypes.FT_IC_SIPSUPPORT)
-                        CleanICTimeData = RemovedFeatures.Contains(DeviceEnums.FeatureTypes.FT_IC_NTPONLY)
+                        CleanConfigSip = RemovedFeatures.Contains(DeviceEnums.FeatureTypes.IC_SIPSupport)
+                        CleanICTimeData = RemovedFeatures.Contains(DeviceEnums.FeatureTypes.IC_NtpOnly)
 
                         ' Losing either manual mode or broadcast addressing triggers the
                         ' address check.
-                        If (RemovedFeatures.Contains(DeviceEnums.FeatureTypes.FT_IC_MANUAL) = True) Then
+                        If (RemovedFeatures.Contains(DeviceEnums.FeatureTypes.IC_Manual) = True) Then
                             CleanICAddress = True
 
-                        ElseIf (RemovedFeatures.Contains(DeviceEnums.FeatureTypes.FT_IC_BCASTADDR) = True) Then
+                        ElseIf (RemovedFeatures.Contains(DeviceEnums.FeatureTypes.IC_SnmpTraps) = True) Then
                             CleanICAddress = True
                         End If
                     End If
@@ -2350,7 +2350,7 @@ Class clsCleanDevice
             SysLogDData.SysLogD = False
             SysLogDData.SysLogDIP = String.Empty
             SysLogDData.SysLogDPort = 514
-            SysLogDData.SyslogDTransport = DeviceEnums.SyslogDTransports.UDP
+            SysLogDData.SyslogDTransport = DeviceEnums.SyslogTransport.UDP
 
             ' A type without syslog has the whole syslog record reset. A type with syslog but
             ' no TCP transport has only the transport reset.
@@ -2393,7 +2393,7 @@ Class clsCleanDevice
             End If
 
             'Remaining actions apply to TIME VALUES ONLY.......
-            If (DEVINFO(DevType).TimeLevel = DeviceEnums.TimeLevels.TIMELEVEL_NONE) Then
+            If (DEVINFO(DevType).TimeLevel = DeviceEnums.TimeLevels.None) Then
                 ' The time server address is cleared only for types with no time level and no
                 ' web config. An unsupported NtpMultiServers alone triggers the server and
                 ' order reset below but keeps this address.
@@ -3000,9 +3000,9 @@ Class clsCleanDevice
                                 ElseIf ((ChangedBoxes IsNot Nothing) AndAlso (ChangedBoxes.Count > 0)) Then
                                     If (ChangedBoxes.Contains("00-00-00-00-00-00") = True) Then
                                         ' When the returned set holds this address,
-                                        ' DEVCON_GROUP is flagged by device condition instead
+                                        ' GroupMemList is flagged by device condition instead
                                         ' of by box list.
-                                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DEVCON_GROUP)
+                                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMemList)
 
                                     Else
                                         dbAccess.Boxes_SetUpdateRequired(True, ChangedBoxes)
@@ -3613,7 +3613,7 @@ Class clsCleanDevice
                         ' used.
                         DevPropInfo = dbAccess.UPIProps_GetIFMode(MacNum)
                     Else
-                        DevPropInfo = DeviceEnums.UPIPageModes.OFF
+                        DevPropInfo = DeviceEnums.UPIPageModes.NotSet
                     End If
 
                     If (DEVINFO(DevType).UseSIPAutoDest(FeatSet, VersObj, DevPropInfo) = False) Then
@@ -3728,10 +3728,10 @@ Class clsCleanDevice
             'SET UP SIPADDRESS TABLE IF ANY ITEMS SHOULD BE FLAGGED AS CHANGED
             If (ChangedBoxes IsNot Nothing) Then
                 If (ChangedBoxes.Count > 0) Then
-                    ' When the returned set holds this address, DEVCON_SIPCHANGED is flagged
+                    ' When the returned set holds this address, SIPAddressList is flagged
                     ' by device condition instead of by box list.
                     If (ChangedBoxes.Contains("00-00-00-00-00-00") = True) Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DEVCON_SIPCHANGED)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SIPAddressList)
 
                     Else
                         dbAccess.Boxes_SetUpdateRequired(True, ChangedBoxes)
@@ -3884,7 +3884,7 @@ Class clsCleanDevice
                             SignItem.TextColor = 1
                             WasChangedFromDef = True
                         Else
-                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.FT_SIGN_TEXTCOLOR)
+                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor)
                             If ((ValidOptions.Count > 0) AndAlso
                                 (ValidOptions.Contains(SignItem.TextColor) = False) AndAlso
                                 (ValidOptions.Contains(1) = True)) Then
@@ -3903,7 +3903,7 @@ Class clsCleanDevice
                             SignItem.ClockColor = 1
                             WasChangedFromDef = True
                         Else
-                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.FT_SIGN_TEXTCOLOR)
+                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor)
                             If ((ValidOptions.Count > 0) AndAlso
                                 (ValidOptions.Contains(SignItem.ClockColor) = False) AndAlso
                                 (ValidOptions.Contains(1) = True)) Then
@@ -3919,7 +3919,7 @@ Class clsCleanDevice
                             SignItem.ClockFormat = 11
                             WasChangedFromDef = True
                         Else
-                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.FT_SIGN_CLKFORMAT)
+                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockFormat)
                             If ((ValidOptions.Count > 0) AndAlso
                                 (ValidOptions.Contains(SignItem.ClockFormat) = False) AndAlso
                                 (ValidOptions.Contains(11) = True)) Then
@@ -3935,7 +3935,7 @@ Class clsCleanDevice
                             SignItem.Language = 1
                             WasChangedFromDef = True
                         Else
-                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.FT_SIGN_LANGUAGE)
+                            ValidOptions = FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_Language)
                             If ((ValidOptions.Count > 0) AndAlso
                                 (ValidOptions.Contains(SignItem.Language) = False) AndAlso
                                 (ValidOptions.Contains(1) = True)) Then
@@ -4660,7 +4660,7 @@ Class clsCleanDevice
 
     ''' <summary>
     ''' Flags the boxes whose code lists changed. A null or empty set does nothing and returns
-    ''' True. A set holding the address tested below requests DEVCON_TRANSLATION by device
+    ''' True. A set holding the address tested below requests CodeList by device
     ''' condition instead of listing boxes.
     ''' </summary>
     Private Function SetCodeListUpdateRequired(ByVal ChangedMacs As HashSet(Of String)) As Boolean
@@ -4669,7 +4669,7 @@ Class clsCleanDevice
             If (ChangedMacs IsNot Nothing) Then
                 If (ChangedMacs.Count > 0) Then
                     If (ChangedMacs.Contains("00-00-00-00-00-00") = True) Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DEVCON_TRANSLATION)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeList)
 
                     Else
                         dbAccess.Boxes_SetUpdateRequired(True, ChangedMacs)
@@ -4687,7 +4687,7 @@ Class clsCleanDevice
 
     ''' <summary>
     ''' Follows the same rule as SetCodeListUpdateRequired, but the device condition used is
-    ''' DEVCON_LOCKDOWN.
+    ''' LockdownList.
     ''' </summary>
     Private Function SetLockdownListUpdateRequired(ByVal ChangedMacs As HashSet(Of String)) As Boolean
 
@@ -4695,7 +4695,7 @@ Class clsCleanDevice
             If (ChangedMacs IsNot Nothing) Then
                 If (ChangedMacs.Count > 0) Then
                     If (ChangedMacs.Contains("00-00-00-00-00-00") = True) Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DEVCON_LOCKDOWN)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.LockdownList)
 
                     Else
                         dbAccess.Boxes_SetUpdateRequired(True, ChangedMacs)

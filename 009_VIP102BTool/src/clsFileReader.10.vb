@@ -319,7 +319,7 @@ Partial Friend Class clsFileReader
         PropsRec.BoxTimeZone = CInt(Val(GetItemValue(PageProps, "timezone")))
 
         'Get the time offset
-        JustZ = (DEVINFO(DestType).TimeLevel = VoipDeviceInfo.DeviceEnums.TimeLevels.TimeOffset)
+        JustZ = (DEVINFO(DestType).TimeLevel = VoipDeviceInfo.DeviceEnums.TimeLevels.Offsets)
         strTimeOffset = GetItemValue(PageProps, "timeoffset")
         If Len(strTimeOffset) = 0 Then
           If JustZ = True Then ReadVals.NeedsUpdate = True

@@ -557,7 +557,7 @@ Partial Friend Class clsFileReader
             ' Both records are created before the file is checked. A missing file still returns
             ' default records, but the method returns False.
             PropsRec = New dbAdminProps() : InitDefaults(PropsRec) : PropsRec.MacNum = ReadVals.MacNum
-            IOCodeRec = New dbCodeMisc(ReadVals.MacNum, CodeMiscTypes.GPIOUnit, 5)
+            IOCodeRec = New dbCodeMisc(ReadVals.MacNum, 0, 5)
             '--
             '++ Obtain a reference to the *.properties file
             FullPath = DataFiles.GetFileName(VoipFiles.AdminProps)

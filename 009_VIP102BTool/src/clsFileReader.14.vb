@@ -117,10 +117,10 @@ Partial Friend Class clsFileReader
                                             Vals = Split(TempVal, ";")
                                             If J = 1 Then
                                                 gotDay = True
-                                                HuntMode = DeviceEnums.DayNightModes.Day
+                                                HuntMode = DeviceEnums.DayNightModes.DayMode
                                             Else
                                                 gotNight = True
-                                                HuntMode = DeviceEnums.DayNightModes.Night
+                                                HuntMode = DeviceEnums.DayNightModes.NightMode
                                             End If
                                             If SupportsHunt And Vals.Length > 0 Then
                                                 HuntVal = 0
@@ -173,14 +173,14 @@ Partial Friend Class clsFileReader
                                                 NewHunt = New VoipDataAccess.DataItems.dbHuntGroup
                                                 NewHunt.MacNum = MacNum
                                                 NewHunt.ItemIndex = NumVal
-                                                NewHunt.ItemMode = DeviceEnums.DayNightModes.Day
+                                                NewHunt.ItemMode = DeviceEnums.DayNightModes.DayMode
                                                 NewHunt.DialCode = S
                                                 NewHunt.HuntOrder = HuntVal
                                                 ThisHuntList.Add(NewHunt)
                                                 ' The Night entry is made from the Day entry already
                                                 ' added, with only ItemMode changed.
                                                 NewHunt = NewHunt.Clone
-                                                NewHunt.ItemMode = DeviceEnums.DayNightModes.Night
+                                                NewHunt.ItemMode = DeviceEnums.DayNightModes.NightMode
                                                 ThisHuntList.Add(NewHunt)
                                                 HuntSet.Add(S)
                                                 HuntVal += 1

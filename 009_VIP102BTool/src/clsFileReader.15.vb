@@ -229,15 +229,15 @@ Partial Friend Class clsFileReader
 							' line may come before or after the DND keys. A default is set only
 							' while that key is unseen, and a later explicit line in the same
 							' section still overwrites it.
-							If InputRec.InputFunction = DeviceEnums.InputFunctionCodes.DoNotDisturb Then
+							If InputRec.InputFunction = DeviceEnums.InputFuncsStnd.DoNotDisturb Then
 								If Not DNDPrioritySeen Then InputRec.DNDPriority = 5 : DNDPrioritySeen = True
 								If Not DNDDurationSeen Then InputRec.DNDDuration = 30 : DNDDurationSeen = True
 								If Not DNDNotifySeen Then InputRec.DNDNotify = 0 : DNDNotifySeen = True
 							End If
 
 							' SMProtocol is taken only from a digit string. Otherwise it defaults
-							' to 0 once the function is SIPMulticast.
-							If InputRec.InputFunction = DeviceEnums.InputFunctionCodes.SIPMulticast Then
+							' to 0 once the function is SiteManager.
+							If InputRec.InputFunction = DeviceEnums.InputFuncsStnd.SiteManager Then
 								If Not SMProtocolSeen Then InputRec.SMProtocol = 0 : SMProtocolSeen = True
 								If Not SMValidateSeen Then InputRec.SMValidate = False : SMValidateSeen = True
 							End If

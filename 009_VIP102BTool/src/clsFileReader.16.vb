@@ -186,7 +186,7 @@ Partial Friend Class clsFileReader
 
                                 End If
 
-                                If InputFuncIndex = VoipInputFunctions.ToHost Then
+                                If InputFuncIndex = InputFuncsStnd.ExtSupervision Then
                                     RecInput.DestCode = GetItemValue(KeyCode, "destcode")
                                     RecInput.SyslogMsg = GetItemValue(KeyCode, "syslogmsg")
                                 End If
@@ -197,7 +197,7 @@ Partial Friend Class clsFileReader
                                     RecInput.StrobeGroup = GetItemValue(KeyCode, "strobegroup")
                                 End If
 
-                                If InputFuncIndex = VoipInputFunctions.Strobe Then
+                                If InputFuncIndex = InputFuncsStnd.StrobeTimer Then
 
                                     ItemVal = GetItemValue(KeyCode, "strobeduration")
                                     If Not String.IsNullOrWhiteSpace(ItemVal) AndAlso IsDigitString(ItemVal) Then
@@ -209,7 +209,7 @@ Partial Friend Class clsFileReader
 
                                 End If
 
-                                If InputFuncIndex = VoipInputFunctions.DoNotDisturb Then
+                                If InputFuncIndex = InputFuncsStnd.DoNotDisturb Then
 
                                     ' These defaults apply only to do-not-disturb inputs. Each is
                                     ' replaced only by a nonblank all-digit value from the file.
@@ -234,7 +234,7 @@ Partial Friend Class clsFileReader
 
                                 End If
 
-                                If InputFuncIndex = VoipInputFunctions.SoundMachine Then
+                                If InputFuncIndex = InputFuncsStnd.SiteManager Then
 
                                     ' Protocol and validation are reset before reading, so a blank
                                     ' or non-numeric file value leaves 0 and False.
@@ -288,7 +288,7 @@ Partial Friend Class clsFileReader
                                 End If
 
 
-                                If InputFuncIndex = VoipInputFunctions.Key Then
+                                If InputFuncIndex = InputFuncsStnd.GroupSelect Then
 
                                     ' Group selections are built only on a full read. With
                                     ' MissingOnly, no dbGroupSelect records are produced for key
@@ -477,30 +477,30 @@ Partial Friend Class clsFileReader
                                 Select Case InputStyle
                                     Case InputStyles.HybridCPU
                                         Select Case RecInput.InputFunction
-                                            Case VoipInputFunctions.Speakerphone
+                                            Case InputFuncsHybridCPU.CrisisMode
                                                 If AllDigits(ItemVal) Then RecInput.GroupID = ItemVal
 
-                                            Case VoipInputFunctions.SetClock
+                                            Case InputFuncsHybridCPU.SystemTime
                                                 If AllDigits(ItemVal) Then RecInput.SetSysTime = ItemVal
 
                                         End Select
                                     Case InputStyles.HybridAdmin
                                         Select Case RecInput.InputFunction
-                                            Case VoipInputFunctions.LocalRelay, VoipInputFunctions.RemoteRelay
+                                            Case InputFuncsHybridAdmin.PlayAux1, InputFuncsHybridAdmin.PlayAux2
                                                 If AllDigits(ItemVal) Then RecInput.GroupID = ItemVal
 
                                             ' In the V4 style the parm of a remote clock source is
                                             ' kept in RelayNum.
-                                            Case VoipInputFunctions.RemoteClockSource
+                                            Case InputFuncsHybridAdmin.CtrlRelay
                                                 If AllDigits(ItemVal) Then RecInput.RelayNum = CInt(ItemVal)
 
                                         End Select
                                     Case InputStyles.ClockGW
                                         Select Case RecInput.InputFunction
-                                            Case VoipInputFunctions.LocalRelay
+                                            Case InputFuncsClockGW.CtrlRelay
                                                 If AllDigits(ItemVal) Then RecInput.RelayNum = CInt(ItemVal)
 
-                                            Case VoipInputFunctions.SetClock
+                                            Case InputFuncsClockGW.SystemTime
                                                 If AllDigits(ItemVal) Then RecInput.SetSysTime = ItemVal
 
                                         End Select
@@ -603,7 +603,7 @@ Partial Friend Class clsFileReader
                                 DataRec = New dbCodeMisc
                                 DataRec.MacNum = FileServer
                                 DataRec.ItemIndex = -1
-                                DataRec.ItemType = ButtonTypes.AuxInput
+                                DataRec.ItemType = CodeListItemTypes.AuxInput
 
                             End If
                         ElseIf DataRec IsNot Nothing Then
@@ -657,7 +657,7 @@ Partial Friend Class clsFileReader
                 If Not InputVals.Contains(NumVal) Then
                     ' Defaults here come from the dbCodeMisc constructor, not from the fields set
                     ' while parsing.
-                    DataRec = New dbCodeMisc(FileServer, NumVal, ButtonTypes.AuxInput)
+                    DataRec = New dbCodeMisc(FileServer, NumVal, CodeListItemTypes.AuxInput)
                     Recs.Add(DataRec)
                     InputVals.Add(NumVal)
                 End If
@@ -786,7 +786,7 @@ Partial Friend Class clsFileReader
 
                     Relay.RelayFunction = FuncVal
 
-                    If FuncVal = RelayFunction.Door Then
+                    If FuncVal = RelayFuncsStnd.OnDTMF Then
 
                         ItemVal = GetItemValue(TempRead, "dtmfrelaytone")
                         If Not String.IsNullOrWhiteSpace(ItemVal) Then
@@ -802,7 +802,7 @@ Partial Friend Class clsFileReader
 
                     End If
 
-                    If FuncVal = RelayFunction.Controlled Then
+                    If FuncVal = RelayFuncsStnd.OnCall Then
 
                         ItemVal = GetItemValue(TempRead, "lowerpriority")
                         If Not String.IsNullOrWhiteSpace(ItemVal) AndAlso IsDigitString(ItemVal) Then
@@ -825,7 +825,7 @@ Partial Friend Class clsFileReader
 
                     End If
 
-                    If FuncVal = RelayFunction.Supervised Then
+                    If FuncVal = RelayFuncsStnd.Supervise Then
 
                         ItemVal = GetItemValue(TempRead, "failthreshold")
                         If Not String.IsNullOrWhiteSpace(ItemVal) AndAlso IsDigitString(ItemVal) Then
@@ -851,7 +851,7 @@ Partial Friend Class clsFileReader
                     ' The relay record is added before its supervision records are built.
                     RelayRecs.Add(Relay)
 
-                    If FuncVal = RelayFunction.Supervised Then
+                    If FuncVal = RelayFuncsStnd.Supervise Then
 
                         RelayIPs.Clear()
 

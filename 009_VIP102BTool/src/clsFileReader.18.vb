@@ -676,7 +676,7 @@ Partial Friend Class clsFileReader
                                                 MemRec.DestCode = Mid(Member, 1, Offset - 1)
                                                 MemRec.DestRelay = Val(Mid(Member, Offset + 1))
                                                 ' Always assume member is a stereo input until told otherwise
-                                                MemRec.DestFormat = DeviceEnums.CodeMapFormats.MapStatic
+                                                MemRec.DestFormat = DeviceEnums.CodeMapFormats.Relay
 
                                                 MemRecs.Add(MemRec)
                                                 Members.Add(Member)
@@ -783,11 +783,11 @@ Partial Friend Class clsFileReader
                         DestDial = GetItemValue(sReadBuf, "sw" & CStr(Num) & "_destDial")
 
                         blnFound = False
-                        iFormat = DeviceEnums.CodeMapFormats.MapStatic
+                        iFormat = DeviceEnums.CodeMapFormats.Relay
                         Value = GetItemValue(sReadBuf, "sw" & CStr(Num) & "_destFormat", blnFound)
 
                         ' The stored format is used only when the key exists and holds only
-                        ' digits. Otherwise a routed input stays MapStatic.
+                        ' digits. Otherwise a routed input stays Relay.
                         If blnFound AndAlso Len(Value) > 0 AndAlso AllDigits(Value) Then iFormat = CInt(Val(Value))
 
                         If Not String.IsNullOrWhiteSpace(DestDial) Then
@@ -795,14 +795,14 @@ Partial Friend Class clsFileReader
                             Offset = InStr(DestDial, "-")
 
                             ' Offset 0 means there is no hyphen, so the destination is a group.
-                            ' The relay is 0 and the format is forced to MapGroupNum4, whatever
+                            ' The relay is 0 and the format is forced to CtrlGroup, whatever
                             ' destFormat held.
                             If Offset = 0 Then
                                 ' No relay, this is a group
                                 InputRec.DestCode = DestDial
                                 InputRec.DestRelay = 0
                                 InputRec.DestGroup = True
-                                InputRec.DestFormat = DeviceEnums.CodeMapFormats.MapGroupNum4
+                                InputRec.DestFormat = DeviceEnums.CodeMapFormats.CtrlGroup
                             ElseIf Offset > 1 And Offset < Len(DestDial) Then
                                 InputRec.DestCode = Mid(DestDial, 1, Offset - 1)
                                 InputRec.DestRelay = Val(Mid(DestDial, Offset + 1))

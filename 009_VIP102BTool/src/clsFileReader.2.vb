@@ -88,9 +88,9 @@ Partial Friend Class clsFileReader
 								' Section names are matched case-insensitively.
 								Select Case FeatValLower
 									Case "global"
-										GroupType = DeviceEnums.FeatureGroups.GlobalSys
+										GroupType = DeviceEnums.FeatureGroups.GlobalVals
 									Case "informacast"
-										GroupType = DeviceEnums.FeatureGroups.InfoCast
+										GroupType = DeviceEnums.FeatureGroups.InformaCast
 									Case "synapps"
 										GroupType = DeviceEnums.FeatureGroups.SynApps
 									Case "signdisplay"
@@ -98,13 +98,13 @@ Partial Friend Class clsFileReader
 									Case "polycom"
 										GroupType = DeviceEnums.FeatureGroups.Polycom
 									Case "sip"
-										GroupType = DeviceEnums.FeatureGroups.SipGroup
+										GroupType = DeviceEnums.FeatureGroups.SIPStandard
 									Case "enhancedsip"
-										GroupType = DeviceEnums.FeatureGroups.EnhancedSip
+										GroupType = DeviceEnums.FeatureGroups.SIPEnhanced
 									Case "snmp"
 										GroupType = DeviceEnums.FeatureGroups.SNMP
 									Case "tli"
-										GroupType = DeviceEnums.FeatureGroups.TliGroup
+										GroupType = DeviceEnums.FeatureGroups.ThreatLevels
 									Case "linesupervision"
 										GroupType = DeviceEnums.FeatureGroups.LineSupervision
 									Case "inputsupervision"
@@ -128,15 +128,15 @@ Partial Friend Class clsFileReader
 									Case "devicesupervision"
 										GroupType = DeviceEnums.FeatureGroups.DeviceSupervision
 									Case "cacert"
-										GroupType = DeviceEnums.FeatureGroups.CA_Certs
+										GroupType = DeviceEnums.FeatureGroups.CACert
 									Case "devicecert"
-										GroupType = DeviceEnums.FeatureGroups.Device_Certs
+										GroupType = DeviceEnums.FeatureGroups.DevCert
 									Case "inputs"
-										GroupType = DeviceEnums.FeatureGroups.SignInputs
+										GroupType = DeviceEnums.FeatureGroups.Inputs
 									Case "wifi"
 										GroupType = DeviceEnums.FeatureGroups.WiFi
 									Case "securecomms"
-										GroupType = DeviceEnums.FeatureGroups.SecureComms
+										GroupType = DeviceEnums.FeatureGroups.EncryptComms
 									Case "relayschedule"
 										GroupType = DeviceEnums.FeatureGroups.RelaySchedule
 									Case "callstatus"
@@ -144,9 +144,9 @@ Partial Friend Class clsFileReader
 									Case "volumeoffset"
 										GroupType = DeviceEnums.FeatureGroups.VolumeOffset
 									Case "vph"
-										GroupType = DeviceEnums.FeatureGroups.VoxPageHandler
+										GroupType = DeviceEnums.FeatureGroups.VPH
 									Case "utm"
-										GroupType = DeviceEnums.FeatureGroups.UniversalTM
+										GroupType = DeviceEnums.FeatureGroups.UTM
 								End Select
 							End If
 						Else
@@ -174,498 +174,498 @@ Partial Friend Class clsFileReader
 								' group must be checked before the key. A key not listed under its
 								' section leaves FeatObj as Nothing.
 								Select Case GroupType
-									Case DeviceEnums.FeatureGroups.GlobalSys
+									Case DeviceEnums.FeatureGroups.GlobalVals
 										Select Case FeatValLower
 											Case "status"
 												' Every section's "status" key is read as a status
 												' code through GetFeatureStatus rather than as a
 												' number or text.
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_Main)
 											Case "fullduplex"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastDuplex)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FullDuplex)
 											Case "ntpdhcpoverride"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastNtpdhcpoverride)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_NtpOverride)
 											Case "ntpdynamicsettings"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastNtpdynamicsettings)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_NtpDynamic)
 											Case "defaultdhcp"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastDefaultDHCP)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DefaultDHCP)
 											Case "voxrelay"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastVoxRelay)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_VoxRelay)
 											Case "pphalfduplex"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastPPHalfDuplex)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_HalfDuplex)
 											Case "superrelaydelay"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastSuperRelayDelay)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_SuperRelayDelay)
 											Case "channelsupervision"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastChannelSupervision)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_ChannelSupervise)
 											Case "relaydtmfconfig"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastRelayDtmfConfig)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_RelayDTMFConfig)
 											Case "pageonlychans"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInformacastPageOnlyChans)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_PageOnlyChans)
 											Case "inputsupervision"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastInputSupervision)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_InputSupervise)
 											Case "combinedinputconfig"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastCombinedInputConfig)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_ComboInputConfig)
 											Case "dialcodepagegroup"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastDialCodePageGroup)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DialCodeGroup)
 											Case "lockdowninput"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastLockDownInput)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_LockdownInput)
 											Case "speakertype"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignSpeakerType)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_SpeakerType)
 											Case "overrideoriginatingpage"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastOverrideOriginatingPage)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_OverrideOrigPage)
 											Case "outputfilter"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastOutputFilter)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_OutputFilter)
 											Case "syslogtcp"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastSyslogTcp)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_SyslogTcp)
 											Case "llmnr"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastLLMNR)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_LLMNR)
 											Case "livetimeadjust"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastLiveTimeAdjust)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_LiveTimeAdjust)
 											Case "dualvolumecontrol"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastDualVolumeControl)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DualVolumeControl)
 											Case "multiplentpservers"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastMultipleNtpServers)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_NtpMultiServers)
 											Case "alternateinputconfig"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastAlternateInputConfig)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_AltInputConfig)
 											Case "emailssl"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InfoCastEmailSsl)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_EmailSSL)
 											Case "fwdnoanswer"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfoCastFwdNoAnswer)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FwdNoAnswer)
 											Case "volumecontrols"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInformacastVolumeControlGroup)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_VolumeControls)
 											Case "timeout_no_fwd"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastTimeoutNoFwd)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_NoFwdTimeout)
 											Case "fxooutorig"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastFxoOutorig)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FXOOutOrig)
 											Case "igmpka"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastIGMPKeepAlive)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_IGMPKeepAlive)
 											Case "flashoncalls"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastFlashOnCalls)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FlashOnCalls)
 											Case "pageonlytoggle"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignPageOnlyToggle)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_LineOutToggle)
 											Case "followdtmf"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastFollowDtmf)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FollowDTMF)
 											Case "ringtones"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.vol_group)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_RingTones)
 											Case "dtmftone"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignDtmfTone)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DTMFTone)
 											Case "callanswerinput"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastCallAnswerInput)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_CallAnswerInput)
 											Case "stealth"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastStealth)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_StealthMode)
 											Case "lockdownlist"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastLockdownList)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_LockdownList)
 											Case "strobepriority"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignStrobePriority)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_StrobePriority)
 											Case "serverinputs"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSerialServerLookupState)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_ServerInputs)
 											Case "globalpagevolume"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastGlobalPageVolume)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_GlobalPageVol)
 											Case "audiostatus"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastAudioStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_AudioStatus)
 											Case "dialtonetype"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastDialtoneType)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DialToneType)
 											Case "fxooutvolume"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastFxoOutVol)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_FXOOutVolume)
 											Case "disablecallqueue"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastDisableCallQueue)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_DisableCallQueue)
 											Case "relaypriority"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastRelayPriority)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_RelayPriority)
 											Case "secondaryspeaker"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignSecondarySpeaker)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_SecondarySpeaker)
 											Case "secondaryautodes"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignSecondaryAutodes)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_ChnlSecAutoDest)
 											Case "autodtmfdes"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastAutodtmfdes)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_AutoDTMFDes)
 											Case "extsuperlist"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SuperAddress)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_ExtSuperList)
 											Case "codetranslation"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subCodeTranslation)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_CodeTranslation)
 										End Select
-									Case DeviceEnums.FeatureGroups.InfoCast
+									Case DeviceEnums.FeatureGroups.InformaCast
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_Main)
 											Case "resilency"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysResilency)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_Manual)
 											Case "ntpclock"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysntpclock)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_TimeCtrl)
 											Case "sipsupport"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysSip)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_SIPSupport)
 											Case "ntponly"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.ClockNTPOnly)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_NtpOnly)
 											Case "snmptraps"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Monitoring)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_SnmpTraps)
 											Case "rtptimeout"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.RTPTimeout)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_RtpTimeout)
 											Case "signfontandcolor"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysSignColor)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_SignFontColor)
 											Case "colorizepriority"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysColorizePriority)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_ColorPriority)
 											Case "dnssrvsupport"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysDnsSrvSupport)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.IC_DNSSrv)
 										End Select
 									Case DeviceEnums.FeatureGroups.SynApps
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignInputs)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SynApps_Main)
 											Case "inputcontrol"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSerialServerInputControl)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SynApps_Input)
 										End Select
 									Case DeviceEnums.FeatureGroups.SignDisplay
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_Main)
 											Case "clockformats"
 												IsTextVal = True
 												' Setting TypeName makes the text value be checked
 												' against this enum below. Values it does not
 												' support are also recorded in ExtraDefs.
 												TypeName = GetType(DeviceEnums.ClockFormats)
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignClockFormats)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_ClockFormat)
 											Case "clockcolors"
 												IsTextVal = True
 												TypeName = GetType(DeviceEnums.SignColors)
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignClockColors)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_ClockColor)
 											Case "lightsensor"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignLightSensor)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_LightSensor)
 											Case "fixedbrightness"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignFixedBrightness)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_FixedBrightness)
 											Case "ecomode"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignECOMode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_EcoMode)
 											Case "maxbrightness"
 												' Min/max items are on only when their number is
 												' above zero, e.g. "maxbrightness=0" gives off and
 												' "maxbrightness=80" gives on.
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignMaxBrightness)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_MaxBrightness)
 											Case "timedbrightness"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignTimedBrightness)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_TimedBrightness)
 											Case "clocklanguage"
 												IsTextVal = True
 												TypeName = GetType(DeviceEnums.SignLanguages)
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignClockLanguage)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Sign_Language)
 										End Select
 									Case DeviceEnums.FeatureGroups.Polycom
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SubInputSuperStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Polycom_Main)
 										End Select
-									Case DeviceEnums.FeatureGroups.SipGroup
+									Case DeviceEnums.FeatureGroups.SIPStandard
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_Main)
 											Case "tcptransport"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsTcpTransport)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TcpTransport)
 											Case "tcptransportvisible"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsTcpTransportVisible)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TransVisible)
 											' Both spellings map to the same feature type, so
 											' whichever appears first in the section is used.
 											Case "registermon", "regmon"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsRegMon)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_RegStatus)
 											Case "multicall"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsMultiCall)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_MultiCall)
 											Case "callpriority"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsCallPriority)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_CallPriority)
 											Case "channelmapping"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsChannelMapping)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_ChannelMapping)
 											Case "trunkdialcode"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SynAppsTrunkDialCode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TrunkDialCode)
 											Case "analogfailover"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SynAppsAnalogFailover)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_AnalogFailover)
 											Case "nightring"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SipNightRing)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_NightRingStandard)
 											Case "tlstransport"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsTLSTransport)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TLSTransport)
 											Case "srtp"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsSrtp)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_SRTP)
 											Case "ring_timeout"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SubAppRingTimeout)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_RingTimeout)
 											Case "sipvol"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastSipVol)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_Volumes)
 											Case "sipautodtmf"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsSipAutodtmf)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_AutoDTMF)
 											Case "trunkmultidestination"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsMultiDest)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TrunkMultiDest)
 											Case "nightringtones"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsNightRingtones)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_NightRingTone)
 											Case "nightringoffset"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsNightRingOffset)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_NightRingOffset)
 											Case "intercomforward"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsIntercomForward)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_IntercomFwd)
 											Case "siptrunkmode"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsSipTrunkMode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_TrunkMode)
 										End Select
-									Case DeviceEnums.FeatureGroups.EnhancedSip
+									Case DeviceEnums.FeatureGroups.SIPEnhanced
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subEnhancedSipStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_Enhanced)
 											Case "nightring"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subEnhancedSipNightRing)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SIP_NightRingEnhanced)
 										End Select
 									Case DeviceEnums.FeatureGroups.SNMP
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSnmpStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SNMP_Main)
 										End Select
-									Case DeviceEnums.FeatureGroups.TliGroup
+									Case DeviceEnums.FeatureGroups.ThreatLevels
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subTliStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.TLI_Main)
 											Case "numtli"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subTliNumtli)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.TLI_Count)
 											Case "colors"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subTliColors)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.TLI_Colors)
 										End Select
 									Case DeviceEnums.FeatureGroups.LineSupervision
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGroundSupStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.LineSuper_Main)
 											Case "localrelaymonitor"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGrndSupLocalRelayMon)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.LineSuper_Relay)
 											Case "selfsupervision"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.LocalSelfSupervision)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.LineSuper_Self)
 										End Select
 									Case DeviceEnums.FeatureGroups.InputSupervision
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDevSupStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InputSuper_Main)
 											Case "localrelaymonitor"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDevSupLocalRelayMon)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.InputSuper_Relay)
 										End Select
 									Case DeviceEnums.FeatureGroups.GroundSupervision
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignCountdownStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GroundSuper_Main)
 											Case "localrelaymonitor"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignCntdwnLocalRelayMonitor)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.GroundSuper_Relay)
 										End Select
 									Case DeviceEnums.FeatureGroups.SignCountdown
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subMqttStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignCD_Main)
 											Case "countdownrelay"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSignCountdownRelay)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SignCD_Relay)
 										End Select
 									Case DeviceEnums.FeatureGroups.MQTT
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subValGatewayStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.MQTT_Main)
 										End Select
 									Case DeviceEnums.FeatureGroups.ValGateway
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subPgAutodtmfStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.ValGateway_Main)
 											Case "pgautodtmf"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subPgAutodtmfTones)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.ValGateway_AutoDTMF)
 										End Select
 									Case DeviceEnums.FeatureGroups.WebInterface
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subWebInterfaceStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Web_Main)
 											Case "hashedpass"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subWebInterfaceHashedPass)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Web_HashedPass)
 											Case "https"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subWebInterfaceHttps)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Web_Https)
 										End Select
 									Case DeviceEnums.FeatureGroups.Codecs
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSynAppsCodecGroup)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Codecs_Main)
 											Case "g711"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfoCastG711)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Codecs_G711)
 											Case "g722"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfoCastG722)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Codecs_G722)
 											Case "g711_g722"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastG711_G722)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Codecs_G711_G722)
 										End Select
 									Case DeviceEnums.FeatureGroups.Security
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastSecurityGroupStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Secure_Main)
 											Case "securesource"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastSecuritySecureSource)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Secure_Source)
 											Case "securedest"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastSecuritySecureDest)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Secure_Dest)
 											Case "acceptinsecurecalls"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastSecurityAcceptInsecure)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Secure_AcceptInsecure)
 										End Select
 									Case DeviceEnums.FeatureGroups.VLAN
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastVlanGroupStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLAN_Main)
 											Case "static_vlan_support"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastVlanStaticSetting)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLAN_Static)
 											Case "lldp_vlan_support"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastVlanLLDP)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLAN_LLDP)
 											Case "dhcp_vlan_support"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subInfocastVlanDHCP)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLAN_DHCP)
 										End Select
 									Case DeviceEnums.FeatureGroups.DeviceSupervision
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysSipStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevSuper_Main)
 											Case "ipmode"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysSipIpMode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevSuper_IPMode)
 											Case "dialcodemode"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subGlobalSysSipDialcodeMode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevSuper_CodeMode)
 										End Select
-									Case DeviceEnums.FeatureGroups.CA_Certs
+									Case DeviceEnums.FeatureGroups.CACert
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSecuritySpaceStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CACert_Main)
 											Case "script"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSecuritySpaceScript)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CACert_Script)
 											Case "slots"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSecuritySpaceSlots)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CACert_Slots)
 											Case "maxsize"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSecuritySpaceMaxSize)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CACert_MaxSize)
 											Case "extension"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSecuritySpaceExt)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CACert_Extension)
 										End Select
-									Case DeviceEnums.FeatureGroups.Device_Certs
+									Case DeviceEnums.FeatureGroups.DevCert
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDeviceSpaceStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_Main)
 											Case "script"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDeviceSpaceScript)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_Script)
 											Case "slots"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDeviceSpaceSlots)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_Slots)
 											Case "maxsize"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDeviceSpaceMaxSize)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_MaxSize)
 											Case "extension"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subDeviceSpaceExt)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_Extension)
 											Case "csr"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DeviceSpaceCsrState)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.DevCert_CSR)
 										End Select
-									Case DeviceEnums.FeatureGroups.SignInputs
+									Case DeviceEnums.FeatureGroups.Inputs
 										Select Case FeatValLower
 										Case "status"
 											IsCombo = True
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSipDbStatus)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_Main)
 										Case "donotdisturb"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSipDbDoNotDisturb)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_DND)
 										Case "sitemanager"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSiginfoSiteManager)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_SiteManager)
 										Case "swbootdelay"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SipDbTimedSwBoot)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_BootDelay)
 										Case "swvaliditydelay"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSiginfoSwValiditydelay)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_ValidityDelay)
 										Case "ignorebootinput"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSiginfoIgnoreBootInput)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_IgnoreBoot)
 										Case "volume_up_down"
-											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SipDbVolUpDown)
+											FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_VolumeUpDown)
 											Case "sipfwdrequest"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.subSinInfoSipFwdRequest)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.Inputs_SIPFwdRequest)
 										End Select
 									Case DeviceEnums.FeatureGroups.WiFi
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.WifiStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.WiFi_Main)
 											Case "apsupported"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.WifiApMode)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.WiFi_AP)
 										End Select
-									Case DeviceEnums.FeatureGroups.SecureComms
+									Case DeviceEnums.FeatureGroups.EncryptComms
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.SecureCommsStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.EncryptComms_Main)
 										End Select
 									Case DeviceEnums.FeatureGroups.RelaySchedule
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.RelayScheduleStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.RelaySched_Main)
 											Case "numevents"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.RelayScheduleNumEvents)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.RelaySched_Events)
 										End Select
 									Case DeviceEnums.FeatureGroups.CallStatus
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatusStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatus_Main)
 											Case "display"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatusDisplay)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatus_Display)
 											Case "endpoint"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatusServer)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.CallStatus_EndPoint)
 										End Select
 									Case DeviceEnums.FeatureGroups.VolumeOffset
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VoxPageHandlerStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VolOffset_Main)
 											Case "ring"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VoxPageHandlerRing)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VolOffset_RingTone)
 
 											Case "ringback"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VoxPageHandlerRingback)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VolOffset_Ringback)
 
 											Case "privacy"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VoxPageHandlerPrivacy)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VolOffset_Privacy)
 
 											Case "preannounce"
 												IsTextVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VoxPageHandlerPreannounce)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VolOffset_PreAnn)
 										End Select
-									Case DeviceEnums.FeatureGroups.VoxPageHandler
+									Case DeviceEnums.FeatureGroups.VPH
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.UniversalTMStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VPH_Main)
 										End Select
-									Case DeviceEnums.FeatureGroups.UniversalTM
+									Case DeviceEnums.FeatureGroups.UTM
 										Select Case FeatValLower
 											Case "status"
 												IsCombo = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLanSupportStatus)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.UTM_Main)
 											Case "maxunicastroutes"
 												IsMinMaxVal = True
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLanSupportMaxUnicastRoutes)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.UTM_MaxRoutes)
 											Case "mcloopblocking"
-												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.VLanSupportMcLoopBlocking)
+												FeatObj = New FeatureItem(DeviceEnums.FeatureTypes.UTM_LoopBlocking)
 										End Select
 								End Select
 							End If
@@ -730,7 +730,7 @@ Partial Friend Class clsFileReader
 										' so the volume sub-items follow their group in FeatSet.
 										FeatSet.Add(FeatObj)
 
-										If FeatObj.FeatType = DeviceEnums.FeatureTypes.subInformacastVolumeControlGroup Then
+										If FeatObj.FeatType = DeviceEnums.FeatureTypes.GB_VolumeControls Then
 											Dim VolSet As List(Of FeatureItem) = Nothing
 											' ComboTxt is cleared so that only text the volume
 											' parser hands back is recorded in ExtraDefs, not the
@@ -751,11 +751,11 @@ Partial Friend Class clsFileReader
 												AddLogic = True
 											End If
 										End If
-										' When "serverinputs" is on, SerialServerInputs is added
+										' When "serverinputs" is on, GB_CodeList is added
 										' as on as well, but only if that feature is not already
 										' in the set.
-										If FeatObj.FeatType = DeviceEnums.FeatureTypes.subSerialServerLookupState And FeatObj.FeatState AndAlso Not FeatSet.Contains(DeviceEnums.FeatureTypes.SerialServerInputs) Then
-											LogicObj = New FeatureItem(DeviceEnums.FeatureTypes.SerialServerInputs)
+										If FeatObj.FeatType = DeviceEnums.FeatureTypes.GB_ServerInputs And FeatObj.FeatState AndAlso Not FeatSet.Contains(DeviceEnums.FeatureTypes.GB_CodeList) Then
+											LogicObj = New FeatureItem(DeviceEnums.FeatureTypes.GB_CodeList)
 											LogicObj.FeatState = True
 											LogicObj.FeatData = CInt(BoolToString(LogicObj.FeatState))
 											FeatSet.Add(LogicObj)

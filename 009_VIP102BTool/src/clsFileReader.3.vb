@@ -16,7 +16,7 @@ Partial Friend Class clsFileReader
     ''' <summary>
     ''' Splits a comma list of "name:param" entries. The five volume names become enabled
     ''' FeatureItems carrying their parameter. Any other entry is kept, trimmed, in ExtraValues. For
-    ''' example, "recvol:5, foo:1" gives one VoipVolRec item with "5" and ExtraValues "foo:1".
+    ''' example, "recvol:5, foo:1" gives one GB_RecVol item with "5" and ExtraValues "foo:1".
     ''' </summary>
     Private Sub ParseVolumeFeatString(ByVal FeatString As String, ByRef Items As List(Of FeatureItem), ByRef ExtraValues As String)
         Try
@@ -59,15 +59,15 @@ Partial Friend Class clsFileReader
                                 ' time, with no merging.
                                 Select Case CmdVal.ToLower
                                     Case "recvol"
-                                        FeatItem = New FeatureItem(FeatureTypes.VoipVolRec)
+                                        FeatItem = New FeatureItem(FeatureTypes.GB_RecVol)
                                     Case "xmtvol"
-                                        FeatItem = New FeatureItem(FeatureTypes.VoipVolXmt)
+                                        FeatItem = New FeatureItem(FeatureTypes.GB_XmtVol)
                                     Case "pagevol"
-                                        FeatItem = New FeatureItem(FeatureTypes.VoipVolPage)
+                                        FeatItem = New FeatureItem(FeatureTypes.GB_ChnlPageVol)
                                     Case "extrecvol"
-                                        FeatItem = New FeatureItem(FeatureTypes.VoipVolExtRec)
+                                        FeatItem = New FeatureItem(FeatureTypes.GB_ExtRecVol)
                                     Case "extxmtvol"
-                                        FeatItem = New FeatureItem(FeatureTypes.VoipVolExtXmt)
+                                        FeatItem = New FeatureItem(FeatureTypes.GB_ExtXmtVol)
                                 End Select
 
                                 If FeatItem IsNot Nothing Then

@@ -1062,7 +1062,7 @@ Partial Friend Class clsFileReader
                 'get list of loaded AuxInput numbers
                 If ReadOk Then
                     If ReadVals.MissingOnly Then
-                        If Not dbAccess.CodeMisc_GetLoadedNums(MacNum, CodeMiscTypes.AuxInput, LoadedNums) Then ReadOk = False
+                        If Not dbAccess.CodeMisc_GetLoadedNums(MacNum, DeviceEnums.CodeListItemTypes.AuxInput, LoadedNums) Then ReadOk = False
                     End If
                 End If
 

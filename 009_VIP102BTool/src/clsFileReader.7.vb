@@ -905,7 +905,7 @@ Partial Friend Class clsFileReader
             If Not ReadVals.MissingOnly Then
                 ' Only devices whose time level is full time zones have this section; other levels
                 ' skip it and return True.
-                If DEVINFO(DevType).TimeLevel = VoipDeviceInfo.DeviceEnums.TimeLevels.TimeZones Then
+                If DEVINFO(DevType).TimeLevel = VoipDeviceInfo.DeviceEnums.TimeLevels.NamedZones Then
                     If Not ReadMultiTimeZones(ReadVals, TimeList) Then
                         CanProcess = False
                     ElseIf ReadVals.ChangeDB Then

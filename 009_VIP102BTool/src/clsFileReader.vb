@@ -86,7 +86,7 @@ Partial Friend Class clsFileReader
       Case "notsubscribed"
         Return FeatureStates.NotSubscribed
       Case Else
-        Return FeatureStates.Unknown
+        Return FeatureStates.Unrecognized
     End Select
   End Function
 

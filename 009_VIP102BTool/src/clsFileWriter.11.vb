@@ -322,10 +322,10 @@ Partial Friend Class clsFileWriter
             If (Not dbAccess.Relays_GetAll(objDic, MacNum)) Then Exit Try
 
             ' Determine Max line count
-            If (FeatSet.Supports(FeatureTypes.Schedules)) Then
+            If (FeatSet.Supports(FeatureTypes.RelaySched_Events)) Then
                 ' The feature data gives the number of schedule lines. When the feature is
                 ' absent, 100 lines are written.
-                numLines = FeatSet.Item(FeatureTypes.Schedules).FeatData
+                numLines = FeatSet.Item(FeatureTypes.RelaySched_Events).FeatData
             Else
                 numLines = 100
             End If

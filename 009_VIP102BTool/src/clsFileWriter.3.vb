@@ -244,13 +244,13 @@ Partial Friend Class clsFileWriter
                                 ' Added 04/27/2020 for Paging Adapter project
                                 If (String.IsNullOrWhiteSpace(hg.DialCode) = False) Then
                                     Select Case hg.ItemMode
-                                        Case DeviceEnums.GroupModes.Release
+                                        Case DeviceEnums.DayNightModes.DayMode
                                             ' The separator goes only before the second and later
                                             ' codes, so a group never starts or ends with ';'.
                                             If (RelWriter.Length > 0) Then RelWriter.Append(ItmSep)
                                             RelWriter.Append(hg.DialCode)
 
-                                        Case DeviceEnums.GroupModes.NOC
+                                        Case DeviceEnums.DayNightModes.NightMode
                                             If (NOCWriter.Length > 0) Then NOCWriter.Append(ItmSep)
                                             NOCWriter.Append(hg.DialCode)
 
@@ -368,7 +368,7 @@ Partial Friend Class clsFileWriter
                 End If
 
                 ' Added 05/13/2020 for Paging Adapter project
-                If (DeviceInfo.GetInputConfigTypes(CType(DevType, DeviceEnums.DeviceTypes)).Contains(DeviceEnums.InputConfigTypes.SigningTone) = True) AndAlso
+                If (DeviceInfo.GetInputConfigTypes(CType(DevType, DeviceEnums.DeviceTypes)).Contains(DeviceEnums.InputConfigs.CountdownTimer) = True) AndAlso
                     (DEVINFO(DevType).SignCD_Main.HasFeature(FeatSet, VersObj) = True) Then
                     ' SignCD is used only to fill channel slots that have no stored entry.
                     SignCD = True
@@ -506,7 +506,7 @@ Partial Friend Class clsFileWriter
                     End If
 
                     ' Added 02/03/2020 for Paging Adapter project
-                    If (DEVINFO(DevType).TimeLevel = DeviceEnums.TimeLevels.Host) AndAlso
+                    If (DEVINFO(DevType).TimeLevel = DeviceEnums.TimeLevels.ServerOnly) AndAlso
                (Props.TimeOffset <> 0) Then
                         Try
                             ' Test to be sure there aren't conflicting values

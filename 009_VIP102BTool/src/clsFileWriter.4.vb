@@ -79,7 +79,7 @@ Partial Friend Class clsFileWriter
                     End If
 
                     If FeatSet IsNot Nothing AndAlso DEVINFO(DevType).PageOnlyChans.HasFeature(FeatSet, VersObj) Then
-                        OnlyPageChans = FeatSet.GetFeatStringValues(FeatureTypes.PageOnlyChans)
+                        OnlyPageChans = FeatSet.GetFeatStringValues(FeatureTypes.GB_PageOnlyChans)
                     End If
 
                     If SuccessFlag Then
@@ -299,8 +299,8 @@ Partial Friend Class clsFileWriter
                                     TextOut.WriteLine("pagevol=" & ChanObj.PageVol)
                                 End If
                                 ' The extended volume keys depend only on whether the feature set
-                                ' contains SystemChanIDOffset.
-                                If FeatSet IsNot Nothing AndAlso FeatSet.Contains(FeatureTypes.SystemChanIDOffset) Then
+                                ' contains GB_ExtRecVol.
+                                If FeatSet IsNot Nothing AndAlso FeatSet.Contains(FeatureTypes.GB_ExtRecVol) Then
                                     TextOut.WriteLine("extrecvol=" & ChanObj.ExtRecVol)
                                     TextOut.WriteLine("extxmtvol=" & ChanObj.ExtXmtVol)
                                 End If
@@ -377,22 +377,22 @@ Partial Friend Class clsFileWriter
                                 End If
 
                                 ' Only write out ring volume offset if nonzero or included in feature set
-                                If ChanObj.RingToneVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.RingToneVolumeOffset) Then
+                                If ChanObj.RingToneVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.VolOffset_RingTone) Then
                                     TextOut.WriteLine("ringvolumeoffset=" & ChanObj.RingToneVolume)
                                 End If
 
                                 ' Only write out ringback volume offset if nonzero or included in feature set
-                                If ChanObj.RingbackVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.RingbackVolumeOffset) Then
+                                If ChanObj.RingbackVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.VolOffset_Ringback) Then
                                     TextOut.WriteLine("ringbackvolumeoffset=" & ChanObj.RingbackVolume)
                                 End If
 
                                 ' Only write out privacy tone volume offset if nonzero or included in feature set
-                                If ChanObj.PrivacyVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.PrivacyToneVolumeOffset) Then
+                                If ChanObj.PrivacyVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.VolOffset_Privacy) Then
                                     TextOut.WriteLine("privacyvolumeoffset=" & ChanObj.PrivacyVolume)
                                 End If
 
                                 ' Only write out pre-announce volume offset if nonzero or included in feature set
-                                If ChanObj.PreAnnVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.PreAnnounceVolumeOffset) Then
+                                If ChanObj.PreAnnVolume <> 0 OrElse FeatSet.Supports(FeatureTypes.VolOffset_PreAnn) Then
                                     TextOut.WriteLine("preannvolumeoffset=" & ChanObj.PreAnnVolume)
                                 End If
 

@@ -71,7 +71,7 @@ Partial Friend Class clsFileWriter
                         End If
 
                         If WriteData = True Then
-                            If dbInput.InputFunction = VoipInputFuncs.Group Then
+                            If dbInput.InputFunction = InputFuncsStnd.GroupSelect Then
                                 ' The group lookup happens before the file is created, so a
                                 ' failure leaves no file for this input.
                                 If dbAccess.GroupSelect_GetGroups(MacNum, Channel, InputNum, lstGroups) = False Then
@@ -102,14 +102,14 @@ Partial Friend Class clsFileWriter
                                 FSWriter.WriteLine("toolflag=" & dbInput.ToolFlag)
                             End If
 
-                            If dbInput.InputFunction = VoipInputFuncs.Force Then
+                            If dbInput.InputFunction = InputFuncsStnd.ExtSupervision Then
                                 FSWriter.WriteLine("destcode=" & dbInput.DestCode)
                                 FSWriter.WriteLine("syslogmsg=" & dbInput.SyslogMsg)
                             End If
 
-                            ' The lock message line is written for LockSIP, and for any other
+                            ' The lock message line is written for Lockdown, and for any other
                             ' function whenever a non-blank message is stored.
-                            If dbInput.InputFunction = VoipInputFuncs.LockSIP Or String.IsNullOrWhiteSpace(dbInput.LockMsg) = False Then
+                            If dbInput.InputFunction = InputFuncsStnd.Lockdown Or String.IsNullOrWhiteSpace(dbInput.LockMsg) = False Then
                                 FSWriter.WriteLine("ldMsg=" & dbInput.LockMsg)
                             End If
 
@@ -117,18 +117,18 @@ Partial Friend Class clsFileWriter
                                 FSWriter.WriteLine("strobegroup=" & dbInput.StrobeGroup)
                             End If
 
-                            If dbInput.InputFunction = VoipInputFuncs.Strobe Then
+                            If dbInput.InputFunction = InputFuncsStnd.StrobeTimer Then
                                 FSWriter.WriteLine("strobeduration=" & dbInput.StrobeDuration)
                                 FSWriter.WriteLine("allowcancel=" & modUtility.BoolToString(dbInput.AllowCancel))
                             End If
 
-                            If dbInput.InputFunction = VoipInputFuncs.DoNotDisturb Then
+                            If dbInput.InputFunction = InputFuncsStnd.DoNotDisturb Then
                                 FSWriter.WriteLine("dndPriorityThreshold=" & dbInput.DNDPriority)
                                 FSWriter.WriteLine("dndTimedDuration=" & dbInput.DNDDuration)
                                 FSWriter.WriteLine("dndActiveNotification=" & dbInput.DNDNotify)
                             End If
 
-                            If dbInput.InputFunction = VoipInputFuncs.SmartMusic Then
+                            If dbInput.InputFunction = InputFuncsStnd.SiteManager Then
                                 FSWriter.WriteLine("smAddress=" & dbInput.SMAddress)
                                 FSWriter.WriteLine("smApiToken=" & dbInput.SMToken)
                                 FSWriter.WriteLine("smPlaylistName=" & dbInput.SMPlaylist)
@@ -156,7 +156,7 @@ Partial Friend Class clsFileWriter
                                 End If
                             End If
 
-                            If dbInput.InputFunction = VoipInputFuncs.Group Then
+                            If dbInput.InputFunction = InputFuncsStnd.GroupSelect Then
 
                                 lstUsedGroups = New List(Of String)
 
@@ -278,26 +278,26 @@ Partial Friend Class clsFileWriter
                         Select Case InputStyle
                             Case InputStyles.HybridCPU
                                 Select Case dbInput.InputFunction
-                                    Case VoipInputFuncs.SetSystemTime
+                                    Case InputFuncsHybridCPU.SystemTime
                                         ' The time parameter here depends only on the firmware
                                         ' version, not on the feature set.
                                         HasTimeParm = DEVINFO(DevType).SetSysTimeVal.HasFeature(VersObj)
-                                    Case VoipInputFuncs.Page
+                                    Case InputFuncsHybridCPU.CrisisMode
                                         HasGroupParm = True
                                 End Select
-                            ' In this style SetSystemTime takes a group parameter, not a time.
+                            ' In this style the two aux play functions take a group parameter, not a time.
                             Case InputStyles.HybridAdmin
                                 Select Case dbInput.InputFunction
-                                    Case VoipInputFuncs.OpenCloseRelay, VoipInputFuncs.SetSystemTime
+                                    Case InputFuncsHybridAdmin.PlayAux1, InputFuncsHybridAdmin.PlayAux2
                                         HasGroupParm = True
-                                    Case VoipInputFuncs.PulsedRelay
+                                    Case InputFuncsHybridAdmin.CtrlRelay
                                         HasRelayParm = True
                                 End Select
                             Case InputStyles.ClockGW
                                 Select Case dbInput.InputFunction
-                                    Case VoipInputFuncs.OpenCloseRelay
+                                    Case InputFuncsClockGW.CtrlRelay
                                         HasRelayParm = True
-                                    Case VoipInputFuncs.SetSystemTime
+                                    Case InputFuncsClockGW.SystemTime
                                         HasTimeParm = DEVINFO(DevType).SetSysTimeVal.HasFeature(VersObj)
                                 End Select
                         End Select
@@ -368,7 +368,7 @@ Partial Friend Class clsFileWriter
 
             If NumAuxIn > 0 Then
 
-                If dbAccess.CodeMisc_GetAll(MacNum, VoipCodeMiscType.AuxInput, DictAuxIn) = False Then
+                If dbAccess.CodeMisc_GetAll(MacNum, CodeListItemTypes.AuxInput, DictAuxIn) = False Then
                     WriteData = False
                 End If
 
@@ -386,7 +386,7 @@ Partial Friend Class clsFileWriter
                         If DictAuxIn.ContainsKey(IndexAuxInput) = True Then
                             dbAuxIn = DictAuxIn(IndexAuxInput)
                         Else
-                            dbAuxIn = New dbCodeMisc(MacNum, IndexAuxInput, VoipCodeMiscType.AuxInput)
+                            dbAuxIn = New dbCodeMisc(MacNum, IndexAuxInput, CodeListItemTypes.AuxInput)
                         End If
 
                         FSWriter.WriteLine("[INPUT]")
@@ -471,7 +471,7 @@ Partial Friend Class clsFileWriter
                     ' The supervise list is read before the file is created, so a failed lookup
                     ' leaves no file for this relay instead of a partial one.
                     SuperArray = Nothing
-                    If dbR.RelayFunction = VoipRelayFuncs.SuperRelay Then
+                    If dbR.RelayFunction = RelayFuncsStnd.Supervise Then
                         If dbAccess.RelaySupervise_GetWithNames(MacNum, RelayNum, SuperArray, NumSupervise) = False Then
                             WriteData = False
                             WriteItem = False
@@ -485,7 +485,7 @@ Partial Friend Class clsFileWriter
                         FSWriter.WriteLine("channel=" & dbR.Channel)
                         FSWriter.WriteLine("function=" & dbR.RelayFunction)
 
-                        If dbR.RelayFunction = VoipRelayFuncs.DtmfAct Then
+                        If dbR.RelayFunction = RelayFuncsStnd.OnDTMF Then
                             ToneStr = Trim(dbR.RelayTone)
 
                             ' Devices with a local relay tone get "#" when the tone is blank.
@@ -527,7 +527,7 @@ Partial Friend Class clsFileWriter
                             End If
                         End If
 
-                        If dbR.RelayFunction = VoipRelayFuncs.Voip Then
+                        If dbR.RelayFunction = RelayFuncsStnd.OnCall Then
                             WriteFlag = False
 
                             'May 2018, Nortavio One support added in 8.12.5 build 3, that breaks existing settings
@@ -554,7 +554,7 @@ Partial Friend Class clsFileWriter
                             End If
                         End If
 
-                        If dbR.RelayFunction = VoipRelayFuncs.SuperRelay Then
+                        If dbR.RelayFunction = RelayFuncsStnd.Supervise Then
 
                             WriteFlag = False
                             Thresh = dbR.FailThreshold
@@ -690,7 +690,7 @@ Partial Friend Class clsFileWriter
                             ' Pulse start time and duration are written only for Monitor150, and
                             ' only when the firmware version lists that clock type. The clocktype
                             ' line itself is written for every clock control relay.
-                            If dbR.ClockType = RelayClockTypes.Monitor150 AndAlso ClockTypes.Contains(CType(dbR.ClockType, RelayClockTypes)) Then
+                            If dbR.ClockType = RelayClockTypes.ClockOADP AndAlso ClockTypes.Contains(CType(dbR.ClockType, RelayClockTypes)) Then
                                 FSWriter.WriteLine("start_hour=" & dbR.PulseHour)
                                 FSWriter.WriteLine("start_mins=" & dbR.PulseMins)
                                 FSWriter.WriteLine("start_secs=" & dbR.PulseSecs)

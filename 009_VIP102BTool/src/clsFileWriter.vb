@@ -191,7 +191,7 @@ Partial Friend Class clsFileWriter
                         End If
 
                         'If no software build and use startup rev, load from startup rev
-                        If intRevision = 0 AndAlso DEVINFO(intDevID).StartupRevType = StartupRevTypes.AsNumber _
+                        If intRevision = 0 AndAlso DEVINFO(intDevID).StartupRevType = StartupRevTypes.RevIsSoftware _
                                 AndAlso Len(arrBoxes(intPos).StartupRev) > 0 Then
 
                             strRevision = Split(arrBoxes(intPos).StartupRev, ".")

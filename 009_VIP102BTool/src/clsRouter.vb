@@ -164,12 +164,12 @@ Friend Class clsRouter
 			Res = True
 			m_MaxUnicastRoutes = 0
 
-			Dim IPRouteTypes As List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.IPRoute)
+			Dim IPRouteTypes As List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes) = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.UTM)
 			If Not (modVIPTool.dbAccess.Features_GetDeviceSet(FeatureSet, m_MacNum, IPRouteTypes, False)) Then
 				Res = False
 			ElseIf FeatureSet IsNot Nothing Then
-				If FeatureSet.Supports(FeatureTypes.IPR_MAXROUTES) Then
-					MaxRoutes = FeatureSet.Item(FeatureTypes.IPR_MAXROUTES).FeatData
+				If FeatureSet.Supports(FeatureTypes.UTM_MaxRoutes) Then
+					MaxRoutes = FeatureSet.Item(FeatureTypes.UTM_MaxRoutes).FeatData
 					If MaxRoutes > 0 Then
 						m_MaxUnicastRoutes = MaxRoutes
 					End If

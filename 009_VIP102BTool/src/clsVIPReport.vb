@@ -524,7 +524,7 @@ Friend Class clsVIPReport
             If m_TablePrinter.InitTableSettings() AndAlso dbAccess.Channels_GetInfo(ChanList) AndAlso _
                 ChanList.Count > 0 Then
                 Dim GroupMems As New Dictionary(Of String, List(Of Integer))
-                Features = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.FriendlyCID)
+                Features = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
                 ' If the caller ID feature group is empty, AllFeatures stays Nothing and every
                 ' device is checked with MyFeatures = Nothing.
                 If Features.Count > 0 Then dbAccess.Features_GetMultiSet(AllFeatures, Features, Nothing, False)

@@ -312,7 +312,7 @@ Friend Class frmAccessories
                     ' Resources is overwritten by each build call, so each list holds only the
                     ' current kind. The Cast throws if the records are of another type, and the
                     ' Catch turns that into False.
-                    If Not LssResource_BuildDefaultRecs(MacNum, AccessoryNum, LSSDevice.LSSDeviceInfo.LSSResourceTypes.DigitalInput, AccessTypeRec.Inputs, Nothing, Resources) Then
+                    If Not LssResource_BuildDefaultRecs(MacNum, AccessoryNum, LSSDevice.LSSDeviceInfo.LSSResourceTypes.Input, AccessTypeRec.Inputs, Nothing, Resources) Then
                         ReturnVal = False
 
                     ElseIf Not dbAccess.LssInputs_Add(Resources.Cast(Of DataItemsLSS.dbLSSInput).ToList) Then
@@ -349,7 +349,7 @@ Friend Class frmAccessories
                 End If
 
                 If AccessTypeRec.Nacs > 0 Then
-                    If Not LssResource_BuildDefaultRecs(MacNum, AccessoryNum, LSSDevice.LSSDeviceInfo.LSSResourceTypes.Nacs, AccessTypeRec.Nacs, Nothing, Resources) Then
+                    If Not LssResource_BuildDefaultRecs(MacNum, AccessoryNum, LSSDevice.LSSDeviceInfo.LSSResourceTypes.NAC, AccessTypeRec.Nacs, Nothing, Resources) Then
                         ReturnVal = False
 
                     ElseIf Not dbAccess.NACS_Add(Resources.Cast(Of DataItemsLSS.dbNAC).ToList) Then

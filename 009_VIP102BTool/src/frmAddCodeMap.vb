@@ -29,8 +29,8 @@ Friend Class frmAddCodeMap
     ''' last accepted entry.
     ''' </summary>
     Private Class MapParams
-        Public Property ItemStyle() As DeviceEnums.CodeMapStyles = DeviceEnums.CodeMapStyles.NOTSET
-        Public Property ItemFormat() As DeviceEnums.CodeMapFormats = DeviceEnums.CodeMapFormats.NOTSET
+        Public Property ItemStyle() As DeviceEnums.CodeMapStyles = DeviceEnums.CodeMapStyles.Unknown
+        Public Property ItemFormat() As DeviceEnums.CodeMapFormats = DeviceEnums.CodeMapFormats.Unknown
         Public Property MacNum() As String = ""
         Public Property DialCode() As String = ""
         ''' <summary>
@@ -73,18 +73,18 @@ Friend Class frmAddCodeMap
     Public Property AllowHybrid() As Boolean = False
     Public Property AllowServer() As Boolean = False
     Public Property AllowVirtual() As Boolean = False
-    Public Property EntryMode() As DeviceEnums.CodeMapModes = DeviceEnums.CodeMapModes.NOTSET
+    Public Property EntryMode() As DeviceEnums.CodeMapModes = DeviceEnums.CodeMapModes.Unknown
 
     ''' <summary>
     ''' Shared, so these last values outlive the dialog instance for the whole process. They are
     ''' cleared when a dialog closes without OK.
     ''' </summary>
-    Private Shared m_LastMode As DeviceEnums.CodeMapModes = DeviceEnums.CodeMapModes.NOTSET
-    Private Shared m_LastStyle As DeviceEnums.CodeMapStyles = DeviceEnums.CodeMapStyles.NOTSET
+    Private Shared m_LastMode As DeviceEnums.CodeMapModes = DeviceEnums.CodeMapModes.Unknown
+    Private Shared m_LastStyle As DeviceEnums.CodeMapStyles = DeviceEnums.CodeMapStyles.Unknown
     Private Shared m_LastMacNum As String = ""
     Private Shared m_LastMappedCode As String = ""
     Private Shared m_LastMappedValue As Integer = 0
-    Private Shared m_LastMappedFormat As DeviceEnums.CodeMapFormats = DeviceEnums.CodeMapFormats.NOTSET
+    Private Shared m_LastMappedFormat As DeviceEnums.CodeMapFormats = DeviceEnums.CodeMapFormats.Unknown
 
 
     Private Sub frmAddCodeMap_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
@@ -95,13 +95,13 @@ Friend Class frmAddCodeMap
             Me.Icon = My.Resources.BoxGray
 
             Select Case EntryMode
-                Case DeviceEnums.CodeMapModes.CONTROL
+                Case DeviceEnums.CodeMapModes.ControlItem
                     lblHybridItem.Text = "Control Item:"
                     ' Title is the label minus its colon, e.g. "Control Item:" becomes "Control
                     ' Item".
                     Me.Text = Replace(lblHybridItem.Text, ":", "")
 
-                Case DeviceEnums.CodeMapModes.FOLLOW
+                Case DeviceEnums.CodeMapModes.FollowItem
                     lblHybridItem.Text = "Follow Item:"
                     Me.Text = Replace(lblHybridItem.Text, ":", "")
 
@@ -118,7 +118,7 @@ Friend Class frmAddCodeMap
             txtManualItem.MaxLength = Len(CStr(8))
 
             ' determine what hybrid devices can be configured for this unit/condition
-            If (Not DEVINFO.VCSHybridAllowed()) AndAlso (Not dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.VCSHYBRID)) Then
+            If (Not DEVINFO.VCSHybridAllowed()) AndAlso (Not dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.HasSerialCards)) Then
                 AllowHybrid = False
                 AllowVirtual = False
             End If
@@ -140,7 +140,7 @@ Friend Class frmAddCodeMap
             End If
 
             If (m_InitParams IsNot Nothing) Then
-                If (m_InitParams.ItemStyle = DeviceEnums.CodeMapStyles.HYBRID) Then
+                If (m_InitParams.ItemStyle = DeviceEnums.CodeMapStyles.HybridFunc) Then
                     If HasDevToMap Then
                         ' An existing hybrid mapping forces the style on, so it can still be
                         ' edited when the caller disallowed new hybrid entries. Last-used values
@@ -154,7 +154,7 @@ Friend Class frmAddCodeMap
             End If
 
             If m_InitParams IsNot Nothing Then
-                If (m_InitParams.ItemStyle = DeviceEnums.CodeMapStyles.VIRTUAL) Then
+                If (m_InitParams.ItemStyle = DeviceEnums.CodeMapStyles.VirtRelay) Then
                     If HasDevToMap Then
                         AllowVirtual = True
                     ElseIf (Not AllowVirtual) Then
@@ -179,12 +179,12 @@ Friend Class frmAddCodeMap
         Try
             ' clear last used values if cancelled otherwise will keep restoring on re-opens
             If (Me.DialogResult <> Windows.Forms.DialogResult.OK) Then
-                m_LastMode = DeviceEnums.CodeMapModes.NOTSET
-                m_LastStyle = DeviceEnums.CodeMapStyles.NOTSET
+                m_LastMode = DeviceEnums.CodeMapModes.Unknown
+                m_LastStyle = DeviceEnums.CodeMapStyles.Unknown
                 m_LastMacNum = ""
                 m_LastMappedCode = ""
                 m_LastMappedValue = 0
-                m_LastMappedFormat = DeviceEnums.CodeMapFormats.NOTSET
+                m_LastMappedFormat = DeviceEnums.CodeMapFormats.Unknown
             End If
 
         Catch ex As Exception
@@ -222,28 +222,28 @@ Friend Class frmAddCodeMap
             Dim SubIndex As Integer = -1
 
             If (cboStyle.SelectedItem Is Nothing) Then
-                ItemStyle = DeviceEnums.CodeMapStyles.NOTSET
+                ItemStyle = DeviceEnums.CodeMapStyles.Unknown
             Else
                 ItemStyle = CType(DirectCast(cboStyle.SelectedItem, clsItemForList).ItemVal, DeviceEnums.CodeMapStyles)
             End If
 
 
             Select Case ItemStyle
-                Case DeviceEnums.CodeMapStyles.MANUAL_RELAY
+                Case DeviceEnums.CodeMapStyles.Relay
                     ' manual relays
                     BoolVal = True
                     strControlCode = Trim(txtManualCode.Text)
                     strControlItem = Trim(txtManualItem.Text)
-                    ItemFormat = DeviceEnums.CodeMapFormats.RELAY_BRD
-                Case DeviceEnums.CodeMapStyles.MANUAL_ACTIVE
+                    ItemFormat = DeviceEnums.CodeMapFormats.Relay
+                Case DeviceEnums.CodeMapStyles.Device
                     BoolVal = True
                     strControlCode = Trim(txtManualCode.Text)
                     ' Device-defined entries have no item number. "0" lets them pass the item
                     ' check with Index 0.
                     strControlItem = "0"
-                    ItemFormat = DeviceEnums.CodeMapFormats.SRVR_DFND
+                    ItemFormat = DeviceEnums.CodeMapFormats.Device
 
-                Case DeviceEnums.CodeMapStyles.HYBRID
+                Case DeviceEnums.CodeMapStyles.HybridFunc
                     ' hybrid units
                     If cboHybridDevice.SelectedItem IsNot Nothing Then
                         strMacNum = DirectCast(cboHybridDevice.SelectedItem, clsItemForStrList).ItemVal
@@ -270,9 +270,9 @@ Friend Class frmAddCodeMap
                         End With
                     End If
 
-                Case DeviceEnums.CodeMapStyles.VIRTUAL
+                Case DeviceEnums.CodeMapStyles.VirtRelay
                     ' virtual relays
-                    ItemFormat = DeviceEnums.CodeMapFormats.VIRT_RELAY
+                    ItemFormat = DeviceEnums.CodeMapFormats.VirtRelay
 
                     If cboVirtDevice.SelectedItem IsNot Nothing Then
                         strMacNum = DirectCast(cboVirtDevice.SelectedItem, clsItemForStrList).ItemVal
@@ -311,13 +311,13 @@ Friend Class frmAddCodeMap
                 If Not String.IsNullOrWhiteSpace(strControlItem) AndAlso AllDigits(strControlItem) Then
                     IntNum = CInt(strControlItem)
                     Select Case ItemFormat
-                        Case DeviceEnums.CodeMapFormats.RELAY_BRD
+                        Case DeviceEnums.CodeMapFormats.Relay
                             ' Relay board numbers are 1 to 8 on screen and stored 0-based.
                             If (IntNum >= 1 And IntNum <= 8) Then
                                 HasValidItemNumber = True
                                 IntNum -= 1
                             End If
-                        Case DeviceEnums.CodeMapFormats.VIRT_RELAY
+                        Case DeviceEnums.CodeMapFormats.VirtRelay
                             ' m_NumVirtRelays comes from the last FillVirtualItemList call. When
                             ' it is 0, every virtual relay number is rejected.
                             If (IntNum >= 1 And IntNum <= m_NumVirtRelays) Then
@@ -334,9 +334,9 @@ Friend Class frmAddCodeMap
 
                 If Not HasValidItemNumber Then
                     Select Case ItemFormat
-                        Case DeviceEnums.CodeMapFormats.RELAY_BRD
+                        Case DeviceEnums.CodeMapFormats.Relay
                             ErrMsg = "A valid relay number (" & "1 - " & 8 & ") is required for this entry."
-                        Case DeviceEnums.CodeMapFormats.VIRT_RELAY
+                        Case DeviceEnums.CodeMapFormats.VirtRelay
                             ErrMsg = "A valid relay number (" & "1 - " & m_NumVirtRelays & ") is required for this entry."
                         Case Else
                             ErrMsg = "A valid item is required for this entry."
@@ -417,13 +417,13 @@ Friend Class frmAddCodeMap
             Dim ItemStyle As DeviceEnums.CodeMapStyles
 
             If (cboStyle.SelectedItem Is Nothing) Then
-                ItemStyle = DeviceEnums.CodeMapStyles.NOTSET
+                ItemStyle = DeviceEnums.CodeMapStyles.Unknown
             Else
                 ItemStyle = CType(DirectCast(cboStyle.SelectedItem, clsItemForList).ItemVal, DeviceEnums.CodeMapStyles)
             End If
 
             Select Case ItemStyle
-                Case DeviceEnums.CodeMapStyles.MANUAL_RELAY
+                Case DeviceEnums.CodeMapStyles.Relay
                     PanelHybrid.Visible = False
                     PanelManual.Visible = True
                     PanelVirtual.Visible = False
@@ -434,7 +434,7 @@ Friend Class frmAddCodeMap
                         txtManualCode.Text = m_InitParams.DialCode
                         txtManualItem.Text = CStr(m_InitParams.ItemValue + 1)
                     End If
-                Case DeviceEnums.CodeMapStyles.MANUAL_ACTIVE
+                Case DeviceEnums.CodeMapStyles.Device
                     PanelHybrid.Visible = False
                     PanelManual.Visible = True
                     PanelVirtual.Visible = False
@@ -444,7 +444,7 @@ Friend Class frmAddCodeMap
                         txtManualCode.Text = m_InitParams.DialCode
                     End If
 
-                Case DeviceEnums.CodeMapStyles.HYBRID
+                Case DeviceEnums.CodeMapStyles.HybridFunc
                     ' Lists are filled only the first time this style is chosen, so switching
                     ' styles back and forth keeps the user's picks. The device list is filled
                     ' before the item list because FillHybridCodeList reads the caches set when
@@ -461,7 +461,7 @@ Friend Class frmAddCodeMap
                     lblManualItem.Visible = False
                     txtManualItem.Visible = False
 
-                Case DeviceEnums.CodeMapStyles.VIRTUAL
+                Case DeviceEnums.CodeMapStyles.VirtRelay
                     ' Only the device list is filled here. The code and relay lists follow from
                     ' the device selection.
                     If cboVirtDevice.Items.Count = 0 Then
@@ -603,14 +603,14 @@ Friend Class frmAddCodeMap
             If AllowHybrid Then
                 If (cboHybridItem.SelectedItem Is Nothing) Then
                     ItemNum = -1
-                    ItemFormat = DeviceEnums.CodeMapFormats.NOTSET
+                    ItemFormat = DeviceEnums.CodeMapFormats.Unknown
                 Else
                     ItemNum = CInt(DirectCast(cboHybridItem.SelectedItem, clsItemForList).ItemVal)
                     ItemFormat = CType(DirectCast(cboHybridItem.SelectedItem, clsItemForList).ItemTag, DeviceEnums.CodeMapFormats)
                 End If
 
                 Select Case ItemFormat
-                    Case DeviceEnums.CodeMapFormats.CPU_IO_BRD, DeviceEnums.CodeMapFormats.IO_BRD
+                    Case DeviceEnums.CodeMapFormats.HybridStnCtrl, DeviceEnums.CodeMapFormats.HybridStnFollow
                         ' Channel-based items need a valid device type and non-empty card and
                         ' channel lists; otherwise the list stays empty.
                         If DEVINFO.IsValidDevice(m_DevType) AndAlso (m_CardList IsNot Nothing) And (m_Channels IsNot Nothing) Then
@@ -628,7 +628,7 @@ Friend Class frmAddCodeMap
                                             If DEVINFO(m_DevType).CardInfo.HasInput(intItemNum, m_CardList) Then
                                                 ' use as normal
                                                 HasValidItem = True
-                                            ElseIf (Me.EntryMode = DeviceEnums.CodeMapModes.FOLLOW) And (ItemNum = 3) Then
+                                            ElseIf (Me.EntryMode = DeviceEnums.CodeMapModes.FollowItem) And (ItemNum = 3) Then
                                                 ' allow, cards default to input = 0 so special case for input follow
                                                 ' output followers only identified by having a station
                                                 ' mode NONE stations will not be followed
@@ -665,7 +665,7 @@ Friend Class frmAddCodeMap
                         End If
 
                     ' Only one entry is possible here: the unit's system access dial code.
-                    Case DeviceEnums.CodeMapFormats.OPER_BRD
+                    Case DeviceEnums.CodeMapFormats.HybridSysFollow
                         If m_HybridProps IsNot Nothing Then
                             strDialCode = m_HybridProps.AccessDialCode
                             If strDialCode.Length > 0 Then
@@ -716,7 +716,7 @@ Friend Class frmAddCodeMap
                 Dim BCond As New BoxConditions
                 BCond.UseScanState = True
                 BCond.ScanState = 4
-                BCond.DevCondition = DeviceEnums.DevConditionTypes.VCSHYBRID
+                BCond.DevCondition = DeviceEnums.DevConditionTypes.HasSerialCards
 
                 If Not dbAccess.Boxes_GetAll(DataList, BCond) Then
                     Retval = False
@@ -782,45 +782,45 @@ Friend Class frmAddCodeMap
             If AllowHybrid Then
                 ' add new values
                 Select Case EntryMode
-                    Case DeviceEnums.CodeMapModes.CONTROL
+                    Case DeviceEnums.CodeMapModes.ControlItem
                         strDescr = "Handsfree Session"
-                        Format = DeviceEnums.CodeMapFormats.CPU_IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnCtrl
                         cboHybridItem.Items.Add(New clsItemForList(0, strDescr, Format))
 
-                    Case DeviceEnums.CodeMapModes.FOLLOW
+                    Case DeviceEnums.CodeMapModes.FollowItem
                         strDescr = "CPU Relay 1"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(0, strDescr, Format))
                         strDescr = "CPU Relay 2"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(1, strDescr, Format))
                         strDescr = "CPU Relay 3"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(2, strDescr, Format))
                         strDescr = "CPU Relay 4"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(3, strDescr, Format))
                         strDescr = "Mic Input"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(4, strDescr, Format))
                         strDescr = "Stealth Mode"
-                        Format = DeviceEnums.CodeMapFormats.OPER_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridSysFollow
                         cboHybridItem.Items.Add(New clsItemForList(5, strDescr, Format))
 
                         strDescr = "Call Button Press"
-                        Format = DeviceEnums.CodeMapFormats.IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnFollow
                         cboHybridItem.Items.Add(New clsItemForList(4, strDescr, Format))
                         strDescr = "Handsfree / Group Page"
-                        Format = DeviceEnums.CodeMapFormats.IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnFollow
                         cboHybridItem.Items.Add(New clsItemForList(1, strDescr, Format))
                         strDescr = "Handsfree Session"
-                        Format = DeviceEnums.CodeMapFormats.IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnFollow
                         cboHybridItem.Items.Add(New clsItemForList(2, strDescr, Format))
                         strDescr = "Group Page"
-                        Format = DeviceEnums.CodeMapFormats.IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnFollow
                         cboHybridItem.Items.Add(New clsItemForList(3, strDescr, Format))
                         strDescr = "Switch Control Item"
-                        Format = DeviceEnums.CodeMapFormats.IO_BRD
+                        Format = DeviceEnums.CodeMapFormats.HybridStnFollow
                         cboHybridItem.Items.Add(New clsItemForList(0, strDescr, Format))
                 End Select
 
@@ -868,21 +868,21 @@ Friend Class frmAddCodeMap
             cboStyle.Items.Clear()
 
             ' Manual    
-            cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.MANUAL_RELAY, "I/O Relay"))
+            cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.Relay, "I/O Relay"))
 
             ' Virtual
             If AllowVirtual Then
-                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.VIRTUAL, "Virtual Relay"))
+                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.VirtRelay, "Virtual Relay"))
             End If
 
             ' Server Defined
             If AllowServer Then
-                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.MANUAL_ACTIVE, "Device Defined"))
+                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.Device, "Device Defined"))
             End If
 
             ' Hybrid
             If AllowHybrid Then
-                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.HYBRID, "CPU Feature"))
+                cboStyle.Items.Add(New clsItemForList(DeviceEnums.CodeMapStyles.HybridFunc, "CPU Feature"))
             End If
 
             ' determine which to default select
@@ -1126,14 +1126,14 @@ Friend Class frmAddCodeMap
     ''' </summary>
     Private Function FormatUsesMac(FormatVal As DeviceEnums.CodeMapFormats) As Boolean
         Select Case FormatVal
-            Case DeviceEnums.CodeMapFormats.CPU_IO_BRD, DeviceEnums.CodeMapFormats.IO_BRD, DeviceEnums.CodeMapFormats.OPER_BRD, DeviceEnums.CodeMapFormats.VIRT_RELAY
+            Case DeviceEnums.CodeMapFormats.HybridStnCtrl, DeviceEnums.CodeMapFormats.HybridStnFollow, DeviceEnums.CodeMapFormats.HybridSysFollow, DeviceEnums.CodeMapFormats.VirtRelay
                 Return True
             Case Else
                 Return False
         End Select
     End Function
     ''' <summary>
-    ''' Returns Nothing for a blank dial code, a NOTSET format, or a format with no style. A device
+    ''' Returns Nothing for a blank dial code, an Unknown format, or a format with no style. A device
     ''' format with a blank MacNum is restored as a manual entry.
     ''' </summary>
     Private Function GetCurrentInitParams() As MapParams
@@ -1145,9 +1145,9 @@ Friend Class frmAddCodeMap
                 Dim intControlItem As Integer = MappedItem.Index
                 Dim ItemFormat As DeviceEnums.CodeMapFormats = MappedItem.MapFormat
 
-                If Not String.IsNullOrWhiteSpace(strControlCode) AndAlso (ItemFormat <> DeviceEnums.CodeMapFormats.NOTSET) Then
+                If Not String.IsNullOrWhiteSpace(strControlCode) AndAlso (ItemFormat <> DeviceEnums.CodeMapFormats.Unknown) Then
                     Dim ItemStyle As DeviceEnums.CodeMapStyles = GetStyleFromFormat(ItemFormat)
-                    If (ItemStyle <> DeviceEnums.CodeMapStyles.NOTSET) Then
+                    If (ItemStyle <> DeviceEnums.CodeMapStyles.Unknown) Then
                         Dim strMacNum As String
                         If FormatUsesMac(ItemFormat) Then
                             strMacNum = MappedItem.MacNum
@@ -1187,15 +1187,15 @@ Friend Class frmAddCodeMap
 
         Try
             If (EntryMode = m_LastMode) AndAlso (Not String.IsNullOrWhiteSpace(m_LastMappedCode)) Then
-                If (m_LastMappedFormat <> DeviceEnums.CodeMapFormats.NOTSET) Then
+                If (m_LastMappedFormat <> DeviceEnums.CodeMapFormats.Unknown) Then
                     ItemStyle = GetStyleFromFormat(m_LastMappedFormat)
                     Select Case ItemStyle
-                        Case DeviceEnums.CodeMapStyles.NOTSET
+                        Case DeviceEnums.CodeMapStyles.Unknown
                             ' resulting style is not currently supported so exit
                             Exit Try
-                        Case DeviceEnums.CodeMapStyles.HYBRID
+                        Case DeviceEnums.CodeMapStyles.HybridFunc
                             StyleAllowed = AllowHybrid
-                        Case DeviceEnums.CodeMapStyles.VIRTUAL
+                        Case DeviceEnums.CodeMapStyles.VirtRelay
                             StyleAllowed = AllowVirtual
                         Case Else
                             StyleAllowed = True
@@ -1217,11 +1217,11 @@ Friend Class frmAddCodeMap
                                         ' lists can show.
                                         If (BoxData.ScanState = 4) Then
                                             Select Case ItemStyle
-                                                Case DeviceEnums.CodeMapStyles.HYBRID
+                                                Case DeviceEnums.CodeMapStyles.HybridFunc
                                                     If DEVINFO(BoxData.DevType).HasSerialCards Then
                                                         CanAdd = True
                                                     End If
-                                                Case DeviceEnums.CodeMapStyles.VIRTUAL
+                                                Case DeviceEnums.CodeMapStyles.VirtRelay
                                                     If (BoxData.VirtRelays > 0) Then
                                                         CanAdd = True
                                                     End If
@@ -1251,23 +1251,23 @@ Friend Class frmAddCodeMap
         Return InitParams
     End Function
     ''' <summary>
-    ''' PARALLEL_DTR maps to a style that FillStyleList never adds, so such an entry opens on the
+    ''' CtrlGroup maps to a style that FillStyleList never adds, so such an entry opens on the
     ''' default style.
     ''' </summary>
     Private Function GetStyleFromFormat(FormatVal As DeviceEnums.CodeMapFormats) As DeviceEnums.CodeMapStyles
         Select Case FormatVal
-            Case DeviceEnums.CodeMapFormats.RELAY_BRD
-                Return DeviceEnums.CodeMapStyles.MANUAL_RELAY
-            Case DeviceEnums.CodeMapFormats.SRVR_DFND
-                Return DeviceEnums.CodeMapStyles.MANUAL_ACTIVE
-            Case DeviceEnums.CodeMapFormats.PARALLEL_DTR
-                Return DeviceEnums.CodeMapStyles.PARALLEL_DTR
-            Case DeviceEnums.CodeMapFormats.CPU_IO_BRD, DeviceEnums.CodeMapFormats.IO_BRD, DeviceEnums.CodeMapFormats.OPER_BRD
-                Return DeviceEnums.CodeMapStyles.HYBRID
-            Case DeviceEnums.CodeMapFormats.VIRT_RELAY
-                Return DeviceEnums.CodeMapStyles.VIRTUAL
+            Case DeviceEnums.CodeMapFormats.Relay
+                Return DeviceEnums.CodeMapStyles.Relay
+            Case DeviceEnums.CodeMapFormats.Device
+                Return DeviceEnums.CodeMapStyles.Device
+            Case DeviceEnums.CodeMapFormats.CtrlGroup
+                Return DeviceEnums.CodeMapStyles.CtrlGroup
+            Case DeviceEnums.CodeMapFormats.HybridStnCtrl, DeviceEnums.CodeMapFormats.HybridStnFollow, DeviceEnums.CodeMapFormats.HybridSysFollow
+                Return DeviceEnums.CodeMapStyles.HybridFunc
+            Case DeviceEnums.CodeMapFormats.VirtRelay
+                Return DeviceEnums.CodeMapStyles.VirtRelay
             Case Else
-                Return DeviceEnums.CodeMapStyles.NOTSET
+                Return DeviceEnums.CodeMapStyles.Unknown
         End Select
     End Function
     ''' <summary>

@@ -786,7 +786,7 @@ Partial Friend Class frmAddSampleDevices
                         ' When this check returns False, the shared CURRENT_CODE_LENGTH is set to
                         ' 3 before it is copied into DialCodeLength below. Otherwise its current
                         ' value is kept.
-                        If (dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.EnforceLength) = False) Then
+                        If (dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.UsesCodes) = False) Then
                             CURRENT_CODE_LENGTH = 3
                         End If
 
@@ -899,7 +899,7 @@ Partial Friend Class frmAddSampleDevices
                                         End If
 
                                         '--- Get The Type Specific Startup Rev ---
-                                        If (DEVINFO(J).StartupRevType = StartupRevTypes.Generic) Then
+                                        If (DEVINFO(J).StartupRevType = StartupRevTypes.RevIsSoftware) Then
                                             BoxRec.StartupRev = DEVINFO.FixSoftwareRev(IDVer, "", J)
                                         Else
                                             BoxRec.StartupRev = "1.00"

@@ -108,7 +108,7 @@ Friend Class frmAllConflicts
                     '===== Get the conflict/error to fix
                     SelectedConflict = CType(DirectCast(lb1.Items(Idx), clsItemForList).ItemVal, ConflictTypes)
                     Select Case SelectedConflict
-                        Case ConflictTypes.PhoneBooks
+                        Case ConflictTypes.ConflictStatic
                             '===== Create new Static/CID/Group conflict object
                             Dim frmNew As New frmStaticCache()
                             ' ShowDialog does not dispose the form, so each editor is disposed
@@ -119,7 +119,7 @@ Friend Class frmAllConflicts
                             HadChange = True
 
 
-                        Case ConflictTypes.GroupCache
+                        Case ConflictTypes.ConflictGroup
                             '===== Create new conflict object
                             Dim frmNew As New frmGroupCache()
                             frmNew.ShowDialog()
@@ -127,7 +127,7 @@ Friend Class frmAllConflicts
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.CIDRingingData
+                        Case ConflictTypes.ConflictCID
                             '===== Create new Static/CID/Group conflict object
                             Dim frmNew As New frmCIDRinging()
                             frmNew.ShowDialog()
@@ -135,21 +135,21 @@ Friend Class frmAllConflicts
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.CodeTranslation
+                        Case ConflictTypes.ConflictCodeTrans
                             Dim frmNew As New frmCodeTranslation()
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.SystemSettings
+                        Case ConflictTypes.ConflictNetwork
                             Dim frmNew As New frmNetworkGlobal()
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.DialCodes
+                        Case ConflictTypes.ConflictDialCode
                             ' A False return means detection failed. The editor gets that as
                             ' HadDetectError along with whatever list was filled.
                             DoScan = dbAccess.DialCodes_GetAllConflicts(ConflictItem)
@@ -163,7 +163,7 @@ Friend Class frmAllConflicts
                             frmNew.Dispose()
                             frmNew = Nothing
 
-                        Case ConflictTypes.CodeLengths
+                        Case ConflictTypes.ConflictCodeLength
                             ' Checks every dial code against CURRENT_CODE_LENGTH. The results go
                             ' to the same error editor in CodeLengths mode.
                             DoScan = dbAccess.DialCodes_CheckLengths(CURRENT_CODE_LENGTH, ConflictItem)
@@ -175,28 +175,28 @@ Friend Class frmAllConflicts
                             frmNew.Dispose()
                             frmNew = Nothing
 
-                        Case ConflictTypes.IPAddress
+                        Case ConflictTypes.ConflictIPAddr
                             DoScan = dbAccess.Boxes_GetAllIPConflicts(IPConflicts)
                             Dim frmNew As New frmIPConflicts() With {.ShowIPError = False, .IPConflicts = IPConflicts}
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
 
-                        Case ConflictTypes.ControlGroups
+                        Case ConflictTypes.ConflictControlGroup
                             Dim frmNew As New frmControlGroups()
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.VolumeOffsets
+                        Case ConflictTypes.ConflictVolumeOffsets
                             Dim frmNew As New frmVolumeOffsets()
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.SIPAddress
+                        Case ConflictTypes.ConflictSIPAddress
                             ' A False return is passed on as HadDetectError, so the editor can
                             ' report that the scan itself failed.
                             DoScan = dbAccess.SIPAddress_GetAllConflicts(SIPConflicts)
@@ -208,21 +208,21 @@ Friend Class frmAllConflicts
                             frmNew.Dispose()
                             frmNew = Nothing
 
-                        Case ConflictTypes.Scope
+                        Case ConflictTypes.ConflictScope
                             Dim frmNew As New frmScope()
                             frmNew.ShowDialog()
                             frmNew.Dispose()
                             frmNew = Nothing
                             HadChange = True
 
-                        Case ConflictTypes.StrobeSyncMaster
+                        Case ConflictTypes.ConflictStrobeSync
                             Dim frmNew As New frmStrobeMaster() With {.SourceMac = ""}
                             frmNew.ShowDialog()
                             HadChange = frmNew.ChangesMade
                             frmNew.Dispose()
                             frmNew = Nothing
 
-                        Case ConflictTypes.FlasherGroups
+                        Case ConflictTypes.ConflictFlashGroups
                             Dim frmNew As New frmFlashGroups()
                             Dim Result As DialogResult
 
@@ -235,7 +235,7 @@ Friend Class frmAllConflicts
                                 HadChange = True
                             End If
 
-                        Case ConflictTypes.Features
+                        Case ConflictTypes.ConflictFeatureDefs
                             Dim frmNew As New frmFeatureDefs() With {.MacNum = String.Empty}
                             frmNew.ShowDialog()
                             frmNew.Dispose()
@@ -247,7 +247,7 @@ Friend Class frmAllConflicts
                                 HadChange = True
                             End If
 
-                        Case ConflictTypes.EncrypComm
+                        Case ConflictTypes.ConflictEncryptComms
                             Dim frmNew As New frmEncryptComms
                             frmNew.ShowDialog()
                             HadChange = frmNew.AnyChanged
@@ -363,52 +363,52 @@ Friend Class frmAllConflicts
         Try
             ' Any type not listed here keeps the empty description, and BuildList then skips it.
             Select Case TypeID
-                Case ConflictTypes.PhoneBooks
+                Case ConflictTypes.ConflictStatic
                     TypeDesc = "Phone Book Data"
 
-                Case ConflictTypes.GroupCache
+                Case ConflictTypes.ConflictGroup
                     TypeDesc = "Audio Groups Data"
 
-                Case ConflictTypes.CIDRingingData
+                Case ConflictTypes.ConflictCID
                     TypeDesc = "CID Ringing Data"
 
-                Case ConflictTypes.CodeTranslation
+                Case ConflictTypes.ConflictCodeTrans
                     TypeDesc = "Code Translation Data"
 
-                Case ConflictTypes.SystemSettings
+                Case ConflictTypes.ConflictNetwork
                     TypeDesc = "System Network Settings"
 
-                Case ConflictTypes.DialCodes
+                Case ConflictTypes.ConflictDialCode
                     TypeDesc = "Dial Code Conflicts"
 
-                Case ConflictTypes.CodeLengths
+                Case ConflictTypes.ConflictCodeLength
                     TypeDesc = "Dial Code Lengths"
 
-                Case ConflictTypes.IPAddress
+                Case ConflictTypes.ConflictIPAddr
                     TypeDesc = "IP Address Conflicts"
 
-                Case ConflictTypes.ControlGroups
+                Case ConflictTypes.ConflictControlGroup
                     TypeDesc = "Control Groups Data"
 
-                Case ConflictTypes.VolumeOffsets
+                Case ConflictTypes.ConflictVolumeOffsets
                     TypeDesc = "Volume Offsets"
 
-                Case ConflictTypes.SIPAddress
+                Case ConflictTypes.ConflictSIPAddress
                     TypeDesc = "SIP Address Conflicts"
 
-                Case ConflictTypes.Scope
+                Case ConflictTypes.ConflictScope
                     TypeDesc = "Global Scope Definitions"
 
-                Case ConflictTypes.StrobeSyncMaster
+                Case ConflictTypes.ConflictStrobeSync
                     TypeDesc = "Strobe Sync Master"
 
-                Case ConflictTypes.FlasherGroups
+                Case ConflictTypes.ConflictFlashGroups
                     TypeDesc = "Flasher Groups"
 
-                Case ConflictTypes.Features
+                Case ConflictTypes.ConflictFeatureDefs
                     TypeDesc = "Unrecognized Features"
 
-                Case ConflictTypes.EncrypComm
+                Case ConflictTypes.ConflictEncryptComms
                     TypeDesc = "VoIP Encryption Settings"
 
             End Select

@@ -848,7 +848,7 @@ Friend Class frmAssignDialCodes
                             If (TransSuccess AndAlso _
                                 Not dbAccess.CodeList_DeleteCode(MacNum, _
                                                                  Channel, _
-                                                                 CodeListItemTypes.DialCode, _
+                                                                 CodeListItemTypes.Channel, _
                                                                  CurCode)) Then
                                 TransSuccess = False
                             End If
@@ -1003,7 +1003,7 @@ Friend Class frmAssignDialCodes
                         Success = True
                         AnyCacheError = True
                     End If
-                    FeatureList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.PhoneBook)
+                    FeatureList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
                     If (FeatureList.Count > 0) AndAlso _
                             Not dbAccess.Features_GetMultiSet(FeatureSetDict, FeatureList, Nothing, False) Then
                         Success = True
@@ -1025,8 +1025,8 @@ Friend Class frmAssignDialCodes
                     If (ItemsToAssign IsNot Nothing AndAlso ItemsToAssign.Count > 0) Then
 
                         'Check for currently used phonebook management settings.
-                        UseCodeList = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.CodeRSLViaRS232_IncomingViaRS232)
-                        UseStaticCache = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.RemoteDialPB_ID30)
+                        UseCodeList = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.CodeList)
+                        UseStaticCache = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.StaticCache)
                         UseLockdown = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.LockdownList)
 
                         'Loop through all sent items.
@@ -1123,7 +1123,7 @@ Friend Class frmAssignDialCodes
                                         If (TransSuccess) Then
                                             If (UseCodeList AndAlso Not DEVINFO(DevType).ExcludeFromCodeList AndAlso _
                                                 Not dbAccess.CodeList_UpdateDialCode(MacNum, Channel, _
-                                                                                     CodeListItemTypes.DialCode, DevType, _
+                                                                                     CodeListItemTypes.Channel, DevType, _
                                                                                      CurCode, CurCID, CodeListUpdate)) Then
                                                 TransSuccess = False
                                             End If
@@ -1211,7 +1211,7 @@ Friend Class frmAssignDialCodes
                         'Update the code list.
                         If (UseCodeList) Then
                             CodeListTypes = New HashSet(Of CodeListItemTypes)
-                            CodeListTypes.Add(CodeListItemTypes.DialCode)
+                            CodeListTypes.Add(CodeListItemTypes.Channel)
                             dbAccess.CodeList_Synchronize("", CodeListTypes)
                         End If
 
@@ -1231,7 +1231,7 @@ Friend Class frmAssignDialCodes
                     End If
 
                     'Mark updated boxes.
-                    If (BoxesUpdate) Then dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeRSLViaRS232_IncomingViaRS232)
+                    If (BoxesUpdate) Then dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList)
                     If (LockdownBoxesUpdate) Then dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.LockdownList)
 
                 Catch ex As Exception
@@ -1320,7 +1320,7 @@ Friend Class frmAssignDialCodes
                         SerialConfigs = New Dictionary(Of String, List(Of Integer))
 
                         'Get feature settings.
-                        FeatureList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.PhoneBook)
+                        FeatureList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
                         If (FeatureList.Count > 0) AndAlso _
                                 Not dbAccess.Features_GetMultiSet(FeatureSets, FeatureList, Nothing, False) Then
                             ' A failed feature read still lists the channels, with FeatureSetObj

@@ -1000,7 +1000,7 @@ Friend Class frmAssignFallback
                     SearchData = New VoipDataAccess.DataSupport.BoxConditions With {
                         .UseScanState = True,
                         .ScanState = VoipDataAccess.DataSupport.SCAN_STATE.LastScanOK,
-                        .DevCondition = DevConditionTypes.Running
+                        .DevCondition = DevConditionTypes.AllowNetChange
                     }
 
                     If Not dbAccess.Boxes_GetAll(dbBoxes, SearchData) Then

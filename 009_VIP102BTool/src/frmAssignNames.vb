@@ -499,13 +499,13 @@ Friend Class frmAssignNames
                     Next AssignItem
                     'set for update once all items are done
                     If HostSetAny Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.NameDeviceChange)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.BoxList)
                     End If
                     If RemoteSetAny Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.NameResChgRem)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeList)
                     End If
                     If PanelSetAny Then
-                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.NameMakePanelUpdate)
+                        dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SIPAddressList)
                     End If
                 Catch ex As Exception
                     'a problem with the transaction

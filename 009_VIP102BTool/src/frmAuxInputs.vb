@@ -534,7 +534,7 @@ Friend Class frmAuxInputs
 
 										'Update the device condition for the boxes affected by the code list changes
 										If RetVal And ListSyncRequired Then
-											If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.FuncToSetChanged, AffectedBoxes) Then
+											If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, AffectedBoxes) Then
 												'Set the return value to false and get out
 												RetVal = False
 											End If
@@ -820,7 +820,7 @@ Friend Class frmAuxInputs
 					'The code list actions are processed during the save data process
 					EnteredItem = New dbCodeItem
 					EnteredItem.DialCode = EnteredDialCode
-					EnteredItem.CodeType = CodeTypes.AuxInput
+					EnteredItem.CodeType = CodeTypes.AuxInputCode
 					EnteredItem.CurrentCode = CurrDialCode
 					EnteredItem.MacNum = m_MacNum
 					EnteredItem.DevType = m_DevType

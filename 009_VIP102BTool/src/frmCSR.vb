@@ -1124,8 +1124,8 @@ CleanUp:
 			myCondition = New BoxConditions
 			myCondition.ExcludeSample = True
 			myCondition.VerifiedOnly = True
-			myCondition.DevCondition = DeviceEnums.DevConditionTypes.Any
-			myCondition.StateCondition = DeviceEnums.StateConditionTypes.ProcessedOnly
+			myCondition.DevCondition = DeviceEnums.DevConditionTypes.AnyDevice
+			myCondition.StateCondition = DeviceEnums.StateConditionTypes.StateForCertManage
 			If Not String.IsNullOrWhiteSpace(SingleMac) Then
 				HasSingle = True
 				SelectedMac = SingleMac
@@ -1140,8 +1140,8 @@ CleanUp:
 
 				'get the feature sets
 				AllOps = New List(Of DeviceEnums.FeatureTypes)
-				AllOps.Add(DeviceEnums.FeatureTypes.SecureComm)
-				AllOps.Add(DeviceEnums.FeatureTypes.CertMgr)
+				AllOps.Add(DeviceEnums.FeatureTypes.DevCert_CSR)
+				AllOps.Add(DeviceEnums.FeatureTypes.DevCert_Main)
 				myHash = New HashSet(Of String)
 				For Each DevRec In BoxList
 					myHash.Add(DevRec.MacNum)

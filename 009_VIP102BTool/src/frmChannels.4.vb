@@ -48,7 +48,7 @@ Partial Friend Class frmChannels
             'Make certain we have a codec list.
             If CodecList Is Nothing Then CodecList = New List(Of VoipDeviceInfo.DeviceEnums.Codecs)
             ' An empty list passed in gets the None entry added to the caller's own list object.
-            If CodecList.Count = 0 Then CodecList.Add(VoipDeviceInfo.DeviceEnums.Codecs.None)
+            If CodecList.Count = 0 Then CodecList.Add(VoipDeviceInfo.DeviceEnums.Codecs.CODEC_UNDEF)
 
             'Now fill the list.
             For Each CodecVal In CodecList
@@ -359,9 +359,9 @@ Partial Friend Class frmChannels
             cboRingTone.SelectedIndex = 0
 
             'Now the others.
-            If m_FeatSet IsNot Nothing AndAlso m_FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.RingTone) Then
+            If m_FeatSet IsNot Nothing AndAlso m_FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.GB_RingTones) Then
                 Dim ToneSet As HashSet(Of Integer) = Nothing
-                ToneSet = m_FeatSet.GetFeatStringValues(VoipDeviceInfo.DeviceEnums.FeatureTypes.RingTone)
+                ToneSet = m_FeatSet.GetFeatStringValues(VoipDeviceInfo.DeviceEnums.FeatureTypes.GB_RingTones)
                 If ToneSet IsNot Nothing AndAlso ToneSet.Count > 0 Then
                     lst = ToneSet.ToList
                     lst.Sort()

@@ -110,7 +110,7 @@ Partial Friend Class frmChannels
 
             If Not (m_FeatSet Is Nothing) Then
                 If DEVINFO(DispPage).PageOnlyChans.HasFeature(m_FeatSet, HVer) Then
-                    Dim PageChans As List(Of String) = m_FeatSet.GetFeatStringValues(FeatureTypes.PageOnlyChannels)
+                    Dim PageChans As HashSet(Of Integer) = m_FeatSet.GetFeatStringValues(FeatureTypes.GB_PageOnlyChans)
                     If PageChans.Contains(m_ChannelNum) Then
                         m_HideTB = True
                         m_PageOnlyChannel = True
@@ -778,11 +778,11 @@ Partial Friend Class frmChannels
 
             If Not FeatSet Is Nothing Then
                 ' Each label is overridden only when its feature is present and has a non-blank
-                ' string. For example, a CallRecIn string of "Mic" with the call prefix gives
+                ' string. For example, a GB_RecVol string of "Mic" with the call prefix gives
                 ' "Call Input (Mic):".
-                If FeatSet.Supports(FeatureTypes.ModVolLabels) Then
-                    If FeatSet.Contains(FeatureTypes.CallRecIn) Then
-                        FeatStr = FeatSet(FeatureTypes.CallRecIn).FeatString
+                If FeatSet.Supports(FeatureTypes.GB_VolumeControls) Then
+                    If FeatSet.Contains(FeatureTypes.GB_RecVol) Then
+                        FeatStr = FeatSet(FeatureTypes.GB_RecVol).FeatString
 
                         If Not String.IsNullOrWhiteSpace(FeatStr) Then
                             If UseAudioText Then
@@ -793,8 +793,8 @@ Partial Friend Class frmChannels
                         End If
                     End If
 
-                    If FeatSet.Contains(FeatureTypes.CallRecOut) Then
-                        FeatStr = FeatSet(FeatureTypes.CallRecOut).FeatString
+                    If FeatSet.Contains(FeatureTypes.GB_XmtVol) Then
+                        FeatStr = FeatSet(FeatureTypes.GB_XmtVol).FeatString
 
                         If Not String.IsNullOrWhiteSpace(FeatStr) Then
                             If UseAudioText Then
@@ -805,24 +805,24 @@ Partial Friend Class frmChannels
                         End If
                     End If
 
-                    If FeatSet.Contains(FeatureTypes.PageRecOut) Then
-                        FeatStr = FeatSet(FeatureTypes.PageRecOut).FeatString
+                    If FeatSet.Contains(FeatureTypes.GB_ChnlPageVol) Then
+                        FeatStr = FeatSet(FeatureTypes.GB_ChnlPageVol).FeatString
 
                         If Not String.IsNullOrWhiteSpace(FeatStr) Then
                             PageText = String.Format("Page Output ({0}):", FeatStr)
                         End If
                     End If
 
-                    If FeatSet.Contains(FeatureTypes.ExtRecIn) Then
-                        FeatStr = FeatSet(FeatureTypes.ExtRecIn).FeatString
+                    If FeatSet.Contains(FeatureTypes.GB_ExtRecVol) Then
+                        FeatStr = FeatSet(FeatureTypes.GB_ExtRecVol).FeatString
 
                         If Not String.IsNullOrWhiteSpace(FeatStr) Then
                             ExtRecText = String.Format("Ext Input ({0}):", FeatStr)
                         End If
                     End If
 
-                    If FeatSet.Contains(FeatureTypes.ExtRecOut) Then
-                        FeatStr = FeatSet(FeatureTypes.ExtRecOut).FeatString
+                    If FeatSet.Contains(FeatureTypes.GB_ExtXmtVol) Then
+                        FeatStr = FeatSet(FeatureTypes.GB_ExtXmtVol).FeatString
 
                         If Not String.IsNullOrWhiteSpace(FeatStr) Then
                             ExtXmtText = String.Format("Ext Output ({0}):", FeatStr)

@@ -541,15 +541,15 @@ Partial Friend Class frmChannels
 
                     Dim TypeList As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups( _
                         New List(Of FeatureGroups) From {
-                            FeatureGroups.Devices,
-                            FeatureGroups.Channels,
-                            FeatureGroups.OutputRelays,
-                            FeatureGroups.InputRelays,
+                            FeatureGroups.GlobalVals,
+                            FeatureGroups.Codecs,
+                            FeatureGroups.LineSupervision,
+                            FeatureGroups.Security,
                             FeatureGroups.HuntGroups,
-                            FeatureGroups.HuntGroupsHunt,
-                            FeatureGroups.HuntGroupsPage,
-                            FeatureGroups.VoipPhpChans,
-                            FeatureGroups.Zones})
+                            FeatureGroups.CallStatus,
+                            FeatureGroups.SIPStandard,
+                            FeatureGroups.VPH,
+                            FeatureGroups.VolumeOffset})
 
                     ' The feature set loaded here is read by nearly every later step. When
                     ' InitDevice is False, the set from the previous device load is reused.

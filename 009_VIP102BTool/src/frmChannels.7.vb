@@ -233,19 +233,19 @@ Partial Friend Class frmChannels
                         GoTo LabelVOXChecksDone
                     End If
 
-                    If Not DeviceInfo.GetStndInputFunctions(DevType, InputTypes.Normal, m_FeatSet).Contains(InputFuncs.Paging) Then
+                    If Not DeviceInfo.GetStndInputFunctions(DevType, InputTypes.Normal, m_FeatSet).Contains(InputFuncsStnd.AudioOnOff) Then
                         GoTo LabelVOXChecksDone
                     End If
 
                     ' see if there are any inputs to modify
-                    If Not dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, InputFuncs.ConsoleLine) Then
+                    If Not dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, InputFuncsStnd.NotActive) Then
                         GoTo LabelVOXChecksDone
                     End If
 
                     Me.Cursor = Cursors.Default
 
                     ' determine user response
-                    strMatch = DeviceInfo.GetInputFunctionDesc(0, InputFuncs.Paging)
+                    strMatch = DeviceInfo.GetInputFunctionDesc(0, InputFuncsStnd.AudioOnOff)
 
                     ' Yes or No only sets whether inputs are restored. Cancel, or closing the box,
                     ' aborts the whole save.
@@ -272,10 +272,10 @@ Partial Friend Class frmChannels
                 ' This is reached only when the stored VOX value is off. When it was on, every
                 ' path in the branch above jumps to the label past this check.
                 If VoxConflictPossible(DevType) Then
-                    If dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, InputFuncs.Paging) Then
+                    If dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, InputFuncsStnd.AudioOnOff) Then
                         Me.Cursor = Cursors.Default
 
-                        strMatch = DeviceInfo.GetInputFunctionDesc(0, InputFuncs.Paging)
+                        strMatch = DeviceInfo.GetInputFunctionDesc(0, InputFuncsStnd.AudioOnOff)
 
                         ' Yes disables the paging inputs inside the transaction. Cancel, or
                         ' closing the box, aborts the save.
@@ -594,13 +594,13 @@ LabelVOXChecksDone:
 
                     If SaveOK _
                         AndAlso VoxDisableInp Then
-                        If dbAccess.Inputs_DisableStndFunction(m_MacNum, m_ChannelNum, InputFuncs.Paging, m_ConfigStyle) = False Then
+                        If dbAccess.Inputs_DisableStndFunction(m_MacNum, m_ChannelNum, InputFuncsStnd.AudioOnOff, m_ConfigStyle) = False Then
                             SaveOK = False
                         End If
                     End If
 
                     If SaveOK AndAlso RestoreInputs Then
-                        If dbAccess.Inputs_ResetStndVals(m_MacNum, InputFuncs.Paging, InputFuncs.ConsoleLine, m_ChannelNum, UpdateFlag) = False Then
+                        If dbAccess.Inputs_ResetStndVals(m_MacNum, InputFuncsStnd.AudioOnOff, InputFuncsStnd.NotActive, m_ChannelNum, UpdateFlag) = False Then
                             SaveOK = False
                         End If
                     End If
@@ -616,7 +616,7 @@ LabelVOXChecksDone:
                             ' this code from the possible broadcast codes
                             If (SaveOK = True) Then
                                 changeCodeTypes = New HashSet(Of CodeListItemTypes)
-                                changeCodeTypes.Add(CodeListItemTypes.MessageActivation)
+                                changeCodeTypes.Add(CodeListItemTypes.Channel)
 
                                 If (dbAccess.CodeList_Synchronize(m_MacNum, changeCodeTypes, CodeSuccessList, ViewCodeChange) = False) Then
                                     SaveOK = False
@@ -630,7 +630,7 @@ LabelVOXChecksDone:
                                 ' before each one. Otherwise a previous True would be read as a
                                 ' change.
                                 UpdateFlag = False
-                                If dbAccess.CodeList_UpdateDesc(m_MacNum, m_ChannelNum, CodeListItemTypes.MessageActivation, NewDesc, OldDesc, UpdateFlag) = False Then
+                                If dbAccess.CodeList_UpdateDesc(m_MacNum, m_ChannelNum, CodeListItemTypes.Channel, NewDesc, OldDesc, UpdateFlag) = False Then
                                     SaveOK = False
 
                                 ElseIf (UpdateFlag = True) Then
@@ -642,7 +642,7 @@ LabelVOXChecksDone:
                             If (SaveOK = True) Then
                                 UpdateFlag = False
                                 If (dbAccess.CodeList_UpdateDialCode(
-                                    m_MacNum, m_ChannelNum, CodeListItemTypes.MessageActivation, DevType, NewCode, OldCode, UpdateFlag) = False) Then
+                                    m_MacNum, m_ChannelNum, CodeListItemTypes.Channel, DevType, NewCode, OldCode, UpdateFlag) = False) Then
                                     SaveOK = False
 
                                 ElseIf (UpdateFlag = True) Then
@@ -655,7 +655,7 @@ LabelVOXChecksDone:
                                     ' flag update required for any boxes with speakers converted to
                                     ' viewers with the changing code
                                     If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(
-                                        DevConditionTypes.SpeakerCode, CodeSuccessList) = False) Then
+                                        DevConditionTypes.CodeList, CodeSuccessList) = False) Then
                                         SaveOK = False
                                     End If
                                 End If
@@ -680,7 +680,7 @@ LabelVOXChecksDone:
                             ElseIf (UpdateLockdown = True) Then
                                 ' flag update required for any boxes with stealth channels configured using this code
                                 If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(
-                                    DevConditionTypes.StealthDialCode, LockSuccessList) = False) Then
+                                    DevConditionTypes.LockdownList, LockSuccessList) = False) Then
                                     SaveOK = False
                                 End If
 

@@ -102,10 +102,10 @@ Partial Friend Class frmChannels
 
                 '--- Show the tones button?
                 If FeatSet IsNot Nothing Then
-                    Dim ToneFeats As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.PageTones)
-                    ' GlobalTone1 alone does not justify the button. A device whose only page tone
-                    ' feature is GlobalTone1 gets no tone volume button.
-                    ToneFeats.Remove(FeatureTypes.GlobalTone1)
+                    Dim ToneFeats As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VolumeOffset)
+                    ' VolOffset_Main alone does not justify the button. A device whose only page tone
+                    ' feature is VolOffset_Main gets no tone volume button.
+                    ToneFeats.Remove(FeatureTypes.VolOffset_Main)
                     AnyToneVols = FeatSet.SupportsAny(ToneFeats)
                 End If
                 cmdToneVolumes.Visible = AnyToneVols

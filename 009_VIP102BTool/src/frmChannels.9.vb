@@ -489,7 +489,7 @@ Partial Friend Class frmChannels
 
                 ItemRec = New dbCodeItem
                 ItemRec.DialCode = ValStr
-                ItemRec.CodeType = CodeTypes.DialCode
+                ItemRec.CodeType = CodeTypes.ChannelCode
                 ItemRec.CurrentCode = ValStr
                 ItemRec.MacNum = m_MacNum
                 ItemRec.ItemIndex = m_ChannelNum

@@ -878,7 +878,7 @@ Friend Class frmCodeTranslation
                     For Each ClearedItem As dbCodeItem In ClearedItems
                         ' Only cleared dial code entries change what lvCodes shows, so only they
                         ' force a reload.
-                        If (ClearedItem.CodeType = DeviceEnums.CodeTypes.DialCode) Then
+                        If (ClearedItem.CodeType = DeviceEnums.CodeTypes.TranslateCode) Then
                             'The entered dial code is listed in the conflicting entries
                             'Refresh the display list
                             IsConflict = True
@@ -1233,7 +1233,7 @@ Friend Class frmCodeTranslation
             If (ErrStr = "" And (MsgShown = False)) Then
                 EnteredItem = New dbCodeItem()
                 EnteredItem.DialCode = DialCode
-                EnteredItem.CodeType = DeviceEnums.CodeTypes.DialCode
+                EnteredItem.CodeType = DeviceEnums.CodeTypes.TranslateCode
                 EnteredItem.CurrentCode = CurrentCode
 
                 'Get a list of items that conflict with this item

@@ -299,7 +299,7 @@ Friend Class frmControlGroups
                             TranOK = False
                         End If
                         If (TranOK) Then
-                            If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RELAY_GROUPS)) Then
+                            If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups)) Then
                                 TranOK = False
                             Else
                                 NeedsRefresh = True
@@ -677,7 +677,7 @@ Friend Class frmControlGroups
                                     ' in-use group fails to commit, the next in-use group still
                                     ' sets the flag.
                                     If (TranOK AndAlso (IsInUseError) And Not (InUseFound)) Then
-                                        If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RELAY_GROUPS)) Then
+                                        If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups)) Then
                                             TranOK = False
                                         End If
                                     End If
@@ -764,7 +764,7 @@ Friend Class frmControlGroups
                     ' In the delete-all path InUseFound is always False here, so devices are
                     ' flagged whenever any group was in use.
                     If (TranOK AndAlso (IsInUseError) And Not (InUseFound)) Then
-                        If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RELAY_GROUPS)) Then
+                        If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups)) Then
                             TranOK = False
                         End If
                     End If

@@ -136,7 +136,7 @@ Friend Class frmControlGroupsEdit
             lbOut.Sorted = False
 
             'Determine if extended format can be entered for this map
-            NewIsExt = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.UseExtChanFormat) Or
+            NewIsExt = dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.HasSerialCards) Or
                                                            m_AnyExtFormat
 
             'Get a new item using the Add Code dialog
@@ -144,7 +144,7 @@ Friend Class frmControlGroupsEdit
             AddForm.AllowServer = True
             AddForm.AllowHybrid = NewIsExt
             AddForm.AllowVirtual = NewIsExt
-            AddForm.EntryMode = CodeMapModes.Relay
+            AddForm.EntryMode = CodeMapModes.ControlItem
             AddForm.MappedItem = Nothing
             If AddForm.ShowDialog() = DialogResult.OK Then
                 If AddForm.MappedItem IsNot Nothing Then
@@ -168,7 +168,7 @@ Friend Class frmControlGroupsEdit
                     If lbIn.Items.Count > 0 Then
                         ItemIndex = -1
                         CodeMatch = False
-                        FoundFmt = CodeMapFormats.Server
+                        FoundFmt = CodeMapFormats.Device
                         ' The loop stops at an exact format match. Otherwise ItemIndex ends on the
                         ' last member with the same code.
                         For Curr_i = 0 To lbIn.Items.Count - 1
@@ -196,7 +196,7 @@ Friend Class frmControlGroupsEdit
                                 EntryCancelled = True
                             Else
                                 'If other entry is not a camped transmitter, remove it
-                                If (FoundFmt = CodeMapFormats.Server) And (DefFormat <> CodeMapFormats.Server) Then
+                                If (FoundFmt = CodeMapFormats.Device) And (DefFormat <> CodeMapFormats.Device) Then
                                     lbIn.Items.RemoveAt(ItemIndex)
                                     m_MembersChanged = True
                                 End If
@@ -388,7 +388,7 @@ Friend Class frmControlGroupsEdit
                     Cmp_Code = KVP.Key
                     If Not AddedCodes.Contains(Cmp_Code) Then
                         Curr_CGMem = KVP.Value
-                        Cmp_Map = BuildCodeMapItem(CodeMapModes.Relay, Curr_CGMem.DestCode,
+                        Cmp_Map = BuildCodeMapItem(CodeMapModes.ControlItem, Curr_CGMem.DestCode,
                                 Curr_CGMem.DestRelay, Curr_CGMem.DestFormat)
                         If Cmp_Map Is Nothing Then
                             AllOK = False
@@ -603,10 +603,10 @@ Friend Class frmControlGroupsEdit
                     'If the group has changed, flag the affected boxes for an update
                     If Commit_OK Then
                         ' Any change to the group or its members flags every box using
-                        ' UseSvrDefConfig for an update.
+                        ' ControlGroups for an update.
                         If GroupChanged Then
                             If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(
-                                    DevConditionTypes.UseSvrDefConfig) Then
+                                    DevConditionTypes.ControlGroups) Then
                                 Commit_OK = False
                             End If
                         End If
@@ -830,7 +830,7 @@ Friend Class frmControlGroupsEdit
             If MsgText = "" And Not MsgShown Then
                 Cur_CodeItem = New dbCodeItem()
                 Cur_CodeItem.DialCode = Cur_DialCode
-                Cur_CodeItem.CodeType = CodeTypes.RelayGroup
+                Cur_CodeItem.CodeType = CodeTypes.ControlGroupCode
                 Cur_CodeItem.CurrentCode = CurrentCode
                 If Not dbAccess.DialCodes_GetItemConflicts(CodeConflicts, Cur_CodeItem) Then
                     MsgText = "The validity of the entered dial code could not be determined."

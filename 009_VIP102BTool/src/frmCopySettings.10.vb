@@ -249,7 +249,7 @@ Partial Friend Class frmCopySettings
                             Macs.Add(DestMac)
                         Next DestItem
                         Dim FeatTypes As New Generic.List(Of FeatureTypes)
-                        FeatTypes.Add(VoipDeviceInfo.DeviceEnums.FeatureTypes.IvrOptFlAct)
+                        FeatTypes.Add(VoipDeviceInfo.DeviceEnums.FeatureTypes.GB_FlashOnCalls)
                         If Not dbAccess.Features_GetMultiSet(DestFeatureSets, FeatTypes, Macs, False) Then
                             Error_Renamed = True
                         End If
@@ -264,7 +264,7 @@ Partial Friend Class frmCopySettings
             Dim defFlasher As New dbFlasher
             ' One default object serves all destinations. Its mac and flash number are overwritten
             ' for each destination before use.
-            modDefaultVIP.InitDefaults(defFlasher, FlashStyles.audio_and_text)
+            modDefaultVIP.InitDefaults(defFlasher, FlashStyles.Both)
 
             'Are there destination items to copy the data to
             If Not DestItems Is Nothing AndAlso DestItems.Count > 0 Then
@@ -585,8 +585,8 @@ Partial Friend Class frmCopySettings
                         Next DestItem
                     End If
                     Dim FeatTypes As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups(New Generic.List(Of FeatureGroups) From {
-                        FeatureGroups.BoardOptions,
-                        FeatureGroups.OptionActivations
+                        FeatureGroups.Polycom,
+                        FeatureGroups.SynApps
                     })
                     If Not dbAccess.Features_GetMultiSet(DestFeatureSets, FeatTypes, Macs, False) Then
                         Error_Renamed = True

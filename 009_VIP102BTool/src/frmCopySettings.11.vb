@@ -853,7 +853,7 @@ Partial Friend Class frmCopySettings
 												oDevRestart = True
 												' The device-condition update runs at most once per
 												' run, after its transaction commits.
-												If Not bDevCondToggle AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.PolycomIncomplete) Then
+												If Not bDevCondToggle AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.GroupMemList) Then
 													bSourceFailed = True
 												End If
 											End If

@@ -296,7 +296,7 @@ Partial Friend Class frmCopySettings
             If (DestItems IsNot Nothing) Then
                 If (DestItems.Count > 0) Then
 
-                    FeatTypes = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.General, DeviceEnums.FeatureGroups.Operating})
+                    FeatTypes = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.InformaCast, DeviceEnums.FeatureGroups.SignDisplay})
 
                     For Each DestItem In DestItems
                         Try
@@ -894,7 +894,7 @@ Partial Friend Class frmCopySettings
             If (DestItems IsNot Nothing) Then
                 If (DestItems.Count > 0) Then
                     ' Only Operating feature types are loaded for each target.
-                    DevFeatureTypes = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.Operating)
+                    DevFeatureTypes = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.SignDisplay)
 
                     For Each DestItem In DestItems
                         Try

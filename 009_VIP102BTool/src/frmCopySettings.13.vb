@@ -125,9 +125,9 @@ Partial Friend Class frmCopySettings
                     'get feature listing for just the settings we need
                     Dim GetFeats As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups(
                         New List(Of FeatureGroups) From {
-                        FeatureGroups.Network,
-                        FeatureGroups.ICMain,
-                        FeatureGroups.Sign})
+                        FeatureGroups.GlobalVals,
+                        FeatureGroups.InformaCast,
+                        FeatureGroups.SignDisplay})
 
                     'load up hash set of boxes that we want feature info on
                     Dim FeatBoxes As New HashSet(Of String)
@@ -256,10 +256,10 @@ Partial Friend Class frmCopySettings
 
                                     'Set init vals
                                     InitOutCorr = CurClkGwyRec.NTPCorrect
-                                    If InitNtpType = NtpCorrectTypes.Daily Then
+                                    If InitNtpType = NtpCorrectTypes.TimeBased Then
                                         InitHour = CurClkGwyRec.NTPHour
                                         InitMin = CurClkGwyRec.NTPMinutes
-                                    ElseIf InitNtpType = NtpCorrectTypes.Periodic Then
+                                    ElseIf InitNtpType = NtpCorrectTypes.Interval Then
                                         ' A Daily or Periodic correction type selects which fields
                                         ' are taken. Hybrid records supply no interval.
                                         InitInt = CurClkGwyRec.NTPSynchInt
@@ -276,7 +276,7 @@ Partial Friend Class frmCopySettings
 
                                     'Set init vals
                                     InitOutCorr = CurHybPropsRec.NTPCorrect
-                                    If InitNtpType = NtpCorrectTypes.Daily Then
+                                    If InitNtpType = NtpCorrectTypes.TimeBased Then
                                         InitHour = CurHybPropsRec.NTPHour
                                         InitMin = CurHybPropsRec.NTPMinutes
                                     End If
@@ -404,9 +404,9 @@ Partial Friend Class frmCopySettings
                                             If Not UseServerTime AndAlso
                                             CopyItems.Contains(ItemsToCopy.PropTimeSettings) Then
                                                 ' ActiveTime is copied only when both the source and
-                                                ' the destination are at TimeLevels.Base.
-                                                If DEVINFO(m_DevType).TimeLevel = TimeLevels.Base And
-                                                    DEVINFO(NextVipType).TimeLevel = TimeLevels.Base Then
+                                                ' the destination are at TimeLevels.Offsets.
+                                                If DEVINFO(m_DevType).TimeLevel = TimeLevels.Offsets And
+                                                    DEVINFO(NextVipType).TimeLevel = TimeLevels.Offsets Then
                                                     UseOptSrcFeats.Add(ItemsToCopy.PropTimeSettings)
                                                 End If
                                             End If

@@ -649,7 +649,7 @@ Partial Friend Class frmCopySettings
 					Select Case m_CopyType
 						Case CopyTypes.CopyChannel
 							blnAddToList = True
-							iFeatTypes = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.CHANNEL)
+							iFeatTypes = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.GlobalVals)
 						Case CopyTypes.CopyPolycom
 							blnAddToList = True
 							iFeatTypes = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.POLYCOM)

@@ -77,7 +77,7 @@ Partial Friend Class frmCopySettings
             boxCond = New BoxConditions
             ' Only devices in the designated scan state are candidates.
             boxCond.UseScanState = True
-            boxCond.ScanState = ScanStateValues.ScanState_Designated
+            boxCond.ScanState = ScanStates.StateLoaded
 
             If dbAccess.Boxes_GetAll(boxData, boxCond) = False Then
                 allOk = False
@@ -93,33 +93,33 @@ Partial Friend Class frmCopySettings
                     Select Case m_CopyType
                         Case CopyTypes.CopyTime
                             fromDec = True
-                            gList.Add(FeatureGroups.Group_IC)
-                            gList.Add(FeatureGroups.Group_Sign)
+                            gList.Add(FeatureGroups.InformaCast)
+                            gList.Add(FeatureGroups.SignDisplay)
 
                             fList = DeviceInfo.GetFeatureTypesForGroups(gList)
 
                         Case CopyTypes.CopySign
                             fromDec = True
-                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Group_Sign)
+                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.SignDisplay)
 
                         Case CopyTypes.CopyInformaCast
                             fromDec = True
-                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Group_IC)
+                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.InformaCast)
 
                         Case CopyTypes.CopyHwOptions
                             fromDec = True
-                            gList.Add(FeatureGroups.Group_SynApps)
-                            gList.Add(FeatureGroups.Group_HW)
+                            gList.Add(FeatureGroups.SynApps)
+                            gList.Add(FeatureGroups.Polycom)
 
                             fList = DeviceInfo.GetFeatureTypesForGroups(gList)
 
                         Case CopyTypes.CopySynApps
                             fromDec = True
-                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Group_SynApps)
+                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.SynApps)
 
                         Case CopyTypes.CopyTalkback
                             fromDec = True
-                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Group_TB)
+                            fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.GlobalVals)
 
                         Case Else
                             fromDec = False
@@ -557,7 +557,7 @@ Partial Friend Class frmCopySettings
 
                 Dim macSet As HashSet(Of String)
 
-                fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Group_TB)
+                fList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.GlobalVals)
 
                 ' The set removes duplicate MACs, since a box usually has several inputs.
                 macSet = New HashSet(Of String)
@@ -579,7 +579,7 @@ Partial Friend Class frmCopySettings
                 Dim bCond As BoxConditions
                 bCond = New BoxConditions
                 bCond.UseScanState = True
-                bCond.ScanState = ScanStateValues.ScanState_Designated
+                bCond.ScanState = ScanStates.StateLoaded
 
                 If dbAccess.Boxes_GetAll(boxData, bCond) = False Then
                     allOk = False

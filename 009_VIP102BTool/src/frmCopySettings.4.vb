@@ -136,7 +136,7 @@ Partial Friend Class frmCopySettings
                         ' a non-blank configured label at that index. For example, item 4 with a
                         ' three-entry label list shows "5".
                         sValue = (m_ItemNum + 1).ToString()
-                        KeyList = m_FeatSet.GetFeatStringList(DeviceEnums.FeatureTypes.Code_TLILabels)
+                        KeyList = m_FeatSet.GetFeatStringList(DeviceEnums.FeatureTypes.TLI_Colors)
                         If KeyList IsNot Nothing Then
                             If m_ItemNum < KeyList.Count Then
                                 If Not String.IsNullOrWhiteSpace(KeyList(m_ItemNum)) Then
@@ -402,7 +402,7 @@ Partial Friend Class frmCopySettings
                         'then no line output changes, since the current mode should
                         'not be able to be changed
                         If DEVINFO(m_DevType).PageOnlyChans.HasFeature(m_FeatSet, m_VersObj) AndAlso _
-                        m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_PageOnlyChans).Contains(m_ItemNum) Then
+                        m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.GB_PageOnlyChans).Contains(m_ItemNum) Then
                             ' A page-only channel sets both output flags. Every later item gated
                             ' on either flag is then dropped, and the line-out and one-way checks
                             ' below are skipped.
@@ -685,24 +685,24 @@ Partial Friend Class frmCopySettings
                         If DEVINFO(m_DevType).AudioStatus.HasFeature(m_FeatSet, m_VersObj) Then clbFrom.Items.Add(New clsItemForList(195, "Audio Status Settings"))
 
                         'checks for tone volume
-                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.Byte_ChanCallRingVol)
+                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.VolOffset_RingTone)
                         ' Each tone volume is offered only when the feature set supplies a valid
                         ' range for it.
                         If RInfo IsNot Nothing AndAlso RInfo.ValidRange() Then
                             clbFrom.Items.Add(New clsItemForList(186, "Ring Tone Volume"))
                         End If
 
-                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.Byte_ChanCallBackVol)
+                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.VolOffset_Ringback)
                         If RInfo IsNot Nothing AndAlso RInfo.ValidRange() Then
                             clbFrom.Items.Add(New clsItemForList(187, "Ringback Tone Volume"))
                         End If
 
-                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.Byte_ChanPrivacyVol)
+                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.VolOffset_Privacy)
                         If RInfo IsNot Nothing AndAlso RInfo.ValidRange() Then
                             clbFrom.Items.Add(New clsItemForList(188, "Privacy Tone Volume"))
                         End If
 
-                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.Byte_PreAnnVol)
+                        RInfo = m_FeatSet.GetFeatRangeInfo(DeviceEnums.FeatureTypes.VolOffset_PreAnn)
                         If RInfo IsNot Nothing AndAlso RInfo.ValidRange() Then
                             clbFrom.Items.Add(New clsItemForList(189, "Pre-Announce Volume"))
                         End If
@@ -1291,13 +1291,13 @@ Partial Friend Class frmCopySettings
                                 ' is a defined enum member that the device's feature set also
                                 ' allows.
                                 If [Enum].IsDefined(GetType(DeviceEnums.SignColors), dbSign.TextColor) AndAlso _
-                                m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_SignColorList).Contains(dbSign.TextColor) _
+                                m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor).Contains(dbSign.TextColor) _
                                 Then HSList.Add(DeviceEnums.ItemsToCopy.SignTextColor)
                             End If
 
                             If DEVINFO(m_DevType).Sign_Language.HasFeature(m_FeatSet, m_VersObj) AndAlso _
                                     [Enum].IsDefined(GetType(DeviceEnums.SignLanguages), dbSign.Language) AndAlso _
-                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_SignLanguage).Contains(dbSign.Language) _
+                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_Language).Contains(dbSign.Language) _
                             Then HSList.Add(DeviceEnums.ItemsToCopy.SignLanguage)
 
                             If DEVINFO(m_DevType).Sign_TimedBrightness.HasFeature(m_FeatSet, m_VersObj) Then
@@ -1374,7 +1374,7 @@ Partial Friend Class frmCopySettings
                             clbFrom.Items.Add(New clsItemForList(21, "Time Server Settings")) 'no print item for this either
                             'zone adjustment is based on a value with time formats, so they show
                             'both zone and date format together
-                            If DEVINFO(m_DevType).TimeLevel = DeviceEnums.TimeLevels.One Then
+                            If DEVINFO(m_DevType).TimeLevel = DeviceEnums.TimeLevels.Offsets Then
                                 clbFrom.Items.Add(New clsItemForList(32, "Zone Adjustment Settings")) 'no printing item for this second item
                             End If
                         End If
@@ -1390,13 +1390,13 @@ Partial Friend Class frmCopySettings
                             Else
                                 If DEVINFO(m_DevType).Sign_ClockColor.HasFeature(m_FeatSet, m_VersObj) Then
                                     If [Enum].IsDefined(GetType(DeviceEnums.SignColors), dbSign.ClockColor) AndAlso _
-                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_SignColorList).Contains(dbSign.ClockColor) _
+                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor).Contains(dbSign.ClockColor) _
                                     Then clbFrom.Items.Add(New clsItemForList(121, "Clock Display Color"))
                                 End If
 
                                 If bHasSecondary Then
                                     If [Enum].IsDefined(GetType(DeviceEnums.ClockFormats), dbSign.ClockFormat) AndAlso _
-                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Byte_SignClockFormats).Contains(dbSign.ClockFormat) _
+                                    m_FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockFormat).Contains(dbSign.ClockFormat) _
                                     Then clbFrom.Items.Add(New clsItemForList(122, "Clock Format"))
                                 End If
                             End If

@@ -354,13 +354,13 @@ Partial Friend Class frmCopySettings
                     End If
 
 
-                    ' Audio, General and AudioFuncs are always requested. The other groups are
+                    ' Codecs, GlobalVals and VolumeControls are always requested. The other groups are
                     ' added only when a selected item needs them.
                     Dim DestGroups As New List(Of DeviceEnums.FeatureGroups)
 
-                    DestGroups.Add(DeviceEnums.FeatureGroups.Audio)
-                    DestGroups.Add(DeviceEnums.FeatureGroups.General)
-                    DestGroups.Add(DeviceEnums.FeatureGroups.AudioFuncs)
+                    DestGroups.Add(DeviceEnums.FeatureGroups.Codecs)
+                    DestGroups.Add(DeviceEnums.FeatureGroups.GlobalVals)
+                    DestGroups.Add(DeviceEnums.FeatureGroups.VolumeControls)
 
                     If (needHuntFeatures) Then
                         DestGroups.Add(DeviceEnums.FeatureGroups.HuntGroups)
@@ -381,15 +381,15 @@ Partial Friend Class frmCopySettings
                     End If
 
                     If (needAudioPatterns1_3) Then
-                        DestGroups.Add(DeviceEnums.FeatureGroups.AudioPattenrsPart1)
+                        DestGroups.Add(DeviceEnums.FeatureGroups.AudioPatternsPart1)
                     End If
 
                     If (needAudioPatterns4_6) Then
-                        DestGroups.Add(DeviceEnums.FeatureGroups.AudioPattenrsPart2)
+                        DestGroups.Add(DeviceEnums.FeatureGroups.AudioPatternsPart2)
                     End If
 
                     If (needVPH) Then
-                        DestGroups.Add(DeviceEnums.FeatureGroups.VoipPhone)
+                        DestGroups.Add(DeviceEnums.FeatureGroups.VPH)
                     End If
 
                     Dim DestTypes As List(Of DeviceEnums.FeatureTypes)
@@ -488,7 +488,7 @@ Partial Friend Class frmCopySettings
                                     ' A channel listed in the device's page-only channel values is
                                     ' marked PgOnly. Its one-way flag is then left unchanged.
                                     If (DEVINFO(xType).PageOnlyChans.HasFeature(CopyFeatures, xVers)) Then
-                                        If (CopyFeatures.GetFeatStringValues(FeatureTypes.PageOnlyChans).Contains(xItem)) Then
+                                        If (CopyFeatures.GetFeatStringValues(FeatureTypes.GB_PageOnlyChans).Contains(xItem)) Then
                                             PgOnly = True
                                         End If
                                     End If
@@ -922,7 +922,7 @@ Partial Friend Class frmCopySettings
                                                         ' scanPageSources stays False and the next such
                                                         ' destination tries again.
                                                         If Not scanPageSources Then
-                                                            If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.PgGroupReferenceChange) Then
+                                                            If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.GroupMemList) Then
                                                                 ok = False
                                                             End If
                                                         End If

@@ -108,7 +108,7 @@ Partial Friend Class frmCopySettings
 
                 If ContinueCopy Then
                     Dim RestoreTypes As List(Of FeatureTypes) = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) _
-                    From {FeatureGroups.InputConfig, FeatureGroups.InputFunction, FeatureGroups.InputGroupSelect})
+                    From {FeatureGroups.GlobalVals, FeatureGroups.Inputs, FeatureGroups.InputGroupSelect})
 
                     Dim DestMacs As New HashSet(Of String)
 
@@ -362,7 +362,7 @@ Partial Friend Class frmCopySettings
                 If dbAccess.Inputs_GetItem(CurrIO, MacNum, CurrBaseIndex, CurrInputNum) = False Then
                     ContinueCopy = False
 
-                ElseIf CurrIO.InputFunction = InputFunctions.Page Then
+                ElseIf CurrIO.InputFunction = InputFuncsStnd.GroupSelect Then
 
                     ' The cache is ByRef and shared by all destinations of one copy, so each box's
                     ' scope is read once. Only successful reads are cached, and entries are never
@@ -563,7 +563,7 @@ Partial Friend Class frmCopySettings
                                 ContinueCopy = False
                                 Exit For
                             Else
-                                If SourceInput.InputFunction = InputFunctions.Page Then
+                                If SourceInput.InputFunction = InputFuncsStnd.GroupSelect Then
                                     If dbAccess.GroupSelect_GetGroups(m_MacNum, m_BaseIndex, InputIndex, AudioGroups) = False Then
                                         ContinueCopy = False
                                     ElseIf (AudioGroups IsNot Nothing AndAlso AudioGroups.Count > 0) Then
@@ -577,8 +577,8 @@ Partial Friend Class frmCopySettings
 
                 If ContinueCopy Then
                     Dim RestoreTypes As List(Of FeatureTypes) = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) _
-                    From {FeatureGroups.InputConfig, FeatureGroups.InputFunction, FeatureGroups.InputGroupSelect, _
-                          FeatureGroups.InputChanType, FeatureGroups.InputCountdown})
+                    From {FeatureGroups.GlobalVals, FeatureGroups.Inputs, FeatureGroups.InputGroupSelect, _
+                          FeatureGroups.InputSupervision, FeatureGroups.SignCountdown})
 
                     Dim DestMacs As New HashSet(Of String)
 
@@ -966,7 +966,7 @@ Partial Friend Class frmCopySettings
                                                             End If
                                                         End If
 
-                                                        If SourceInput.InputFunction = InputFunctions.Page Then
+                                                        If SourceInput.InputFunction = InputFuncsStnd.GroupSelect Then
                                                             CopyDev = False
                                                             ' TryGetValue leaves AudioGroups as Nothing for
                                                             ' inputs whose source had no groups.

@@ -170,7 +170,7 @@ Partial Friend Class frmCopySettings
                         Case ItemsToCopy.NetDHCP
                             GotCtlNet = True
                             ControlStatic = True
-                            FeatList.Add(FeatureTypes.DhcpMode)
+                            FeatList.Add(FeatureTypes.GB_DefaultDHCP)
                         Case ItemsToCopy.NetVLAN
                             GotCtlNet = True
                             ControlVlan = True
@@ -214,7 +214,7 @@ Partial Friend Class frmCopySettings
                         Case ItemsToCopy.NetLLMNR
                             GotCtlNet = True
                             ControlLLMNR = True
-                            FeatList.Add(FeatureTypes.LLMNR)
+                            FeatList.Add(FeatureTypes.GB_LLMNR)
                     End Select
                 Next CopyItem
             End If
@@ -243,7 +243,7 @@ Partial Friend Class frmCopySettings
                             SourceDNS2 = SourceNet.DNS2
                         End If
                         If ControlDhcp Then
-                            FeatList.Add(FeatureTypes.DefaultDHCP)
+                            FeatList.Add(FeatureTypes.GB_DefaultDHCP)
                         End If
                         EnableBeacon = SourceNet.Beacon
                         SourceStunIP = SourceNet.StunServer
@@ -258,12 +258,12 @@ Partial Friend Class frmCopySettings
                             LongStunHost = DeviceInfo.AddrIsLongHost(SourceStunIP)
                         End If
                         If ControlSyslog Then
-                            FeatList.Add(FeatureTypes.SysLogDaemon)
+                            FeatList.Add(FeatureTypes.GB_SyslogTcp)
                             If Not SourceNet.SysLogD Then
                                 SyslogProtoCopy = True
                                 SourceNet.SysLogDIP = ""
                                 SourceNet.SysLogDPort = 514
-                                SourceNet.SyslogDTransport = SyslogTransports.UDP
+                                SourceNet.SyslogDTransport = SyslogTransport.UDP
                             Else
                                 SourceSyslogMcast = ValidMulticast(SourceNet.SysLogDIP)
                                 If ValidNetAddress(SourceNet.SysLogDIP, SourceSyslogIPType) And SourceSyslogIPType = IPHOST_TYPE.HostName Then
@@ -327,7 +327,7 @@ Partial Friend Class frmCopySettings
                 If Not AnyFailure Then
                     If ControlSNMP Then
                         If dbAccess.SNMP_GetItem(m_MacNum, SourceSNMP) Then
-                            FeatList.Add(FeatureTypes.SnmpMain)
+                            FeatList.Add(FeatureTypes.SNMP_Main)
                         Else
                             AnyFailure = True
                         End If
@@ -385,7 +385,7 @@ Partial Friend Class frmCopySettings
                             AnyFailure = True
                         End If
                         If Not AnyFailure Then
-                            FeatList.Add(FeatureTypes.Igmp)
+                            FeatList.Add(FeatureTypes.GB_IGMPKeepAlive)
                         End If
                     End If
                 End If
@@ -396,7 +396,7 @@ Partial Friend Class frmCopySettings
                         If Not dbAccess.MQTT_GetItem(m_MacNum, SourceMQTT) Then
                             AnyFailure = True
                         Else
-                            FeatList.Add(FeatureTypes.MqttMain)
+                            FeatList.Add(FeatureTypes.MQTT_Main)
                             If Not String.IsNullOrWhiteSpace(SourceMQTT.MQTTServer) AndAlso _
                                     (ValidNetAddress(SourceMQTT.MQTTServer, SourceMQTTIPType) And SourceMQTTIPType = IPHOST_TYPE.HostName) Then
                                 LongMQTTHost = DeviceInfo.AddrIsLongHost(SourceMQTT.MQTTServer)
@@ -664,12 +664,12 @@ Partial Friend Class frmCopySettings
                                                     End If
                                                     If Not ItemFailed Then
                                                         ' Cleared so that only a box list address change
-                                                        ' triggers the IPAddress device-condition update.
+                                                        ' triggers the BoxListIP device-condition update.
                                                         RecChanged = False
                                                         If Not dbAccess.BoxList_UpdateIPAddr(DestMac, "0.0.0.0", RecChanged) Then
                                                             ItemFailed = True
                                                         ElseIf RecChanged AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition( _
-                                                                                        DevConditionTypes.IPAddress) Then
+                                                                                        DevConditionTypes.BoxListIP) Then
                                                             ItemFailed = True
                                                         End If
                                                     End If

@@ -156,22 +156,22 @@ Partial Friend Class frmCopySettings
                 featuresList = New List(Of DeviceEnums.FeatureTypes)
 
                 'Build features list
-                If blnCopyGroundSuper Then featuresList = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.GroundSuper_Main)
-                If blnCopyGlobalPageVol Then featuresList.Add(DeviceEnums.FeatureTypes.GlobalPageVol)
-                If blnCopySpeakerType Then featuresList.Add(DeviceEnums.FeatureTypes.SpeakerType)
-                If blnCopyMCLoop Then featuresList.Add(DeviceEnums.FeatureTypes.AllowMCLoopBlocking)
+                If blnCopyGroundSuper Then featuresList = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.GroundSupervision)
+                If blnCopyGlobalPageVol Then featuresList.Add(DeviceEnums.FeatureTypes.GB_GlobalPageVol)
+                If blnCopySpeakerType Then featuresList.Add(DeviceEnums.FeatureTypes.GB_SpeakerType)
+                If blnCopyMCLoop Then featuresList.Add(DeviceEnums.FeatureTypes.UTM_LoopBlocking)
                 If blnCopyGroupPolling Then
                     Dim lstListFeatures As List(Of DeviceEnums.FeatureTypes)
-                    lstListFeatures = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.Web_MainPage)
+                    lstListFeatures = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.WebInterface)
                     If lstListFeatures.Count > 0 Then featuresList.AddRange(lstListFeatures)
-                    ' Web_Enabled is requested so AllowWebInterface can be judged per destination.
-                    featuresList.Add(DeviceEnums.FeatureTypes.Web_Enabled)
+                    ' Web_Main is requested so AllowWebInterface can be judged per destination.
+                    featuresList.Add(DeviceEnums.FeatureTypes.Web_Main)
                 End If
-                If CopyItems.Contains(DeviceEnums.ItemsToCopy.PropPageOverride) Then featuresList.Add(DeviceEnums.FeatureTypes.OverrideOrigPage)
-                If blnCopyStrobePri Then featuresList.Add(DeviceEnums.FeatureTypes.StrobePriority)
+                If CopyItems.Contains(DeviceEnums.ItemsToCopy.PropPageOverride) Then featuresList.Add(DeviceEnums.FeatureTypes.GB_OverrideOrigPage)
+                If blnCopyStrobePri Then featuresList.Add(DeviceEnums.FeatureTypes.GB_StrobePriority)
                 If blnCopyCallStatus Then
                     Dim lstListFeatures As List(Of DeviceEnums.FeatureTypes)
-                    lstListFeatures = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.Call_Pages)
+                    lstListFeatures = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.CallStatus)
                     If lstListFeatures.Count > 0 Then featuresList.AddRange(lstListFeatures)
                 End If
                 'Build key list

@@ -407,8 +407,8 @@ Partial Friend Class frmCopySettings
 
 					' Feature sets are fetched once for all destination boxes. A box absent from
 					' the result is later handled with a Nothing feature set.
-					lTypesToCopy = DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) From {FeatureGroups.Audio,
-						 FeatureGroups.SIP_TLS,
+					lTypesToCopy = DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) From {FeatureGroups.Codecs,
+						 FeatureGroups.SIPStandard,
 						 FeatureGroups.ScheduleBlocks,
 						 FeatureGroups.Scope})
 

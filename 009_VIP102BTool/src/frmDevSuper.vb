@@ -677,7 +677,7 @@ Friend Class frmDevSuper
             m_DevType = RebootRec.DevType
             m_VersObj = RebootRec.GetVersion
 
-            FeatTypesForGroup = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Superviser)
+            FeatTypesForGroup = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.DeviceSupervision)
             If Not dbAccess.Features_GetDeviceSet(m_FeatSet, m_MacNum, FeatTypesForGroup, False) Then
               LoadData = False
 
@@ -929,7 +929,7 @@ Friend Class frmDevSuper
         ExtraIPs = ADD_SUPER_IPS.ToHashSet
 
         ' Only online units are offered. The unit being edited is excluded below.
-        If Not dbAccess.Boxes_GetLoadedIPRecs(True, DevConditionTypes.Online, IPAddList) Then
+        If Not dbAccess.Boxes_GetLoadedIPRecs(True, DevConditionTypes.AnyDevice, IPAddList) Then
           RetVal = False
 
         ElseIf IPAddList.Count > 0 Then
@@ -1025,7 +1025,7 @@ Friend Class frmDevSuper
           SectionList = New Dictionary(Of String, List(Of Integer))
           ' The AudioAux feature sets for all devices are fetched once. If the fetch fails, the
           ' loop still runs and each device's CurrFeatures stays Nothing.
-          TypeList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.AutoV_AudioAux)
+          TypeList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
 
           If TypeList.Count > 0 AndAlso
             Not dbAccess.Features_GetMultiSet(FeatDict, TypeList, Nothing, False) Then

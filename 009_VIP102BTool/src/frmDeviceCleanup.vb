@@ -507,18 +507,18 @@ Friend Class frmDeviceCleanup
                                     ' appears as "Channel 1".
                                     ItemDetail = "Channel " & (ItemIndex + 1)
 
-                                Case DeviceEnums.CodeListItemTypes.Input  'keycodes, input 1-4 and set area = 0
+                                Case DeviceEnums.CodeListItemTypes.Input848  'keycodes, input 1-4 and set area = 0
                                     ItemDetail = "Input " & (ItemIndex + 1)
 
                                 ' Relay and Relay2 share the label "Relay n". The key above still
                                 ' includes the type number, so both appear as separate rows.
-                                Case DeviceEnums.CodeListItemTypes.Relay, DeviceEnums.CodeListItemTypes.Relay2  'relay codes
+                                Case DeviceEnums.CodeListItemTypes.Relay848, DeviceEnums.CodeListItemTypes.RelayStnd  'relay codes
                                     ItemDetail = "Relay " & (ItemIndex + 1)
 
-                                Case DeviceEnums.CodeListItemTypes.AuxIn  'AuxInput Code
+                                Case DeviceEnums.CodeListItemTypes.AuxInput  'AuxInput Code
                                     ItemDetail = "Aux Input " & (ItemIndex + 1)
 
-                                Case DeviceEnums.CodeListItemTypes.IOAccess  'IO Access code
+                                Case DeviceEnums.CodeListItemTypes.IOControl  'IO Access code
                                     ItemDetail = "I/O Access"
 
                                 Case Else

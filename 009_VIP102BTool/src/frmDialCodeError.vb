@@ -142,13 +142,13 @@ Class frmDialCodeError
                     Success = False
                 End If
                 For Each code As dbCodeItem In Me.CodesToList
-                    ' MACs are fetched at most once, and only if some code is an H_Call_Code or
-                    ' H_Dial_Code. Otherwise Macs stays Nothing when passed to CodeDescription.
-                    If code.CodeType = CodeTypes.H_Call_Code Or code.CodeType = CodeTypes.H_Dial_Code Then
+                    ' MACs are fetched at most once, and only if some code is a hunt group
+                    ' code. Otherwise Macs stays Nothing when passed to CodeDescription.
+                    If code.CodeType = CodeTypes.HuntGroupCode Then
                         If HasMoreBoxes = False Then
                             HasMoreBoxes = True
                             Conds = New BoxConditions
-                            Conds.DevCondition = DevConditionTypes.All_but_Removed
+                            Conds.DevCondition = DevConditionTypes.AnyDevice
                             If dbAccess.Boxes_GetMacs(Macs, Conds) = False Then
                                 Success = False
                             End If

@@ -212,12 +212,7 @@ Friend Class frmDialCodeLength
             With cons
                 .UseScanState = True
                 .ScanState = VoipDeviceInfo.DeviceEnums.eScanState.NOT_SCANNED
-                .DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.INVALID_CODE_SIZE Or _
-                    VoipDeviceInfo.DeviceEnums.DevConditionTypes.MODBUS_ERROR Or _
-                    VoipDeviceInfo.DeviceEnums.DevConditionTypes.SCAN_ERROR_MULTIPLE_HITS Or _
-                    VoipDeviceInfo.DeviceEnums.DevConditionTypes.SCAN_ERROR_NOT_IN_RANGE Or _
-                    VoipDeviceInfo.DeviceEnums.DevConditionTypes.SCAN_ERROR_POSSIBLE_CONFLICT Or _
-                    VoipDeviceInfo.DeviceEnums.DevConditionTypes.SCAN_ERROR
+                .DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.UsesCodes
             End With
 
             ' Get all devices that match the conditions and process each box

@@ -946,7 +946,7 @@ Friend Class frmEncryptComms
                     ElseIf (AllBoxes.Count > 0) Then
 
                         'get the aprropriate features according to the grouping for each type record
-                        FeatApps = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.EncryptedComms)
+                        FeatApps = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.EncryptComms)
 
                         'Get and save all of the features for all mac addresses in the list of boxes
                         If Not dbAccess.Features_GetMultiSet(AllFeatures, FeatApps, Nothing, False) Then
@@ -1096,7 +1096,7 @@ Friend Class frmEncryptComms
                                 'Default sort
                                 dg1.Sort(colName, ComponentModel.ListSortDirection.Ascending)
 
-                            ElseIf (dg1.SortOrder = SortOrder.Descending) Then
+                            ElseIf (dg1.SortOrder = System.Windows.Forms.SortOrder.Descending) Then
                                 'Stay on the last sorted column
                                 dg1.Sort(dg1.SortedColumn, ComponentModel.ListSortDirection.Descending)
 

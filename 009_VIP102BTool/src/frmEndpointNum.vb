@@ -256,7 +256,7 @@ Friend Class frmEndpointNum
                 conds = New DataSupport.BoxConditions
                 conds.UseScanState = True
                 conds.ScanState = ScanStateTypes.Passed
-                conds.DevCondition = DevConditionTypes.Programmed Or DevConditionTypes.Upgraded
+                conds.DevCondition = DevConditionTypes.LSSDevice
                 If Not dbAccess.Boxes_GetAll(deviceList, conds) Then
                     bSuccess = False
                 ElseIf deviceList.Count > 0 Then

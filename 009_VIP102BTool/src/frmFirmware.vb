@@ -1728,7 +1728,7 @@ Friend Class frmFirmware
          '*** Get all the updatable boxtable items from the database ***
          bcConditions = New DataSupport.BoxConditions()
          bcConditions.ExcludeSample = True
-         bcConditions.StateCondition = DeviceEnums.StateConditionTypes.Active
+         bcConditions.StateCondition = DeviceEnums.StateConditionTypes.StateForFirmware
          '*** Load and filter the devices if the load succeeds ***
          If Not dbAccess.Boxes_GetAll(alBoxRecs, bcConditions) Then
             bSuccess = False

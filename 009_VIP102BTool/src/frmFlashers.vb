@@ -452,7 +452,7 @@ Friend Class frmFlashers
                         Dim FlashFeats As List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes)
 
                         FlashFeats = New List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes)
-                        FlashFeats.Add(VoipDeviceInfo.DeviceEnums.FeatureTypes.FlashOnCalls)
+                        FlashFeats.Add(VoipDeviceInfo.DeviceEnums.FeatureTypes.GB_FlashOnCalls)
 
                         Dim MySet As VoipDeviceInfo.FeatureSet = Nothing
                         ' A failed feature read marks the load as failed but the tabs and controls

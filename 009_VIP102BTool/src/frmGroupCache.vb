@@ -154,7 +154,7 @@ Friend Class frmGroupCache
                 m_AnyUsesCodes = True
             Else
                 'Check for any current system using codes
-                m_AnyUsesCodes = dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.CodeLength)
+                m_AnyUsesCodes = dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.UsesCodes)
             End If
 
             'Save form heights
@@ -446,7 +446,7 @@ Friend Class frmGroupCache
                                 If AddOK Then
                                     ' The stamp is written before the next step, which flags boxes
                                     ' by their updated stamp.
-                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureGroups) Then
+                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest) Then
                                         AddOK = False
                                     End If
                                 End If
@@ -621,7 +621,7 @@ Friend Class frmGroupCache
 
                                             'Set security stamp only for the first group that is deleted
                                             If IsOK And lvItemList.Count = 0 And m_UseSecurity Then
-                                                If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureGroups) Then
+                                                If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest) Then
                                                     IsOK = False
                                                 End If
                                             End If
@@ -775,7 +775,7 @@ Friend Class frmGroupCache
                         'Set security stamp
                         If Ret Then
                             If m_UseSecurity Then
-                                If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureGroups) Then
+                                If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest) Then
                                     Ret = False
                                 End If
                             End If
@@ -1172,7 +1172,7 @@ Friend Class frmGroupCache
 
                                 'Set secure stamp on all related boxes
                                 If GoodUpd And (CurrentID <> GroupID) Then
-                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureGroups) Then
+                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest) Then
                                         GoodUpd = False
                                     End If
                                 End If
@@ -2850,7 +2850,7 @@ Friend Class frmGroupCache
             If (ErrMsg = "") And (Not MsgShown) Then
                 StateItem = New dbCodeItem()
                 StateItem.DialCode = DialCode
-                StateItem.CodeType = DeviceEnums.CodeTypes.AudioGL
+                StateItem.CodeType = DeviceEnums.CodeTypes.GroupCacheCode
                 StateItem.CurrentCode = CurrentID
                 ' The current code is passed along so the entered code can be told apart from the
                 ' one being replaced.

@@ -494,7 +494,7 @@ Friend Class frmGroupMembers
                         'Set to prevent the same channel being added twice (audio cards)
                         CurChanItems = New HashSet(Of String)
 
-                        FeatureTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.GroupMembers)
+                        FeatureTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
                         If FeatureTypes.Count > 0 Then
                             If dbAccess.Features_GetMultiSet(FeatureDic, FeatureTypes, Nothing, False) = False Then
                                 ReturnVal = False
@@ -534,9 +534,9 @@ Friend Class frmGroupMembers
                             ' when some group already has members of that device type. All other
                             ' types are listed.
                             Select Case ObjState
-                                Case GlobalMemStates.NotPresent
+                                Case GlobalMemStates.NeverShow
                                     ItemCanBeMember = False
-                                Case GlobalMemStates.Conditional
+                                Case GlobalMemStates.ShowWhenMembers
                                     If GroupsWithMems IsNot Nothing Then
                                         If GroupsWithMems.Contains(DevType) = True Then
                                             ItemCanBeMember = True
@@ -754,8 +754,8 @@ Friend Class frmGroupMembers
 
                     ' Devices with a group condition are flagged once per save. m_MainNeedsRefresh
                     ' then makes Closing refresh the main display.
-                    If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.Group) = True Then
-                        If dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Group) = True Then
+                    If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.GroupMemList) = True Then
+                        If dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.GroupMemList) = True Then
                             UpdateHub = True
                         End If
                     End If

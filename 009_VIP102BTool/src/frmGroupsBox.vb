@@ -338,9 +338,9 @@ Friend Class frmGroupsBox
                     End If
                     If (RetVal = True) Then
                         If (NewMembers = True) Then
-                            ' Membership changes also flag other devices through NeedVIFButtons.
+                            ' Membership changes also flag other devices through GroupMemList.
                             ' UpdateList receives them for the main form.
-                            If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.NeedVIFButtons, UpdateList) = False) Then
+                            If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMemList, UpdateList) = False) Then
                                 RetVal = False
                             End If
                         End If
@@ -782,10 +782,10 @@ Friend Class frmGroupsBox
                 m_DevType = DB_Box.DevType
                 m_NumChannels = DB_Box.Channels
                 m_HasScope = DEVINFO(m_DevType).ScopeDefs.HasFeature(DevVersion)
-                Dim fts As List(Of DeviceEnums.FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.Group)
-                ' The list is extended so the feature set read below also carries NetScopeEnabled
+                Dim fts As List(Of DeviceEnums.FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.ValGateway)
+                ' The list is extended so the feature set read below also carries SIP_AutoDTMF
                 ' next to the group features.
-                fts.Add(DeviceEnums.FeatureTypes.NetScopeEnabled)
+                fts.Add(DeviceEnums.FeatureTypes.SIP_AutoDTMF)
                 If dbAccess.Features_GetDeviceSet(DevSet, Me.m_MacNum, fts, False) = False Then
                     RetVal = False
                 Else
@@ -1074,7 +1074,7 @@ Friend Class frmGroupsBox
                                     If (Updated = True) Then
                                         ' Updated covers both membership and auto code changes.
                                         ' Only membership changes also flag other devices through
-                                        ' NeedVIFButtons below.
+                                        ' GroupMemList below.
                                         If (dbAccess.Boxes_SetUpdateRequired(True, Me.m_MacNum) = False) Then
                                             RetVal = False
                                         End If
@@ -1082,7 +1082,7 @@ Friend Class frmGroupsBox
                                 End If
                                 If (RetVal = True) Then
                                     If (MembersUpdated = True) Then
-                                        If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.NeedVIFButtons, UpdateList) = False) Then
+                                        If (dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMemList, UpdateList) = False) Then
                                             RetVal = False
                                         End If
                                     End If

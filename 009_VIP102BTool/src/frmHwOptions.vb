@@ -165,18 +165,18 @@ Friend Class frmHwOptions
                         TempStr = ""
                         HasOption = False
                         Select Case ListVal
-                            Case ModuleTypeCodes.Flasher
+                            Case DeviceEnums.HW_Options.Flasher
                                 TempStr = "Flasher"
                                 ' A flasher counts as installed when the box has one or more
                                 ' flashers.
                                 If BoxData.Flashers > 0 Then HasOption = True
-                            Case ModuleTypeCodes.Polycom
+                            Case DeviceEnums.HW_Options.Polycom
                                 TempStr = "Polycom"
                                 If dbAccess.Polycom_IsEnabled(m_MacNum) Then HasOption = True
-                            Case ModuleTypeCodes.Cistera
+                            Case DeviceEnums.HW_Options.Cistera
                                 TempStr = "Cistera"
                                 If dbAccess.Cistera_IsEnabled(m_MacNum) Then HasOption = True
-                            Case ModuleTypeCodes.Revolution
+                            Case DeviceEnums.HW_Options.SynApps
                                 TempStr = "Revolution"
                                 If dbAccess.SynAppsMain_IsEnabled(m_MacNum) Then HasOption = True
                         End Select
@@ -247,13 +247,13 @@ Friend Class frmHwOptions
                                 ModID = CInt(ListItem.Tag)
                                 ChkState = ListItem.Checked
                                 Select Case ModID
-                                    Case ModuleTypeCodes.Flasher
+                                    Case DeviceEnums.HW_Options.Flasher
                                         If Not SaveFlasherOption(ChkState, SpecResult) Then RetStat = False
-                                    Case ModuleTypeCodes.Polycom
+                                    Case DeviceEnums.HW_Options.Polycom
                                         If Not SavePolycomOption(ChkState, SpecResult) Then RetStat = False Else ModPresent = True
-                                    Case ModuleTypeCodes.Cistera
+                                    Case DeviceEnums.HW_Options.Cistera
                                         If Not SaveCisteraOption(ChkState, SpecResult) Then RetStat = False Else ModPresent = True
-                                    Case ModuleTypeCodes.Revolution
+                                    Case DeviceEnums.HW_Options.SynApps
                                         If Not SaveSynAppsOption(ChkState, SpecResult) Then RetStat = False Else ModPresent = True
                                 End Select
                                 ' Boxes_SetUpdateRequired runs at most once per save, because

@@ -203,7 +203,7 @@ Friend Class frmHybridInputs
             Dim ThisFunc As Integer
             Dim ThisDesc As String
 
-            Dim FuncList As List(Of Integer) = DeviceInfo.GetHybridInputFunctions(m_DevType)
+            Dim FuncList As List(Of Integer) = DEVINFO.GetHybridInputFunctions(m_DevType)
             If FuncList IsNot Nothing AndAlso FuncList.Count > 0 Then
                 For Each ThisFunc In FuncList
                     ThisDesc = DeviceInfo.GetInputFunctionDesc(m_InputStyle, ThisFunc)

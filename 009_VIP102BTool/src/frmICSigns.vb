@@ -167,7 +167,7 @@ Friend Class frmICSigns
                             If Not String.IsNullOrWhiteSpace(ColorName) Then
                                 res = cboColor.Items.Add(New clsItemForList(ColorVal, ColorName))
 
-                                If ColorVal = DeviceEnums.SignColors.Normal Then
+                                If ColorVal = DeviceEnums.SignColors.Red Then
                                     iNormalScale = res
                                 End If
                             End If
@@ -299,8 +299,8 @@ Friend Class frmICSigns
 
             Else
                 ' Only the InformaCast and Display feature groups are read for this device.
-                FeatSet = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.InformaCastAttrib,
-                                                                                                            DeviceEnums.FeatureGroups.DisplayAttrib})
+                FeatSet = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.InformaCast,
+                                                                                                            DeviceEnums.FeatureGroups.SignDisplay})
 
                 If Not dbAccess.Features_GetDeviceSet(FeatRec, m_MacNum, FeatSet, False) Then
                     LoadData = False
@@ -317,7 +317,7 @@ Friend Class frmICSigns
                     m_AllowFontInfo = DEVINFO(DevTypeId).Allow_IC_SignFontColor(FeatRec, DevVersion)
                     m_AllowPriority = DEVINFO(DevTypeId).Allow_IC_ColorPriority(FeatRec, DevVersion)
 
-                    ColorValues = FeatRec.GetFeatStringValues(DeviceEnums.FeatureTypes.InformaCast_SignColors)
+                    ColorValues = FeatRec.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor)
                     If Not FillColorList(ColorValues) Then
                         LoadData = False
                     End If

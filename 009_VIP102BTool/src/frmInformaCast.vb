@@ -733,7 +733,7 @@ Friend Class frmInformaCast
                         Dim FTypes As List(Of VoipDeviceInfo.DeviceEnums.FeatureTypes)
                         FTypes = VoipDeviceInfo.DeviceInfo.GetFeatureTypesForGroups( _
                                  New List(Of VoipDeviceInfo.DeviceEnums.FeatureGroups) From {VoipDeviceInfo.DeviceEnums.FeatureGroups.InformaCast, _
-                                                                                            VoipDeviceInfo.DeviceEnums.FeatureGroups.Profile})
+                                                                                            VoipDeviceInfo.DeviceEnums.FeatureGroups.SignDisplay})
 
                         If Not dbAccess.Features_GetDeviceSet(ActFeatures, m_MacNum, FTypes, False) Then
                             Success = False   ' specify that an error occurred

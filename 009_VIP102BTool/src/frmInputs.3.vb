@@ -609,10 +609,10 @@ Partial Friend Class frmInputs
                         'Build a new item
                         If Input848.DestGroup = True Then
                             ' This is a group address
-                            CodeItem = BuildCodeMapItem(CodeMapModes.Output, Input848.DestCode, 0, CType(3, CodeMapFormats))
+                            CodeItem = BuildCodeMapItem(CodeMapModes.ControlItem, Input848.DestCode, 0, CType(3, CodeMapFormats))
                         Else
                             ' This is a normal address
-                            CodeItem = BuildCodeMapItem(CodeMapModes.Output, Input848.DestCode, Input848.DestRelay,
+                            CodeItem = BuildCodeMapItem(CodeMapModes.ControlItem, Input848.DestCode, Input848.DestRelay,
                                                         Input848.DestFormat)
                         End If
 
@@ -1009,7 +1009,7 @@ Partial Friend Class frmInputs
                 End If
 
                 'load destCode and msg if func = SYSLOG
-                If InputItem.InputFunction = ControlFunctions.cfSysLog Then
+                If InputItem.InputFunction = InputFuncsStnd.ExtSupervision Then
 
                     ' These boxes are filled only for syslog inputs and stay blank otherwise.
                     txtDestCode.Text = InputItem.DestCode
@@ -1018,7 +1018,7 @@ Partial Friend Class frmInputs
                 End If
 
                 'Load dnd stuff?
-                If InputItem.InputFunction = ControlFunctions.cfDoNotDisturb Then
+                If InputItem.InputFunction = InputFuncsStnd.DoNotDisturb Then
 
                     LoadDNDDuration(InputItem.DNDDuration)
                     LoadDNDNotify(InputItem.DNDNotify)
@@ -1037,9 +1037,9 @@ Partial Friend Class frmInputs
                 End If
 
                 'load SM address, playlist and protocol
-                If InputItem.InputFunction = ControlFunctions.cfScheduled Then
+                If InputItem.InputFunction = InputFuncsStnd.SiteManager Then
 
-                    ' These fields are filled only for scheduled inputs and keep their cleared
+                    ' These fields are filled only for site manager inputs and keep their cleared
                     ' values otherwise.
                     txtSMAddress.Text = InputItem.SMAddress
                     txtSMPlaylist.Text = InputItem.SMPlaylist
@@ -1109,8 +1109,8 @@ Partial Friend Class frmInputs
                 End If
 
                 'Do we allow strobe duration and cancel for this function?
-                If InputItem.InputFunction = ControlFunctions.cfOperatorMonitor Then
-                    ' These values are overwritten only for operator monitor inputs.
+                If InputItem.InputFunction = InputFuncsStnd.StrobeTimer Then
+                    ' These values are overwritten only for strobe timer inputs.
                     dpStrobeDuration.Duration = InputItem.StrobeDuration
                     chkAllowCancel.Checked = InputItem.AllowCancel
                 End If
@@ -1215,7 +1215,7 @@ Partial Friend Class frmInputs
 
                 'Do we have groups?
                 ' If no access to groups we won't even have listview items
-                If InputItem.InputFunction = ControlFunctions.cfSwitchGroup Then
+                If InputItem.InputFunction = InputFuncsStnd.GroupSelect Then
                     'Yes, this is a group function
                     If lvGroups.Items.Count > 0 Then
                         ' Wouldn't happen if channel has no groups assigned.

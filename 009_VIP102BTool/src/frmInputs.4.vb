@@ -328,7 +328,7 @@ Partial Friend Class frmInputs
                     dbInput848.DestCode = ""
                     dbInput848.DestRelay = 0
                     dbInput848.DestGroup = False
-                    dbInput848.DestFormat = CodeMapFormats.None
+                    dbInput848.DestFormat = CodeMapFormats.Unknown
                     '* create dial string based on the selected function
                     If cboControl.SelectedIndex >= 0 Then
                         dbCodeMap = CType(cboControl.SelectedItem, dbCodeMap)
@@ -539,7 +539,7 @@ Partial Friend Class frmInputs
                             ' still Nothing before this call, so only devices that call returns
                             ' are merged.
                             If Success And UpdateStatus Then
-                                If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ConditionCodeSend, aryMacs) Then
+                                If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, aryMacs) Then
                                     Success = False
                                 ElseIf aryMacs IsNot Nothing Then
                                     If aryMacs.Count > 0 Then

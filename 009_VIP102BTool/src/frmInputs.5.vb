@@ -406,7 +406,7 @@ Partial Friend Class frmInputs
                 eProto = CType(CType(Me.cboSMProtocol.SelectedItem, clsItemForList).ItemVal, DeviceEnums.SMProtocols)
             End If
 
-            If eProto = DeviceEnums.SMProtocols.BSM2 Then
+            If eProto = DeviceEnums.SMProtocols.Https Then
                 Me.chkSMValidate.Visible = True
             Else
                 Me.chkSMValidate.Visible = False
@@ -945,7 +945,7 @@ Partial Friend Class frmInputs
                     If (selItem.CodeString.Length > 0) Then
                         ' Only a control group missing from the list of groups that have members
                         ' raises the warning. Relays and server inputs never do.
-                        If (selItem.MapFormat = DeviceEnums.CodeMapFormats.ArrayControl) Then
+                        If (selItem.MapFormat = DeviceEnums.CodeMapFormats.CtrlGroup) Then
                             If (Me.m_MemCtrlGroups IsNot Nothing) Then
                                 If Not (Me.m_MemCtrlGroups.Contains(selItem.DialCode)) Then
                                     bWarn = True

@@ -207,23 +207,23 @@ Partial Friend Class frmInputs
 				ShowSiteManager = False
 
 				Select Case FunctionIndex
-					Case (CInt(InputFunctions.ExtendedSuper))
+					Case (CInt(InputFuncsStnd.ExtSupervision))
 						ShowExtendedSuper = True
 
-					Case (CInt(InputFunctions.LocationSelect))
+					Case (CInt(InputFuncsStnd.GroupSelect))
 						ShowGroupSelect = True
 
-					Case (CInt(InputFunctions.DoNotDisturb))
+					Case (CInt(InputFuncsStnd.DoNotDisturb))
 						ShowDND = True
 
-					Case (CInt(InputFunctions.SiteManager))
+					Case (CInt(InputFuncsStnd.SiteManager))
 						ShowSiteManager = True
 
-					Case (CInt(InputFunctions.Strobe))
+					Case (CInt(InputFuncsStnd.StrobeTimer))
 						ShowStrobe = True
 
-					Case (CInt(InputFunctions.StoreDevState))
-					Case (CInt(InputFunctions.SendDevState))
+					Case (CInt(InputFuncsStnd.SynAppsControl))
+					Case (CInt(InputFuncsStnd.CallAnswer))
 				End Select
 
 				' The channel is only shown when there is more than one choice, the config does
@@ -502,15 +502,15 @@ Partial Friend Class frmInputs
 
 								If (AllowDevice) Then
 									Select Case ItemVal
-										Case (CInt(InputFunctions.PushToPage))
+										Case (CInt(InputFuncsStnd.PushToPage))
 											If (Not (DEVINFO(m_DevType).InputPushToPage.HasFeature(m_VersObj))) Then
 												AllowDevice = False
 											End If
-										Case (CInt(InputFunctions.LocationSelect))
+										Case (CInt(InputFuncsStnd.GroupSelect))
 											If (Not (DEVINFO(m_DevType).InputGroupSelect.HasFeature(m_VersObj))) Then
 												AllowDevice = False
 											End If
-										Case (CInt(InputFunctions.StoreDevState))
+										Case (CInt(InputFuncsStnd.SynAppsControl))
 											If (Not (dbAccess.SynAppsMain_IsEnabled(m_MacNum))) Then
 												AllowDevice = False
 											End If

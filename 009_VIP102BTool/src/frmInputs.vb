@@ -169,7 +169,7 @@ Partial Friend Class frmInputs
             tDlg.AllowServer = True
             tDlg.AllowHybrid = m_Ext848Values
             tDlg.AllowVirtual = m_Ext848Values
-            tDlg.EntryMode = CodeMapModes.Edit
+            tDlg.EntryMode = CodeMapModes.ControlItem
             tDlg.MappedItem = tOldMap
             If (tDlg.ShowDialog() = DialogResult.OK) Then
                 If (tDlg.MappedItem IsNot Nothing) Then

@@ -5,7 +5,7 @@ Friend Class frmLssAudioInputs
 
     Private Sub frmLssAudioInputs_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            Me.m_ResourceType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSResourceTypes.AudioIn
+            Me.m_ResourceType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSResourceTypes.AudioInput
             Call SetupControls()
             Call LoadData(True, True)
         Catch ex As Exception
@@ -75,8 +75,8 @@ Friend Class frmLssAudioInputs
             Dim RetVal As Boolean = False
             ' Only Emergency and Non-Emergency inputs carry a microphone; Background Music does
             ' not.
-            If (InputType = DataItemsLSS.dbLSSAudioInput.AudioInputTypes.Emergency Or _
-                    InputType = DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NonEmergency) Then
+            If (InputType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Emergency Or _
+                    InputType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.NonEmergency) Then
                 RetVal = True
             End If
             HasMicInput = RetVal
@@ -179,11 +179,11 @@ Friend Class frmLssAudioInputs
                 LssMonitorDataInfo.Description = FixStringForTool(txtDesc.Text)
                 'get data type
                 If (cboInputType.SelectedItem Is Nothing) Then
-                    LssMonitorDataInfo.InputType = DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NotActive
+                    LssMonitorDataInfo.InputType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Inactive
                 Else
                     LssMonitorDataInfo.InputType = CType(cboInputType.SelectedItem, clsItemForList).ItemVal
                 End If
-                If (LssMonitorDataInfo.InputType <> DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NotActive) Then
+                If (LssMonitorDataInfo.InputType <> VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Inactive) Then
                     LssMonitorDataInfo.InVol = Me.tbInVol.Value
                     LssMonitorDataInfo.Vox = Me.chkVOX.Checked
                     'get codec type
@@ -260,14 +260,14 @@ Friend Class frmLssAudioInputs
             m_IgnoreClicks = True
 
             cboInputType.Items.Clear()
-            cboInputType.Items.Add(New clsItemForList(DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NotActive, "Not Active"))
-            cboInputType.Items.Add(New clsItemForList(DataItemsLSS.dbLSSAudioInput.AudioInputTypes.BackgroundMusic, "Background Music"))
-            cboInputType.Items.Add(New clsItemForList(DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NonEmergency, "Non-Emergency Audio Input"))
-            cboInputType.Items.Add(New clsItemForList(DataItemsLSS.dbLSSAudioInput.AudioInputTypes.Emergency, "Emergency Audio Input"))
+            cboInputType.Items.Add(New clsItemForList(VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Inactive, "Not Active"))
+            cboInputType.Items.Add(New clsItemForList(VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.BGM, "Background Music"))
+            cboInputType.Items.Add(New clsItemForList(VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.NonEmergency, "Non-Emergency Audio Input"))
+            cboInputType.Items.Add(New clsItemForList(VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Emergency, "Emergency Audio Input"))
             cboInputType.SelectedIndex = 0
 
             cboCodecType.Items.Clear()
-            cboCodecType.Items.Add(New clsItemForList(DataItemsLSS.dbLSSAudioInput.AudioCodecTypes.Codec1, "G.711"))
+            cboCodecType.Items.Add(New clsItemForList(VoipDeviceInfo.DeviceEnums.Codecs.G711, "G.711"))
             cboCodecType.SelectedIndex = 0
 
             Me.tbInVol.Minimum = -48
@@ -291,11 +291,11 @@ Friend Class frmLssAudioInputs
         Try
             Dim InputType As Integer
             If (cboInputType.SelectedItem Is Nothing) Then
-                InputType = DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NotActive
+                InputType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Inactive
             Else
                 InputType = CType(cboInputType.SelectedItem, clsItemForList).ItemVal
             End If
-            If (InputType = DataItemsLSS.dbLSSAudioInput.AudioInputTypes.NotActive) Then
+            If (InputType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSAudioInputTypes.Inactive) Then
                 lblCodecType.Visible = False
                 cboCodecType.Visible = False
                 lblInVol.Visible = False

@@ -7,7 +7,7 @@ Friend Class frmLssAudioOutputs
         Try
 
             ' SaveData deletes group memberships keyed on this resource type.
-            m_ResourceType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSResourceTypes.eLSSRTAudioOut
+            m_ResourceType = VoipDeviceInfo.LSSDevice.LSSDeviceInfo.LSSResourceTypes.AudioOutput
 
             SetupControls()
             LoadData(True, True)

@@ -9,7 +9,7 @@ Friend Class frmLssInputs
 
     Private Sub frmLssInputs_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.AioInput
+            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.Input
 
             SetupControls()
 

@@ -13,7 +13,7 @@ Friend Class frmLssNacs
         Try
             ' Set before LoadData. SaveData also uses it as the resource type key when it deletes
             ' this output's group members.
-            m_ResourceType = LSSResourceTypes.NACs
+            m_ResourceType = LSSResourceTypes.NAC
             SetupControls()
             LoadData(True, True)
         Catch ex As Exception

@@ -15,7 +15,7 @@ Friend Class frmLssRelays
     Private Sub frmLssRelays_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' m_ResourceType is also used when group memberships are deleted on save.
-            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.Relays
+            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.Relay
 
             Call SetupControls()
 

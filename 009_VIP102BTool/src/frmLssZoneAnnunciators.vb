@@ -18,7 +18,7 @@ Friend Class frmLssZoneAnnunciators
         Try
             ' SetupControls must fill the mode and button lists before LoadData runs.
             ' LoadResourceData selects stored values by matching items in those lists.
-            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.Zone_Annunciators
+            m_ResourceType = LSSDeviceInfo.LSSResourceTypes.ZoneAnnunciator
             SetupControls()
             LoadData(True, True)
 
@@ -178,23 +178,23 @@ Friend Class frmLssZoneAnnunciators
                         LoadResourceData = False
                     End If
                     Select Case ZoneAnnun.Mode
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Audio_Group
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.AudioGroup
                             ' If the stored group is not in the list, for example because it was
                             ' filtered out by scope, the result is False but loading carries on.
                             If SelectStrComboByValue(cboGroup, ZoneAnnun.GroupID) = False Then
                                 LoadResourceData = False
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Mimic_Panel_Button
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Mimic
                             If SelectComboByValue(cboMimicKey, ZoneAnnun.MimicKey) = False Then
                                 LoadResourceData = False
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.NAC_Silence
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.ECSSilence
                             chkSilence.Checked = ZoneAnnun.SilenceAudibleOnly
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Prog_Button
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Programmable
                             If SelectComboByValue(cboProgMode, ZoneAnnun.ProgMode) = False Then
                                 LoadResourceData = False
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Take_System_Control
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Control
                             'nothing for system control
                     End Select
                 End If
@@ -249,23 +249,23 @@ Friend Class frmLssZoneAnnunciators
                         ZoneAnnun.Mode = CType(cboMode.SelectedItem, clsItemForList).ItemVal
                     End If
                     Select Case ZoneAnnun.Mode
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Audio_Group
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.AudioGroup
                             If cboGroup.SelectedItem IsNot Nothing Then
                                 ' Group IDs are strings, so this combo uses clsItemForStrList. The
                                 ' None entry saves an empty GroupID.
                                 ZoneAnnun.GroupID = CType(cboGroup.SelectedItem, clsItemForStrList).ItemVal
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Mimic_Panel_Button
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Mimic
                             If cboMimicKey.SelectedItem IsNot Nothing Then
                                 ZoneAnnun.MimicKey = CType(cboMimicKey.SelectedItem, clsItemForList).ItemVal
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.NAC_Silence
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.ECSSilence
                             ZoneAnnun.SilenceAudibleOnly = chkSilence.Checked
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Prog_Button
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Programmable
                             If cboProgMode.SelectedItem IsNot Nothing Then
                                 ZoneAnnun.ProgMode = CType(cboProgMode.SelectedItem, clsItemForList).ItemVal
                             End If
-                        Case LSSDeviceInfo.ZoneAnnunciatorModes.Take_System_Control
+                        Case LSSDeviceInfo.LSSZoneAnnunModes.Control
                             'nothing
                     End Select
 
@@ -332,12 +332,12 @@ Friend Class frmLssZoneAnnunciators
             m_IgnoreClicks = True
 
             cboMode.Items.Clear()
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.Not_Active, "Not Active"))
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.Audio_Group, "Audio Group"))
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.Mimic_Panel_Button, "Mimic Primary Button on Panel"))
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.NAC_Silence, "NAC Silence"))
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.Prog_Button, "Programmable Button"))
-            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnunciatorModes.Take_System_Control, "Take System Control"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.None, "Not Active"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.AudioGroup, "Audio Group"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.Mimic, "Mimic Primary Button on Panel"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.ECSSilence, "NAC Silence"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.Programmable, "Programmable Button"))
+            cboMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunModes.Control, "Take System Control"))
             cboMode.SelectedIndex = 0
 
             cboGroup.Items.Clear()
@@ -347,18 +347,18 @@ Friend Class frmLssZoneAnnunciators
             cboGroup.SelectedIndex = 0
 
             cboMimicKey.Items.Clear()
-            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorCallReleaseButtons.Not_Active, "None"))
-            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorCallReleaseButtons.All_Call, "All Call"))
-            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorCallReleaseButtons.Trouble_Ack, "Trouble Acknowledge"))
-            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorCallReleaseButtons.Lamp_Test, "Lamp Test"))
-            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorCallReleaseButtons.Mic_Page, "Cancel Manual Page"))
+            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunMimicKeys.None, "None"))
+            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunMimicKeys.AllCall, "All Call"))
+            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunMimicKeys.TroubleAck, "Trouble Acknowledge"))
+            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunMimicKeys.LampTest, "Lamp Test"))
+            cboMimicKey.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunMimicKeys.CancelManualPage, "Cancel Manual Page"))
             cboMimicKey.SelectedIndex = 0
 
             cboProgMode.Items.Clear()
-            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorProgButtons.Not_Active, "None"))
-            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorProgButtons.Momentary_Op, "Momentary Operation"))
-            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorProgButtons.Toggle_Op, "Toggle Operation"))
-            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.ZoneAnnuciatorProgButtons.Msg_Launch, "Message Launch"))
+            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunProgOps.None, "None"))
+            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunProgOps.Momentary, "Momentary Operation"))
+            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunProgOps.Toggle, "Toggle Operation"))
+            cboProgMode.Items.Add(New clsItemForList(LSSDeviceInfo.LSSZoneAnnunProgOps.Launch, "Message Launch"))
             cboProgMode.SelectedIndex = 0
 
             Return True
@@ -371,7 +371,7 @@ Friend Class frmLssZoneAnnunciators
     End Function
 
     ''' <summary>
-    ''' Not_Active and Take_System_Control have no extra control, so every per-mode control is
+    ''' None and Control have no extra control, so every per-mode control is
     ''' hidden for them.
     ''' </summary>
     Private Function SetupForSelectedValues() As Boolean
@@ -389,19 +389,19 @@ Friend Class frmLssZoneAnnunciators
                 CurrVal = CType(cboMode.SelectedItem, clsItemForList).ItemVal
             End If
 
-            bVisible = IIf(CurrVal = LSSDeviceInfo.ZoneAnnunciatorModes.Audio_Group, True, False)
+            bVisible = IIf(CurrVal = LSSDeviceInfo.LSSZoneAnnunModes.AudioGroup, True, False)
             lblGroup.Visible = bVisible
             cboGroup.Visible = bVisible
 
-            bVisible = IIf(CurrVal = LSSDeviceInfo.ZoneAnnunciatorModes.Mimic_Panel_Button, True, False)
+            bVisible = IIf(CurrVal = LSSDeviceInfo.LSSZoneAnnunModes.Mimic, True, False)
             lblMimicKey.Visible = bVisible
             cboMimicKey.Visible = bVisible
 
-            bVisible = IIf(CurrVal = LSSDeviceInfo.ZoneAnnunciatorModes.Prog_Button, True, False)
+            bVisible = IIf(CurrVal = LSSDeviceInfo.LSSZoneAnnunModes.Programmable, True, False)
             lblProgMode.Visible = bVisible
             cboProgMode.Visible = bVisible
 
-            bVisible = IIf(CurrVal = LSSDeviceInfo.ZoneAnnunciatorModes.NAC_Silence, True, False)
+            bVisible = IIf(CurrVal = LSSDeviceInfo.LSSZoneAnnunModes.ECSSilence, True, False)
             chkSilence.Visible = bVisible
 
             Return True

@@ -1184,16 +1184,16 @@ Friend Class frmNetworkBox
                 'Get the feature set
                 FeatList = DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) From
                 {
-                    FeatureGroups.TITLE_NET_AND_VLAN_SELECTIONS,
-                    FeatureGroups.TITLE_SIP_DATA,
-                    FeatureGroups.TITLE_BOX_VERSIONS
+                    FeatureGroups.VLAN,
+                    FeatureGroups.SNMP,
+                    FeatureGroups.WiFi
                 })
-                FeatList.Add(FeatureTypes.PullboxAuthRegEnable)
-                FeatList.Add(FeatureTypes.SIPKeepAlive)
-                FeatList.Add(FeatureTypes.AutoDetect)
-                FeatList.Add(FeatureTypes.AutoLogout)
-                FeatList.Add(FeatureTypes.SysLogDUseTcp)
-                FeatList.Add(FeatureTypes.UsesLLMNR)
+                FeatList.Add(FeatureTypes.MQTT_Main)
+                FeatList.Add(FeatureTypes.GB_IGMPKeepAlive)
+                FeatList.Add(FeatureTypes.GB_DefaultDHCP)
+                FeatList.Add(FeatureTypes.VPH_Main)
+                FeatList.Add(FeatureTypes.GB_SyslogTcp)
+                FeatList.Add(FeatureTypes.GB_LLMNR)
 
                 ' A failed feature lookup lets loading continue but makes LoadData return False.
                 If Not dbAccess.Features_GetDeviceSet(m_FeatSet, m_MacNum, FeatList, False) Then
@@ -1857,17 +1857,17 @@ Friend Class frmNetworkBox
                                             ' The lists collect the affected devices. They are
                                             ' used after the commit to mark the main window's
                                             ' lists.
-                                            If NameSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.NameFail, _
+                                            If NameSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.BoxList, _
                                                                                                                           NameSynchList) Then
                                                 RetVal = False
                                             End If
 
-                                            If CodeSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SupFail, _
+                                            If CodeSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, _
                                                                                                                           CodeSynchList) Then
                                                 RetVal = False
                                             End If
 
-                                            If ModeSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SmdrFail, _
+                                            If ModeSynchUpdate AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPAddressList, _
                                                                                                                           ModeSynchList) Then
                                                 RetVal = False
                                             End If
@@ -1920,7 +1920,7 @@ Friend Class frmNetworkBox
                                 If Not RetVal Then
                                     'Error report
                                 ElseIf IPListChanged Then
-                                    RetVal = dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.IpChange, _
+                                    RetVal = dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.BoxListIP, _
                                                                                              MacSynchList)
                                 End If
                             End If

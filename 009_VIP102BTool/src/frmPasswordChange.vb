@@ -1355,7 +1355,7 @@ Friend Class frmPasswordChange
             Conditions.VerifiedOnly = True
             Conditions.ExcludeSample = True
             '   all but not installed and bad ip
-            Conditions.StateCondition = StateConditionTypes.GoodPasswd + StateConditionTypes.BadPasswd + StateConditionTypes.GoodShell
+            Conditions.StateCondition = StateConditionTypes.StateForChangePasswd
 
             If dbAccess.Boxes_GetAll(AllBoxes, Conditions) Then
                 If AllBoxes.Count > 0 Then

@@ -828,7 +828,7 @@ Friend Class frmPolycom
                             '** If the new group has been checked
                             '** but cannot be found, add the group
                             If bSuccess Then
-                                ' The Group_Added condition is raised only for the first new group
+                                ' The Polycom condition is raised only for the first new group
                                 ' in a save. AddedGroups is still empty at that point, and later
                                 ' new groups in the same pass reuse the flags and ChangedMacs it
                                 ' already set.
@@ -837,7 +837,7 @@ Friend Class frmPolycom
                                     '** Update the box if necessary
                                     If AddedGroups.Count = 0 AndAlso Not _
                                         dbAccess.Boxes_SetUpdateRequiredForDevCondition( _
-                                        DeviceEnums.DevConditionTypes.Group_Added, ChangedMacs) Then
+                                        DeviceEnums.DevConditionTypes.Polycom, ChangedMacs) Then
 
                                         bSuccess = False
                                     End If
@@ -896,13 +896,13 @@ Friend Class frmPolycom
                                                 bSuccess = False
 
                                             '** Set the mode change flag
-                                            '** If there is only one new group.  The Secure_Group_Added flag
+                                            '** If there is only one new group.  The SecureDest flag
                                             '** was set above, so there is no more we can do.
                                             If (AddedGroups.Count = 1) Then
                                                 ' The secure stamp is set only once per save, on the
                                                 ' first added group. Later new groups in the same
                                                 ' pass rely on that single stamp.
-                                                If (bSuccess AndAlso Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.Secure_Group_Added)) Then _
+                                                If (bSuccess AndAlso Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest)) Then _
                                                     bSuccess = False
                                             End If
                                         End If
@@ -971,14 +971,14 @@ Friend Class frmPolycom
 
                 '** Update the box if necessary
                 If bSuccess AndAlso Not dbAccess.Boxes_SetUpdateRequiredForDevCondition( _
-                    DeviceEnums.DevConditionTypes.Group_Member_Modified, ChangedMacs) Then
+                    DeviceEnums.DevConditionTypes.Polycom, ChangedMacs) Then
 
                     bSuccess = False
 
                 End If
 
                 ' This runs only when memberships changed and no group was created. When a group
-                ' was created, Group_Added has already flagged the devices, so
+                ' was created, Polycom has already flagged the devices, so
                 ' Group_Member_Modified is not raised as well. The device is added to ChangedMacs
                 ' so the main list marks it after commit.
                 If bSuccess Then
@@ -1503,7 +1503,7 @@ Friend Class frmPolycom
                                 '** Setup the temp record for checking conflicts
                                 rsTmp = New dbCodeItem
                                 rsTmp.DialCode = GroupID
-                                rsTmp.CodeType = DeviceEnums.CodeTypes.DialGroup
+                                rsTmp.CodeType = DeviceEnums.CodeTypes.GroupCacheCode
                                 rsTmp.CurrentCode = ""
 
                                 '** Check for conflicts with this group ID

@@ -1053,14 +1053,14 @@ Friend Class frmRelaySchedule
                     RelayStyle = DEVINFO(DeviceType).RelayStyle
 
                     'Read all events in database if the feature is present
-                    Dim MyFeatures As List(Of DeviceEnums.FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.SCHEDULER)
+                    Dim MyFeatures As List(Of DeviceEnums.FeatureTypes) = DeviceInfo.GetFeatureTypesForGroup(DeviceEnums.FeatureGroups.RelaySchedule)
 
                     If Not dbAccess.Features_GetDeviceSet(MyFeats, m_MacNum, MyFeatures, False) Then
                         LoadData = False
                     Else
                         'Set control values
-                        If (MyFeats IsNot Nothing) AndAlso (MyFeats.Supports(DeviceEnums.FeatureTypes.SCH_MAXEVTS)) Then
-                            m_MaxEvents = MyFeats.Item(DeviceEnums.FeatureTypes.SCH_MAXEVTS).FeatData
+                        If (MyFeats IsNot Nothing) AndAlso (MyFeats.Supports(DeviceEnums.FeatureTypes.RelaySched_Events)) Then
+                            m_MaxEvents = MyFeats.Item(DeviceEnums.FeatureTypes.RelaySched_Events).FeatData
                         End If
                     End If
                 End If

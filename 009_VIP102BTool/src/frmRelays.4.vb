@@ -231,73 +231,73 @@ txtMonSecs.TextChanged
             If lstCT IsNot Nothing Then
                 For Each eCT In lstCT
                     Select Case eCT
-                        Case DeviceEnums.RelayClockTypes.Synch_Wired_12_Hour
+                        Case DeviceEnums.RelayClockTypes.Clock1
                             strName = "1 - Synch-Wired 12hr"
 
-                        Case DeviceEnums.RelayClockTypes.Synch_Wired_12_Hour_2
+                        Case DeviceEnums.RelayClockTypes.Clock1Gen
                             strName = "1 - Synch-Wired 12hr Generator"
 
-                        Case DeviceEnums.RelayClockTypes.Synch_Wired_24_Hour
+                        Case DeviceEnums.RelayClockTypes.Clock2
                             strName = "2 - Synch-Wired 24hr"
 
-                        Case DeviceEnums.RelayClockTypes.Synch_Wired_24_Hour_2
+                        Case DeviceEnums.RelayClockTypes.Clock2Gen
                             strName = "2 - Synch-Wired 24hr Generator"
 
-                        Case DeviceEnums.RelayClockTypes.Digital_12_Hr
+                        Case DeviceEnums.RelayClockTypes.Clock23
                             strName = "23 - Digital 12 Hr"
 
-                        Case DeviceEnums.RelayClockTypes.Digital_24_Hr
+                        Case DeviceEnums.RelayClockTypes.Clock24
                             strName = "24 - Digital 24 Hr"
 
-                        Case DeviceEnums.RelayClockTypes.Minute_59th_K1
+                        Case DeviceEnums.RelayClockTypes.Clock4K1
                             strName = "4 - 59th Minute K1"
 
-                        Case DeviceEnums.RelayClockTypes.Minute_59th_K2
+                        Case DeviceEnums.RelayClockTypes.Clock4K2
                             strName = "4 - 59th Minute K2"
 
-                        Case DeviceEnums.RelayClockTypes.National_Time
+                        Case DeviceEnums.RelayClockTypes.Clock9_27m
                             strName = "9 - National Time 12hr 27m"
 
-                        Case DeviceEnums.RelayClockTypes.National_Time_2
+                        Case DeviceEnums.RelayClockTypes.Clock9_25m24s
                             strName = "9 - National Time 12hr 25m24s"
 
-                        Case DeviceEnums.RelayClockTypes.IMPULSE_12_K1
+                        Case DeviceEnums.RelayClockTypes.Clock13K1
                             strName = "13 - Cincinnati D6 Impulse 12hr K1"
 
-                        Case DeviceEnums.RelayClockTypes.IMPULSE_12_K2
+                        Case DeviceEnums.RelayClockTypes.Clock13K2
                             strName = "13 - Cincinnati D6 Impulse 12hr K2"
 
-                        Case DeviceEnums.RelayClockTypes.IMPULSE_59th_K1
+                        Case DeviceEnums.RelayClockTypes.Clock14K1
                             strName = "14 - Cincinnati D3 Impulse 59th K1"
 
-                        Case DeviceEnums.RelayClockTypes.IMPULSE_59th_K2
+                        Case DeviceEnums.RelayClockTypes.Clock14K2
                             strName = "14 - Cincinnati D3 Impulse 59th K2"
 
-                        Case DeviceEnums.RelayClockTypes.MINUTE_58th_1
+                        Case DeviceEnums.RelayClockTypes.Clock58Min1
                             strName = "58th Minute 1"
 
-                        Case DeviceEnums.RelayClockTypes.MINUTE_58th_2
+                        Case DeviceEnums.RelayClockTypes.Clock58Min2
                             strName = "58th Minute 2"
 
-                        Case DeviceEnums.RelayClockTypes.MINUTE_58th_3
+                        Case DeviceEnums.RelayClockTypes.Clock58Min3
                             strName = "58th Minute 3"
 
-                        Case DeviceEnums.RelayClockTypes.MINUTE_58th_4
+                        Case DeviceEnums.RelayClockTypes.Clock58Min4
                             strName = "58th Minute 4"
 
-                        Case DeviceEnums.RelayClockTypes.NATL_TME_RLD_1
+                        Case DeviceEnums.RelayClockTypes.ClockNTR1
                             strName = "National Time & Rauland 1"
 
-                        Case DeviceEnums.RelayClockTypes.NATL_TME_RLD_2
+                        Case DeviceEnums.RelayClockTypes.ClockNTR2
                             strName = "National Time & Rauland 2"
 
-                        Case DeviceEnums.RelayClockTypes.ONCE_A_DAY
+                        Case DeviceEnums.RelayClockTypes.ClockOADP
                             strName = "Once-A-Day Pulse"
 
-                        Case DeviceEnums.RelayClockTypes.RAULAND_DIGITAL
+                        Case DeviceEnums.RelayClockTypes.ClockRauDig
                             strName = "Rauland Digital"
 
-                        Case DeviceEnums.RelayClockTypes.EXTERNAL_CONTROL
+                        Case DeviceEnums.RelayClockTypes.ClockCustom
                             strName = "External Nortavio Control"
 
                         ' Clock types with no label here are not offered, even if the device
@@ -540,7 +540,7 @@ txtMonSecs.TextChanged
                 ' Starts as every IP in ADD_SUPER_IPS. Each IP matched by a loaded device is
                 ' removed, so whatever is left has no device record.
                 hsAdd = ADD_SUPER_IPS.ToHashSet
-                If dbAccess.Boxes_GetLoadedIPRecs(True, VoipDeviceInfo.DeviceEnums.DevConditionTypes.NULL, lstBoxes) = False Then
+                If dbAccess.Boxes_GetLoadedIPRecs(True, VoipDeviceInfo.DeviceEnums.DevConditionTypes.AnyDevice, lstBoxes) = False Then
                     FillSuperviseList = False
                 ElseIf lstBoxes.Count > 0 Then
                     For Each BoxItem In lstBoxes

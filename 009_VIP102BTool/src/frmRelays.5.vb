@@ -233,7 +233,7 @@ Partial Friend Class frmRelays
                 ' Nothing code also lands here, because Len returns 0 for it.
                 If oItem.FollowCode = "OFF" Or Len(oItem.FollowCode) = 0 Then
                     sTgt = "OFF"
-                    iFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.TouchTone
+                    iFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Unknown
                 Else
                     ' The target must match the list's CodeString layout. For example, code "12"
                     ' with relay 3 gives "12-3".
@@ -248,10 +248,10 @@ Partial Friend Class frmRelays
 
                     For i = 0 To (cboFollowRelay.Items.Count - 1)
                         oCode = CType(cboFollowRelay.Items(i), dbCodeMap)
-                        ' A TouchTone format acts as a wildcard and matches an entry of any
+                        ' An Unknown format acts as a wildcard and matches an entry of any
                         ' MapFormat. Any other format must equal the entry's MapFormat exactly.
                         If oCode.CodeString = sTgt AndAlso
-                           (iFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.TouchTone Or iFormat = oCode.MapFormat) Then
+                           (iFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Unknown Or iFormat = oCode.MapFormat) Then
                             iFound = i
                             cboFollowRelay.SelectedIndex = i
                             Exit For
@@ -272,7 +272,7 @@ Partial Friend Class frmRelays
                         ' A stored follow target that is not in the list is appended as its own
                         ' entry and selected, so it still shows and can be saved back. Its index
                         ' is remembered so a later load can remove it.
-                        oCode = BuildCodeMapItem(VoipDeviceInfo.DeviceEnums.CodeMapModes.RelayFollow, oItem.FollowCode, oItem.FollowRelay, oItem.FollowFormat)
+                        oCode = BuildCodeMapItem(VoipDeviceInfo.DeviceEnums.CodeMapModes.FollowItem, oItem.FollowCode, oItem.FollowRelay, oItem.FollowFormat)
                         If oCode Is Nothing Then
                             bRet = False
                         Else
@@ -526,7 +526,7 @@ Partial Friend Class frmRelays
                         SelectFirstClockType()
                     Else
                         If cboClockType.SelectedItem IsNot Nothing AndAlso  'This check not necessary but prevents a warning
-                           CType(cboClockType.SelectedItem, clsItemForList).ItemVal = VoipDeviceInfo.DeviceEnums.ModExtensions.Pulsing Then
+                           CType(cboClockType.SelectedItem, clsItemForList).ItemVal = VoipDeviceInfo.DeviceEnums.RelayClockTypes.ClockOADP Then
                             dpPulseDuration.Duration = oItem.PulseDuration
                             If SetPulseStart(oItem.PulseHour, oItem.PulseMins, oItem.PulseSecs) = False Then bRet = False
                         End If
@@ -640,7 +640,7 @@ Partial Friend Class frmRelays
 
                 ' The priority range is loaded only for a FollowRelay when priority is allowed.
                 ' Every other case resets both combos in Finally.
-                If iType = VoipDeviceInfo.DeviceEnums.ModExtensions.FollowRelay AndAlso m_AllowPriority = True Then
+                If iType = VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.OnCall AndAlso m_AllowPriority = True Then
                     bPrio = True
                     If SelectComboValue(cboMinPriority, oItem.LowerPriority) = False Then
                         bRet = False
@@ -652,7 +652,7 @@ Partial Friend Class frmRelays
                     End If
                 End If
 
-                If iType = VoipDeviceInfo.DeviceEnums.ModExtensions.Supervision Then
+                If iType = VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.Supervise Then
                     SelectComboValue(cboFailThreshold, oItem.FailThreshold)
                     txtNotifyDelay.Text = CStr(oItem.NotifyDelay)
 
@@ -705,7 +705,7 @@ Partial Friend Class frmRelays
                 ' outside the Else.
                 If m_LocalDoorTime = True AndAlso
                    oItem IsNot Nothing AndAlso
-                   oItem.RelayFunction = VoipDeviceInfo.DeviceEnums.ModExtensions.Strike Then
+                   oItem.RelayFunction = VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.OnDTMF Then
                     iValue = oItem.DoorTime
                 End If
 
@@ -735,7 +735,7 @@ Partial Friend Class frmRelays
 
                 If m_LocalRelayTone = True AndAlso
                    oItem IsNot Nothing AndAlso
-                   oItem.RelayFunction = VoipDeviceInfo.DeviceEnums.ModExtensions.Strike Then
+                   oItem.RelayFunction = VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.OnDTMF Then
                     sTone = oItem.RelayTone
                 End If
 

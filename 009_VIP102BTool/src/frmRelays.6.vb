@@ -64,7 +64,7 @@ Partial Friend Class frmRelays
 				' The "OFF" code makes the self-follow check below skip this relay.
 				Rel848.FollowCode = "OFF"
 				Rel848.FollowRelay = 0
-				Rel848.FollowFormat = CodeMapFormats.SIP
+				Rel848.FollowFormat = CodeMapFormats.Unknown
 			End If
 			
 			'''MON INTERVAL
@@ -246,7 +246,7 @@ Partial Friend Class frmRelays
 					
 					If (success = True And NeedsUpdate = True) Then
 						'''Set Update Required for Device Condition Data
-						If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Relays, ChangedList)) Then
+						If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, ChangedList)) Then
 							success = False
 						End If
 					End If
@@ -399,7 +399,7 @@ Partial Friend Class frmRelays
 			currRelayRec.PulseDuration = 0
 			If (DeviceInfo.IsClockCtrlRelay(m_RelayStyle, currRelayRec.RelayFunction)) AndAlso (cboClockType.SelectedItem IsNot Nothing) Then
 				currRelayRec.ClockType = DirectCast(cboClockType.SelectedItem, clsItemForList).ItemVal
-				If currRelayRec.ClockType = ScheduleClockTypes.Pulse Then
+				If currRelayRec.ClockType = RelayClockTypes.ClockOADP Then
 					' Only the time of day is taken from the picker, and its date part is ignored.
 					sched = dtpPulseStart.Value
 					currRelayRec.PulseHour = sched.Hour
@@ -443,7 +443,7 @@ Partial Friend Class frmRelays
 					End If
 					
 					''''Have to mess with card icon on Enterprise
-					If (success) AndAlso (m_RelayStyle = RelayStyles.HybridCPU) AndAlso (currRelayRec.RelayFunction = RelayFunctions.Fault) Then
+					If (success) AndAlso (m_RelayStyle = RelayStyles.HybridCPU) AndAlso (currRelayRec.RelayFunction = RelayFuncsHybridCPU.CardFault) Then
 						If (Not dbAccess.HybridProps_SetCardFaults(m_MacNum, True)) Then
 							success = False
 						End If
@@ -458,7 +458,7 @@ Partial Friend Class frmRelays
 					
 					If (success AndAlso NeedsUpdate) Then
 						'''Set Update Required for Device Condition Data
-						If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Relays, ChangedList)) Then
+						If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, ChangedList)) Then
 							success = False
 						End If
 					End If
@@ -584,7 +584,7 @@ Partial Friend Class frmRelays
 				' Card not selected.  If changing to relay function, set default value
 				UseDefault = True
 				
-			ElseIf (tmpInt = RelayFunctions.Super) Then
+			ElseIf (tmpInt = RelayFuncsStnd.Supervise) Then
 				UseDefault = True
 				
 			Else
@@ -600,18 +600,18 @@ Partial Friend Class frmRelays
 			End If
 			
 			''''Setup door time values
-			If ((m_AllowDoorTime) And (m_LocalDoorTime) And (tmpInt = RelayFunctions.Relay)) Then
+			If ((m_AllowDoorTime) And (m_LocalDoorTime) And (tmpInt = RelayFuncsStnd.OnDTMF)) Then
 				currRelayRec.DoorTime = DoorTime
 			End If
 			
 			''''Setup relay tone values
-			If ((m_AllowRelayTone) And (m_LocalRelayTone) And (tmpInt = RelayFunctions.Relay)) Then
+			If ((m_AllowRelayTone) And (m_LocalRelayTone) And (tmpInt = RelayFuncsStnd.OnDTMF)) Then
 				currRelayRec.RelayTone = RelayTone
 			End If
 			
 			
 			'''SUPERVISION
-			If (tmpInt = RelayFunctions.Super) Then
+			If (tmpInt = RelayFuncsStnd.Supervise) Then
 				
 				supervise = UseLocalSupervision()
 				
@@ -663,7 +663,7 @@ Partial Friend Class frmRelays
 				End If
 			End If
 			
-			If (tmpInt = RelayFunctions.Rly_Sup) AndAlso (m_AllowPriority) Then
+			If (tmpInt = RelayFuncsStnd.OnCall) AndAlso (m_AllowPriority) Then
 				FormFuncVal = True
 				currRelayRec.LowerPriority = GetMinPriority
 				currRelayRec.UpperPriority = GetMaxPriority
@@ -690,7 +690,7 @@ Partial Friend Class frmRelays
 					If (success = True AndAlso (Not dbAccess.Relays_AddEdit(currRelayRec))) Then
 						success = False
 					End If
-					If (success = True) AndAlso (tmpInt = RelayFunctions.Super) AndAlso ((Not SuperList Is Nothing) AndAlso (SuperList.Count > 0)) Then
+					If (success = True) AndAlso (tmpInt = RelayFuncsStnd.Supervise) AndAlso ((Not SuperList Is Nothing) AndAlso (SuperList.Count > 0)) Then
 						HasSuperList = True
 						If (success = True) AndAlso (Not dbAccess.RelaySupervise_Add(SuperList)) Then
 							success = False
@@ -701,7 +701,7 @@ Partial Friend Class frmRelays
 					End If
 					
 					If success Then
-						If (tmpInt = RelayFunctions.Relay) Then
+						If (tmpInt = RelayFuncsStnd.OnDTMF) Then
 							
 							'''On external door time, update the door time
 							If ((m_AllowDoorTime) And (Not m_LocalDoorTime)) Then

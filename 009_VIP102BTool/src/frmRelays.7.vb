@@ -239,7 +239,7 @@ Partial Friend Class frmRelays
             SetupPulseControls()
 
             'Warning message
-            If (m_RelayStyle = DeviceEnums.RelayStyles.HybridCPU And FuncID = DeviceHybridRelayFuncs.SubOffHook) Then
+            If (m_RelayStyle = DeviceEnums.RelayStyles.HybridCPU And FuncID = DeviceEnums.RelayFuncsHybridCPU.WireFault) Then
                 ' The note applies only to the Sub Off Hook function on a hybrid relay. The text
                 ' is cleared otherwise.
                 lblHybridMsg.Text = "Note: This function requires the use of Supervised Station Cards with speaker or input supervision enabled on the desired channels."
@@ -268,7 +268,7 @@ Partial Friend Class frmRelays
             ' With no selection RelayFunc stays -1 and falls to Case Else, which shows only the
             ' main panel.
             Select Case RelayFunc
-                Case DeviceStandardRelayFuncs.SupervisedDevice
+                Case DeviceEnums.RelayFuncsStnd.OnCall
                     PanelStndMain.Visible = True
                     PanelStndSuper.Visible = False
                     PanelStndDTMF.Visible = False
@@ -276,7 +276,7 @@ Partial Friend Class frmRelays
                     PanelStndPriority.Visible = m_AllowPriority
                     'Nothing else to set up
 
-                Case DeviceStandardRelayFuncs.RemoteDoorUnlock
+                Case DeviceEnums.RelayFuncsStnd.OnDTMF
                     PanelStndMain.Visible = True
                     PanelStndSuper.Visible = False
                     PanelStndDTMF.Visible = True
@@ -286,7 +286,7 @@ Partial Friend Class frmRelays
                     ShowRelayTone = m_AllowRelayTone
                     'Nothing else to set up
 
-                Case DeviceStandardRelayFuncs.AnyDeviceFail
+                Case DeviceEnums.RelayFuncsStnd.Supervise
                     PanelStndMain.Visible = False
                     PanelStndDTMF.Visible = False
                     PanelStndPriority.Visible = False
@@ -321,7 +321,7 @@ Partial Friend Class frmRelays
             ' A warning is possible only for the Any Device Fail function on a device with main
             ' supervision. In every other case Msg stays empty, which clears the tooltip, and the
             ' icon is hidden.
-            If (m_HasDevSuperMain = True AndAlso RelayFunc = DeviceStandardRelayFuncs.AnyDeviceFail) Then
+            If (m_HasDevSuperMain = True AndAlso RelayFunc = DeviceEnums.RelayFuncsStnd.Supervise) Then
                 If UsingLocal = True Then
                     'Using Local Supervision - Warning about deleted devices
                     ShowWarning = True
@@ -353,7 +353,7 @@ Partial Friend Class frmRelays
 
         Try
             If cboClockType.SelectedItem IsNot Nothing Then
-                If (CType(cboClockType.SelectedItem, clsItemForList).ItemVal) = DeviceClockTypes.Pulse Then
+                If (CType(cboClockType.SelectedItem, clsItemForList).ItemVal) = DeviceEnums.RelayClockTypes.ClockOADP Then
                     NewState = True
                 End If
             End If

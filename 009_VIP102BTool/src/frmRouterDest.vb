@@ -303,7 +303,7 @@ Friend Class frmRouterDest
 
                         If m_GotDevices Then
                             LoadedRecs = m_DeviceRecs
-                        ElseIf Not dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.AllDevices, m_DeviceRecs) Then
+                        ElseIf Not dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.AnyDevice, m_DeviceRecs) Then
                             FillOK = False
                         Else
                             m_GotDevices = True

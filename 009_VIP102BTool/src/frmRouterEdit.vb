@@ -310,7 +310,7 @@ Friend Class frmRouterEdit
 
             NewOkay = True
             '// May want to implement this to only allow one multicast destination
-            If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                 ' The prompt appears only when exactly one destination already exists. After the
                 ' user agrees to a second one, later adds are not asked again.
                 If lvDst.Items.Count = 1 Then
@@ -544,7 +544,7 @@ Friend Class frmRouterEdit
 
         Try
 
-            If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                 AddrDesc = m_Router.GetMulticastDesc(OutputRec.Addr, OutputRec.Port)
             Else
                 AddrDesc = m_Router.GetUnicastDesc(OutputRec.Addr)
@@ -921,7 +921,7 @@ Friend Class frmRouterEdit
             '// from a list that is defined by the selected port type.
             PortVal = 0
             '
-            If m_Router.ActiveView = VoipDataAccess.RouterView.UCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_UNICAST Then
                 PortStr = txtSrcPort.Text
                 If PortStr.Length > 0 Then
                     If ValidPort(PortStr, True) Then
@@ -953,7 +953,7 @@ Friend Class frmRouterEdit
             '// from a list that is defined by the selected port type.
             PortTypeVal = 0
             '
-            If m_Router.ActiveView = VoipDataAccess.RouterView.UCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_UNICAST Then
                 If Not cboType.SelectedItem Is Nothing Then
                     PortTypeVal = CType(cboType.SelectedItem, clsItemForList).ItemVal
                 Else
@@ -1069,7 +1069,7 @@ Friend Class frmRouterEdit
                     ' This overwrites the default of 64 set in Load with the route's stored TTL.
                     txtTTL.Text = InputRec.MCastTTL
 
-                    If m_Router.ActiveView = RouterView.MCAST_VIEW Then
+                    If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                         If m_OrigAddress = "0.0.0.0" Then
                             '
                             If SelectComboByValue(cboType, ANY_UNICAST) Then
@@ -1136,7 +1136,7 @@ Friend Class frmRouterEdit
 
             ReturnVal = False
             '
-            If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                 ' With "Any Address" as the source in the multicast view there is no specific
                 ' address to send back to. CreateReverseRoute would reject such a route anyway.
                 If AddrType <> ANY_UNICAST Then
@@ -1252,7 +1252,7 @@ Friend Class frmRouterEdit
                         MainInputRec.OutputList = OutputList
                         MainInputRec.MCastTTL = CInt(txtTTL.Text)
                         '
-                        If m_Router.ActiveView = RouterView.MCAST_VIEW Then
+                        If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                             ' The MCast flag is the inverse of the view. In the multicast view the
                             ' input is unicast, and in the other view it is multicast.
                             ' SaveReverseRoutes rejects an input that breaks this rule.
@@ -1318,7 +1318,7 @@ Friend Class frmRouterEdit
                             MsgBox(tempStr, MsgBoxStyle.Exclamation, "Data Error")
                             '
                             '// Only unicast routes have a max device limit
-                        ElseIf m_Router.ActiveView = VoipDataAccess.RouterView.UCAST_VIEW Then
+                        ElseIf m_Router.ActiveView = clsRouter.VIEW_UNICAST Then
                             ' A limit of 0 or less means the device has no unicast destination
                             ' limit, and the check is skipped.
                             If m_Router.MaxUnicastRoutes > 0 Then
@@ -1477,7 +1477,7 @@ Friend Class frmRouterEdit
                 OkayToCont = False
             Else
                 '
-                If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+                If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                     '// In multicast view mode the main input
                     '// must be unicast
                     If MainInputRec.MCast Then
@@ -1624,7 +1624,7 @@ Friend Class frmRouterEdit
             Else
                 ' Both views fall back to type 0 when nothing is selected. In the multicast view
                 ' that is "Any Address", and in the other view it is Manual.
-                If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+                If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                     AddrType = 0
                 Else
                     AddrType = 0
@@ -1632,7 +1632,7 @@ Friend Class frmRouterEdit
             End If
             chkReverseRoutes.Visible = ReverseRouteAllowed(AddrType)
             '
-            If m_Router.ActiveView = RouterView.MCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                 Select Case AddrType
 
                     Case ANY_UNICAST
@@ -1707,7 +1707,7 @@ Friend Class frmRouterEdit
 
             ' True outside the multicast view, which matches the MCast flag SaveData writes for
             ' inputs in that view.
-            MulticastOutputs = m_Router.ActiveView <> VoipDataAccess.RouterView.MCAST_VIEW
+            MulticastOutputs = m_Router.ActiveView <> clsRouter.VIEW_MULTICAST
             '
             If Not dbAccess.RouterInputs_GetUsedLists(m_Router.MacNum, MulticastOutputs, OutputLists) Then
                 ReturnVal = False
@@ -1758,8 +1758,8 @@ Friend Class frmRouterEdit
             cboSrcAddr.BeginUpdate()
             cboSrcAddr.Items.Clear()
             '
-            If m_Router.ActiveView = RouterView.MCAST_VIEW Then
-                If Not dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.AllConveyable, TempList) Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
+                If Not dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.AnyDevice, TempList) Then
                     ReturnVal = False
                 ElseIf TempList.Count > 0 Then
                     '
@@ -1812,7 +1812,7 @@ Friend Class frmRouterEdit
 
         Try
 
-            If m_Router.ActiveView = VoipDataAccess.RouterView.MCAST_VIEW Then
+            If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                 gbSrc.Text = "Unicast Source"
                 gbDst.Text = "Multicast Destinations"
                 cboType.Items.Clear()
@@ -1922,7 +1922,7 @@ Friend Class frmRouterEdit
             '
             '// Source Address
             If ErrMsg.Length = 0 And Not MsgShown Then
-                If m_Router.ActiveView = RouterView.MCAST_VIEW Then
+                If m_Router.ActiveView = clsRouter.VIEW_MULTICAST Then
                     If AddrType <> ANY_UNICAST Then
                         AddrVal = ""
                         ' For the Router type the address comes from the combo, and for Manual it

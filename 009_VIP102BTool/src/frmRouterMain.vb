@@ -183,7 +183,7 @@ Friend Class frmRouterMain
         Try
 
             'User prompt
-            If (m_Router.ActiveView = clsRouter.VIEW_UNI) Then
+            If (m_Router.ActiveView = clsRouter.VIEW_UNICAST) Then
                 bMCastSource = False
                 strView = "Unicast to Multicast"
             Else
@@ -345,7 +345,7 @@ Friend Class frmRouterMain
         Try
             ' With AutoCheck off, the space bar no longer switches the view, so it is routed here
             ' the same way as a left mouse click.
-            If (e.KeyCode = Keys.Space) Then Me.HandleViewClicked(sender, clsRouter.VIEW_MCAST)
+            If (e.KeyCode = Keys.Space) Then Me.HandleViewClicked(sender, clsRouter.VIEW_MULTICAST)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -353,7 +353,7 @@ Friend Class frmRouterMain
 
     Private Sub rbMulticast_MouseClick(sender As Object, e As MouseEventArgs) Handles rbMulticast.MouseClick
         Try
-            If (e.Button = System.Windows.Forms.MouseButtons.Left) Then Me.HandleViewClicked(sender, clsRouter.VIEW_MCAST)
+            If (e.Button = System.Windows.Forms.MouseButtons.Left) Then Me.HandleViewClicked(sender, clsRouter.VIEW_MULTICAST)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -369,7 +369,7 @@ Friend Class frmRouterMain
 
     Private Sub rbUnicast_KeyUp(sender As Object, e As KeyEventArgs) Handles rbUnicast.KeyUp
         Try
-            If (e.KeyCode = Keys.Space) Then Me.HandleViewClicked(sender, clsRouter.VIEW_UNI)
+            If (e.KeyCode = Keys.Space) Then Me.HandleViewClicked(sender, clsRouter.VIEW_UNICAST)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -377,7 +377,7 @@ Friend Class frmRouterMain
 
     Private Sub rbUnicast_MouseClick(sender As Object, e As MouseEventArgs) Handles rbUnicast.MouseClick
         Try
-            If (e.Button = System.Windows.Forms.MouseButtons.Left) Then Me.HandleViewClicked(sender, clsRouter.VIEW_UNI)
+            If (e.Button = System.Windows.Forms.MouseButtons.Left) Then Me.HandleViewClicked(sender, clsRouter.VIEW_UNICAST)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -390,7 +390,7 @@ Friend Class frmRouterMain
         Try
 
             'Get our strings
-            If (m_Router.ActiveView = clsRouter.VIEW_UNI) Then
+            If (m_Router.ActiveView = clsRouter.VIEW_UNICAST) Then
                 strDesc = m_Router.GetMulticastDesc(OutputRec.Addr, OutputRec.Port)
             Else
                 strDesc = m_Router.GetUnicastDesc(OutputRec.Addr)
@@ -904,10 +904,10 @@ Friend Class frmRouterMain
                 ' itself. Acting only while the sender is unchecked makes a click on the view
                 ' already shown do nothing, and it avoids a needless reload.
                 If (sender IsNot Nothing AndAlso TypeOf sender Is RadioButton AndAlso CType(sender, RadioButton).Checked = False) Then
-                    If (ViewValue = clsRouter.VIEW_UNI) Then
-                        m_Router.ActiveView = clsRouter.VIEW_UNI
+                    If (ViewValue = clsRouter.VIEW_UNICAST) Then
+                        m_Router.ActiveView = clsRouter.VIEW_UNICAST
                     Else
-                        m_Router.ActiveView = clsRouter.VIEW_MCAST
+                        m_Router.ActiveView = clsRouter.VIEW_MULTICAST
                     End If
                     Me.RefreshViewControls()
                     Me.LoadData()
@@ -956,9 +956,9 @@ Friend Class frmRouterMain
                         ' multicast sources in the multicast view, unicast sources in the unicast
                         ' view.
                         If (SrcRet.MCast = True) Then
-                            If (m_Router.ActiveView = clsRouter.VIEW_MCAST) Then bAddItem = True
+                            If (m_Router.ActiveView = clsRouter.VIEW_MULTICAST) Then bAddItem = True
                         Else
-                            If (m_Router.ActiveView = clsRouter.VIEW_UNI) Then bAddItem = True
+                            If (m_Router.ActiveView = clsRouter.VIEW_UNICAST) Then bAddItem = True
                         End If
                         If (bAddItem = True) Then
                             If (Me.AddSourceItem(SrcRet, False) = False) Then bRet = False
@@ -1046,7 +1046,7 @@ Friend Class frmRouterMain
             'Init
             Me.rbMulticast.AutoCheck = False
             Me.rbUnicast.AutoCheck = False
-            If (m_Router.ActiveView = clsRouter.VIEW_UNI) Then
+            If (m_Router.ActiveView = clsRouter.VIEW_UNICAST) Then
                 Me.rbMulticast.Checked = False
                 Me.rbUnicast.Checked = True
             Else
@@ -1089,7 +1089,7 @@ Friend Class frmRouterMain
             ' Add is disabled once both views together hold 500 routes. For example, 320 multicast
             ' plus 180 unicast disables it.
             Me.cmdAdd.Enabled = (NumDestAll < 500) 'max size of sources supported by routing sets
-            If (m_Router.ActiveView = clsRouter.VIEW_UNI) Then
+            If (m_Router.ActiveView = clsRouter.VIEW_UNICAST) Then
                 ' Delete View follows only the count of the view being shown.
                 Me.cmdDeleteView.Enabled = (NumUnicastDest > 0)
             Else
@@ -1152,7 +1152,7 @@ Friend Class frmRouterMain
 
             'Get limit and warning message
             'Unicast: Unique List Values Across ALL routes
-            If (m_Router.ActiveView = clsRouter.VIEW_MCAST) Then
+            If (m_Router.ActiveView = clsRouter.VIEW_MULTICAST) Then
                 MaxUCastVals = m_Router.MaxUnicastRoutes
                 If (MaxUCastVals > 0) Then
                     ActualUCastVals = modVIPTool.dbAccess.RouterOutputs_GetNumUnicastDests(Me.m_MacNum)

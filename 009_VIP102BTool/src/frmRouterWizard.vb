@@ -2162,9 +2162,7 @@ Friend Class frmRouterWizard
             lvRouters.BeginUpdate()
             lvRouters.Items.Clear()
 
-            ' The conditions are added together as flags. The sum equals a bitwise Or only while
-            ' each flag is a distinct bit.
-            If dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.Discovered + DevConditionTypes.Registered + DevConditionTypes.AssociatedWLAN + DevConditionTypes.AssociatedLAN + DevConditionTypes.Auto, BoxAry) = False Then
+            If dbAccess.Boxes_GetLoadedIPRecs(False, DevConditionTypes.RouterVals, BoxAry) = False Then
                 Result = False
             Else
                 If BoxAry IsNot Nothing Then

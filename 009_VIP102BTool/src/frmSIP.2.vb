@@ -594,14 +594,14 @@ Partial Friend Class frmSIP
                                         End If
 
                                         If WasDeleted AndAlso
-                                            Not dbAccess.SIPAddressList_Delete(m_MacNum, SIPAddressType.Extension, m_ChannelNum, _
+                                            Not dbAccess.SIPAddressList_Delete(m_MacNum, SIPAddressType.TrunkExt, m_ChannelNum, _
                                                                                ExtTracker, HaveMsg) Then WasDeleted = False
 
                                         ' Devices are flagged for the SIP-mode condition at most
                                         ' once. After a commit that returns a mode list,
                                         ' TrackerDevCondList is no longer Nothing.
                                         If WasDeleted AndAlso HaveMsg And TrackerDevCondList Is Nothing AndAlso _
-                                            Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPMode, ModeList) Then WasDeleted = False
+                                            Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPAddressList, ModeList) Then WasDeleted = False
 
                                         If Not WasDeleted Then
                                             dbAccess.Transaction_Rollback()
@@ -789,11 +789,11 @@ Partial Friend Class frmSIP
                         ' DeactivateExtn is returned by the delete call and decides whether
                         ' devices with the SIP-mode condition must also be flagged.
                         If WasDeleted AndAlso
-                            Not dbAccess.SIPAddressList_Delete(m_MacNum, SIPAddressType.Extension, m_ChannelNum, DeactivateExtn) Then WasDeleted = False
+                            Not dbAccess.SIPAddressList_Delete(m_MacNum, SIPAddressType.TrunkExt, m_ChannelNum, DeactivateExtn) Then WasDeleted = False
 
                         If WasDeleted Then
                             If DeactivateExtn Then
-                                If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPMode, ModeList) Then WasDeleted = False
+                                If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SIPAddressList, ModeList) Then WasDeleted = False
                             End If
                         End If
 

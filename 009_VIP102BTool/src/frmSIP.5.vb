@@ -74,7 +74,7 @@ Partial Friend Class frmSIP
 
             If (FeatSet IsNot Nothing) Then
                 'we know that the session is for Phone Extension field
-                FeatType = FeatureTypes.RingTones
+                FeatType = FeatureTypes.SIP_NightRingTone
                 If FeatSet.Supports(FeatType) Then
                     'User Intervention Matrix may have changed the usage...
                     Dim RingIDs As HashSet(Of Integer) = FeatSet.GetFeatStringValues(FeatType)
@@ -298,7 +298,7 @@ Partial Friend Class frmSIP
             tbNightRingOffset.Value = 0
             If (FeatSet IsNot Nothing) Then
                 Dim RangeInfo As RangeInfo
-                Dim FeatType As FeatureTypes = FeatureTypes.NightRingOffset
+                Dim FeatType As FeatureTypes = FeatureTypes.SIP_NightRingOffset
                 If FeatSet.Supports(FeatType) Then
                     RangeInfo = FeatSet.GetFeatRangeInfo(FeatType)
                     ' The device range replaces -12 to 12 only when the feature is supported and

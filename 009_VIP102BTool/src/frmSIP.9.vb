@@ -106,11 +106,11 @@ Partial Friend Class frmSIP
             IsSampleDevice = DeviceInfo.IsSampleDevice(m_MacNum)
 
             FeatList = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From
-                                                    {FeatureGroups.SIP,
-                                                     FeatureGroups.SIPV2,
-                                                     FeatureGroups.SIPTrunk,
+                                                    {FeatureGroups.SIPStandard,
+                                                     FeatureGroups.SIPEnhanced,
+                                                     FeatureGroups.Security,
                                                      CType(MAIN_NORM_TOP, FeatureGroups),
-                                                     FeatureGroups.RegSettings})
+                                                     FeatureGroups.InformaCast})
             ' A failure here marks the result invalid but setup continues. m_FeatSet may then be
             ' Nothing, which the InformaCast check below tests for.
             If (Not dbAccess.Features_GetDeviceSet(m_FeatSet, m_MacNum, FeatList, False)) Then

@@ -580,7 +580,7 @@ Friend Class frmSIPConflicts
 
                     'Remove the address for this channel
                     If Success Then
-                        If Not dbAccess.SIPAddressList_Delete(MacNum, DeviceEnums.SIPAddressType.IsSIPTrunk, Channel, BaseAddress, DeviceFullRefresh) Then
+                        If Not dbAccess.SIPAddressList_Delete(MacNum, DeviceEnums.SIPAddressType.TrunkExt, Channel, BaseAddress, DeviceFullRefresh) Then
                             Success = False
                         End If
                     End If
@@ -594,7 +594,7 @@ Friend Class frmSIPConflicts
 
                     'Remove the address for this channel
                     If Success Then
-                        If Not dbAccess.SIPAddressList_Delete(MacNum, DeviceEnums.SIPAddressType.IsEndpoint, Channel, DeviceFullRefresh) Then
+                        If Not dbAccess.SIPAddressList_Delete(MacNum, DeviceEnums.SIPAddressType.Identity, Channel, DeviceFullRefresh) Then
                             Success = False
                         End If
                     End If
@@ -609,7 +609,7 @@ Friend Class frmSIPConflicts
 
                 'Only needed when the address change affects other devices
                 If Success AndAlso DeviceFullRefresh AndAlso Not FullListFlagged Then
-                    If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.IPConflict, DeviceConditions) Then
+                    If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SIPAddressList, DeviceConditions) Then
                         Success = False
                     End If
                 End If

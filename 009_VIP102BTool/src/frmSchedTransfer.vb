@@ -541,9 +541,9 @@ Friend Class frmSchedTransfer
           bSuccess = False
         ElseIf Not fs Is Nothing Then
           ' The device feature overrides the default limit only when the device supports
-          ' MaxRelayEvents.
-          If fs.Supports(FeatureTypes.MaxRelayEvents) Then
-            m_MaxEvents = fs(FeatureTypes.MaxRelayEvents).FeatData
+          ' RelaySched_Events.
+          If fs.Supports(FeatureTypes.RelaySched_Events) Then
+            m_MaxEvents = fs(FeatureTypes.RelaySched_Events).FeatData
           End If
         End If
 

@@ -266,7 +266,7 @@ Friend Class frmSecurity
                             If (fCompleted) Then
                                 ' Devices are stamped first. The next call marks updates required
                                 ' based on that stamp, so the order matters.
-                                If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.MultiChangesPending) = False) Then
+                                If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureSource) = False) Then
                                     fCompleted = False
                                 End If
                             End If
@@ -365,7 +365,7 @@ Friend Class frmSecurity
                         End If
                         'Set the SecureStamp
                         If (fCompleted) Then
-                            If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.MultiChangesPending) = False) Then
+                            If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureSource) = False) Then
                                 fCompleted = False
                             End If
                         End If
@@ -795,7 +795,7 @@ Friend Class frmSecurity
                         If (fComplete) Then
                             ' Stamp first, then mark updates required for stamped devices, so the
                             ' order matters.
-                            If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.MultiChangesPending) = False) Then
+                            If (dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureSource) = False) Then
                                 fComplete = False
                             End If
                         End If
@@ -955,8 +955,8 @@ Friend Class frmSecurity
                         End If
                     End If
                     'Set Update 
-                    If fCompleted = True AndAlso dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.DeviceUpdatesPending) = False Then fCompleted = False
-                    If fCompleted = True AndAlso dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.MultiChangesPending) = False Then fCompleted = False
+                    If fCompleted = True AndAlso dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SecureDest) = False Then fCompleted = False
+                    If fCompleted = True AndAlso dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SecureSource) = False Then fCompleted = False
                     'Was the transaction successful
                     If (Not fCompleted) Then
                         'Rollback
@@ -1372,8 +1372,8 @@ Friend Class frmSecurity
         Try
             'If we have devices, verify they all have the ability
             If (dbAccess.Boxes_GetNumWorking() > 0 AndAlso _
-                dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.DeviceUpdatesPending) = False AndAlso _
-                dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.MultiChangesPending) = False) Then
+                dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.SecureDest) = False AndAlso _
+                dbAccess.Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.SecureSource) = False) Then
                 'Set an error
                 strMsg = "No devices are loaded that support this feature.  " & _
                          "Firmware upgrades may be required."
@@ -1979,7 +1979,7 @@ Friend Class frmSecurity
                     'Set the SecureStamp
                     If (fCompleted) Then
                         ' Devices are stamped only for a PIN or password length change.
-                        If (m_PinLengthChanged Or m_PasswdLengthChanged) AndAlso dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.MultiChangesPending) = False Then
+                        If (m_PinLengthChanged Or m_PasswdLengthChanged) AndAlso dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureSource) = False Then
                             fCompleted = False
                         End If
                     End If

@@ -182,11 +182,11 @@ Friend Class frmSelectDevices
 
             ' Determine the selection conditions
             Select Case m_SelectType
-                Case SelectTypes.Scan : cond.StateCondition = StateConditionTypes.Scan
+                Case SelectTypes.Scan : cond.StateCondition = StateConditionTypes.StateForSelectScan
 
-                Case SelectTypes.Update : cond.StateCondition = StateConditionTypes.Update
+                Case SelectTypes.Update : cond.StateCondition = StateConditionTypes.StateForUpdate
 
-                Case SelectTypes.Reset : cond.StateCondition = StateConditionTypes.Reset
+                Case SelectTypes.Reset : cond.StateCondition = StateConditionTypes.StateForReset
 
                 Case Else
                     NoCriteria = True

@@ -758,7 +758,7 @@ Friend Class frmSerialCards
                 If (IsNone) Then
                     'all buttons must be removed
 
-                    If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Speed, CardMin, CardMax, CodeListChanged)) Then
+                    If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Channel, CardMin, CardMax, CodeListChanged)) Then
                         Success = False
 
                     ElseIf (Not dbAccess.Lockdown_DeleteRange(Me.m_MacNum, CardMin, CardMax, LockdownChanged)) Then
@@ -775,7 +775,7 @@ Friend Class frmSerialCards
                             If (StationMax < CardMax) Then
                                 'remove only excess channels
 
-                                If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Speed, StationMax + 1, CardMax, CodeListChanged)) Then
+                                If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Channel, StationMax + 1, CardMax, CodeListChanged)) Then
                                     Success = False
 
                                 ElseIf (Not dbAccess.Lockdown_DeleteRange(Me.m_MacNum, StationMax + 1, CardMax, LockdownChanged)) Then
@@ -786,7 +786,7 @@ Friend Class frmSerialCards
                         Else
                             'no stations must remain or keep setting not indicated
 
-                            If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Speed, CardMin, CardMax, CodeListChanged)) Then
+                            If (Not dbAccess.CodeList_DeleteRange(Me.m_MacNum, CodeListItemTypes.Channel, CardMin, CardMax, CodeListChanged)) Then
                                 Success = False
 
                             ElseIf (Not dbAccess.Lockdown_DeleteRange(Me.m_MacNum, CardMin, CardMax, LockdownChanged)) Then
@@ -1590,7 +1590,7 @@ Friend Class frmSerialCards
                             If (Success) Then
                                 If (AnyCodeSet) Then
                                     CodeSet = New HashSet(Of CodeListItemTypes)
-                                    CodeSet.Add(CodeListItemTypes.Speed)
+                                    CodeSet.Add(CodeListItemTypes.Channel)
 
                                     If (Not dbAccess.CodeList_Synchronize(Me.m_MacNum, CodeSet, ChanList, ListChanged)) Then Success = False
                                 End If
@@ -2027,7 +2027,7 @@ Friend Class frmSerialCards
                                                                     ' Saved flags are set only after a commit, so if a
                                                                     ' row is rolled back, the next changed row flags the
                                                                     ' boxes again.
-                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Personal_Speed_Dials, CodeListBoxes)) Then Success = False
+                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.CodeList, CodeListBoxes)) Then Success = False
                                                                 End If
 
                                                                 If (Success And (LockdownChanged And Not LockdownSaved)) Then
@@ -2035,11 +2035,11 @@ Friend Class frmSerialCards
                                                                 End If
 
                                                                 If (Success And (ExtSuperChanged And Not ExtSuperSaved)) Then
-                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Inputs, ExtSuperBoxes)) Then Success = False
+                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ExtSuperList, ExtSuperBoxes)) Then Success = False
                                                                 End If
 
                                                                 If (Success And (GroupMemsChanged And Not GroupMemsSaved)) Then
-                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Supervised_Groups, GroupMemBoxes)) Then Success = False
+                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.GroupMemList, GroupMemBoxes)) Then Success = False
                                                                 End If
 
                                                                 If (Not Success) Then
@@ -2355,7 +2355,7 @@ Friend Class frmSerialCards
             End If
 
             'setup the feat set
-            FeatList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.Card_Support)
+            FeatList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
 
             If (Not dbAccess.Features_GetDeviceSet(Me.m_FeatSet, Me.m_MacNum, FeatList, False)) Then
                 'error - leave set to default

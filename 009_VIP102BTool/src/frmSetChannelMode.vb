@@ -332,12 +332,12 @@ Friend Class frmSetChannelMode
                 If (Not dbAccess.Channels_GetAllWithMode(channels)) Then
                     retval = False
                 ElseIf (channels.Count > 0) Then
-                    ' Only boxes in the Identified scan state that also pass the combined device
+                    ' Only boxes in the Identified scan state that also pass the one-way device
                     ' condition are loaded.
                     conn = New BoxConditions
                     conn.UseScanState = True
                     conn.ScanState = CByte(ScanStateValues.Identified)
-                    conn.DevCondition = CByte(CInt(DevConditionTypes.NotInSimpleWaiting) + CInt(DevConditionTypes.NotInTransient))
+                    conn.DevCondition = DevConditionTypes.OneWayFlag
                     If (Not dbAccess.Boxes_GetAll(boxes, conn)) Then
                         retval = False
                     ElseIf (boxes.Count = 0) Then
@@ -347,8 +347,8 @@ Friend Class frmSetChannelMode
                     Else
                         dbAccess.DevTypes_GetAll(devtypes)
                         feats = New List(Of FeatureTypes)
-                        feats.Add(FeatureTypes.HandsFreeChannels)
-                        feats.Add(FeatureTypes.TalkChants)
+                        feats.Add(FeatureTypes.GB_PageOnlyChans)
+                        feats.Add(FeatureTypes.GB_LineOutToggle)
                         serials = New HashSet(Of String)
                         For Each chanitem In channels
                             serials.Add(chanitem.MacNum)
@@ -386,7 +386,7 @@ Friend Class frmSetChannelMode
                             End If
                             If (AllowedFlag) Then
                                 If (fset IsNot Nothing AndAlso DEVINFO(DevType).PageOnlyChans.HasFeature(fset, Model) AndAlso _
-                                 fset.GetFeatStringValues(FeatureTypes.HandsFreeChannels).Contains(Channel)) Then
+                                 fset.GetFeatStringValues(FeatureTypes.GB_PageOnlyChans).Contains(Channel)) Then
                                     AllowedFlag = False
                                 End If
                             End If

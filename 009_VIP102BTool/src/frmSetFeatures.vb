@@ -66,11 +66,11 @@ Friend Class frmSetFeatures
 
 			Dim Exists As Boolean
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.PrivacyToneActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.PrivacyTone) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.PrivacyTone, "Privacy Tone"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChPreAnnounceActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChannelPreAnnounce) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.ChannelPreAnnounce, "Channel Pre-Announce Tone (Call)"))
 			End If
 
@@ -79,25 +79,25 @@ Friend Class frmSetFeatures
 			Exists = False
 			' The SIP pre-announce entry is listed when either ringback condition exists in any
 			' box. The ElseIf skips the second query once the first matches.
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.RingbackAlertBlasterActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.SIPPreAnnBasic) Then
 				'VIP-SW
 				Exists = True
-			ElseIf dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.RingbackAlertExtenActive) Then
+			ElseIf dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.SIPSettings) Then
 				Exists = True
 			End If
 			If Exists Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.SIPPreAnnounce, "SIP Pre-Announce Tone (Page)"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.RingbackAlertChActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChannelRingbackTone) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.ChannelRingbackTone, "Ringback Alert Tone"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.IncompleteCallMessageActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChannelIncompleteMsg) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.ChannelIncompleteMsg, "Incomplete Call Message"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChAuxInputActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.ChannelAuxInput) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.ChannelAuxInput, "Channel Aux Input Enabled"))
 			End If
 
@@ -120,15 +120,15 @@ Friend Class frmSetFeatures
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.FlashGroups, "Flasher Groups"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.SNMPIsEnabled) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.SNMP) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.SNMP, "SNMP"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.PolycomActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.Polycom) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.Polycom, "Polycom"))
 			End If
 
-			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.CisteraActive) Then
+			If dbAccess.Boxes_ExistForDevCondition(DevConditionTypes.Cistera) Then
 				clbFeatures.Items.Add(New clsItemForList(FeaturesVals.Cistera, "Cistera"))   'VIP-SW
 			End If
 
@@ -293,17 +293,17 @@ Friend Class frmSetFeatures
                                             ' reports failure.
                                             Select Case FeatureVal
                                                 Case FeaturesVals.PrivacyTone
-                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.PrivacyToneActive, NewState, ChangeApplied)
+                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.PrivacyTone, NewState, ChangeApplied)
                                                 Case FeaturesVals.ChannelPreAnnounce
-                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChPreAnnounceActive, NewState, ChangeApplied)
+                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChannelPreAnnounce, NewState, ChangeApplied)
                                                 Case FeaturesVals.SIPPreAnnounce
                                                     FeatureSet = dbAccess.SIPExtensions_SetPreAnnounce(NewState, ChangeApplied)
                                                 Case FeaturesVals.ChannelRingbackTone
-                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.RingbackAlertChActive, NewState, ChangeApplied)
+                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChannelRingbackTone, NewState, ChangeApplied)
                                                 Case FeaturesVals.ChannelIncompleteMsg
-                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.IncompleteCallMessageActive, NewState, ChangeApplied)
+                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChannelIncompleteMsg, NewState, ChangeApplied)
                                                 Case FeaturesVals.ChannelAuxInput
-                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChAuxInputActive, NewState, ChangeApplied)
+                                                    FeatureSet = dbAccess.Channels_SetTone(DevConditionTypes.ChannelAuxInput, NewState, ChangeApplied)
                                                 Case FeaturesVals.GMCastActive
                                                     FeatureSet = dbAccess.Properties_SetFeature(DevConditionTypes.GMCastActive, NewState, ChangeApplied)
                                                 Case FeaturesVals.SIPActive

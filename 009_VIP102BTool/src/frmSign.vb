@@ -177,7 +177,7 @@ Friend Class frmSign
             End If
 
             If m_HasTextColor Then
-                Call SelectComboByValue(cboTextColor, CInt(DeviceEnums.SignColors.Default))
+                Call SelectComboByValue(cboTextColor, CInt(DeviceEnums.SignColors.Red))
             End If
 
             If m_HasLanguage Then
@@ -425,8 +425,8 @@ Friend Class frmSign
                 DevType = TmpDbBox.DevType
                 DevVersion = TmpDbBox.GetVersion()
 
-                FeatureTypes = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.FirmwareFeature,
-                                                                                                                 DeviceEnums.FeatureGroups.ChangeableSetting})
+                FeatureTypes = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.SignDisplay,
+                                                                                                                 DeviceEnums.FeatureGroups.SignCountdown})
 
                 If Not dbAccess.Features_GetDeviceSet(DevFeatures, m_MacNum, FeatureTypes, False) Then
                     Success = False
@@ -447,12 +447,12 @@ Friend Class frmSign
                             m_MaxBrightAllowed = .GetSignMaxBrightness(DevFeatures)
                             m_HasTextColor = .HasSignTextColor(DevFeatures, DevVersion)
                             If m_HasTextColor Then
-                                AvailColors = DevFeatures.GetFeatStringValues(DeviceEnums.FeatureTypes.SignColors)
+                                AvailColors = DevFeatures.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor)
                             End If
 
                             m_HasLanguage = .Sign_Language.HasFeature(DevFeatures, DevVersion)
                             If m_HasLanguage Then
-                                AvailLanguages = DevFeatures.GetFeatStringValues(DeviceEnums.FeatureTypes.SignLanguage)
+                                AvailLanguages = DevFeatures.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_Language)
                             End If
 
                             m_HasCountdown = .SignCD_Main.HasFeature(DevFeatures, DevVersion)

@@ -978,7 +978,7 @@ Friend Class frmStaticCache
                 ' Boxes are flagged for update only when rows were actually deleted. An empty
                 ' table commits without touching them.
                 If bGoodData AndAlso bDeletedCodes Then
-                    If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.StaticCacheEntryDeleted) Then
+                    If Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.StaticCache) Then
                         bGoodData = False
                     End If
                 End If
@@ -1262,7 +1262,7 @@ Friend Class frmStaticCache
                         'Exclude from static cache (artificial exclusion)
                         bVisible = False
 
-                    ElseIf ((ParentStyle <> DeviceEnums.ParentStyles.None) And (ParentStyle <> DeviceEnums.ParentStyles.ChildBox)) Then
+                    ElseIf ((ParentStyle <> DeviceEnums.ParentStyles.None) And (ParentStyle <> DeviceEnums.ParentStyles.CacheByFeature)) Then
                         'Exclude anything except simple conventional (and child-box) devices
                         'NOTE: This may be too strict in the long run but at least
                         '      it keeps the invalid devtypes (and devnum RANGES) out
@@ -1440,7 +1440,7 @@ Friend Class frmStaticCache
             If Prompt = "" And MsgShown = False Then
                 CodeItem = New dbCodeItem
                 CodeItem.DialCode = DialCode
-                CodeItem.CodeType = DeviceEnums.CodeTypes.CacheDialCode
+                CodeItem.CodeType = DeviceEnums.CodeTypes.StaticCacheCode
                 CodeItem.CurrentCode = CurrentCode
                 CodeItem.IPAddr = IPAddr
                 CodeItem.ItemIndex = CheckChan

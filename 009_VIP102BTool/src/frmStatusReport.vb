@@ -200,10 +200,10 @@ Friend Class frmStatusReport
             Me.SuspendLayout()
 
             ' Get the list of Features for the indicated FeatureGroups
-            FeatureList = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups)() From {DeviceEnums.FeatureGroups.Channel_ExtStatus, DeviceEnums.FeatureGroups.Channel_AudioStatus})
+            FeatureList = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups)() From {DeviceEnums.FeatureGroups.CallStatus, DeviceEnums.FeatureGroups.GlobalVals})
 
             ' Add any other individual Features
-            FeatureList.Add(DeviceEnums.FeatureTypes.CID_Step)
+            FeatureList.Add(DeviceEnums.FeatureTypes.VPH_Main)
 
             ' Get the set of Features supported by the Module
             If Not dbAccess.Features_GetDeviceSet(DevSet, m_MacNum, FeatureList, False) Then

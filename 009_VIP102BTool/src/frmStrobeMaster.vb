@@ -218,7 +218,7 @@ Friend Class frmStrobeMaster
             BoxCond = New VoipDataAccess.DataSupport.BoxConditions()
             BoxCond.UseScanState = True
             BoxCond.ScanState = VoipDeviceInfo.DeviceEnums.ScanStateTypes.VOIPTypes
-            BoxCond.DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.Good Or VoipDeviceInfo.DeviceEnums.DevConditionTypes.OneOnOne
+            BoxCond.DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.HasStrobeProps
 
             ' Need to get the list of masters and the list of all Voip devices that are Good condition
             If Not dbAccess.Boxes_GetAll(boxList, BoxCond) Then

@@ -210,7 +210,7 @@ Friend Class frmSummary
 		Try
 
 			' Retrieve data from file store if it exists.
-			If dbAccess.FileStore_GetItem(m_MacNum, FileTypes.CpuInfo, objFileStore) Then
+			If dbAccess.FileStore_GetItem(m_MacNum, DeviceEnums.FileStoreTypes.CpuInfo, objFileStore) Then
 
 				If objFileStore IsNot Nothing Then
 
@@ -876,7 +876,7 @@ Friend Class frmSummary
 						If DEVINFO(intDevType).HasCpuInfo Then
 
 							' Check for CPU Info in the database.
-							If dbAccess.FileStore_GetItem(m_MacNum, FileTypes.CpuInfo, objFileStore) Then
+							If dbAccess.FileStore_GetItem(m_MacNum, DeviceEnums.FileStoreTypes.CpuInfo, objFileStore) Then
 
 								' Store the flag only if the retrieve was successful.
 
@@ -957,7 +957,7 @@ Friend Class frmSummary
 			txtPlatformRev.Text = strPlatVers
 
 			' Display the startup version in the startup rev field if it will not become part of the software rev.
-			If DEVINFO(intDevType).StartupRevType = DeviceEnums.StartupRevTypes.NoVerReplace Then
+			If DEVINFO(intDevType).StartupRevType = DeviceEnums.StartupRevTypes.RevIsUsed Then
 				If blnWasReplaced Then
 					txtStartupRev.Text = objBox.ReplaceStartup
 				Else
@@ -1022,7 +1022,7 @@ Friend Class frmSummary
 
 			End If
 
-			If (intDevType <> intOrigType) AndAlso (intDevType = DeviceTypes.NA_SecureWeb And intOrigType = DeviceTypes.LoudPhoneFlash) Then
+			If (intDevType <> intOrigType) AndAlso (intDevType = DeviceTypes.DevTBGateway And intOrigType = DeviceTypes.DevTieLine) Then
 				' Indicates that this device has changed from the original device type that started this project.
 				strFailover = dbAccess.DevTypes_GetDesc(intOrigType)
 				If String.IsNullOrWhiteSpace(strFailover) = False Then

@@ -280,7 +280,7 @@ Friend Class frmSupervision
                 Else
                     devType = retItem.DevType
                     devVersion = retItem.GetVersion
-                    FeaterTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.atLine)
+                    FeaterTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.LineSupervision)
                     Result = dbAccess.Features_GetDeviceSet(devFeatures, m_MacNum, FeaterTypes, False)
                     If Not Result Then
                         RetVal = False

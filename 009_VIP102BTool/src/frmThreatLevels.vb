@@ -828,7 +828,7 @@ Friend Class frmThreatLevels
                         If (DevTLICount > 0) Then
                             ' Save
                             NumTLI = DevTLICount
-                            TabNameList = DeviceSet.GetFeatStringList(FeatureTypes.ft14ThreatLevelLabels)
+                            TabNameList = DeviceSet.GetFeatStringList(FeatureTypes.TLI_Colors)
                         End If
                     End If
                 End If

@@ -65,7 +65,7 @@ Partial Friend Class frmTime
 
             ' Every capability starts off; only LoadData can turn a feature on for this device.
             m_PropType = DeviceEnums.PropTypes.None
-            m_TimeLevel = DeviceEnums.TimeLevels.NoTime
+            m_TimeLevel = DeviceEnums.TimeLevels.None
 
             m_ICTime = False
             m_HasMultiNtp = False
@@ -84,7 +84,7 @@ Partial Friend Class frmTime
 
             m_MaxBrightAllowed = 12
             m_AddrStyle = DeviceEnums.AddrStyles.Unlimited
-            m_NtpCorrectType = DeviceEnums.NtpCorrectTypes.NoNtpCorrect
+            m_NtpCorrectType = DeviceEnums.NtpCorrectTypes.None
 
             FillDstWeeks()
             FillDstDays()
@@ -321,10 +321,10 @@ Partial Friend Class frmTime
                 ' frmMaine), then set appropriate values for real clock;
                 ' otherwise, some default values are set behind the scenes.
                 '-------------------------------------------------------------
-                If m_TimeLevel = DeviceEnums.TimeLevels.ZoneTime Then
+                If m_TimeLevel = DeviceEnums.TimeLevels.NamedZones Then
                     modUtility.SelectComboByValue(Me.cboBoxTimeZone, DefProps.BoxTimeZone)
 
-                ElseIf m_TimeLevel = DeviceEnums.TimeLevels.ClockTime Then
+                ElseIf m_TimeLevel = DeviceEnums.TimeLevels.Offsets Then
 
                     SelectTimeOffset(DefProps)
                     Me.chkDST.Checked = DefProps.UseDST
@@ -389,7 +389,7 @@ Partial Friend Class frmTime
                 ''''''''''''''''''''''''''''''''''''''''''''''
                 ' Time Correction Control defaults.
                 ''''''''''''''''''''''''''''''''''''''''''''''
-                If m_NtpCorrectType <> DeviceEnums.NtpCorrectTypes.NoNtpCorrect Then
+                If m_NtpCorrectType <> DeviceEnums.NtpCorrectTypes.None Then
                     ' m_IgnoreClicks is False during defaults, so this also raises
                     ' chkNTPCorrect_CheckedChanged, which calls SetCorrectState and marks the form
                     ' changed. CorrectOn is False unless FillServersGrid ran and returned True.
@@ -397,10 +397,10 @@ Partial Friend Class frmTime
                     SetCorrectState()
 
                     Select Case m_NtpCorrectType
-                        Case DeviceEnums.NtpCorrectTypes.DstDatesAndTime
+                        Case DeviceEnums.NtpCorrectTypes.TimeBased
                             SetNTPCorrectTime(2, 45)
 
-                        Case DeviceEnums.NtpCorrectTypes.IntPeriod
+                        Case DeviceEnums.NtpCorrectTypes.Interval
                             modUtility.SelectComboByValue(Me.cboNTPSynchInt, 1)
 
                         Case Else
@@ -440,8 +440,8 @@ Partial Friend Class frmTime
             If m_ShowClockFormat = True Then
                 ' Only reselected when it differs, to avoid rebuilding the selection for no
                 ' change.
-                If GetActiveClockFormat() <> DeviceEnums.ClockFormats.JapaneseWest Then
-                    SelectClockFormat(DeviceEnums.ClockFormats.JapaneseWest)
+                If GetActiveClockFormat() <> DeviceEnums.ClockFormats.Large12PM Then
+                    SelectClockFormat(DeviceEnums.ClockFormats.Large12PM)
                 End If
             End If
 
@@ -562,7 +562,7 @@ Partial Friend Class frmTime
                 ' be times when changing the style, where there is
                 ' no alternate format to change to.
                 '-----------------------------------------------------
-                If ClFormat = DeviceEnums.ClockFormats.NotUsed AndAlso m_CurrFormat <> DeviceEnums.ClockFormats.NotUsed Then
+                If ClFormat = -1 AndAlso m_CurrFormat <> -1 Then
 
                     OldKey = BuildClockFormatKey(m_CurrFormat)
                     FormatItem = m_ListTracker.GetItem(OldKey)

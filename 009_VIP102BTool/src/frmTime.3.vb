@@ -362,179 +362,179 @@ Partial Class frmTime
         Try
             ' A new list replaces the old one, so calling this again does not duplicate entries.
             ' Each format maps to one style: Device12hr, DeviceMilitary, Device24hr or DeviceDate,
-            ' which also holds BlankScreen and RedDot. A format not added here makes
+            ' which also holds Blank and SingleDot. A format not added here makes
             ' GetClockFormatInfo return Nothing.
             m_ClockInfo = New List(Of ClockFormatInfo)
 
             Dim info1 As ClockFormatInfo
 
-            info1 = New ClockFormatInfo(ClockFormats.LargeClock12hrShort)
+            info1 = New ClockFormatInfo(ClockFormats.Large12PM)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Large 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.WideClock12hrShort)
+            info1 = New ClockFormatInfo(ClockFormats.Wide12PM)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Wide 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.WideClock12hrLong)
+            info1 = New ClockFormatInfo(ClockFormats.Wide12Sec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Wide 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecSmall)
+            info1 = New ClockFormatInfo(ClockFormats.Split12MedSec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr w/Medium Secs"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecLarge)
+            info1 = New ClockFormatInfo(ClockFormats.Split12SecPM)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr Secs/PM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrDate)
+            info1 = New ClockFormatInfo(ClockFormats.Split12PMDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr PM/Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClock12hrSecDate)
+            info1 = New ClockFormatInfo(ClockFormats.Split12SecPMDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Split 12hr Secs/PM/Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrLongDateLongTime)
+            info1 = New ClockFormatInfo(ClockFormats.Multi12LongDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Long Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrLongTimeLongDate)
+            info1 = New ClockFormatInfo(ClockFormats.Multi12TimeLongDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Time/Long Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrShortDateShortTime)
+            info1 = New ClockFormatInfo(ClockFormats.Multi12ShortDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Short Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock12hrShortTimeShortDate)
+            info1 = New ClockFormatInfo(ClockFormats.Multi12TimeShortDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Multiline 12hr Time/Short Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClock12hrSe)
+            info1 = New ClockFormatInfo(ClockFormats.Medium12Sec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Medium 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClock12hrSh)
+            info1 = New ClockFormatInfo(ClockFormats.Medium12PM)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Medium 12hr HH:MM AM/PM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SmallClock12hrSe)
+            info1 = New ClockFormatInfo(ClockFormats.Small12Sec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Standard
             info1.Description = "Small Line 12hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.LargeClockMilitaryShort)
+            info1 = New ClockFormatInfo(ClockFormats.LargeMil)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Large Military HHMM"
             m_ClockInfo.Add(info1)
 
 
-            info1 = New ClockFormatInfo(ClockFormats.WideClockMilitaryShort)
+            info1 = New ClockFormatInfo(ClockFormats.WideMil)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Wide Military HHMM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecSmall)
+            info1 = New ClockFormatInfo(ClockFormats.SplitMilMedSec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military w/Medium Secs"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecLargeUmbra)
+            info1 = New ClockFormatInfo(ClockFormats.SplitMilSmallSec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military w/Small Secs"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClockMilitarySecDate)
+            info1 = New ClockFormatInfo(ClockFormats.SplitMilSecDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Split Military Secs/Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryLongDateLongTime)
+            info1 = New ClockFormatInfo(ClockFormats.MultiMilLongDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Long Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryLongTimeLongDate)
+            info1 = New ClockFormatInfo(ClockFormats.MultiMilTimeLongDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Time/Long Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryShortDateShortTime)
+            info1 = New ClockFormatInfo(ClockFormats.MultiMilShortDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Short Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClockMilitaryShortTimeShortDate)
+            info1 = New ClockFormatInfo(ClockFormats.MultiMilTimeShortDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Multiline Military Time/Short Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClockMilitarySe)
+            info1 = New ClockFormatInfo(ClockFormats.MediumMilSec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Medium Military HHMM SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClockMilitarySh)
+            info1 = New ClockFormatInfo(ClockFormats.MediumMil)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Medium Military HHMM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SmallClockMilitarySe)
+            info1 = New ClockFormatInfo(ClockFormats.SmallMilSec)
             info1.ClockStyle = DeviceEnums.ClockStyles.Military
             info1.Description = "Small Line Military HHMM SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.LargeClock24hrS)
+            info1 = New ClockFormatInfo(ClockFormats.Large24)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Large 24hr HH:MM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.SplitClock24hrSecDate)
+            info1 = New ClockFormatInfo(ClockFormats.Split24SecDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Split 24hr Secs/Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClock24hrSh)
+            info1 = New ClockFormatInfo(ClockFormats.Medium24)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Medium 24hr HH:MM"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MediumClock24hrSe)
+            info1 = New ClockFormatInfo(ClockFormats.Medium24Sec)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Medium 24hr HH:MM:SS"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrLongDateLongTime)
+            info1 = New ClockFormatInfo(ClockFormats.Multi24LongDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Long Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrLongTimeLongDate)
+            info1 = New ClockFormatInfo(ClockFormats.Multi24TimeLongDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Time/Long Date"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrShortDateShortTime)
+            info1 = New ClockFormatInfo(ClockFormats.Multi24ShortDateTime)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Short Date/Time"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.MultilineClock24hrShortTimeShortDate)
+            info1 = New ClockFormatInfo(ClockFormats.Multi24TimeShortDate)
             info1.ClockStyle = DeviceEnums.ClockStyles.TwentyFour
             info1.Description = "Multiline 24hr Time/Short Date"
             m_ClockInfo.Add(info1)
@@ -544,12 +544,12 @@ Partial Class frmTime
             info1.Description = "Date Only"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.BlankScreen)
+            info1 = New ClockFormatInfo(ClockFormats.Blank)
             info1.ClockStyle = DeviceEnums.ClockStyles.Other
             info1.Description = "Total Blank Screen"
             m_ClockInfo.Add(info1)
 
-            info1 = New ClockFormatInfo(ClockFormats.RedDot)
+            info1 = New ClockFormatInfo(ClockFormats.SingleDot)
             info1.ClockStyle = DeviceEnums.ClockStyles.Other
             info1.Description = "Single Dot on Left"
             m_ClockInfo.Add(info1)

@@ -241,7 +241,7 @@ Partial Friend Class frmTime
             m_PosixAllowed = False
             m_PosixSupport = False
             m_CheckForServer = False
-            m_CurrFormat = ClockFormats.e_Inv
+            m_CurrFormat = CType(-1, ClockFormats)
             m_DefaultNtpOrder = 0
             m_MaxBrightAllowed = 12
 
@@ -438,7 +438,7 @@ Partial Friend Class frmTime
                     ' receives Nothing when colour is hidden.
                     FeatValues = Nothing
                     If m_ShowClockColor Then
-                        FeatValues = VersObj.GetFeatStringValues(FeatureTypes.e_FeatClockColor)
+                        FeatValues = VersObj.GetFeatStringValues(FeatureTypes.Sign_ClockColor)
                     End If
                     FillClockColor(FeatValues)
                 End If
@@ -450,7 +450,7 @@ Partial Friend Class frmTime
                     ' unfilled when it has one entry or fewer.
                     FeatValues = Nothing
                     If m_ShowClockFormat Then
-                        FeatValues = VersObj.GetFeatStringValues(FeatureTypes.e_FeatClockFormat)
+                        FeatValues = VersObj.GetFeatStringValues(FeatureTypes.Sign_ClockFormat)
                     End If
                     PrepareClockFormats(FeatValues)
                 End If
@@ -558,12 +558,12 @@ Partial Friend Class frmTime
 
                     ' Midnight correction uses the time picker and interval correction uses the
                     ' sync interval combo. Any other type hides all three controls.
-                    Case NtpCorrectTypes.e_MidnightCorrect
+                    Case NtpCorrectTypes.TimeBased
                         chkNTPCorrect.Visible = True
                         dtp1.Visible = True
                         cboNTPSynchInt.Visible = False
 
-                    Case NtpCorrectTypes.e_IntervalCorrect
+                    Case NtpCorrectTypes.Interval
                         chkNTPCorrect.Visible = True
                         dtp1.Visible = False
                         cboNTPSynchInt.Visible = True
@@ -621,7 +621,7 @@ Partial Friend Class frmTime
                 cboBoxTimeZone.Items.Clear()
                 ' The combo is cleared for every device but filled only for devices that use time
                 ' zones.
-                If (m_TimeLevel = TimeLevels.e_UseTimeZones) Then
+                If (m_TimeLevel = TimeLevels.NamedZones) Then
 
                     ' Fill in the entries for Time Zones
 
@@ -711,7 +711,7 @@ Partial Friend Class frmTime
                 ' For NTP devices correct from either
                 ' properties object or NTP correct object.
 
-                If (m_NtpCorrectType <> NtpCorrectTypes.e_None) Then
+                If (m_NtpCorrectType <> NtpCorrectTypes.None) Then
                     ' Gateway devices take NTP correction from the gateway record. Other devices
                     ' take it from the hybrid properties record when they use one. All remaining
                     ' devices keep the defaults set at the start.
@@ -723,11 +723,11 @@ Partial Friend Class frmTime
                         If (TimeGWRec IsNot Nothing) Then
                             chkNTPCorrect.Checked = TimeGWRec.NTPCorrect
                             Select Case m_NtpCorrectType
-                                Case NtpCorrectTypes.e_MidnightCorrect
+                                Case NtpCorrectTypes.TimeBased
                                     If SetNTPCorrectTime(TimeGWRec.NTPHour, TimeGWRec.NTPMinutes) = False Then
                                         RetState = False
                                     End If
-                                Case NtpCorrectTypes.e_IntervalCorrect
+                                Case NtpCorrectTypes.Interval
                                     If SelectComboByValue(cboNTPSynchInt, TimeGWRec.NTPSynchInt) = False Then
                                         RetState = False
                                         cboNTPSynchInt.SelectedIndex = (-1)
@@ -743,7 +743,7 @@ Partial Friend Class frmTime
                             chkNTPCorrect.Checked = HybridRec.NTPCorrect
                             ' The hybrid record supplies only the midnight time. For interval
                             ' correction, the sync interval keeps its default.
-                            If (m_NtpCorrectType = NtpCorrectTypes.e_MidnightCorrect) Then
+                            If (m_NtpCorrectType = NtpCorrectTypes.TimeBased) Then
                                 If Not SetNTPCorrectTime(HybridRec.NTPHour, HybridRec.NTPMinutes) Then
                                     RetState = False
                                 End If
@@ -788,7 +788,7 @@ Partial Friend Class frmTime
                     chkFmt24Hour.Checked = PropRec.Fmt24Hour
                 End If
 
-                If (m_TimeLevel = TimeLevels.e_UseTimeZones) Then
+                If (m_TimeLevel = TimeLevels.NamedZones) Then
                     ' Display the time zone
 
                     FoundIndex = PropRec.BoxTimeZone
@@ -801,7 +801,7 @@ Partial Friend Class frmTime
                         cboBoxTimeZone.SelectedIndex = NewColWidth
                     End If
 
-                ElseIf (m_TimeLevel = TimeLevels.e_UseOffsets) Then
+                ElseIf (m_TimeLevel = TimeLevels.Offsets) Then
                     chkDST.Checked = PropRec.UseDST
 
                     If Not SelectTimeOffset(PropRec) Then

@@ -136,13 +136,13 @@ Partial Friend Class frmTime
                     InitDefaults(PropsRec)
                     PropsRec.MacNum = Me.m_MacNum
 
-                    If Me.m_TimeLevel = DeviceEnums.TimeLevels.BoxZone Then
+                    If Me.m_TimeLevel = DeviceEnums.TimeLevels.NamedZones Then
 
                         If cboBoxTimeZone.SelectedIndex >= 0 Then
                             PropsRec.BoxTimeZone = CInt(DirectCast(cboBoxTimeZone.SelectedItem, clsItemForList).ItemVal)
                         End If
 
-                    ElseIf Me.m_TimeLevel = DeviceEnums.TimeLevels.Offset Then
+                    ElseIf Me.m_TimeLevel = DeviceEnums.TimeLevels.Offsets Then
 
                         If m_PosixAllowed And rbPosix.Checked Then
                             PropsRec.PosixString = txtPosix.Text
@@ -182,11 +182,11 @@ Partial Friend Class frmTime
                             NTPCorrStat = chkNTPCorrect.Checked
                         End If
                         Select Case m_NtpCorrectType
-                            Case DeviceEnums.NtpCorrectTypes.TimeOnly
+                            Case DeviceEnums.NtpCorrectTypes.TimeBased
                                 ntpValue = dtp1.Value
                                 NTPNumCorrHour = ntpValue.Hour
                                 NTPNumCorrMinutes = ntpValue.Minute
-                            Case DeviceEnums.NtpCorrectTypes.TimeAndInterval
+                            Case DeviceEnums.NtpCorrectTypes.Interval
                                 If cboNTPSynchInt.SelectedItem IsNot Nothing Then
                                     SyncInterval = CInt(DirectCast(cboNTPSynchInt.SelectedItem, clsItemForList).ItemVal)
                                 End If
@@ -250,7 +250,7 @@ Partial Friend Class frmTime
                     ' PropsRec is Nothing for IC time, so DST rules are only written for non-IC
                     ' devices using an hours/minutes offset. This matches when
                     ' SetupAdjustmentCtrls shows the DST date panel.
-                    If Not m_ICTime And m_TimeLevel = DeviceEnums.TimeLevels.Offset AndAlso PropsRec IsNot Nothing Then
+                    If Not m_ICTime And m_TimeLevel = DeviceEnums.TimeLevels.Offsets AndAlso PropsRec IsNot Nothing Then
                         'DST rules
                         'Only record DST rules in boxes which do not use POSIX settings
 
@@ -678,9 +678,9 @@ Partial Friend Class frmTime
             'Properties selector section
             'Shows different time controls depending on the time level type
             Select Case Me.m_TimeLevel
-                Case DeviceEnums.TimeLevels.BoxZone
+                Case DeviceEnums.TimeLevels.NamedZones
                     ShowBoxZone = True
-                Case DeviceEnums.TimeLevels.Offset
+                Case DeviceEnums.TimeLevels.Offsets
                     ShowPosix = Me.m_PosixAllowed
                     PosixEnabled = Me.m_PosixAllowed And Me.rbPosix.Checked
                     ManualEnabled = Not PosixEnabled

@@ -131,10 +131,10 @@ Partial Friend Class frmTime
                     If ErrMsg = "" And Not MsgShown Then
                         ' The server count comes from addresses accepted above. When daily
                         ' synchronization is enabled, at least one of them is required.
-                        If m_NtpCorrectType <> DeviceEnums.NtpCorrectTypes.NotSupported And chkNTPCorrect.Checked Then
+                        If m_NtpCorrectType <> DeviceEnums.NtpCorrectTypes.None And chkNTPCorrect.Checked Then
                             If ServerList.Count = 0 Then
                                 ErrMsg = "A NTP Server is required when daily synchronization is enabled."
-                            ElseIf m_NtpCorrectType = DeviceEnums.NtpCorrectTypes.TimeIntervals Then
+                            ElseIf m_NtpCorrectType = DeviceEnums.NtpCorrectTypes.Interval Then
                                 If cboNTPSynchInt.SelectedItem Is Nothing Then
                                     ErrMsg = "A Daily Synchronization Interval must be selected."
                                 End If
@@ -145,8 +145,8 @@ Partial Friend Class frmTime
             End If
 
             If ErrMsg = "" And Not MsgShown Then
-                ' POSIX and DST checks apply only to VIP102_TL3 devices that do not use IC time.
-                If Not m_ICTime And m_TimeLevel = DeviceEnums.TimeLevels.VIP102_TL3 Then
+                ' POSIX and DST checks apply only to Offsets devices that do not use IC time.
+                If Not m_ICTime And m_TimeLevel = DeviceEnums.TimeLevels.Offsets Then
                     If m_PosixAllowed And rbPosix.Checked Then
                         Dim PosixVal As String = Trim(txtPosix.Text)
                         ' The trimmed text is written back only when trimming removed something.

@@ -233,7 +233,7 @@ Friend Class frmTimedBrightness
         oFeature = Nothing
         devType = oBox.DevType
         oFeatList = New List(Of DeviceEnums.FeatureTypes)
-        oFeatList.Add(DeviceEnums.FeatureTypes.AUD_SGNBRIGHT)
+        oFeatList.Add(DeviceEnums.FeatureTypes.Sign_MaxBrightness)
         If dbAccess.Features_GetDeviceSet(oFeature, m_MacNum, oFeatList, False) = False Then
           retValue = False
         Else

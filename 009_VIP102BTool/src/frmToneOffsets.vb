@@ -164,7 +164,7 @@ Friend Class frmToneOffsets
       CurTop = PanelRingTone.Top
       HeightInc = PanelRingback.Top - PanelRingTone.Top
 
-      FeatList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VolumeOffsets)
+      FeatList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VolumeOffset)
       ' On failure SupportSet stays Nothing, every panel stays hidden and the "none" message
       ' shows.
       If (dbAccess.Features_GetDeviceSet(SupportSet, m_MacNum, FeatList, False) = False) Then RetVal = False
@@ -192,22 +192,22 @@ Friend Class frmToneOffsets
             ctlTrack = tbRingTone
             ctlPanel = PanelRingTone
             FeatValue = tmpDB.RingToneVolume
-            SupportFeat = FeatureTypes.RingToneVolume
+            SupportFeat = FeatureTypes.VolOffset_RingTone
           Case 2
             ctlTrack = tbRingback
             ctlPanel = PanelRingback
             FeatValue = tmpDB.RingbackVolume
-            SupportFeat = FeatureTypes.RingbackVolume
+            SupportFeat = FeatureTypes.VolOffset_Ringback
           Case 3
             ctlTrack = tbPrivacy
             ctlPanel = PanelPrivacy
             FeatValue = tmpDB.PrivacyVolume
-            SupportFeat = FeatureTypes.PrivacyVolume
+            SupportFeat = FeatureTypes.VolOffset_Privacy
           Case 4
             ctlTrack = tbPreAnn
             ctlPanel = PanelPreAnn
             FeatValue = tmpDB.PreAnnVolume
-            SupportFeat = FeatureTypes.PreAnnVolume
+            SupportFeat = FeatureTypes.VolOffset_PreAnn
         End Select
 
         If (ctlPanel Is Nothing = False) Then
@@ -306,19 +306,19 @@ Friend Class frmToneOffsets
               Case 1
                 SetValue = tbRingTone.Value
                 ExistValue = tmpDB.RingToneVolume
-                SetFeat = FeatureTypes.RingToneVolume
+                SetFeat = FeatureTypes.VolOffset_RingTone
               Case 2
                 SetValue = tbRingback.Value
                 ExistValue = tmpDB.RingbackVolume
-                SetFeat = FeatureTypes.RingbackVolume
+                SetFeat = FeatureTypes.VolOffset_Ringback
               Case 3
                 SetValue = tbPrivacy.Value
                 ExistValue = tmpDB.PrivacyVolume
-                SetFeat = FeatureTypes.PrivacyVolume
+                SetFeat = FeatureTypes.VolOffset_Privacy
               Case 4
                 SetValue = tbPreAnn.Value
                 ExistValue = tmpDB.PreAnnVolume
-                SetFeat = FeatureTypes.PreAnnVolume
+                SetFeat = FeatureTypes.VolOffset_PreAnn
             End Select
 
             ' Only changed values of supported tones are written; hidden sliders are ignored even

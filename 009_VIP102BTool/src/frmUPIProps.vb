@@ -380,7 +380,7 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasAutoDTMF Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageDest = PageDests.FXO Then Allowed = True
+                If m_HWSettings.PageDest = HW_PageDest.FXO Then Allowed = True
             End If
         End If
         Return Allowed
@@ -407,9 +407,9 @@ Friend Class frmUPIProps
     Private Function DTMFValuesAllowed(ByVal CurrMode As UPIPageModes, ByVal CurrMethod As StoreFwdTypes) As Boolean
         Dim Allowed As Boolean = False
         If CurrMode = UPIPageModes.Analog Then
-            If CurrMethod = StoreFwdTypes.StoreAndForward Then
+            If CurrMethod = StoreFwdTypes.StoreAndPlay Then
                 If m_HWSettings Is Nothing = False Then
-                    If m_HWSettings.PageDest = PageDests.FXO Then Allowed = True
+                    If m_HWSettings.PageDest = HW_PageDest.FXO Then Allowed = True
                 End If
             End If
         End If
@@ -420,7 +420,7 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasFXOOutOrig Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageDest = PageDests.FXO Then Allowed = True
+                If m_HWSettings.PageDest = HW_PageDest.FXO Then Allowed = True
             End If
         End If
         Return Allowed
@@ -430,7 +430,7 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasFXOOutOrig Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageDest = PageDests.FXO Then Allowed = True
+                If m_HWSettings.PageDest = HW_PageDest.FXO Then Allowed = True
             End If
         End If
         Return Allowed
@@ -440,7 +440,7 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasFXOOutVolume Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageDest = PageDests.FXO Then Allowed = True
+                If m_HWSettings.PageDest = HW_PageDest.FXO Then Allowed = True
             End If
         End If
         Return Allowed
@@ -454,8 +454,8 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasFXOOutOrig Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageSource = PageSources.FXO Then
-                    If m_HWSettings.PageDest = PageDests.FXO Then
+                If m_HWSettings.PageSource = HW_PageSource.FXO Then
+                    If m_HWSettings.PageDest = HW_PageDest.FXO Then
                         Allowed = True
                     Else
                         ' Without FXO output, routing is still offered for Nortavio mode on a
@@ -474,8 +474,8 @@ Friend Class frmUPIProps
         Dim Allowed As Boolean = False
         If m_HasFXOOutOrig Then
             If m_HWSettings Is Nothing = False Then
-                If m_HWSettings.PageSource = PageSources.FXS Then
-                    If m_HWSettings.PageDest = PageDests.FXO Then
+                If m_HWSettings.PageSource = HW_PageSource.FXS Then
+                    If m_HWSettings.PageDest = HW_PageDest.FXO Then
                         Allowed = True
                     Else
                         If m_HasValGateway And CurrMode = UPIPageModes.Nortavio Then
@@ -512,7 +512,7 @@ Friend Class frmUPIProps
     Private Function PageVolumeAllowed() As Boolean
         Dim Allowed As Boolean = False
         If m_HWSettings Is Nothing = False Then
-            If m_HWSettings.PageDest = PageDests.Tone Then Allowed = True
+            If m_HWSettings.PageDest = HW_PageDest.Speaker Then Allowed = True
         End If
         Return Allowed
     End Function
@@ -583,8 +583,8 @@ Friend Class frmUPIProps
         Try
             cboDialToneType.BeginUpdate()
             cboDialToneType.Items.Clear()
-            cboDialToneType.Items.Add(New clsItemForList(DialToneTypes.Standard, "Standard"))
-            cboDialToneType.Items.Add(New clsItemForList(DialToneTypes.Alternate, "Alternate"))
+            cboDialToneType.Items.Add(New clsItemForList(UPIDialToneTypes.Standard, "Standard"))
+            cboDialToneType.Items.Add(New clsItemForList(UPIDialToneTypes.Alternate, "Alternate"))
             cboDialToneType.SelectedIndex = 0
         Catch ex As Exception
             InitializeControls = False
@@ -613,7 +613,7 @@ Friend Class frmUPIProps
             cboStoreForward.BeginUpdate()
             cboStoreForward.Items.Clear()
             cboStoreForward.Items.Add(New clsItemForList(StoreFwdTypes.Live, "Live"))
-            cboStoreForward.Items.Add(New clsItemForList(StoreFwdTypes.StoreAndForward, "Store and Play"))
+            cboStoreForward.Items.Add(New clsItemForList(StoreFwdTypes.StoreAndPlay, "Store and Play"))
             cboStoreForward.SelectedIndex = 0
         Catch ex As Exception
             InitializeControls = False
@@ -750,9 +750,9 @@ Friend Class frmUPIProps
             ' same wording as the read-only box it replaces.
             DefaultSettings = New dbHWSettings
             Call InitDefaults(DefaultSettings)
-            DefaultSettings.PageSource = PageSources.FXO
+            DefaultSettings.PageSource = HW_PageSource.FXO
             cboPageSource.Items.Add(New clsItemForList(DefaultSettings.PageSource, DefaultSettings.SourceDesc))
-            DefaultSettings.PageSource = PageSources.FXS
+            DefaultSettings.PageSource = HW_PageSource.FXS
             cboPageSource.Items.Add(New clsItemForList(DefaultSettings.PageSource, DefaultSettings.SourceDesc))
             cboPageSource.SelectedIndex = 0
             ' The combo sits over txtPageSource. It is moved up and left by one scaled pixel so
@@ -771,9 +771,9 @@ Friend Class frmUPIProps
             cboPageDest.Items.Clear()
             DefaultSettings = New dbHWSettings
             Call InitDefaults(DefaultSettings)
-            DefaultSettings.PageDest = PageDests.FXO
+            DefaultSettings.PageDest = HW_PageDest.FXO
             cboPageDest.Items.Add(New clsItemForList(DefaultSettings.PageDest, DefaultSettings.DestDesc))
-            DefaultSettings.PageDest = PageDests.Tone
+            DefaultSettings.PageDest = HW_PageDest.Speaker
             cboPageDest.Items.Add(New clsItemForList(DefaultSettings.PageDest, DefaultSettings.DestDesc))
             cboPageDest.SelectedIndex = 0
             ' Same overlay offset as the page input chooser, over txtPageDest.
@@ -842,11 +842,11 @@ Friend Class frmUPIProps
 
                         ' Features outside the two groups are added by hand, because HasFeature is
                         ' called on them below.
-                        Dim ListOfTypes As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) From {FeatureGroups.UPIGeneral, FeatureGroups.GPIOBuiltIn})
+                        Dim ListOfTypes As List(Of FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups(New List(Of FeatureGroups) From {FeatureGroups.GlobalVals, FeatureGroups.ValGateway})
                         ListOfTypes.Add(FeatureTypes.ValGateway_Main)
-                        ListOfTypes.Add(FeatureTypes.DialToneType)
-                        ListOfTypes.Add(FeatureTypes.AutoDTMFDes)
-                        ListOfTypes.Add(FeatureTypes.FXOOutVolume)
+                        ListOfTypes.Add(FeatureTypes.GB_DialToneType)
+                        ListOfTypes.Add(FeatureTypes.GB_AutoDTMFDes)
+                        ListOfTypes.Add(FeatureTypes.GB_FXOOutVolume)
                         If dbAccess.Features_GetDeviceSet(m_FeatSet, m_MacNum, ListOfTypes, False) = False Then
                             LoadData = False
                         Else
@@ -1086,7 +1086,7 @@ Friend Class frmUPIProps
             End If
 
             If m_HasDialToneType = False Then
-                NewRec.DialToneType = DialToneTypes.Standard
+                NewRec.DialToneType = UPIDialToneTypes.Standard
             Else
                 If cboDialToneType.SelectedItem Is Nothing = False Then
                     NewRec.DialToneType = CType(cboDialToneType.SelectedItem, clsItemForList).ItemVal
@@ -1131,7 +1131,7 @@ Friend Class frmUPIProps
 
             ' Live paging stores fixed defaults for every Store and Play value, whatever the
             ' hidden combos hold: repeat 0, delay 1, priority 35, no DTMF, 3 digits, 2 secs.
-            If NewRec.StoreForward <> StoreFwdTypes.StoreAndForward Then
+            If NewRec.StoreForward <> StoreFwdTypes.StoreAndPlay Then
                 NewRec.ForwardRepeat = 0
                 NewRec.InterPageDelay = 1
                 NewRec.PotsPriority = 35
@@ -1309,7 +1309,7 @@ Friend Class frmUPIProps
         Try
             ' The replay panel is shown only for Store and Play. A blank method selection also
             ' hides it.
-            If GetPagingMethod() = StoreFwdTypes.StoreAndForward Then
+            If GetPagingMethod() = StoreFwdTypes.StoreAndPlay Then
                 PanelStoreForward.Visible = True
             Else
                 PanelStoreForward.Visible = False

@@ -915,7 +915,7 @@ Friend Class frmUser
 
                     NewSecureID = New dbSecureID
                     NewSecureID.SecureID = SecureID
-                    NewSecureID.SecureType = DeviceEnums.SecureTypes.SecUser
+                    NewSecureID.SecureType = DeviceEnums.SecureTypes.User
                     NewSecureID.SuperSource = SuressVal
 
                     NewUser = New dbSecureUser
@@ -1008,7 +1008,7 @@ Friend Class frmUser
 
                                 If (FuncOK) Then
                                     'Anytime any settings change, flag that we need to update the security stamp
-                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureChange) Then
+                                    If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureSource) Then
                                         FuncOK = False
                                     End If
                                 End If
@@ -1230,7 +1230,7 @@ Friend Class frmUser
 
             'write all the individual group perms
             If FuncOK AndAlso (AllowGroups.Count > 0) Then
-                If Not dbAccess.SecureGroupMaps_SetPermByID(SecureID, SecureTypes.SecUser, AllowGroups, ChgsDone) Then
+                If Not dbAccess.SecureGroupMaps_SetPermByID(SecureID, SecureTypes.User, AllowGroups, ChgsDone) Then
                     FuncOK = False
                 Else
                     ' AnyMapsAdded is only ever raised here and never cleared, so a change

@@ -780,7 +780,7 @@ Friend Class frmVirtRelays
 
                         newCodeItem = New dbCodeItem
                         newCodeItem.DialCode = CodeText
-                        newCodeItem.CodeType = CodeTypes.VirtualRelayCode
+                        newCodeItem.CodeType = CodeTypes.VirtRelayCode
                         newCodeItem.CurrentCode = CurrentCode
                         newCodeItem.MacNum = m_MacNum
                         newCodeItem.DevType = m_DevType

@@ -186,14 +186,14 @@ Partial Friend Class frmVolume
                 strDesc = lblSender.Text
                 ' A state not listed here leaves only the label text in the footer.
                 Select Case iStatus
-                    Case CInt(ALevelPresentStates.ChangeNone) : strDesc &= vbNewLine & "Adjustments have not been requested"
-                    Case CInt(ALevelPresentStates.ChangeWorking) : strDesc &= vbNewLine & "Adjustments are being attempted"
-                    Case CInt(ALevelPresentStates.ChangePending) : strDesc &= vbNewLine & "Adjustments have been requested, but are not yet active on the device"
-                    Case CInt(ALevelPresentStates.ChangeRequested) : strDesc &= vbNewLine & "Adjustments are active on the device, but have not been finalized"
+                    Case CInt(clsVolStates.VolStates.Unchanged) : strDesc &= vbNewLine & "Adjustments have not been requested"
+                    Case CInt(clsVolStates.VolStates.Working) : strDesc &= vbNewLine & "Adjustments are being attempted"
+                    Case CInt(clsVolStates.VolStates.AdjPending) : strDesc &= vbNewLine & "Adjustments have been requested, but are not yet active on the device"
+                    Case CInt(clsVolStates.VolStates.AdjActive) : strDesc &= vbNewLine & "Adjustments are active on the device, but have not been finalized"
                     ' Both states share the same description.
-                    Case CInt(ALevelPresentStates.ChangeInit),
-                         CInt(ALevelPresentStates.ChangeExists) : strDesc &= vbNewLine & "Adjustments will be finalized once the device is updated or reset"
-                    Case CInt(ALevelPresentStates.ChangeComplete) : strDesc &= vbNewLine & "Adjustments have been made and finalized on the device"
+                    Case CInt(clsVolStates.VolStates.FinalCancel),
+                         CInt(clsVolStates.VolStates.FinalCommit) : strDesc &= vbNewLine & "Adjustments will be finalized once the device is updated or reset"
+                    Case CInt(clsVolStates.VolStates.FinalComplete) : strDesc &= vbNewLine & "Adjustments have been made and finalized on the device"
                 End Select
 
                 'Copy to footer and completely show it

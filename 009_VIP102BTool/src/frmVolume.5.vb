@@ -39,7 +39,7 @@ Partial Friend Class frmVolume
                 Dim myParams As New VolumeParams
 
                 'Check each parameter type to see if we can include it
-                If cmdItem.InputFlag <> CommEnums.VolFlags.None Then
+                If cmdItem.InputFlag <> CommEnums.VolUseFlags.Ignore Then
                     If cmdItem.IsVolumeAllowed(i, VolumeTypes.RecVol) Then
                         bAdd = True
                         myParams.InputFlag = cmdItem.InputFlag
@@ -49,7 +49,7 @@ Partial Friend Class frmVolume
                     End If
                 End If
 
-                If cmdItem.OutputFlag <> CommEnums.VolFlags.None Then
+                If cmdItem.OutputFlag <> CommEnums.VolUseFlags.Ignore Then
                     If cmdItem.IsVolumeAllowed(i, VolumeTypes.XmtVol) Then
                         bAdd = True
                         myParams.OutputFlag = cmdItem.OutputFlag
@@ -59,7 +59,7 @@ Partial Friend Class frmVolume
                     End If
                 End If
 
-                If cmdItem.PageFlag <> CommEnums.VolFlags.None Then
+                If cmdItem.PageFlag <> CommEnums.VolUseFlags.Ignore Then
                     If cmdItem.IsVolumeAllowed(i, VolumeTypes.PageVol) Then
                         bAdd = True
                         myParams.PageFlag = cmdItem.PageFlag
@@ -69,7 +69,7 @@ Partial Friend Class frmVolume
                     End If
                 End If
 
-                If cmdItem.ExtRecFlag <> CommEnums.VolFlags.None Then
+                If cmdItem.ExtRecFlag <> CommEnums.VolUseFlags.Ignore Then
                     If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtRecVol) Then
                         bAdd = True
                         myParams.ExtRecFlag = cmdItem.ExtRecFlag
@@ -79,7 +79,7 @@ Partial Friend Class frmVolume
                     End If
                 End If
 
-                If cmdItem.ExtXmtFlag <> CommEnums.VolFlags.None Then
+                If cmdItem.ExtXmtFlag <> CommEnums.VolUseFlags.Ignore Then
                     If cmdItem.IsVolumeAllowed(i, VolumeTypes.ExtXmtVol) Then
                         bAdd = True
                         myParams.ExtXmtFlag = cmdItem.ExtXmtFlag

@@ -355,12 +355,8 @@ Partial Friend Class frmVolume
             Dim BoxConds As New DataSupport.BoxConditions
             BoxConds.VerifiedOnly = True
             BoxConds.ExcludeSample = True
-            BoxConds.DevCondition = (DevConditionTypes.HasVol Or
-                                     DevConditionTypes.ReadyForVol Or
-                                     DevConditionTypes.GoodStatus)
-            BoxConds.StateCondition = (StateConditionTypes.InitAllowed Or
-                                         StateConditionTypes.CancelAllowed Or
-                                         StateConditionTypes.CommitAllowed)
+            BoxConds.DevCondition = DevConditionTypes.RealTimeVolume
+            BoxConds.StateCondition = StateConditionTypes.StateForVolumeAdjust
 
             ' With m_SingleDevice, the condition query is limited to SingleMac.
             If m_SingleDevice Then

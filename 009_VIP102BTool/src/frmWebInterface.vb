@@ -259,7 +259,7 @@ Friend Class frmWebInterface
             Else
                 DevType = WebItem.DevType
                 Version = WebItem.GetVersion
-                FeatureList = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.HTTPS, DeviceEnums.FeatureGroups.DevCerts, DeviceEnums.FeatureGroups.InformaCast})
+                FeatureList = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.WebInterface, DeviceEnums.FeatureGroups.DevCert, DeviceEnums.FeatureGroups.InformaCast})
                 If Not dbAccess.Features_GetDeviceSet(CurrFeatures, m_MacNum, FeatureList, False) Then
                     ReturnVal = False
                 Else

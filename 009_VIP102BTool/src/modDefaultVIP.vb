@@ -411,11 +411,12 @@ Module modDefaultVIP
             '************************************************************************************
 
             If Not FeatSet Is Nothing Then
-                ' SuperMode becomes 1 only when the feature set supports Ts and CB but not T. A
-                ' Nothing FeatSet, or any other combination, keeps the 0 set above.
-                If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.Ts) = True Then
-                    If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.T) = False Then
-                        If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.CB) = True Then
+                ' SuperMode becomes 1 only when the feature set supports DevSuper_Main and
+                ' DevSuper_CodeMode but not DevSuper_IPMode. A Nothing FeatSet, or any other combination,
+                ' keeps the 0 set above.
+                If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.DevSuper_Main) = True Then
+                    If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.DevSuper_IPMode) = False Then
+                        If FeatSet.Supports(VoipDeviceInfo.DeviceEnums.FeatureTypes.DevSuper_CodeMode) = True Then
                             dbItem.SuperMode = 1
                         End If
                     End If
@@ -1037,7 +1038,7 @@ Module modDefaultVIP
             dbItem.DestCode = ""
             dbItem.DestRelay = 0
             dbItem.DestGroup = False
-            dbItem.DestFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Plain
+            dbItem.DestFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Unknown
             dbItem.ResendInterval = 30
             dbItem.ResendCheck = 0
 
@@ -1465,7 +1466,7 @@ Module modDefaultVIP
             dbItem.DefState = "OPEN"
             dbItem.FollowCode = "OFF"
             dbItem.FollowRelay = 0
-            dbItem.FollowFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Plain
+            dbItem.FollowFormat = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Unknown
             dbItem.MonitorInterval = 250
             dbItem.BlinkRate = 0
             dbItem.BlinkOn = "CLOSED"

@@ -34,6 +34,11 @@ Module modVIPTool
 
     Public Const TCP_MS_DELAY As Integer = 125 ' IF CHANGED MUST BE BELOW 1000
     ''' <summary>
+    ''' Encrypted key that DataHelper.BuildWebPassHash puts in front of the web admin password. The
+    ''' key is not part of this source, so it is empty like the other hidden keys (Decrypt("")).
+    ''' </summary>
+    Public Const WebAdmin_PassHashKey As String = ""
+    ''' <summary>
     ''' SW_SHOWNORMAL shows and activates the window, restoring it if it was minimized.
     ''' </summary>
     Private Const SW_SHOWNORMAL As Integer = 1
@@ -166,7 +171,7 @@ Module modVIPTool
                 Item.Index = Index
 
                 Dim InputFeats As New List(Of FeatureTypes)
-                InputFeats.Add(FeatureTypes.AutoDest)
+                InputFeats.Add(FeatureTypes.GB_ServerInputs)
 
                 Dim MapFmtAry As New List(Of CodeMapFormats)
                 Dim BoxNum As Dictionary(Of String, dbBox)
@@ -175,20 +180,20 @@ Module modVIPTool
 
                 BoxNum = New Dictionary(Of String, dbBox)
                 'Determine Map Formats
-                If (Not MapFormat = CodeMapFormats.AnyType) Then
+                If (Not MapFormat = CodeMapFormats.Unknown) Then
                     MapFmtAry.Add(MapFormat)
                 Else
-                    MapFmtAry.Add(CodeMapFormats.OneIndex)
-                    MapFmtAry.Add(CodeMapFormats.VirtualIndex)
+                    MapFmtAry.Add(CodeMapFormats.Relay)
+                    MapFmtAry.Add(CodeMapFormats.VirtRelay)
 
                     Select Case MapMode
-                        Case CodeMapModes.Channel
-                            MapFmtAry.Add(CodeMapFormats.InputChan1)
-                            MapFmtAry.Add(CodeMapFormats.SerialChan1)
-                            MapFmtAry.Add(CodeMapFormats.ControlGroupMember)
-                        Case CodeMapModes.Suppression
-                            MapFmtAry.Add(CodeMapFormats.SerialChan2)
-                            MapFmtAry.Add(CodeMapFormats.Ethernet1)
+                        Case CodeMapModes.ControlItem
+                            MapFmtAry.Add(CodeMapFormats.Device)
+                            MapFmtAry.Add(CodeMapFormats.HybridStnCtrl)
+                            MapFmtAry.Add(CodeMapFormats.CtrlGroup)
+                        Case CodeMapModes.FollowItem
+                            MapFmtAry.Add(CodeMapFormats.HybridStnFollow)
+                            MapFmtAry.Add(CodeMapFormats.HybridSysFollow)
                     End Select
                 End If
 
@@ -201,7 +206,7 @@ Module modVIPTool
                     Supported = False
                     ' Control group members need no device. A group with this dial code ends the
                     ' search at once, and a missing group just moves on to the next format.
-                    If Map = CodeMapFormats.ControlGroupMember Then
+                    If Map = CodeMapFormats.CtrlGroup Then
                         If dbAccess.RelayGroup_GetItem(DialCode, GrpItem) Then
                             Item.Description = GrpItem.GroupName
                             Item.MapFormat = Map
@@ -210,9 +215,9 @@ Module modVIPTool
                         Else
                             Continue For
                         End If
-                    ElseIf Map = CodeMapFormats.Ethernet1 Then
+                    ElseIf Map = CodeMapFormats.HybridSysFollow Then
                         MacNum = dbAccess.HybridProps_GetMacForCode(DialCode)
-                    ElseIf Map = CodeMapFormats.VirtualIndex Then
+                    ElseIf Map = CodeMapFormats.VirtRelay Then
                         MacNum = dbAccess.VirtCodes_GetMacForCode(DialCode)
                     Else
                         ' The channel lookup for the dial code is done at most once per call and
@@ -246,7 +251,7 @@ Module modVIPTool
                             DevVers = dbBoxItem.GetVersion()
 
                             Select Case Map
-                                Case CodeMapFormats.OneIndex
+                                Case CodeMapFormats.Relay
                                     If DEVINFO(DevType).Use848Values Then
                                         ' Support is decided by the device alone. A missing relay
                                         ' record still counts as a match and only leaves the
@@ -257,7 +262,7 @@ Module modVIPTool
                                         End If
                                     End If
 
-                                Case CodeMapFormats.VirtualIndex
+                                Case CodeMapFormats.VirtRelay
                                     If dbBoxItem.VirtRelays > 0 Then
                                         Supported = True
                                         If dbAccess.VirtRelays_GetItem(MacNum, Index, VirtItem) Then
@@ -265,7 +270,7 @@ Module modVIPTool
                                         End If
                                     End If
 
-                                Case CodeMapFormats.InputChan1
+                                Case CodeMapFormats.Device
                                     If FeatMap.ContainsKey(MacNum) Then
                                         FeatSet = FeatMap(MacNum)
                                     Else
@@ -283,7 +288,7 @@ Module modVIPTool
                                         End If
                                     End If
 
-                                Case CodeMapFormats.SerialChan1, CodeMapFormats.SerialChan2
+                                Case CodeMapFormats.HybridStnCtrl, CodeMapFormats.HybridStnFollow
                                     If DEVINFO(DevType).HasSerialCards Then
                                         Supported = True
                                         If (Not ChanItem2 Is Nothing) Then
@@ -292,7 +297,7 @@ Module modVIPTool
                                         End If
                                     End If
 
-                                Case CodeMapFormats.Ethernet1
+                                Case CodeMapFormats.HybridSysFollow
                                     If DEVINFO(DevType).HasSerialCards Then
                                         Supported = True
                                     End If
@@ -690,115 +695,115 @@ Module modVIPTool
                 End If
 
                 Select Case CodeItem.CodeType()
-                    Case CodeTypes.Audio, CodeTypes.DualAud
+                    Case CodeTypes.AutoDestCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Auto Destination : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.DualAccDual
+                    Case CodeTypes.SecAutoDestCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Sec Auto Destination : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.Input
+                    Case CodeTypes.InputValAutoCode
                         ' Input types pass BaseIndex to the port formatter; the channel types pass
                         ' -1.
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, CodeItem.BaseIndex)
                         Res = ("Auto Destination : " & Name & " : Input " & Port)
 
-                    Case CodeTypes.FailReplayInput
+                    Case CodeTypes.InputValSecCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, CodeItem.BaseIndex)
                         Res = ("Sec Auto Destination : " & Name & " : Input " & Port)
 
-                    Case CodeTypes.CSR
+                    Case CodeTypes.ChannelCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Channel Dial Code : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.LegacyCSR
+                    Case CodeTypes.CodeListChannelCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Channel Dial Code ( ? ) : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.LockConfirm
+                    Case CodeTypes.LockdownCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Lockdown Confirmation : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.Ringer
+                    Case CodeTypes.CIDDestCode
                         Res = ("CID Ringing Destination")
 
-                    Case CodeTypes.CFB
+                    Case CodeTypes.FwdBusyCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Call Fwd Busy : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.CFD
+                    Case CodeTypes.FwdNoAnswerCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Call Fwd No Answer : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.AudGrp
+                    Case CodeTypes.GroupCacheCode
                         Res = ("Audio Group Dial Code")
 
                     Case CodeTypes.Phonebook
                         Res = ("Phone Book Dial Code")
 
-                    Case CodeTypes.Translation
+                    Case CodeTypes.TranslateCode
                         Res = ("Code Translation Dial Code")
 
-                    Case CodeTypes.CodeTranslationDestination
+                    Case CodeTypes.TranslateDestCode
                         Res = ("Code Translation Destination")
 
-                    Case CodeTypes.Control
+                    Case CodeTypes.ControlGroupCode
                         Res = ("Control Group Dial Code")
 
-                    Case CodeTypes.SuperExtInput
+                    Case CodeTypes.SuperInputFuncCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, CodeItem.BaseIndex)
                         Res = ("Supervision Ext Dest Code : " & Name & " : Input " & Port)
 
-                    Case CodeTypes.SuperExtAud
+                    Case CodeTypes.SuperInputChnlCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Supervision Ext Dest Code : " & Name & " : Input Channel " & Port)
 
-                    Case CodeTypes.SuperExtFail
+                    Case CodeTypes.SuperChannelCode
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Supervision Ext Dest Code : " & Name & " : Channel " & Port)
 
-                    Case CodeTypes.SuperExtGFault
+                    Case CodeTypes.SuperGroundCode
                         Res = ("Supervision Ext Dest Code : " & Name & " : Ground Fault")
 
-                    Case CodeTypes.SuperDialCode
+                    Case CodeTypes.SuperItemCode
                         Res = ("Supervision Dial Code : " & Name)
 
-                    Case CodeTypes.ConfInput
+                    Case CodeTypes.InputControlItem
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Input Control Item : " & Name & " : Input " & Port)
 
-                    Case CodeTypes.ConfGroupInput
+                    Case CodeTypes.InputControlGroup
                         Port = DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, -1)
                         Res = ("Input Control Group : " & Name & " : Input " & Port)
 
-                    Case CodeTypes.FollowRelayDest
+                    Case CodeTypes.RelayFollowCode
                         ' ItemIndex is zero-based, so index 0 shows as "Relay 1". The Aux lines
                         ' below do the same.
                         Res = ("Follow Relay Destination : " & Name & " : Relay " & (CodeItem.ItemIndex + 1))
 
-                    Case CodeTypes.ControlGroupMember
+                    Case CodeTypes.ControlGroupMemCode
                         Res = ("Control Group Member - ( Group " & CodeItem.CurrentCode & " )")
 
-                    Case CodeTypes.SysAccess
+                    Case CodeTypes.SystemAccessCode
                         Res = ("System Access Dial Code : " & Name)
 
-                    Case CodeTypes.VirtRelay
+                    Case CodeTypes.VirtRelayCode
                         Res = ("Virtual Relay Dial Code : " & Name)
 
-                    Case CodeTypes.AuxInput
+                    Case CodeTypes.AuxInputCode
                         Res = ("Aux Input Dial Code : " & Name & " : Aux " & (CodeItem.ItemIndex + 1))
 
-                    Case CodeTypes.AuxInputWrongAux
+                    Case CodeTypes.CodeListAuxCode
                         Res = ("Aux Input Dial Code ( ? ) : " & Name & " : Aux " & (CodeItem.ItemIndex + 1))
 
-                    Case CodeTypes.IOAccess
+                    Case CodeTypes.IOControlCode
                         Res = ("I/O Access Dial Code : " & Name)
 
-                    Case CodeTypes.IOAccessWrongIO
+                    Case CodeTypes.CodeListIOCode
                         Res = ("I/O Access Dial Code ( ? ) : " & Name)
 
-                    Case CodeTypes.SIPCFD
+                    Case CodeTypes.SIPIntercomCode
                         Res = ("SIP Call Forward Dial Code : " & Name)
 
                     Case Else

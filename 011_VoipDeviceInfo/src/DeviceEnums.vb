@@ -510,6 +510,14 @@ Public Module DeviceEnums
         SecurityDevices
         MultipleLineSupport
         CID
+        HuntGroups
+        Analog
+        VoipServer
+        AudioPatternsPart1
+        AudioPatternsPart2
+        InputGroupSelect
+        ScheduleBlocks
+        Scope
     End Enum
 
     Public Enum FeatureTypes
@@ -1786,6 +1794,14 @@ Public Module DeviceEnums
     Public Enum UPIDialToneTypes
         Standard
         Alternate
+    End Enum
+
+    ''' <summary>
+    ''' Timeout mode of the absolute and silence timeouts in the UPI hardware settings. The
+    ''' hardware default of 0 means the device has no editable timeout.
+    ''' </summary>
+    Public Enum PhoneTimeouts
+        Timeout = 1
     End Enum
 
     Public Enum ClockFormats

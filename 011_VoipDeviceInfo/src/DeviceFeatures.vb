@@ -173,7 +173,19 @@ Public Class DeviceFeatures
     Public Property LLMNR As FeatureVers
     Public Property LockdownList As FeatureVers
     Public Property LogLevelStyle As DeviceEnums.LogLevelStyles
+    Public Property LSSCtrlFunction As Boolean
+    Public Property LSSCtrlTimeout As Boolean
     Public Property LSSDevice As Boolean
+    Public Property LSSDisableOnAC As Boolean
+    Public Property LSSEvacAll As Boolean
+    Public Property LSSFirePanel As Boolean
+    Public Property LSSKeyDisable As Boolean
+    Public Property LSSMainAccessory As Global.VoipDeviceInfo.LSSDevice.LSSAccessoryTypes
+    Public Property LSSMainAudioMonitor As Boolean
+    Public Property LSSPulseRelay As Boolean
+    Public Property LSSStopOnPage As Boolean
+    Public Property LSSTamperSwitch As Boolean
+    Public Property LSSTrackSilence As Boolean
     Public Property MaxStorePlay As Integer
     Public Property MCLoopBlocking As FeatureVers
     Public Property MQTT_Main As FeatureVers
@@ -1021,7 +1033,19 @@ Public Class DeviceFeatures
         _KnownSet = Nothing
         _LimitCtrlGroups = False
         _LogLevelStyle = DeviceEnums.LogLevelStyles.Basic
+        _LSSCtrlFunction = False
+        _LSSCtrlTimeout = False
         _LSSDevice = False
+        _LSSDisableOnAC = False
+        _LSSEvacAll = False
+        _LSSFirePanel = False
+        _LSSKeyDisable = False
+        _LSSMainAccessory = Global.VoipDeviceInfo.LSSDevice.LSSAccessoryTypes.NONE
+        _LSSMainAudioMonitor = False
+        _LSSPulseRelay = False
+        _LSSStopOnPage = False
+        _LSSTamperSwitch = False
+        _LSSTrackSilence = False
         _MaxStorePlay = 0
         _NeedsFirmware = False
         _OneWayGlobal = False

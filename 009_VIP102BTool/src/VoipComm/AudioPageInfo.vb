@@ -52,7 +52,7 @@ Friend Class AudioPageInfo
                     For Each VoipCodec As CodecInfo In CodecList
                         ' A single codec still needs the assignment message unless it is None; an
                         ' empty list never does.
-                        If VoipCodec.Codec <> DeviceEnums.Codecs.None Then
+                        If VoipCodec.Codec <> DeviceEnums.Codecs.CODEC_UNDEF Then
                             Return True
                         End If
                     Next

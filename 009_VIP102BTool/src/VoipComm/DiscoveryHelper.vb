@@ -140,7 +140,7 @@ Friend Class DiscoveryHelper
                                 ' Ready. Reordering these tests changes which state a device that
                                 ' matches several of them ends up with.
                                 If (IgnoreDevice) Then
-                                    Box.ScanState = DeviceEnums.ScanStates.GenericFailure
+                                    Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.GenericFailure
                                 Else
                                     ' The per-platform rule overrides the caller's UseSecureComm,
                                     ' so a platform that always uses secure comm gets True even
@@ -155,15 +155,15 @@ Friend Class DiscoveryHelper
                                     ' needs firmware still reports ScanToolUpdate when the scan
                                     ' tool version it reports fails against WhoAmIVers.
                                     If (Not (VoipDeviceInfo.VersFuncs.MeetsVersion(WhoAmIVers, ScanVersion, False))) Then
-                                        Box.ScanState = DeviceEnums.ScanStates.ScanToolUpdate
+                                        Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.ScanToolUpdate
                                     Else
                                         If (DEVINFO(DevType).ShowOnly) Then
-                                            Box.ScanState = DeviceEnums.ScanStates.ShowOnly
+                                            Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.ShowOnly
                                         Else
                                             If (DEVINFO(DevType).NeedsFirmware) Then
-                                                Box.ScanState = DeviceEnums.ScanStates.NeedsUpdate
+                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.NeedsUpdate
                                             Else
-                                                Box.ScanState = DeviceEnums.ScanStates.Ready
+                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.Ready
                                             End If
                                         End If
                                     End If

@@ -11,6 +11,11 @@ Friend Class VoipEncryptor
 
 #Region "Constants"
     Public Const ENCRYPT_MSG_ID As String = "1337" 'Message ID defined by system Engineering for encrypted messages.
+    ''' <summary>
+    ''' Encrypted salt that frmEncryptAdd decrypts for GenerateKeyFromPhrase. The salt is not part of
+    ''' this source, so it is empty like the other hidden keys (Decrypt("")).
+    ''' </summary>
+    Public Const VipPassPrefix As String = ""
 
     '*** Constants associated with the Message Header
     Private Const PACKET_VERSION As Byte = 1     'Raw Packet Version.

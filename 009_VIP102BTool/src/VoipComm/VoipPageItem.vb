@@ -21,10 +21,10 @@ Friend Class VoipPageItem
 
             Select Case CodecTag
                 Case "G.711"
-                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.MDCODEC_711_64K)
+                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.G711)
 
                 Case "G.722"
-                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.MDCODEC_722_64K)
+                    szName = VoipDeviceInfo.DeviceInfo.GetCodecDesc(VoipDeviceInfo.DeviceEnums.Codecs.G722)
 
                 Case Else
                     szName = CodecTag
