@@ -87,11 +87,11 @@ Friend Module VoipShared
             'for the data path, add an old and new name, so we can test whether
             'we have transistioned to sqlite from access
             OLD_SYSTEM_DB = IO.Path.Combine(PATH_DATA, ACCESS_SYSTEM_DATABASE)
-            Select Case VoipDataAccess.DataCommon.DEFAULT_PROVIDER_TYPE
-                Case VoipDataAccess.DataCommon.DataProviders.eMicrosoftJet
+            Select Case VoipDataAccess.DataCommon.CURRENT_DATA_PROVIDER
+                Case VoipDataAccess.DataCommon.DataProviders.MSAccess
                     SYSTEM_DB = IO.Path.Combine(PATH_DATA, ACCESS_SYSTEM_DATABASE)
 
-                Case VoipDataAccess.DataCommon.DataProviders.eSQLIte
+                Case VoipDataAccess.DataCommon.DataProviders.SQLite
                     SYSTEM_DB = IO.Path.Combine(PATH_DATA, SQLITE_SYSTEM_DATABASE)
 
                 Case Else
@@ -99,11 +99,11 @@ Friend Module VoipShared
 
             End Select
 
-            Select Case VoipDataAccess.DataCommon.DEFAULT_PROVIDER_TYPE
-                Case VoipDataAccess.DataCommon.DataProviders.eMicrosoftJet
+            Select Case VoipDataAccess.DataCommon.CURRENT_DATA_PROVIDER
+                Case VoipDataAccess.DataCommon.DataProviders.MSAccess
                     DEFAULT_DB = IO.Path.Combine(PATH_APP, ACCESS_DEFAULT_DATABASE)
                     BACKUP_DB = IO.Path.Combine(PATH_DATA, ACCESS_BACKUP_DATABASE)
-                Case VoipDataAccess.DataCommon.DataProviders.eSQLIte
+                Case VoipDataAccess.DataCommon.DataProviders.SQLite
                     DEFAULT_DB = IO.Path.Combine(PATH_APP, SQLITE_DEFAULT_DATABASE)
                     BACKUP_DB = IO.Path.Combine(PATH_DATA, SQLITE_BACKUP_DATABASE)
                 Case Else

@@ -351,25 +351,25 @@ Friend Module modCommand
                         Case VoipDataAccess.DBConvert.DataFlags.JobInfo
                             SlotOption = "Job and Contact Information"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.NetDef
+                        Case VoipDataAccess.DBConvert.DataFlags.Subnets
                             SlotOption = "Network Definitions"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.ToolNet
+                        Case VoipDataAccess.DBConvert.DataFlags.NetOptions
                             SlotOption = "Tool Network Settings"
 
                         Case VoipDataAccess.DBConvert.DataFlags.IgnoreList
                             SlotOption = "Ignore List"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.DevData
+                        Case VoipDataAccess.DBConvert.DataFlags.Devices
                             SlotOption = "Device Data"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.DevDefs
+                        Case VoipDataAccess.DBConvert.DataFlags.ScopeDefs
                             SlotOption = "Global Scope Definitions and Groups"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.CertInfo
+                        Case VoipDataAccess.DBConvert.DataFlags.EncryptCache
                             SlotOption = "Known Encryption Keys"
 
-                        Case VoipDataAccess.DBConvert.DataFlags.CertRequest
+                        Case VoipDataAccess.DBConvert.DataFlags.CSRInfo
                             SlotOption = "Certificate Signing Request Settings"
 
                     End Select
@@ -413,8 +413,8 @@ Friend Module modCommand
                                 LoadItems.Add(Flag)
 
                                 'DevData implies DevDefs
-                                If Flag = VoipDataAccess.DBConvert.DataFlags.DevData AndAlso Not LoadItems.Contains(VoipDataAccess.DBConvert.DataFlags.DevDefs) Then
-                                    LoadItems.Add(VoipDataAccess.DBConvert.DataFlags.DevDefs)
+                                If Flag = VoipDataAccess.DBConvert.DataFlags.Devices AndAlso Not LoadItems.Contains(VoipDataAccess.DBConvert.DataFlags.ScopeDefs) Then
+                                    LoadItems.Add(VoipDataAccess.DBConvert.DataFlags.ScopeDefs)
                                 End If
                             End If
                         End If

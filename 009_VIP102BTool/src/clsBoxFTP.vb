@@ -1026,8 +1026,8 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                     If IsConnectionOpen() Then
 
                         ' A plain FTP connection lists only ftpd. A secure connection probes the
-                        ' device first, and only on platforms whose SecIntegrity state is
-                        ' Advanced. Any other protocol, a canceled probe, or a result that is
+                        ' device first, and only on platforms whose comm state is
+                        ' AlwaysSecure. Any other protocol, a canceled probe, or a result that is
                         ' neither secure nor unsecure writes nothing.
                         Select Case m_Protocol
 

@@ -489,7 +489,7 @@ Partial Friend Class clsFileReader
                                             Case InputFuncsHybridAdmin.PlayAux1, InputFuncsHybridAdmin.PlayAux2
                                                 If AllDigits(ItemVal) Then RecInput.GroupID = ItemVal
 
-                                            ' In the V4 style the parm of a remote clock source is
+                                            ' In the HybridAdmin style the parm of a remote clock source is
                                             ' kept in RelayNum.
                                             Case InputFuncsHybridAdmin.CtrlRelay
                                                 If AllDigits(ItemVal) Then RecInput.RelayNum = CInt(ItemVal)

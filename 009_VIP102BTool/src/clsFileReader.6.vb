@@ -121,7 +121,7 @@ Partial Friend Class clsFileReader
                                     CardTypeNum = SerCards(CardNum)
 
                                     'see if not an empty slot
-                                    If CardTypeNum <> clsPortInfo.PortType.None Then
+                                    If CardTypeNum <> CardTypes.None Then
 
                                         'get first and last port numbers
                                         MinChanNum = VCSCardInfo.GetMinPort(CardNum)
@@ -324,7 +324,7 @@ Partial Friend Class clsFileReader
                                     CardTypeNum = SerCards(CardNum)
 
                                     'see if not an empty slot
-                                    If CardTypeNum <> clsPortInfo.PortType.None Then
+                                    If CardTypeNum <> CardTypes.None Then
 
                                         'get first and last port numbers
                                         MinInputNum = VCSCardInfo.GetMinPort(CardNum)
@@ -733,8 +733,8 @@ Partial Friend Class clsFileReader
 
     ''' <summary>
     ''' Reads standard-style inputs, and input channels where the firmware uses them. This applies
-    ''' only when combo input configuration is off, the input style is Stnd and the input state is
-    ''' not FFor; in every other case it returns True.
+    ''' only when combo input configuration is off, the input style is Standard and the input state is
+    ''' not IgnoreMain; in every other case it returns True.
     ''' </summary>
     Private Function ReadBaseStndInputs(ByRef ReadVals As clsReadVals) As Boolean
 
@@ -926,7 +926,7 @@ Partial Friend Class clsFileReader
 
     ''' <summary>
     ''' Reads hybrid-style inputs from 0 to Inputs - 1 that are not loaded yet. This happens only
-    ''' when combo input configuration is off and the input state is not FFor. SetConfig passes the
+    ''' when combo input configuration is off and the input state is not IgnoreMain. SetConfig passes the
     ''' device's input style on to the reader.
     ''' </summary>
     Private Function ReadBaseHybridInputs(ByRef ReadVals As clsReadVals) As Boolean

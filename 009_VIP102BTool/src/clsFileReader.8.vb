@@ -1166,7 +1166,7 @@ Partial Friend Class clsFileReader
                 If FileData IsNot Nothing AndAlso FileData.Length > 0 Then
                     Rec = New dbFileStore
                     Rec.MacNum = MacNum
-                    Rec.FileType = FileKinds.e_Station_Alarm_StdToneSettings
+                    Rec.FileType = DeviceEnums.FileStoreTypes.SystemAccess
                     Rec.SendFile = False
                     Rec.FileData = FileData
                     If ReadVals.ChangeDB AndAlso dbAccess.FileStore_Add(Rec) = False Then
@@ -1213,7 +1213,7 @@ Partial Friend Class clsFileReader
                 If FileData IsNot Nothing AndAlso FileData.Length > 0 Then
                     Rec = New dbFileStore
                     Rec.MacNum = MacNum
-                    Rec.FileType = FileKinds.e_Cpu_Info_Json
+                    Rec.FileType = DeviceEnums.FileStoreTypes.CpuInfo
                     Rec.SendFile = False
                     Rec.FileData = FileData
                     If ReadVals.ChangeDB AndAlso dbAccess.FileStore_Add(Rec) = False Then

@@ -413,7 +413,7 @@ Partial Friend Class clsFileWriter
                         End If
                     Else
                         VolOff = New dbVolumeOffsets
-                        DefaultVIP.InitDefaults(VolOff)
+                        modDefaultVIP.InitDefaults(VolOff)
                     End If
                 End If
 
@@ -629,7 +629,7 @@ Partial Friend Class clsFileWriter
                             ' Load input channel data
                             If Not InpChanList.TryGetValue(Counter, InpChan) Then
                                 InpChan = New dbInputChannel()
-                                DefaultVIP.InitDefaults(InpChan, Counter, ChanCnt)
+                                modDefaultVIP.InitDefaults(InpChan, Counter, ChanCnt)
                             End If
 
                             ' Build text for setting

@@ -183,7 +183,7 @@ Partial Friend Class clsFileWriter
                                 TextOut.WriteLine("inactivitytimeout=" & ChanObj.IdleTimeout)
                                 TextOut.WriteLine("connectiontimeout=" & ChanObj.CallTimer)
 
-                                ' For USER_SELECT, no oneway line is written when the version does
+                                ' For Dual (selectable) types, no oneway line is written when the version does
                                 ' not allow the toggle. OneWayGlobal picks the box-wide flag over
                                 ' the channel's own flag.
                                 Select Case DEVINFO(DevType).OneWayMode

@@ -91,7 +91,7 @@ Partial Friend Class clsFileWriter
                             FSWriter.WriteLine("type=" & dbInput.InputType)
                             FSWriter.WriteLine("function=" & dbInput.InputFunction)
 
-                            ' The Simple style writes only the channel, type and function lines
+                            ' The FixedInputs style writes only the channel, type and function lines
                             ' here. The function-specific lines below still apply to it.
                             If InputStyle <> InputConfigStyles.FixedInputs Then
                                 FSWriter.WriteLine("vauto=" & dbInput.ValAuto)

@@ -684,7 +684,7 @@ Friend Class clsVIPReport
                 dbAccess.DevTypes_GetAll(AllDevInfo)
                 For CurrCol = 0 To ColList.Count - 1
                     ' A box is kept unless HideBadPasswd is on and its scan found a bad password.
-                    If Not m_HideBadPasswd Or ColList(CurrCol).ScanState <> ScanFoundStates.ScanFoundBadPasswd Then
+                    If Not m_HideBadPasswd Or ColList(CurrCol).ScanState <> ScanStates.StateBadPasswd Then
                         DevDesc = ""
                         DevType = ColList(CurrCol).DevType
                         MyFwVersion = ColList(CurrCol).GetVersion()

@@ -999,7 +999,7 @@ Friend Class frmAssignFallback
 
                     SearchData = New VoipDataAccess.DataSupport.BoxConditions With {
                         .UseScanState = True,
-                        .ScanState = VoipDataAccess.DataSupport.SCAN_STATE.LastScanOK,
+                        .ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded,
                         .DevCondition = DevConditionTypes.AllowNetChange
                     }
 

@@ -880,7 +880,7 @@ Friend Class frmAssignNetwork
 					Dim bConds As New BoxConditions
 					' Only devices whose identify scan state is Success are listed.
 					bConds.UseScanState = True
-					bConds.ScanState = DEV_IDENTIFY_SCANSTATE.Success
+					bConds.ScanState = ScanStates.StateLoaded
 
 					'Get all of the current devices
 					Dim dbBoxes As List(Of dbBox) = Nothing

@@ -708,7 +708,7 @@ Partial Friend Class frmChannels
             ' The VOX info icon shows only when a conflict is possible for this device type and an
             ' input on this channel is assigned the Vox function.
             If VoxConflictPossible(DevType) Then
-                UseVOX = modVIPTool.dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, VIP_Enums.PhysicalSwitchFunctions.Vox)
+                UseVOX = modVIPTool.dbAccess.Inputs_AnyForFunction(m_MacNum, m_ChannelNum, VoipDeviceInfo.DeviceEnums.InputFuncsStnd.AudioOnOff)
             End If
         Catch ex As Exception
             RetVal = False

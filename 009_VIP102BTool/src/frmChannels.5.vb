@@ -160,7 +160,7 @@ Partial Friend Class frmChannels
                             End If
                         End If
 
-                    ' ThruMode always forces one-way, whatever the flags say. m_HideTB is not set
+                    ' FixedOW always forces one-way, whatever the flags say. m_HideTB is not set
                     ' here, so controls gated on it stay visible.
                     Case OneWayModes.FixedOW
                         s = True

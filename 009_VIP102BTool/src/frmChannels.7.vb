@@ -381,7 +381,7 @@ LabelVOXChecksDone:
                 If (DEVINFO(DevType).HasChannelCodec = True) Then
                     If (cboCodecType.SelectedItem Is Nothing) Then
                         ' With no codec selected, MuLaw is stored.
-                        channelInfo.CodecType() = CodecTypes.MuLaw
+                        channelInfo.CodecType() = Codecs.G711
                     Else
                         channelInfo.CodecType() = CType(cboCodecType.SelectedItem, clsItemForList).ItemVal
                     End If

@@ -507,7 +507,7 @@ Partial Friend Class frmChannels
                     For Each CardRec In CardRecs
                         CardNum = CardRec.CardNum
                         CardType = CardRec.CardType
-                        ' Cards of type None or FourPhase, or of a type the device info doesn't
+                        ' Cards of type None or Unknown, or of a type the device info doesn't
                         ' list, count as having no stations and are left out of the list.
                         If CardType <> VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None And _
                            CardType <> VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.Unknown And _

@@ -492,8 +492,8 @@ Partial Friend Class frmCopySettings
 								strDesc = devlist(i).Description
 								If oneWayMode = OneWayModes.Dual And _
 								 DEVINFO.SupportsOneWayGlobal(iNum) Then
-									' A device using OneWayGlobal gets two entries: pass 1 is the
-									' normal type and pass 2 is the one-way variant. OneWayLines
+									' A Dual device using the global one-way flag gets two entries: pass 1 is the
+									' normal type and pass 2 is the one-way variant. FixedOW
 									' types always produce one one-way entry.
 									iEnd = 2
 								Else

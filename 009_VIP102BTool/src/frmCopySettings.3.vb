@@ -655,8 +655,8 @@ Partial Friend Class frmCopySettings
                                 ' AllowInputCopy gates every other test for the destination type.
                                 If AllowInputCopy(dType, m_DevType) = True Then
                                     ' The destination's config style must be in the same family as
-                                    ' the source's. Both must be ByConfig/ByIter, or both must be
-                                    ' Config_Unit. A mixed pair never makes a legal input.
+                                    ' the source's. Both must be SingleConfig/MultiConfig, or both must be
+                                    ' FixedInputs. A mixed pair never makes a legal input.
                                     If (confStyle = InputConfigStyles.SingleConfig Or
                                         confStyle = InputConfigStyles.MultiConfig) Then
 
@@ -746,7 +746,7 @@ Partial Friend Class frmCopySettings
                                     ElseIf confStyle = InputConfigStyles.FixedInputs And
                                            m_FromConfigStyle = InputConfigStyles.FixedInputs Then
 
-                                        ' For Config_Unit, a device without serial cards always
+                                        ' For FixedInputs, a device without serial cards always
                                         ' qualifies. A device with serial cards but no CardInfo
                                         ' never qualifies. Other inputs with serial cards qualify
                                         ' only on the source box itself, when detaching is
@@ -832,7 +832,7 @@ Partial Friend Class frmCopySettings
                                         item.UseItemStyleForSubItems = False
                                         item.Name = itemKey
 
-                                        ' Only ByIter devices include baseIP in the port string.
+                                        ' Only MultiConfig devices include baseIP in the port string.
                                         ' Other styles pass -1.
                                         If confStyle = InputConfigStyles.MultiConfig Then
                                             portList = DEVINFO.GetPortIndexString(dType, itemNum, baseIP)
@@ -855,7 +855,7 @@ Partial Friend Class frmCopySettings
                                         ' count that may have been raised to one above.
                                         item.SubItems.Add(boxInfo.Channels)
                                         item.SubItems.Add(baseIP)
-                                        ' For Config_Unit inputs this is the box's stored
+                                        ' For FixedInputs inputs this is the box's stored
                                         ' InputConfig. For the other styles it is the value
                                         ' resolved above.
                                         item.SubItems.Add(boxInputConfig)

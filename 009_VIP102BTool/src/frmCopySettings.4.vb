@@ -100,7 +100,7 @@ Partial Friend Class frmCopySettings
                     'channel number
                     sIDName &= " : Channel " & DEVINFO.GetPortIndexString(m_DevType, m_ItemNum, -1)
                 Case CopyTypes.CopyInputSingle
-                    ' Assigned-style inputs are numbered relative to m_BaseIndex; every other
+                    ' MultiConfig-style inputs are numbered relative to m_BaseIndex; every other
                     ' style passes -1.
                     If m_FromConfigStyle = DeviceEnums.InputConfigStyles.MultiConfig Then
                         sIDName &= " : Input " & DEVINFO.GetPortIndexString(m_DevType, m_ItemNum, m_BaseIndex)

@@ -87,7 +87,7 @@ Partial Friend Class frmCopySettings
             'Get source channel info
             If (CopyTypes.Count > 0) Then
 
-                For Each item In CopyTypes
+                For Each item As ItemsToCopy In CopyTypes
 
                     Select Case item
                         Case ItemsToCopy.ChnlSourceSettings
@@ -206,9 +206,9 @@ Partial Friend Class frmCopySettings
 
                         If needAudioPage Then
 
-                            ' Sets the one-way value written to every destination. For a box-mode
+                            ' Sets the one-way value written to every destination. For a Dual
                             ' device with a global one-way setting it comes from the form's
-                            ' m_OneWayFlag, otherwise from the source channel. Channel mode always
+                            ' m_OneWayFlag, otherwise from the source channel. ChannelSpecific mode always
                             ' writes True, and any other mode writes False.
                             Select Case DEVINFO(m_DevType).OneWayMode
                                 Case OneWayModes.Dual
@@ -348,7 +348,7 @@ Partial Friend Class frmCopySettings
                     Dim DestMacs As HashSet(Of String) = New HashSet(Of String)
 
                     If (DestItems IsNot Nothing) Then
-                        For Each item In DestItems
+                        For Each item As DataSupport.CopyDestItem In DestItems
                             DestMacs.Add(item.MacNum)
                         Next
                     End If
@@ -421,7 +421,7 @@ Partial Friend Class frmCopySettings
             If (DestItems IsNot Nothing) Then
                 If (DestItems.Count > 0) Then
 
-                    For Each item In DestItems
+                    For Each item As DataSupport.CopyDestItem In DestItems
 
                         Dim devMac As String
                         Dim succeedOK As Boolean

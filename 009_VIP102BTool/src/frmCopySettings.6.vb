@@ -668,7 +668,7 @@ Partial Friend Class frmCopySettings
                                 DestConfigStyle = DEVINFO(DestDevType).GetInputConfigStyle(DestFeatureSet, DestVersObj)
 
                                 ' Config copy is limited to InputSupervision devices with a
-                                ' StandardPlus_V1 or StandardPlus_V2 config style; all others
+                                ' SingleConfig or MultiConfig config style; all others
                                 ' fail.
                                 If DestInputStyle <> InputStyles.Standard Then
                                     ContinueCopy = False

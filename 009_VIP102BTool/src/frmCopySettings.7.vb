@@ -208,7 +208,7 @@ Partial Friend Class frmCopySettings
                                 ItemsToCopy.SNMP_Location, ItemsToCopy.SNMP_Contact
                             GotCtlNet = True
                             ControlSNMP = True
-                        Case ItemsToCopy.MQTT
+                        Case ItemsToCopy.MQTT_Values
                             GotCtlNet = True
                             ControlMQTT = True
                         Case ItemsToCopy.NetLLMNR

@@ -211,7 +211,7 @@ Friend Class frmDialCodeLength
             cons = New VoipDataAccess.DataSupport.BoxConditions
             With cons
                 .UseScanState = True
-                .ScanState = VoipDeviceInfo.DeviceEnums.eScanState.NOT_SCANNED
+                .ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded
                 .DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.UsesCodes
             End With
 

@@ -255,7 +255,7 @@ Friend Class frmEndpointNum
             Else
                 conds = New DataSupport.BoxConditions
                 conds.UseScanState = True
-                conds.ScanState = ScanStateTypes.Passed
+                conds.ScanState = ScanStates.StateLoaded
                 conds.DevCondition = DevConditionTypes.LSSDevice
                 If Not dbAccess.Boxes_GetAll(deviceList, conds) Then
                     bSuccess = False

@@ -1620,7 +1620,7 @@ Friend Class frmFirmware
                            objProg.VersObj = liBox.GetVersion()
                         End If
                         '*** Check if the replacement processing should be verified by a scan later ***
-                        If (liBox.WasReplaced = True) AndAlso (liBox.ScanState = BoxState.FoundConflictReplace) AndAlso (liBox.WasVerified = False) Then
+                        If (liBox.WasReplaced = True) AndAlso (liBox.ScanState = ScanStates.StateReplaced) AndAlso (liBox.WasVerified = False) Then
                            ' A scan before programming is needed only for a replaced device found
                            ' in conflict that is not yet verified. That scan may change the
                            ' device's address, version and platform tag.
@@ -1699,7 +1699,7 @@ Friend Class frmFirmware
    ''' <summary>
    ''' Rebuilds m_BoxRecs and the secure tracker together, using only devices that can be programmed
    ''' now. The type and state must allow firmware. The box must be a pending replacement in
-   ''' FoundConflictReplace, or be verified. It must not have been programmed in this session. When
+   ''' StateReplaced, or be verified. It must not have been programmed in this session. When
    ''' AllowedMacs is non-empty, the MAC must be listed there; a Nothing or empty AllowedMacs places
    ''' no restriction.
    ''' </summary>
@@ -1744,7 +1744,7 @@ Friend Class frmFirmware
                   '*** Only devices that allow firmware programming in their current state ***
                   If DEVINFO.Item(iDevType).AllowProgramFirmware AndAlso DeviceInfo.StateAllowsFirmware(alBoxRecs(iRow).ScanState) Then
                      '*** If REGISTERED or Pending Replacement ok to program firmware ***
-                     If (bReplace And iState = BoxState.FoundConflictReplace) Then
+                     If (bReplace And iState = ScanStates.StateReplaced) Then
                         bAddIt = True
                      ElseIf bVerifyReg Then
                         bAddIt = True
@@ -2990,16 +2990,16 @@ Friend Class frmFirmware
                   ' reported, no record is updated.
                   If dbAccess.Boxes_GetItem(dbBX, boxParams.ProgMac) Then
                      '*** Make sure not to operate on a replaced box object here ***
-                     If (dbBX.ScanState <> BoxState.Replaced) Then
+                     If (dbBX.ScanState <> ScanStates.StateRemoved) Then
                         ' Records in the Replaced state are left untouched.
                         iOldType = dbBX.DevType
                         sDoneMac = dbBX.MacNum
                         '*** Trigger the extra conflict processing if necessary ***
-                        If (dbBX.ScanState <> BoxState.NeverFound) And
-                           (dbBX.ScanState <> BoxState.IDMissing) And
-                           (dbBX.ScanState <> BoxState.Replaced) And
-                           (dbBX.ScanState <> BoxState.FoundConflict) And
-                           (dbBX.ScanState <> BoxState.Booting) Then
+                        If (dbBX.ScanState <> ScanStates.StateUnknown) And
+                           (dbBX.ScanState <> ScanStates.StateIgnored) And
+                           (dbBX.ScanState <> ScanStates.StateRemoved) And
+                           (dbBX.ScanState <> ScanStates.StateIPConflict) And
+                           (dbBX.ScanState <> ScanStates.StateRescan) Then
                            bNeedScan = True
                         End If
                      End If

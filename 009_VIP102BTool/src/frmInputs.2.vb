@@ -628,7 +628,7 @@ Partial Friend Class frmInputs
     Private Function GetSelectedFunction() As Integer
 
         Try
-            ' UnknownInput stands for no selection, so callers still get a value before the list
+            ' NotActive stands for no selection, so callers still get a value before the list
             ' is filled.
             Dim nFunction As Integer = InputFuncsStnd.NotActive
             If cboFunction.SelectedIndex >= 0 Then

@@ -604,6 +604,98 @@ Partial Friend Class frmInputs
 
     End Function
 
+    ''' <summary>
+    ''' Checks the entries SaveData stores for a standard input: a selected function, a dest code
+    ''' of CURRENT_CODE_LENGTH digits (or blank) for ExtSupervision, a valid IP address or host
+    ''' name (or blank) for the SiteManager address, and both access levels where the function
+    ''' has them. 848 inputs have nothing to check here.
+    ''' </summary>
+    Private Function VerifyData(ByRef MsgShown As Boolean) As Boolean
+        Dim Result As Boolean = False
+        Dim CtrlFocus As Control = Nothing
+        Dim EMsg As String = ""
+        Dim SelFunction As Integer
+        Dim TempStr As String
+        Dim AddrType As IPHOST_TYPE
+
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            MsgShown = False
+
+            If Not m_Use848Values Then
+                If cboFunction.SelectedIndex < 0 Then
+                    EMsg = "A valid Input Function must be selected."
+                    CtrlFocus = cboFunction
+                End If
+                SelFunction = GetSelectedFunction()
+
+                If Len(EMsg) = 0 AndAlso SelFunction = InputFuncsStnd.ExtSupervision Then
+                    ' The trimmed code is written back, as SaveData stores the trimmed text.
+                    TempStr = Trim(txtDestCode.Text)
+                    txtDestCode.Text = TempStr
+                    If TempStr.Length > 0 AndAlso Not (TempStr.Length = CURRENT_CODE_LENGTH AndAlso AllDigits(TempStr)) Then
+                        EMsg = "The Dial Code must be " & CURRENT_CODE_LENGTH & " digits or left blank."
+                        CtrlFocus = txtDestCode
+                    End If
+                End If
+
+                If Len(EMsg) = 0 AndAlso SelFunction = InputFuncsStnd.SiteManager Then
+                    TempStr = Trim(txtSMAddress.Text)
+                    txtSMAddress.Text = TempStr
+                    If TempStr.Length > 0 AndAlso Not ValidNetAddress(TempStr, AddrType) Then
+                        EMsg = "The Address must be a valid IP Address or Host Name."
+                        CtrlFocus = txtSMAddress
+                    End If
+                End If
+
+                If Len(EMsg) = 0 AndAlso DEVINFO.InputFuncAllowsAccessLevel(m_HasSerialCards, SelFunction) Then
+                    If cboAccessLevel.SelectedIndex < 0 Then
+                        EMsg = "A valid Access Level must be selected."
+                        CtrlFocus = cboAccessLevel
+                    ElseIf cboAccessNight.SelectedIndex < 0 Then
+                        EMsg = "A valid Night Access Level must be selected."
+                        CtrlFocus = cboAccessNight
+                    End If
+                End If
+            End If
+
+            If Len(EMsg) = 0 Then
+                Result = True
+            Else
+                MsgShown = True
+                Me.Cursor = Cursors.Default
+                MsgBox(EMsg, MsgBoxStyle.Exclamation, "Invalid Data")
+                If CtrlFocus IsNot Nothing AndAlso CtrlFocus.Enabled Then CtrlFocus.Focus()
+            End If
+
+            Return Result
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return Result
+        Finally
+            Me.Cursor = Cursors.Default
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when an AudioOnOff input would turn on the audio of a channel whose VOX activation
+    ''' is still on, on devices that keep VOX and audio inputs apart. The channel is read from the
+    ''' database, so a VOX just cleared by SaveData is no conflict.
+    ''' </summary>
+    Private Function VoxConflictPresent(ByVal InputFunction As Integer, ByVal Channel As Integer) As Boolean
+        Dim ChnlRec As dbChannel = Nothing
+
+        Try
+            If m_DevType < 0 OrElse Channel < 0 OrElse InputFunction <> InputFuncsStnd.AudioOnOff Then Return False
+            If Not (DEVINFO(m_DevType).HasChannelVOX AndAlso DeviceInfo.EnforceVoxAudioToggle(m_ConfigStyle)) Then Return False
+            If Not dbAccess.Channels_GetItem(ChnlRec, m_MacNum, Channel) Then Return False
+            Return ChnlRec.VOX
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return False
+        End Try
+    End Function
+
     Private Function SelectChannelNum(ByVal ChannelNum As Integer) As Boolean
 
         Try

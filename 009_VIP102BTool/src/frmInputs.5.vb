@@ -86,14 +86,14 @@ Partial Friend Class frmInputs
                 m_UserDefined = True
             End If
             If (m_ConfigStyle <> DeviceEnums.InputConfigStyles.SingleConfig) Then
-                ' Every style other than JustStandard discards the stored value and uses 255, the
+                ' Every style other than SingleConfig discards the stored value and uses 255, the
                 ' null config. The 254 check above must run before this line, or m_UserDefined
                 ' could never be set for these styles.
                 m_InputConfig = CType(255, Byte)
             Else
                 'From standard I should not have 254
                 If (m_InputConfig = 254) Then
-                    ' Under JustStandard a 254 is swapped for the config kept in the device
+                    ' Under SingleConfig a 254 is swapped for the config kept in the device
                     ' properties. If that lookup fails, the null config 255 is used and the call
                     ' reports failure.
                     If (dbAccess.Properties_GetItem(tProperty, m_MacNum)) Then

@@ -510,8 +510,8 @@ Partial Friend Class frmMaine
     End Function
 
     ''' <summary>
-    ''' A box conflicts when any card's configured type differs from its detected type, or is Mixed,
-    ''' or is missing from the box type's valid list. Auto with a matching detected Auto is never a
+    ''' A box conflicts when any card's configured type differs from its detected type, or is Unknown,
+    ''' or is missing from the box type's valid list. None with a matching detected None is never a
     ''' conflict. A box type without serial cards, a failed card query or an error all return False.
     ''' </summary>
     Private Function BoxHasSerialCardConflicts(MacNum As String, DevType As Integer) As Boolean
@@ -542,7 +542,7 @@ Partial Friend Class frmMaine
                             TestType = SerialSQL.CardType
                             AssignType = SerialSQL.DetectedType
 
-                            ' This runs before the type test, so a configured Auto card with a
+                            ' This runs before the type test, so a configured None card with a
                             ' different detected type is still a conflict.
                             If TestType <> AssignType Then
                                 HasConflicts = True
@@ -553,8 +553,8 @@ Partial Friend Class frmMaine
                                     Case VCSDevice.VCSDeviceInfo.CardTypes.Unknown
                                         HasConflicts = True
                                     Case Else
-                                        ' With no CardInfo for the box type, every non-Auto,
-                                        ' non-Mixed card counts as a conflict.
+                                        ' With no CardInfo for the box type, every non-None,
+                                        ' non-Unknown card counts as a conflict.
                                         If (ValidTypes Is Nothing) Then
                                             HasConflicts = True
                                         ElseIf Not ValidTypes.Contains(CType(TestType, VCSDevice.VCSDeviceInfo.CardTypes)) Then

@@ -539,7 +539,7 @@ Partial Class frmMaine
                                     FirmSuggest = BoxInfo.FirmSuggest
 
                                     ' HaveIP comes from the device type's one-way mode. For
-                                    ' Selectable types, the box flag is used only when the type
+                                    ' Dual types, the box flag is used only when the type
                                     ' supports it globally; otherwise HaveIP keeps False from the
                                     ' reset. HaveIP is part of the device key, so one device type
                                     ' can appear as two device nodes under a subnet.

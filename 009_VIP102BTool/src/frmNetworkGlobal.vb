@@ -230,8 +230,8 @@ Partial Friend Class frmNetworkGlobal
             'Search for devices that need attention
             SearchFilters = New BoxConditions
             SearchFilters.UseScanState = True
-            ' Only devices in the MATCH_UID scan state are checked.
-            SearchFilters.ScanState = BoxScanState.MATCH_UID
+            ' Only devices in the StateLoaded scan state are checked.
+            SearchFilters.ScanState = ScanStates.StateLoaded
             If Not dbAccess.Boxes_GetAll(DevList, SearchFilters) Then
                 CloseState = True
             Else

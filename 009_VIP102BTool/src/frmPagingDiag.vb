@@ -434,7 +434,7 @@ Friend Class frmPagingDiag
                     SelScopeItem = New dbScopeItem
                     SelScopeItem.MacNum = "00-00-00-00-00-00"
                     SelScopeItem.ScopeID = 0
-                    SelScopeItem.ScopeType = MulticastScope.Local
+                    SelScopeItem.ScopeType = VoipDeviceInfo.DeviceEnums.ScopeTypes.AudioCtrl
                     SelScopeItem.Description = "Local"
                 Else
                     SelScopeItem = CType(cboScope.SelectedItem, dbScopeItem)
@@ -1219,7 +1219,7 @@ Friend Class frmPagingDiag
             End If
             ' The Sample Page button is shown only when the database holds at least one sample
             ' device.
-            If (dbAccess.Boxes_GetNumState(DevState.Sample, True) > 0) Then
+            If (dbAccess.Boxes_GetNumState(VoipDeviceInfo.DeviceEnums.ScanStates.StateGotFiles, True) > 0) Then
                 cmdSample.Visible = True
             Else
                 cmdSample.Visible = False
@@ -1270,7 +1270,7 @@ Friend Class frmPagingDiag
             ListVal = New dbScopeItem
             ListVal.MacNum = "00-00-00-00-00-00"
             ListVal.ScopeID = 0
-            ListVal.ScopeType = MulticastScope.Local
+            ListVal.ScopeType = VoipDeviceInfo.DeviceEnums.ScopeTypes.AudioCtrl
             ListVal.Description = "Local"
             ListVal.Address1 = AudioAddr
             ListVal.Port1 = AudioPort
@@ -1280,7 +1280,7 @@ Friend Class frmPagingDiag
             cboScope.Items.Clear()
             cboScope.Items.Add(ListVal)
             cboScope.SelectedIndex = 0
-            If (dbAccess.ScopeItems_GetAllAvail(MulticastScope.Local, NewItems)) Then
+            If (dbAccess.ScopeItems_GetAllAvail(VoipDeviceInfo.DeviceEnums.ScopeTypes.AudioCtrl, NewItems)) Then
                 If (NewItems IsNot Nothing AndAlso _
                     NewItems.Count > 0) Then
                     ShowScope = True

@@ -280,7 +280,7 @@ Friend Class frmRemoveDevices
 
                         ' Devices in the bad-password state are left out of the list when
                         ' HideBadPasswd is set.
-                        If PASS_TRACK.HideBadPasswd AndAlso Boxes(Count).ScanState = BoxScanState.BadPasswd Then
+                        If PASS_TRACK.HideBadPasswd AndAlso Boxes(Count).ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateBadPasswd Then
                             ShowDevice = False
                         End If
 

@@ -367,7 +367,7 @@ Friend Class frmReplaceDevices
                         CurState = NewBox.ScanState
 
                         ' Devices in a replace-allowing state are listed, and are draggable only
-                        ' with valid versions. BadTool and BadVers devices are listed but not
+                        ' with valid versions. StateToolOld and StateFirmOld devices are listed but not
                         ' draggable, so selecting one shows the reason.
                         If DeviceInfo.StateAllowsReplace(CurState) Then
                             CanUse = True
@@ -413,8 +413,8 @@ Friend Class frmReplaceDevices
                                     End If
 
                                     ' The scanned record replaces the stored one only when the
-                                    ' stored state allows replacement or is NotVerified, Verified
-                                    ' or Whatchanged. Otherwise the stored record stays and the
+                                    ' stored state allows replacement or is StateScanFound, StateLoaded
+                                    ' or StateRescan. Otherwise the stored record stays and the
                                     ' device is not listed.
                                     If DeviceInfo.StateAllowsReplace(i) Then
                                         m_RepRecs(macStr) = NewBox

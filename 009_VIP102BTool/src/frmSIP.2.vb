@@ -53,7 +53,7 @@ Partial Friend Class frmSIP
             ' Click handling stays off while the fields are reset and filled, and the Finally
             ' clears it even when loading fails.
             m_IgnoreClicks = True
-            m_DevType = VoipDeviceTypes.None
+            m_DevType = -1
             m_VersObj = DefaultVersion()
             m_FeatSet = Nothing
             m_LastPhoneNum = ""

@@ -671,7 +671,7 @@ Friend Class frmSecureAdjust
                             initSt = dbRow.CommState
                             devState = dbRow.ScanState
                             ' A row is changeable only for a verified device whose last scan
-                            ' allows Secure and Unsecure, which means FtpTelnet.
+                            ' allows Secure and Unsecure, which means StateLoaded.
                             If dbRow.WasVerified AndAlso ProperStateForChanges(devState) Then allowChg = True Else allowChg = False
                             '****************************************************************************
                             'New password logic...
@@ -948,7 +948,7 @@ Friend Class frmSecureAdjust
                                         'ok nothing
                                     Else
                                         ' Work needs a verified device whose last scan allows the
-                                        ' action (FtpTelnet, or also FtpFull for Validate).
+                                        ' action (StateLoaded, or also StateGotFiles for Validate).
                                         ' Anything else asks for a new scan.
                                         allGood = False
                                         boxChange = False
@@ -1087,7 +1087,7 @@ Friend Class frmSecureAdjust
         Return allGood
     End Function
     ''' <summary>
-    ''' Secure and Unsecure need a last scan of FtpTelnet; Validate also accepts FtpFull. Any other
+    ''' Secure and Unsecure need a last scan of StateLoaded; Validate also accepts StateGotFiles. Any other
     ''' action or state returns False.
     ''' </summary>
     Private Function ProperStateForAction(ByVal ActionType As ActionTypes, ByVal ScanState As DeviceEnums.ScanStates) As Boolean
@@ -1108,7 +1108,7 @@ Friend Class frmSecureAdjust
     End Function
     ''' <summary>
     ''' Whether a row may later be secured or unsecured follows the Secure rule, which means
-    ''' FtpTelnet only.
+    ''' StateLoaded only.
     ''' </summary>
     Private Function ProperStateForChanges(ByVal ScanState As DeviceEnums.ScanStates) As Boolean
         Return ProperStateForAction(ActionTypes.Secure, ScanState)
@@ -1554,7 +1554,7 @@ Friend Class frmSecureAdjust
                     If allowChg AndAlso ProperStateForChanges(devState) Then
                         ' A good result alone does not make the row changeable; the scan state
                         ' must also allow changes. For example, a validated device whose last scan
-                        ' was FtpFull gets its new state but stays unchangeable.
+                        ' was StateGotFiles gets its new state but stays unchangeable.
                         rData.AllowChange = True
                     Else
                         'Changes not allowed...

@@ -206,7 +206,7 @@ Friend Class frmSelectDevices
                         bInclude = True
 
                         ' Don't allow bad passwords unless the option is set to show bad passwords
-                        If PASS_TRACK.HideBadPasswd AndAlso dbList(n).ScanState = ScanStateCodes.BadPwd Then
+                        If PASS_TRACK.HideBadPasswd AndAlso dbList(n).ScanState = ScanStates.StateBadPasswd Then
                             bInclude = False
                         End If
 

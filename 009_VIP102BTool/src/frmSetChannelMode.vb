@@ -332,11 +332,11 @@ Friend Class frmSetChannelMode
                 If (Not dbAccess.Channels_GetAllWithMode(channels)) Then
                     retval = False
                 ElseIf (channels.Count > 0) Then
-                    ' Only boxes in the Identified scan state that also pass the one-way device
+                    ' Only boxes in the StateLoaded scan state that also pass the one-way device
                     ' condition are loaded.
                     conn = New BoxConditions
                     conn.UseScanState = True
-                    conn.ScanState = CByte(ScanStateValues.Identified)
+                    conn.ScanState = CByte(ScanStates.StateLoaded)
                     conn.DevCondition = DevConditionTypes.OneWayFlag
                     If (Not dbAccess.Boxes_GetAll(boxes, conn)) Then
                         retval = False

@@ -217,7 +217,7 @@ Friend Class frmStrobeMaster
             'Get the set of all strobe masters
             BoxCond = New VoipDataAccess.DataSupport.BoxConditions()
             BoxCond.UseScanState = True
-            BoxCond.ScanState = VoipDeviceInfo.DeviceEnums.ScanStateTypes.VOIPTypes
+            BoxCond.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded
             BoxCond.DevCondition = VoipDeviceInfo.DeviceEnums.DevConditionTypes.HasStrobeProps
 
             ' Need to get the list of masters and the list of all Voip devices that are Good condition

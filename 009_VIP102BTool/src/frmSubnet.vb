@@ -130,7 +130,7 @@ Friend Class frmSubnet
             Me.SetToolTips()
 
             'Remember if any boxes are loaded for the modify devices option.
-            If dbAccess.Boxes_GetNumState(LoadedState.Loaded) > 0 Then
+            If dbAccess.Boxes_GetNumState(ScanStates.StateLoaded) > 0 Then
                 m_AnyLoadedBoxes = True
             Else
                 m_AnyLoadedBoxes = False

@@ -755,14 +755,14 @@ Friend Class frmSummary
 
 			Select Case intScanState
 
-				Case UpdateState.NoDevice
+				Case ScanStates.StateUnknown
 
 					blnShowTrouble = True
 					strWarning = "This device has not been detected.  Please ensure it has power and the network cable is firmly attached.  You may rescan to search again or troubleshoot the device."
 					LinkConfigure.Visible = False
 					LinkStatus.Visible = False
 
-				Case UpdateState.NotDirect
+				Case ScanStates.StateScanFound
 
 					blnShowTrouble = blnWasVerified
 					strWarning = "This device was detected but direct communications have not occurred.  " & _
@@ -775,21 +775,21 @@ Friend Class frmSummary
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.NoData
+				Case ScanStates.StateVersOK
 
 					blnShowTrouble = blnWasVerified
 					strWarning = "This device was detected but its data was not retrieved.  Please re-scan to obtain the data."
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.ToolRev
+				Case ScanStates.StateToolOld
 
 					strWarning = "This device requires version " & verTool.ToString() & " or greater of the tool for configuration.  " & _
 								 "Please obtain the latest tool from Technical Support."
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.NoAnalysis
+				Case ScanStates.StateGotFiles
 
 					If blnIsSample Then
 						strWarning = "The data and settings for this device were not properly loaded."
@@ -803,13 +803,13 @@ Friend Class frmSummary
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.CheckFail
+				Case ScanStates.StateRescan
 
 					strWarning = "This device requires a re-scan before it can be configured."
 					LinkConfigure.Visible = False
 					LinkStatus.Visible = False
 
-				Case UpdateState.ConflictAddress
+				Case ScanStates.StateIPConflict
 
 					blnShowTrouble = blnWasVerified
 					strWarning = "This device has an IP address that conflicts with other devices.  " & _
@@ -817,7 +817,7 @@ Friend Class frmSummary
 					LinkConfigure.Visible = False
 					LinkStatus.Visible = False
 
-				Case UpdateState.SoftwareRev
+				Case ScanStates.StateFirmOld
 
 					strWarning = "The Software Rev of this device must be "
 					If Len(strReqVers) = 0 Then strWarning &= "a greater version "
@@ -827,7 +827,7 @@ Friend Class frmSummary
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.InvalidPass
+				Case ScanStates.StateBadPasswd
 
 					strWarning = "The password required to access this device is invalid.  " & _
 								 "Either change the password used by the device or set the main password " & _
@@ -835,13 +835,13 @@ Friend Class frmSummary
 					LinkConfigure.Visible = blnAllowCfg
 					LinkStatus.Visible = blnAllowStatus
 
-				Case UpdateState.NotSupport
+				Case ScanStates.StateNeedsFirmware
 
 					strWarning = "Please use the necessary firmware from Technical Support to program this device."
 					LinkConfigure.Visible = False
 					LinkStatus.Visible = False
 
-				Case UpdateState.ReadyScan
+				Case ScanStates.StateReplaced
 
 					If blnWasReplaced Then
 						strWarning = "An unfinished replacement is pending for this device.  " & _
@@ -922,7 +922,7 @@ Friend Class frmSummary
 
 			If Len(strVersionMessage) > 0 Then
 				blnShowTrouble = False
-				If intScanState <> UpdateState.ToolRev And intScanState <> UpdateState.SoftwareRev Then
+				If intScanState <> ScanStates.StateToolOld And intScanState <> ScanStates.StateFirmOld Then
 					If Len(strWarning) > 0 Then strWarning &= vbNewLine & vbNewLine
 					strWarning &= strVersionMessage
 				End If

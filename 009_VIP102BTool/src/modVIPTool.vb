@@ -671,6 +671,25 @@ Module modVIPTool
     End Function
 
     ''' <summary>
+    ''' As the two-argument form, and also names hunt group codes. Macs holds the MACs of all
+    ''' devices; a hunt group whose device is not among them is marked as such.
+    ''' </summary>
+    Public Function CodeDescription(CodeItem As dbCodeItem, Macs As HashSet(Of String), BoxNames As Dictionary(Of String, String)) As String
+        Try
+            If (CodeItem IsNot Nothing) AndAlso (CodeItem.CodeType = CodeTypes.HuntGroupCode) Then
+                Dim Name As String = CodeItem.MacNum
+                If (BoxNames IsNot Nothing) AndAlso BoxNames.ContainsKey(CodeItem.MacNum) Then Name = BoxNames(CodeItem.MacNum)
+                If (Macs IsNot Nothing) AndAlso Not Macs.Contains(CodeItem.MacNum) Then Name &= " (device not found)"
+                Return ("Hunt Group Dial Code : " & Name & " : Input " & DEVINFO.GetPortIndexString(CodeItem.DevType, CodeItem.ItemIndex, CodeItem.BaseIndex))
+            End If
+            Return CodeDescription(CodeItem, BoxNames)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+            Return "Unknown"
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Builds a display line for a dial code. The device name falls back to the MAC when BoxNames
     ''' has no entry. A CodeItem of Nothing returns an empty string rather than "Unknown".
     ''' </summary>

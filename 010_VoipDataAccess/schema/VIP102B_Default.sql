@@ -1559,6 +1559,202 @@ CREATE TABLE WIFI (
   PRIMARY KEY (MacNum)
 );
 
+-- LSS devices (BaseAccess.LSS.vb): per-box rows keyed by MacNum; resources are further keyed by
+-- their accessory address (0 is the device's own board) and their 1-based index.
+
+CREATE TABLE ACCESSORIES (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  AccessoryType INTEGER DEFAULT 0,
+  DetectedType INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum)
+);
+
+CREATE TABLE ACCESSORYTYPES (
+  AccessoryType INTEGER NOT NULL DEFAULT 0,
+  Tag TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  IsExpansion BOOLEAN DEFAULT 0,
+  Inputs INTEGER DEFAULT 0,
+  Relays INTEGER DEFAULT 0,
+  AudioInputs INTEGER DEFAULT 0,
+  AudioOutputs INTEGER DEFAULT 0,
+  Nacs INTEGER DEFAULT 0,
+  ZoneAnnunciators INTEGER DEFAULT 0,
+  PRIMARY KEY (AccessoryType)
+);
+
+CREATE TABLE AUDIOFILES (
+  MacNum TEXT NOT NULL DEFAULT '',
+  MessageID INTEGER NOT NULL DEFAULT 0,
+  Filename TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  RepeatMode INTEGER DEFAULT 0,
+  RepeatValue INTEGER DEFAULT 0,
+  RepeatMin INTEGER DEFAULT 0,
+  Priority INTEGER DEFAULT 0,
+  VolOffset INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, MessageID)
+);
+
+CREATE TABLE LSSAUDIOINPUTS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  InputType INTEGER DEFAULT 0,
+  IsManPage BOOLEAN DEFAULT 0,
+  AntiFeedback BOOLEAN DEFAULT 0,
+  CodecType INTEGER DEFAULT 0,
+  InVol INTEGER DEFAULT 0,
+  Vox BOOLEAN DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+CREATE TABLE LSSAUDIOOUTPUTS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  CodecType INTEGER DEFAULT 0,
+  OutVol INTEGER DEFAULT 0,
+  Monitor BOOLEAN DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+-- Audio groups a relay, NAC or audio output follows; ResourceType is LSSDeviceInfo.LSSResourceTypes.
+CREATE TABLE LSSGROUPMEMLIST (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceType INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  GroupID TEXT NOT NULL DEFAULT '',
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceType, ResourceIndex, GroupID)
+);
+
+CREATE TABLE LSSINPUTS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  InputMode INTEGER DEFAULT 0,
+  AlarmZone INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+CREATE TABLE LSSMODULENUM (
+  MacNum TEXT NOT NULL DEFAULT '',
+  EndPointNum INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum)
+);
+
+CREATE TABLE LSSPROPERTIES (
+  MacNum TEXT NOT NULL DEFAULT '',
+  PanelInterface INTEGER DEFAULT 0,
+  PanelProtocol INTEGER DEFAULT 0,
+  PanelIP TEXT DEFAULT '',
+  PanelPort INTEGER DEFAULT 0,
+  PanelSerialFormat TEXT DEFAULT '',
+  EvacAllMsgID INTEGER DEFAULT 0,
+  EvacAllAudioGrp TEXT DEFAULT '',
+  TrackPanelSilence BOOLEAN DEFAULT 0,
+  PulseFACPSilenceRelay BOOLEAN DEFAULT 0,
+  UseTamperSwitch BOOLEAN DEFAULT 0,
+  UseKeyDisableSwitch BOOLEAN DEFAULT 0,
+  EndpointFunction INTEGER DEFAULT 0,
+  StopStreamOnPage BOOLEAN DEFAULT 0,
+  DisableManPageOnACFail BOOLEAN DEFAULT 0,
+  CtrlPriority INTEGER DEFAULT 0,
+  CtrlRequestTimeout INTEGER DEFAULT 0,
+  PrimACU TEXT DEFAULT '',
+  DisplayAllEvents BOOLEAN DEFAULT 0,
+  PRIMARY KEY (MacNum)
+);
+
+CREATE TABLE LSSRELAYS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  RelayMode INTEGER DEFAULT 0,
+  ActivateScenarioID INTEGER DEFAULT 0,
+  TrackScenario BOOLEAN DEFAULT 0,
+  PulseSecs INTEGER DEFAULT 0,
+  OffScenarioID INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+CREATE TABLE NACS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  SyncProtocol INTEGER DEFAULT 0,
+  Pattern INTEGER DEFAULT 0,
+  AudibleDevices BOOLEAN DEFAULT 0,
+  VisualDevices BOOLEAN DEFAULT 0,
+  ControlMode INTEGER DEFAULT 0,
+  ActivateScenarioID INTEGER DEFAULT 0,
+  TrackScenario BOOLEAN DEFAULT 0,
+  OffScenarioID INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+-- A scenario entry names its source resource by dial code; ItemMac is the device that owns it.
+CREATE TABLE SCENARIOENTRYS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  Scenario INTEGER NOT NULL DEFAULT 0,
+  EntryIndex INTEGER NOT NULL DEFAULT 0,
+  Invert BOOLEAN DEFAULT 0,
+  ScenarioEntryType INTEGER DEFAULT 0,
+  SourceDialCode TEXT DEFAULT '',
+  ItemMac TEXT DEFAULT '',
+  NextEntryOperator TEXT DEFAULT '',
+  NextEntryOrder INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, Scenario, EntryIndex)
+);
+
+CREATE TABLE SCENARIOS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  ScenarioID INTEGER NOT NULL DEFAULT 0,
+  Description TEXT DEFAULT '',
+  Stateful BOOLEAN DEFAULT 0,
+  PRIMARY KEY (MacNum, ScenarioID)
+);
+
+CREATE TABLE ZONEANNUNCIATORS (
+  MacNum TEXT NOT NULL DEFAULT '',
+  AccessoryNum INTEGER NOT NULL DEFAULT 0,
+  ResourceIndex INTEGER NOT NULL DEFAULT 0,
+  DialCode TEXT DEFAULT '',
+  Description TEXT DEFAULT '',
+  Mode INTEGER DEFAULT 0,
+  GroupID TEXT DEFAULT '',
+  MimicKey INTEGER DEFAULT 0,
+  SilenceAudibleOnly BOOLEAN DEFAULT 0,
+  ProgMode INTEGER DEFAULT 0,
+  PRIMARY KEY (MacNum, AccessoryNum, ResourceIndex)
+);
+
+-- The accessory types of LSSDeviceInfo.LSSAccessoryTypes, with their display names. The expansion
+-- modules carry the resources their names count (ZIM16: 16 inputs, ZAM16: 16 zone annunciators,
+-- NOM2: 2 NACs, ROM8: 8 relays); the counts of the device boards (VEM, RGM, AEM) are not known here.
+INSERT INTO ACCESSORYTYPES (AccessoryType, Tag, Description, IsExpansion, Inputs, Relays, AudioInputs, AudioOutputs, Nacs, ZoneAnnunciators) VALUES
+  (0, 'NONE', 'Blank', 0, 0, 0, 0, 0, 0, 0),
+  (1, 'UNKNOWN', 'Unknown', 0, 0, 0, 0, 0, 0, 0),
+  (2, 'VEM', 'VEM', 0, 0, 0, 0, 0, 0, 0),
+  (3, 'RGM', 'RGM', 0, 0, 0, 0, 0, 0, 0),
+  (4, 'ZIM16', 'ZIM16', 1, 16, 0, 0, 0, 0, 0),
+  (5, 'ZAM16', 'ZAM16', 1, 0, 0, 0, 0, 0, 16),
+  (6, 'NOM2', 'NOM2', 1, 0, 0, 0, 0, 2, 0),
+  (7, 'ROM8', 'ROM8', 1, 0, 8, 0, 0, 0, 0),
+  (8, 'AEM', 'AEM', 0, 0, 0, 0, 0, 0, 0);
+
 -- Views read by the data-access SQL
 
 -- One row per box: its address as held in BOXES (IP conflict checks, supervision look-ups).

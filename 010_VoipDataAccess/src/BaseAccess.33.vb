@@ -174,7 +174,7 @@ Done:
                                 End If
                             End If
 
-                            If (CopyItems.Contains(ItemsToCopy.CpyItm_UseSrvrTime)) Then
+                            If (CopyItems.Contains(ItemsToCopy.IC_TimeCtrl)) Then
                                 ' UseServerTime is copied only to devices with time control that
                                 ' are not limited to NTP.
                                 If (Not DEVINFO(DT).IC_NtpOnly.HasFeature(FeatSet, V)) AndAlso

@@ -94,7 +94,7 @@ Partial Public Class BaseAccess
                 OK = False
             Else
                 ' AllSettings makes every individual item check below pass.
-                AllItems = CopyItems.Contains(DeviceEnums.ItemsToCopy.AllSettings)
+                AllItems = CopyItems.Contains(DeviceEnums.ItemsToCopy.InputConfigFull)
             End If
 
             If (OK) Then

@@ -280,7 +280,7 @@ Partial Public Class BaseAccess
                                 End If
                                 ' ExtStatusEnabled and ExtStatusBankID travel together under one
                                 ' copy item.
-                                If CopyItems.Contains(ItemsToCopy.ExtStatusDisplay) AndAlso DEVINFO(DestDevType).AllowCallStatusDisplay(FeatSet, DestVersObj) Then
+                                If CopyItems.Contains(ItemsToCopy.CallStatus_Display) AndAlso DEVINFO(DestDevType).AllowCallStatusDisplay(FeatSet, DestVersObj) Then
                                     If (.Item("ExtStatusEnabled") <> PropsRec.ExtStatusEnabled) Then
                                         .Item("ExtStatusEnabled") = PropsRec.ExtStatusEnabled
                                         RecsChanged = True

@@ -545,7 +545,7 @@ Partial Public Class BaseAccess
 #Region "PrivacyGroups"
 								' Unlike paging, paging channels cannot be part of the same Rx group as
 								' non-paging channels.
-								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.CH_PrivacyGroups) AndAlso _
+								If Not PageOnlyChan AndAlso CopyItems.Contains(ItemsToCopy.ChnlPrivacyTone) AndAlso _
 								  DEVINFO(DevType).HasChannelPrivacyTone Then
 									' Here we have some specific serial card handling rules for Privacy Groups.
 									Dim SupRec As Boolean = False
@@ -787,7 +787,7 @@ Partial Public Class BaseAccess
 
 #Region "Call Status Settings"
 								' Only copy if destination device supports it in current firmware
-								If CopyItems.Contains(ItemsToCopy.CH_CallStatus) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.CallStatus_EndPoint) AndAlso _
 									DEVINFO(DevType).AllowCallStatusEndPoint(FeatSet, FirmwareVersion) Then
 									If r1.Item("ExtStatusEnabled") <> ChanRec.ExtStatusEnabled Then
 										r1.Item("ExtStatusEnabled") = ChanRec.ExtStatusEnabled

@@ -650,7 +650,7 @@ Partial Public Class BaseAccess
                      End If
 
                      'Set optional brightness/light sensor low/high raw
-                     If SkipLight AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.BrightnessRaw) Then
+                     If SkipLight AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.SignRawVals) Then
                         If DataRow("LowRaw") <> SignRec.LowRaw Then
                            DataRow("LowRaw") = SignRec.LowRaw
                            RecsChanged = True
@@ -662,7 +662,7 @@ Partial Public Class BaseAccess
                      End If
 
                      'Set optional eco settings
-                     If SkipLight AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.BrightnessExtra) AndAlso
+                     If SkipLight AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.SignEcoMode) AndAlso
                             DEVINFO(DestDevType).Sign_EcoMode.HasFeature(FeatSet, DestVersion) Then
                         If DataRow("EcoMode") <> SignRec.EcoMode Then
                            DataRow("EcoMode") = SignRec.EcoMode

@@ -124,7 +124,7 @@ Partial Public Class BaseAccess
 									End If
 								End If
 
-								If CopyItems.Contains(ItemsToCopy.SIPPassCode) Then
+								If CopyItems.Contains(ItemsToCopy.SIPSecret) Then
 									If .Item("Secret") <> SIPRec.Secret Then
 										.Item("Secret") = SIPRec.Secret
 										RecsChanged = True
@@ -174,7 +174,7 @@ Partial Public Class BaseAccess
 
 								End If
 
-								If CopyItems.Contains(ItemsToCopy.AltSIPPort) Then
+								If CopyItems.Contains(ItemsToCopy.SIPPort) Then
 
 									If SourceUsingTLS <> DestUsingTLS Then
 										AnySkipped = True
@@ -275,7 +275,7 @@ Partial Public Class BaseAccess
 								End If
 
 								'Update proxy/register
-								If CopyItems.Contains(ItemsToCopy.SIPProxyIP) Then
+								If CopyItems.Contains(ItemsToCopy.SIPServers) Then
 
 									If IsDefinedAddress(SIPRec.ProxyAddress) Then
 										NewAddress = SIPRec.ProxyAddress
@@ -352,10 +352,10 @@ Partial Public Class BaseAccess
 								End If
 
 								Dim CopyRTPPort As Boolean, CopyRTPVideoPort As Boolean
-								If CopyItems.Contains(ItemsToCopy.SIPAndVideoRTPPorts) Then
+								If CopyItems.Contains(ItemsToCopy.SIPRTPPortDual) Then
 									CopyRTPPort = True
 									CopyRTPVideoPort = True
-								ElseIf CopyItems.Contains(ItemsToCopy.AltSIPRTPPort) Then
+								ElseIf CopyItems.Contains(ItemsToCopy.SIPRTPPortMain) Then
 									CopyRTPPort = True
 									CopyRTPVideoPort = False
 								End If
@@ -506,7 +506,7 @@ Partial Public Class BaseAccess
 
 									End If
 
-									If CopyItems.Contains(ItemsToCopy.SIPRelayToneSim) AndAlso _
+									If CopyItems.Contains(ItemsToCopy.SIPRelayTone) AndAlso _
 										DEVINFO(DevType).SIPRelayTone.HasFeature(VersObj) AndAlso DEVINFO(DevType).SplitDoorUnlock Then
 										If .Item("RelayTone") <> SIPRec.RelayTone Then
 											.Item("RelayTone") = SIPRec.RelayTone

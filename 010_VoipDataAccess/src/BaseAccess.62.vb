@@ -566,7 +566,7 @@ SIPChannelsLookupExit:
                             End If
                             '=================  Relay Control  ====================
                             'do the relay control here
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPRelayControl) Then
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPCtrlKeys) Then
                                 'the relay key
                                 If CurRow("RelayKey") <> CtrlRec.RelayKey Then
                                     CurRow("RelayKey") = CtrlRec.RelayKey

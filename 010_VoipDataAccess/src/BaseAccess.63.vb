@@ -401,7 +401,7 @@ Partial Public Class BaseAccess
                         Else 'Trunk and MP have LIMITED ext table written
                             Rec = Tbl.Rows(0)
                             'FwdBusy on trunk, standalone, LP and PCG (MP in a different mode; DA knows if ext is FwdBusy/AskGroup
-                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPFwdBusyTrunk) AndAlso
+                            If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPFwdBusy) AndAlso
                                 DEVINFO(DestDevType).SIPBusyVals.HasFeature(DestVersion) AndAlso
                                 Rec.Item("FwdBusy") <> ExtRec.FwdBusy Then
                                 Rec.Item("FwdBusy") = ExtRec.FwdBusy
@@ -427,7 +427,7 @@ Partial Public Class BaseAccess
                                 ' copy Night Ring items
                                 If Not DestOnTrunk Then
                                     'does this device need a night ring?
-                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPRingOnHold) AndAlso
+                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPNightRing) AndAlso
                                             DEVINFO(DestDevType).HasSIPNightRing(FeatSet, DestVersion) Then
                                         If Rec.Item("NightRing") <> ExtRec.NightRing Then
                                             Rec.Item("NightRing") = ExtRec.NightRing
@@ -473,7 +473,7 @@ Partial Public Class BaseAccess
                                 ' This step must stay ahead of the pre-announce and store-play
                                 ' steps. They test the destination's NightRing after it is
                                 ' updated, so copying NightRing=True blocks both of them.
-                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPRingOnHold) AndAlso
+                                If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPNightRing) AndAlso
                                             Rec.Item("NightRing") <> ExtRec.NightRing Then
                                     Rec.Item("NightRing") = ExtRec.NightRing
                                     'if moving into NightRing (internal audio), turn off StorePlay/PreAnnounce/PlayCount (for records with STANDALONE)
@@ -514,7 +514,7 @@ Partial Public Class BaseAccess
                                         Rec.Item("IdleTimeout") = ExtRec.IdleTimeout
                                         RecsChanged = True
                                     End If
-                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPConnectTime) AndAlso
+                                    If CopyItems.Contains(DeviceEnums.ItemsToCopy.SIPCallTimer) AndAlso
                                         Rec.Item("CallTimer") <> ExtRec.CallTimer Then
                                         Rec.Item("CallTimer") = ExtRec.CallTimer
                                         RecsChanged = True

@@ -138,7 +138,7 @@ Partial Public Class BaseAccess
                     End If
 
                     '***************** copy records
-                    If RetVal = True AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.MQTT) Then
+                    If RetVal = True AndAlso CopyItems.Contains(DeviceEnums.ItemsToCopy.MQTT_Values) Then
                         '*************************** MQTT
                         If DestRow.Item("MQTTEnabled") <> SrcRec.MQTTEnabled Then
                             DestRow.Item("MQTTEnabled") = SrcRec.MQTTEnabled

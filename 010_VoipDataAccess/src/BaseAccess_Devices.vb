@@ -290,6 +290,45 @@ Partial Public Class BaseAccess
                 CurStatement = String.Format(OrigStatement, "SIPINTERCOM")
                 OpenCommand.CommandText = CurStatement
                 PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSPROPERTIES")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSMODULENUM")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "ACCESSORIES")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSINPUTS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSRELAYS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSAUDIOINPUTS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSAUDIOOUTPUTS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "NACS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "ZONEANNUNCIATORS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "LSSGROUPMEMLIST")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "AUDIOFILES")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "SCENARIOENTRYS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
+                CurStatement = String.Format(OrigStatement, "SCENARIOS")
+                OpenCommand.CommandText = CurStatement
+                PerformCommand(OpenCommand)
 
                 'special cases (set data (but not deleted) for update)
                 FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.StaticCacheBad)

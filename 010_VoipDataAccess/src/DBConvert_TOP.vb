@@ -21,6 +21,7 @@ Partial Public Class DBConvert
       Security = 7
       EncryptCache = 8
       CSRInfo = 9
+      Unknown = 10
    End Enum
 
    ''' <summary>

@@ -388,9 +388,12 @@ Partial Public Class DeviceInfo
 
 	''' <summary>
 	''' Name of an input configuration; the null configuration (255) is named "None" only when
-	''' ShowNullConfig is set. Configurations without a name give an empty string.
+	''' ShowNullConfig holds True (callers pass the flag as text). Configurations without a name
+	''' give an empty string.
 	''' </summary>
-	Public Shared Function GetInputConfigDesc(ByVal InputConfig As Integer, ByVal ShowNullConfig As Boolean) As String
+	Public Shared Function GetInputConfigDesc(ByVal InputConfig As Integer, ByVal ShowNullConfig As String) As String
+		Dim ShowNull As Boolean = False
+		Boolean.TryParse(ShowNullConfig, ShowNull)
 		Select Case InputConfig
 			Case DeviceEnums.InputConfigs.Normal : Return "Normal"
 			Case DeviceEnums.InputConfigs.NormalEmerg : Return "Normal + Emergency"
@@ -401,7 +404,7 @@ Partial Public Class DeviceInfo
 			Case DeviceEnums.InputConfigs.CountdownTimer : Return "Countdown Timer"
 			Case DeviceEnums.InputConfigs.VolumeUpDown : Return "Volume Up/Down"
 			Case DeviceEnums.InputConfigs.UserDefined : Return "User Defined"
-			Case DeviceEnums.InputConfigs.Unknown : Return If(ShowNullConfig, "None", "")
+			Case DeviceEnums.InputConfigs.Unknown : Return If(ShowNull, "None", "")
 			Case Else : Return ""
 		End Select
 	End Function

@@ -134,13 +134,13 @@ Friend Class DiscoveryHelper
                                 Box.EncryptGroup = DiscInfo.EncryptGroup
 
                                 ' Scan state is chosen in a fixed order: an ignored device gets
-                                ' GenericFailure and keeps UseSecure False. Otherwise a failed
+                                ' StateIgnored and keeps UseSecure False. Otherwise a failed
                                 ' tool-version check wins over show-only, show-only wins over
                                 ' needing firmware, and only a device that passes all three is
-                                ' Ready. Reordering these tests changes which state a device that
+                                ' StateScanFound. Reordering these tests changes which state a device that
                                 ' matches several of them ends up with.
                                 If (IgnoreDevice) Then
-                                    Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.GenericFailure
+                                    Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateIgnored
                                 Else
                                     ' The per-platform rule overrides the caller's UseSecureComm,
                                     ' so a platform that always uses secure comm gets True even
@@ -152,18 +152,18 @@ Friend Class DiscoveryHelper
                                     End If
 
                                     ' This check comes first, so a show-only device or one that
-                                    ' needs firmware still reports ScanToolUpdate when the scan
+                                    ' needs firmware still reports StateToolOld when the scan
                                     ' tool version it reports fails against WhoAmIVers.
                                     If (Not (VoipDeviceInfo.VersFuncs.MeetsVersion(WhoAmIVers, ScanVersion, False))) Then
-                                        Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.ScanToolUpdate
+                                        Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateToolOld
                                     Else
                                         If (DEVINFO(DevType).ShowOnly) Then
-                                            Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.ShowOnly
+                                            Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateShowOnly
                                         Else
                                             If (DEVINFO(DevType).NeedsFirmware) Then
-                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.NeedsUpdate
+                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateNeedsFirmware
                                             Else
-                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.Ready
+                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateScanFound
                                             End If
                                         End If
                                     End If

@@ -20,7 +20,7 @@ Namespace DataItems
         Private _MacNum As String = ""
         Private _BoxName As String = ""
         ''' <summary>
-        ''' -1 until set. ToString casts this to DeviceTypes when picking the Plx label.
+        ''' -1 until set. ToString casts this to DeviceTypes when picking the Device label.
         ''' </summary>
         Private _DevType As Integer = -1
         Private _DialCode As String = ""
@@ -186,12 +186,12 @@ Namespace DataItems
                 Dim chk As Boolean = False
 
                 Select Case _MapFormat
-                    ' Rly, Plx, Grp and Undefined are not extended formats.
-                    Case CodeMapFormats.PlxExt
+                    ' Relay, Device, CtrlGroup and Unknown are not extended formats.
+                    Case CodeMapFormats.HybridStnCtrl
                         chk = True
-                    Case CodeMapFormats.LexExt
+                    Case CodeMapFormats.HybridStnFollow
                         chk = True
-                    Case CodeMapFormats.FenExt
+                    Case CodeMapFormats.HybridSysFollow
                         chk = True
                     Case CodeMapFormats.VirtRelay
                         chk = True
@@ -232,7 +232,7 @@ Namespace DataItems
                         Case CodeMapFormats.VirtRelay
                             UseBoxName = True
                             Result = "Code " & _DialCode & " - Virtual Relay " & (_Index + 1)
-                        Case CodeMapFormats.Plx
+                        Case CodeMapFormats.Device
                             UseBoxName = True
                             ' The label depends on how DeviceInfo groups the stored device type.
                             ' Unrecognised types fall back to "Device".
@@ -246,7 +246,7 @@ Namespace DataItems
                             End Select
                         Case CodeMapFormats.CtrlGroup
                             Result = "Group " & _DialCode
-                        Case CodeMapFormats.PlxExt
+                        Case CodeMapFormats.HybridStnCtrl
                             UseBoxName = True
                             Result = "Code " & _DialCode
                             Select Case _Index
@@ -257,7 +257,7 @@ Namespace DataItems
                                     ' show the raw number without channel text.
                                     Result = Result & " - " & _Index
                             End Select
-                        Case CodeMapFormats.LexExt
+                        Case CodeMapFormats.HybridStnFollow
                             UseBoxName = True
                             Result = "Code " & _DialCode
                             Select Case _Index
@@ -274,10 +274,10 @@ Namespace DataItems
                                 Case Else
                                     Result = Result & " - " & _Index
                             End Select
-                        Case CodeMapFormats.FenExt
+                        Case CodeMapFormats.HybridSysFollow
                             UseBoxName = True
                             Result = "Code " & _DialCode
-                            ' Unlike PlxExt and LexExt, these labels never include channel text.
+                            ' Unlike HybridStnCtrl and HybridStnFollow, these labels never include channel text.
                             Select Case _Index
                                 Case 0
                                     Result = Result & " - CPU Relay 1"
