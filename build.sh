@@ -27,6 +27,7 @@ REQUIRED=(
   010_VoipDataAccess/src/VoipDataAccess.vbproj
   tests/VoipDataAccess.Tests/VoipDataAccess.Tests.vbproj
   tests/DefaultDatabase.Tests/DefaultDatabase.Tests.vbproj
+  tests/LssDataAccess.Tests/LssDataAccess.Tests.vbproj
 )
 PENDING=(
   003_VoipDataConverter/src/VoipDataConverter.vbproj

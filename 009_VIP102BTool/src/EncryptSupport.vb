@@ -35,7 +35,7 @@ Friend Module EncryptSupport
             result = True
 
             If (dbAccess.EncryptComms_GetItem(MacNum, DeviceEnums.EncryptRecTypes.DynamicBoot, EncryptItem)) Then
-                'Box has EncryptRecTypes.InstalledKey item
+                'Box has EncryptRecTypes.DynamicBoot item
                 'Now it has left the box.
                 EncryptItem.RecType = DeviceEnums.EncryptRecTypes.CommServer
                 If (Not dbAccess.EncryptComms_AddEdit(EncryptItem)) Then

@@ -3262,7 +3262,7 @@ Class clsCleanDevice
             CheckForFix = False
 
             ' CheckForFix needs both the SIP settings feature for this version and a SIP level
-            ' other than SIP_LEVEL_UNSUPPORTED. Failing either test removes all SIP data for
+            ' other than None. Failing either test removes all SIP data for
             ' the box.
             If ((DEVINFO(DevType).SIPSettings.HasFeature(VersObj) = True) AndAlso
                 (DEVINFO(DevType).SIPLevel <> DeviceEnums.SIPLevels.None)) Then

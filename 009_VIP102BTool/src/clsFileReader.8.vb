@@ -245,7 +245,7 @@ Partial Friend Class clsFileReader
                             End If
                         End If
 
-                        ' In missing-only mode, extension records are considered only for level A
+                        ' In missing-only mode, extension records are considered only for Advanced
                         ' devices. A failed lookup here or above stops every trunk read and save.
                         If OK And LevelA Then
                             If dbAccess.SIPExtensions_GetLoadedFirstExtChannels(MacNum, FirstExtChannelList) = False Then

@@ -127,7 +127,7 @@ Partial Friend Class clsFileWriter
             BoxHasNightRingTone = DEVINFO(DevType).HasSIPNightRingTone(FeatSet, VersObj)
             BoxHasNightRingOffset = DEVINFO(DevType).HasSIPNightRingOffset(FeatSet, VersObj)
 
-            ' Only SIPLev2 devices read and write channel page lists. Every other level gets
+            ' Only Advanced devices read and write channel page lists. Every other level gets
             ' numpage=0.
             If DEVINFO(DevType).SIPLevel = SIPLevels.Advanced Then
                 'channel pages

@@ -483,7 +483,7 @@ Partial Friend Class clsFileWriter
             RingToFeat = DEVINFO(DevType).SIPRingTimeout.HasFeature(FeatSet, VersObj)
             MultiFeat = DEVINFO(DevType).SIPTrunkMultiDest.HasFeature(FeatSet, VersObj)
             VolFeat = DEVINFO(DevType).SIPVolumes.HasFeature(FeatSet, VersObj)
-            ' On AutoTedia devices only extension 1 is loaded and written as autodestination keys,
+            ' On Basic devices only extension 1 is loaded and written as autodestination keys,
             ' and the per-extension [SIPEXT] sections below are skipped.
             If DEVINFO(DevType).SIPLevel = DeviceEnums.SIPLevels.Basic Then
                 DualDest = True

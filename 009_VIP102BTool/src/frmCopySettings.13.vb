@@ -469,8 +469,8 @@ Partial Friend Class frmCopySettings
                                         ' The copy is blocked when any source address was flagged
                                         ' ValidIP. An IP address is copied as is. A host name
                                         ' needs a destination whose address style is not IPOnly,
-                                        ' and a long host name is also refused on IPandLowLvlHost.
-                                        ' For example, a long host name sent to an IPandLowLvlHost
+                                        ' and a long host name is also refused on ShortHost.
+                                        ' For example, a long host name sent to an ShortHost
                                         ' destination gives Incomplete.
                                         If Not ValidIP Then
                                             If Not IsHostName Then

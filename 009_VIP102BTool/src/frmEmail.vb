@@ -201,7 +201,7 @@ Friend Class frmEmail
             Dim KeyAscii As Integer = AscW(e.KeyChar)
 
             ' The allowed characters follow the device's address style: IP characters only for
-            ' IPv4Network, host-name characters otherwise.
+            ' IPOnly, host-name characters otherwise.
             If m_AddrStyle = AddrStyles.IPOnly Then
                 Call Allow_IPDigits_Only(KeyAscii)
             Else
@@ -555,7 +555,7 @@ Friend Class frmEmail
                 If Not String.IsNullOrWhiteSpace(StrTemp) Then
                     IPValid = False
                     ' A host name is accepted only when the device's address style is not
-                    ' IPv4Network. An IP address is rewritten through FixIP before it is kept.
+                    ' IPOnly. An IP address is rewritten through FixIP before it is kept.
                     If ValidNetAddress(StrTemp, m_AddrStyle, IPType) Then
                         If IPType = IPHOST_TYPE.IPAddr Then
                             IPValid = True

@@ -398,7 +398,7 @@ Partial Friend Class frmInputs
 
     Private Sub SetupSMValidate()
         Try
-            ' With nothing selected the protocol is taken as 0. Only BSM2 shows the validate
+            ' With nothing selected the protocol is taken as 0. Only Https shows the validate
             ' option.
             Dim eProto As DeviceEnums.SMProtocols = CType(0, DeviceEnums.SMProtocols)
 

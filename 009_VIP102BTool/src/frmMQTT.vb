@@ -211,7 +211,7 @@ Friend Class frmMQTT
         Try
             LoadData = True
 
-            ' The style is reset to URL first, so a failed device lookup or an unknown device type
+            ' The style is reset to Unlimited first, so a failed device lookup or an unknown device type
             ' still allows host names.
             m_AddrStyle = DeviceEnums.AddrStyles.Unlimited
             If Not dbAccess.Boxes_GetItem(RecBox, m_MacNum) Then

@@ -1171,7 +1171,7 @@ Friend Class frmNetworkBox
 
                 SyslogAdvanced = DEVINFO(m_DevType).Use848Values
 
-                ' LegacyDualNet allows 31-character host names and 61-character domains, matching
+                ' ShortHost allows 31-character host names and 61-character domains, matching
                 ' the 63-character combined limit in VerifyData.
                 If m_AddrStyle = AddrStyles.ShortHost Then
                     txtHostName.MaxLength = 31
@@ -2364,7 +2364,7 @@ Friend Class frmNetworkBox
                                         End If
 
                                         ' Host and domain are joined by one dot. Under
-                                        ' LegacyDualNet a 20-character host with a 43-character
+                                        ' ShortHost a 20-character host with a 43-character
                                         ' domain gives 20 + 43 + 1 = 64 and is rejected.
                                         If Len(EditHost) + Len(EditDomain) + 1 > ItemLen Then
                                             ErrMsg = "The Host Name combined with the Domain Name cannot exceed " & CStr(ItemLen) & " characters."

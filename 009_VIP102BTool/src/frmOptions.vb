@@ -447,10 +447,6 @@ Friend Class frmOptions
                 ' means not keeping values.
                 If SaveBoolToReg("AutoClearFilters", TempValue) Then
                     'notifies the filters in any open forms
-                    If Not (frmScanInclude.BoxFilter Is Nothing) Then
-                        frmScanInclude.BoxFilter.KeepValues = Not TempValue
-                    End If
-
                     If Not (frmNetworkDiag.BoxFilter Is Nothing) Then
                         frmNetworkDiag.BoxFilter.KeepValues = Not TempValue
                     End If

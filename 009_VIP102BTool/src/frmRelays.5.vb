@@ -638,7 +638,7 @@ Partial Friend Class frmRelays
                     cboStndFunction.SelectedIndex = -1
                 End If
 
-                ' The priority range is loaded only for a FollowRelay when priority is allowed.
+                ' The priority range is loaded only for a OnCall when priority is allowed.
                 ' Every other case resets both combos in Finally.
                 If iType = VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.OnCall AndAlso m_AllowPriority = True Then
                     bPrio = True
@@ -700,7 +700,7 @@ Partial Friend Class frmRelays
             If m_AllowDoorTime = True Then
                 iValue = 0
 
-                ' The per-relay door time is used only for a Strike relay when local door time
+                ' The per-relay door time is used only for a OnDTMF relay when local door time
                 ' applies. oItem is Nothing when the relay read failed, because this block runs
                 ' outside the Else.
                 If m_LocalDoorTime = True AndAlso

@@ -578,7 +578,7 @@ Partial Friend Class frmRelays
 			
 			''''Handle Channel value
 			UseDefault = False
-			' With no channel selected, or for a Super relay, the channel defaults to the relay
+			' With no channel selected, or for a Supervise relay, the channel defaults to the relay
 			' number when the list is that long, and to 0 otherwise.
 			If cboChannel.SelectedIndex < 0 Then
 				' Card not selected.  If changing to relay function, set default value

@@ -240,7 +240,7 @@ Partial Friend Class frmRelays
 
             'Warning message
             If (m_RelayStyle = DeviceEnums.RelayStyles.HybridCPU And FuncID = DeviceEnums.RelayFuncsHybridCPU.WireFault) Then
-                ' The note applies only to the Sub Off Hook function on a hybrid relay. The text
+                ' The note applies only to the Wire Fault function on a hybrid relay. The text
                 ' is cleared otherwise.
                 lblHybridMsg.Text = "Note: This function requires the use of Supervised Station Cards with speaker or input supervision enabled on the desired channels."
                 lblHybridMsg.Visible = True

@@ -824,7 +824,7 @@ Friend Class frmScanUnicast
             If dg1.SortedColumn Is Nothing Then
                 'Get default from Reg
                 Dim stype As SubnetSortTypes = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.None)))
-                ' Only Description_Sequence sorts by description. Every other registry value,
+                ' Only Description sorts by description. Every other registry value,
                 ' including one that Val can't parse, sorts by subnet.
                 If stype = SubnetSortTypes.Description Then
                     dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)

@@ -414,7 +414,7 @@ Friend Class frmSecureAdjust
         Return retImg
     End Function
     ''' <summary>
-    ''' In ascending order: Unsecure 1, AlwaysUnsecure 2, Warning 3, Secure 4, AlwaysSecure 5,
+    ''' In ascending order: Unsecure 1, AlwaysUnsecure 2, Indeterminate 3, Secure 4, AlwaysSecure 5,
     ''' Unknown 6. Any other value returns 0 and sorts ahead of Unsecure.
     ''' </summary>
     Private Function GetCommStateSortOrder(ByVal CommState As VoipDeviceInfo.DeviceEnums.CommStates) As Integer

@@ -680,7 +680,7 @@ Friend Class frmSerialCards
                 If (IsNone) Then
                     'all inputs must be removed
 
-                    If (Not dbAccess.Inputs_Delete(Me.m_MacNum, 0, CardMin, CardMax)) Then
+                    If (Not dbAccess.Inputs_Delete(Me.m_MacNum, BASE_INPUT_INDEX, CardMin, CardMax)) Then
                         Success = False
 
                     ElseIf (Not dbAccess.ExtSuperList_DeleteRange(Me.m_MacNum, 0, CardMin, CardMax, ExtSuperChanged)) Then
@@ -699,7 +699,7 @@ Friend Class frmSerialCards
                             If (TalkMax < CardMax) Then
                                 'eliminate excess talkbacks
 
-                                If (Not dbAccess.Inputs_Delete(Me.m_MacNum, 0, TalkMax + 1, CardMax)) Then
+                                If (Not dbAccess.Inputs_Delete(Me.m_MacNum, BASE_INPUT_INDEX, TalkMax + 1, CardMax)) Then
                                     Success = False
 
                                 ElseIf (Not dbAccess.ExtSuperList_DeleteRange(Me.m_MacNum, 0, TalkMax + 1, CardMax, ExtSuperChanged)) Then
@@ -710,7 +710,7 @@ Friend Class frmSerialCards
                         Else
                             'remove all inputs
 
-                            If (Not dbAccess.Inputs_Delete(Me.m_MacNum, 0, CardMin, CardMax)) Then
+                            If (Not dbAccess.Inputs_Delete(Me.m_MacNum, BASE_INPUT_INDEX, CardMin, CardMax)) Then
                                 Success = False
 
                             ElseIf (Not dbAccess.ExtSuperList_DeleteRange(Me.m_MacNum, 0, CardMin, CardMax, ExtSuperChanged)) Then
@@ -1034,7 +1034,7 @@ Friend Class frmSerialCards
 
             'read all input recs into a dictionary
 
-            If (Not dbAccess.Inputs_GetRange(Me.m_MacNum, 0, MinPort, MaxPort, InputDic)) Then
+            If (Not dbAccess.Inputs_GetRange(Me.m_MacNum, BASE_INPUT_INDEX, MinPort, MaxPort, InputDic)) Then
                 'error
 
                 Success = False

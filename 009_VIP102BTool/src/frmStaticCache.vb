@@ -1257,7 +1257,7 @@ Friend Class frmStaticCache
                     ParentStyle = DevTypes(Idx).ParentStyle
 
                     ' A type is offered only if it is not excluded from the cache, and only if its
-                    ' parent style is None or ChildBox.
+                    ' parent style is None or CacheByFeature.
                     If DEVINFO(DevType).ExcludeFromCache Then
                         'Exclude from static cache (artificial exclusion)
                         bVisible = False

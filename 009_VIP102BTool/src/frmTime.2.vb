@@ -151,7 +151,7 @@ Partial Friend Class frmTime
     '----------------------------------------------
     Private ReadOnly Property ServerIPOnly() As Boolean
         Get
-            ' True only for IPAddress; every other style, including the DNSString default, allows
+            ' True only for IPOnly; every other style, including the Unlimited default, allows
             ' host names.
             If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                 Return True

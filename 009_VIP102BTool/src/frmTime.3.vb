@@ -361,7 +361,7 @@ Partial Class frmTime
     Private Function InitializeClockInfo() As Boolean
         Try
             ' A new list replaces the old one, so calling this again does not duplicate entries.
-            ' Each format maps to one style: Device12hr, DeviceMilitary, Device24hr or DeviceDate,
+            ' Each format maps to one style: Standard, Military, TwentyFour or Other,
             ' which also holds Blank and SingleDot. A format not added here makes
             ' GetClockFormatInfo return Nothing.
             m_ClockInfo = New List(Of ClockFormatInfo)

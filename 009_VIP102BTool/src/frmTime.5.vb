@@ -453,7 +453,7 @@ Partial Friend Class frmTime
             ClockInfo = GetClockFormatInfo(ClockFormat)
 
             If ClockInfo IsNot Nothing AndAlso ClockInfo.IsSupported Then
-                ' With all clocks shown, the Default style is kept so the format is chosen from
+                ' With all clocks shown, the All style is kept so the format is chosen from
                 ' the full list rather than from its own style.
                 If ClockStyle = DeviceEnums.ClockStyles.All And m_ShowAllClocks Then
                     If SelectComboByValue(Me.cboClockStyle, DeviceEnums.ClockStyles.All) Then

@@ -853,7 +853,7 @@ Friend Class frmUser
                     ' to create a new random password
                     If m_SecureUser.UserType <> UserTypes.PinPasswd Then
                         ' This generated password is only saved if the type is switched to
-                        ' MultiFactSC; every other type stores a blank password.
+                        ' PinPasswd; every other type stores a blank password.
                         txtPasswd.Text = dbAccess.SecureUsers_GetNewPasswd(txtPasswd.MaxLength)
                     End If
                 End If

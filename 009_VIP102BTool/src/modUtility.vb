@@ -1531,7 +1531,7 @@ Module modUtility
                 Else
                     'it is a host name
                     MaxLength = If(AddrStyle = DeviceEnums.AddrStyles.ShortHost, 63, 255) 'If IPV4 then limit is 63 overall, otherwise 255
-                    ' UNDEFINED style, which the two shorter overloads pass, gets the
+                    ' Unlimited style, which the two shorter overloads pass, gets the
                     ' 255-character limit.
                     If Len(AddrStr) <= MaxLength Then
                         'we need to cycle through the pieces
@@ -1544,7 +1544,7 @@ Module modUtility
                             For Each str As String In NamePieces
                                 HostPart = String.Empty
                                 ' Every label is checked as a domain section with a 31-character
-                                ' limit for IPV4 style and 63 otherwise. Empty labels, as in
+                                ' limit for ShortHost style and 63 otherwise. Empty labels, as in
                                 ' "a..b" or the trailing dot of "host.", make the name invalid.
                                 ' The error text placed in HostPart is dropped.
                                 If Not ValidHostNameSection(str, AddrStyle, True, HostPart,, AllowUnderscores) Then

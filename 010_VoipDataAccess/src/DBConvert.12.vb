@@ -82,7 +82,7 @@ Partial Public Class DBConvert
 #Region "Methods"
 
     Public Sub New(ByVal DevInfo As VoipDeviceInfo.DeviceInfo, ByVal AllowSecurity As Boolean)
-        DEVINFO = DevInfo
+        Me.DEVINFO = DevInfo
         Me.AllowSecurity = AllowSecurity
     End Sub
 
