@@ -25,7 +25,7 @@ Public MustInherit Class BaseLogWriter
     End Sub
 
     ' Logs to FilePath from now on, appending to it or starting it afresh.
-    Protected Sub SetLogFile(ByVal FilePath As String, ByVal Append As Boolean)
+    Public Sub SetLogFile(ByVal FilePath As String, ByVal Append As Boolean)
         If m_Log Is Nothing Then Exit Sub
         m_Log.LogFileName = FilePath
         m_Log.AppendFile = Append

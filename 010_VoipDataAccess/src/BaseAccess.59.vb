@@ -132,13 +132,13 @@ Partial Public Class BaseAccess
                             (RowData("ItemType") = Item.ItemType) And
                             (RowData("Channel") = Item.Channel)) Then
 
-                            ' Audio rows count as duplicates on ItemMac, ItemType and Channel
-                            ' alone. Normal rows also need a BaseAddress that matches ignoring
+                            ' Identity rows count as duplicates on ItemMac, ItemType and Channel
+                            ' alone. TrunkExt rows also need a BaseAddress that matches ignoring
                             ' case. Any other ItemType value is never treated as a duplicate.
-                            If (Item.ItemType = SIPAddressType.Audio) Then
+                            If (Item.ItemType = SIPAddressType.Identity) Then
                                 'do not duplicate the same audio channel entry
                                 BlnAccepted = False
-                            ElseIf (Item.ItemType = SIPAddressType.Normal) Then
+                            ElseIf (Item.ItemType = SIPAddressType.TrunkExt) Then
                                 'do not duplicate the same SIP entry (same base address)
                                 If (UCase(RowData("BaseAddress")) = UCase(Item.BaseAddress)) Then BlnAccepted = False
                             End If
@@ -491,11 +491,11 @@ Partial Public Class BaseAccess
                                             'determine the item type (i.e. whether audio or SIP)
                                             If (IntChannel = 9999) And (IntExtensionNum >= 1) Then
                                                 ' Only channel 9999 with an extension number of 1 or
-                                                ' more is Normal. Every other combination, including
-                                                ' channel 9999 with extension 0 or less, is Audio.
-                                                IntItemType = SIPAddressType.Normal
+                                                ' more is TrunkExt. Every other combination, including
+                                                ' channel 9999 with extension 0 or less, is Identity.
+                                                IntItemType = SIPAddressType.TrunkExt
                                             Else
-                                                IntItemType = SIPAddressType.Audio
+                                                IntItemType = SIPAddressType.Identity
                                             End If
 
                                             'get the matching items in the current list
@@ -504,10 +504,10 @@ Partial Public Class BaseAccess
                                                 StrSql = ("(ItemMac='" & FixString(StrItemMac) & "') AND " _
                                                          & "(ItemType=" & IntItemType & ") AND " _
                                                          & "(Channel=" & IntChannel & ")")
-                                                ' Normal items are keyed by base address as well, so
-                                                ' several Normal rows can share a channel. Audio
+                                                ' TrunkExt items are keyed by base address as well, so
+                                                ' several TrunkExt rows can share a channel. Identity
                                                 ' items are keyed by channel alone.
-                                                If (IntItemType = SIPAddressType.Normal) Then StrSql &= " AND (BaseAddress='" & FixString(StrBaseAddress) & "')"
+                                                If (IntItemType = SIPAddressType.TrunkExt) Then StrSql &= " AND (BaseAddress='" & FixString(StrBaseAddress) & "')"
                                                 ' DataTable.Select returns only current rows by
                                                 ' default, so rows already deleted by an earlier
                                                 ' source row are not matched again. With the default
@@ -785,8 +785,8 @@ Partial Public Class BaseAccess
                          "SET Description='" & FixString(NewDesc) & "' " &
                          "WHERE (ItemMac='" & FixString(ItemMac) & "') " &
                          "AND (Channel=" & Channel & ") " &
-                         "AND (ItemType=" & SIPAddressType.Audio & ")"
-                ' Only Audio rows are updated, for every MacNum, common and device-specific, that
+                         "AND (ItemType=" & SIPAddressType.Identity & ")"
+                ' Only Identity rows are updated, for every MacNum, common and device-specific, that
                 ' has this ItemMac and Channel. ListChanged is True only when at least one row was
                 ' changed.
                 If PerformCommand(StrSql) > 0 Then ListChanged = True

@@ -2239,8 +2239,6 @@ Public Module DeviceEnums
     Public Enum SIPAddressType
         Identity
         TrunkExt
-        Audio
-        Normal
     End Enum
 
     Public Enum SerialFlowControl

@@ -96,6 +96,23 @@ Public Class CommandShell
     End Function
 
     ''' <summary>
+    ''' Copies every file the upload left in TempDir to StorageDir, without a reset.
+    ''' </summary>
+    Public Function CopyUploadedDataFiles(ByVal Settings As ShellSettings, ByVal TempDir As String, ByVal StorageDir As String) As ShellResult
+        Dim Result As New ShellResult
+        Dim Output As String = ""
+        If OpenShell(Settings, Result) Then
+            Dim Source As String = Quote(JoinPath(TempDir, "")) & "*"
+            Result.Success = Exec(Settings, Result, String.Format("cp -f {0} {1}", Source, Quote(StorageDir)), LongTimeout(Settings), Output)
+            If Result.Success AndAlso Settings.ForceCleanup Then
+                Exec(Settings, Result, "rm -f " & Source, Settings.SecureTimeout, Output)
+            End If
+            If Result.Success Then Result.Success = SyncFiles(Settings, Result)
+        End If
+        Return Finish(Settings, Result)
+    End Function
+
+    ''' <summary>
     ''' Unpacks the uploaded archive TempDir/TarFile from the root folder; the archive holds the
     ''' device paths of its files.
     ''' </summary>
