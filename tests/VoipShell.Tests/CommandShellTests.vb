@@ -17,6 +17,27 @@ Public Class CommandShellTests
     End Sub
 
     <Fact>
+    Public Sub UploadedFilesAreCopiedWholeToStorage()
+        Dim TempDir As String = NewTempDir()
+        Dim StorageDir As String = NewTempDir()
+        Try
+            File.WriteAllText(Path.Combine(TempDir, "network.cfg"), "ip=1")
+            File.WriteAllText(Path.Combine(TempDir, "channels.cfg"), "ch=2")
+            ' The shell user is not the test's user; it must be able to write the storage folder.
+            Process.Start("chmod", "777 """ & StorageDir & """").WaitForExit()
+            Using Shell As New CommandShell
+                Dim Result As ShellResult = Shell.CopyUploadedDataFiles(SshSettings(SSH_PASSWD), TempDir, StorageDir)
+                Assert.True(Result.Success, Result.ErrorMsg)
+            End Using
+            Assert.Equal("ip=1", File.ReadAllText(Path.Combine(StorageDir, "network.cfg")))
+            Assert.Equal("ch=2", File.ReadAllText(Path.Combine(StorageDir, "channels.cfg")))
+        Finally
+            Directory.Delete(TempDir, True)
+            Directory.Delete(StorageDir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsBadPasswd()
         Using Shell As New CommandShell
             Dim Result As ShellResult = Shell.ShutdownDevice(SshSettings("wrong-password"))
