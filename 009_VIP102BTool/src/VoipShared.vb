@@ -64,7 +64,7 @@ Module VoipShared
             OLD_SYSTEM_DB = Path.Combine(PATH_DATA, ACCESS_SYSTEM_DATABASE)
 
             Select Case DataProviders.SQLite
-                Case DataProviders.Access
+                Case DataProviders.MSAccess
                     SYSTEM_DB = Path.Combine(PATH_DATA, ACCESS_SYSTEM_DATABASE)
                 Case DataProviders.SQLite
                     SYSTEM_DB = Path.Combine(PATH_DATA, SQLITE_SYSTEM_DATABASE)
@@ -73,7 +73,7 @@ Module VoipShared
             End Select
 
             Select Case DataProviders.SQLite
-                Case DataProviders.Access
+                Case DataProviders.MSAccess
                     DEFAULT_DB = Path.Combine(PATH_APP, ACCESS_DEFAULT_DATABASE)
                     BACKUP_DB = Path.Combine(PATH_DATA, ACCESS_BACKUP_DATABASE)
                 Case DataProviders.SQLite

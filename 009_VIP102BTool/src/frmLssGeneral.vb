@@ -402,7 +402,7 @@ Friend Class frmLssGeneral
             Success = False
           Else
             ' Scope support depends on the device's software version.
-            m_HasScope = DEVINFO(m_DevType).ScopeDefs.HasFeature(dbBox.SoftwareMajor, dbBox.SoftwareMinor)
+            m_HasScope = DEVINFO(m_DevType).ScopeDefs.HasFeature(dbBox.SoftwareMajor, dbBox.SoftwareMinor, dbBox.SoftwareBuild)
           End If
         End If
 
@@ -671,7 +671,7 @@ Friend Class frmLssGeneral
                   dbProperty.PanelPort = 8080
                 Else
                   TempVal = Trim(txtPanelIP.Text)
-                  If (ValidIP(TempVal, False)) Then           'Fire panel IP uses normal ip validation; not subnet validation.
+                  If (ValidIPString(TempVal, False)) Then           'Fire panel IP uses normal ip validation; not subnet validation.
                     dbProperty.PanelIP = FixIP(TempVal)
                     txtPanelIP.Text = dbProperty.PanelIP
                   ElseIf (Len(ErrorText) = 0) Then
@@ -748,7 +748,7 @@ Friend Class frmLssGeneral
                 ' address is cleared.
                 If (CtrlFunctionAllowsPrimACU(dbProperty.EndpointFunction)) Then
                   TempVal = Trim(txtPrimACU.Text)       'Primary ACU IP uses normal ip validation; not subnet validation.
-                  If (ValidIP(TempVal, False)) Then
+                  If (ValidIPString(TempVal, False)) Then
                     dbProperty.PrimACU = FixIP(TempVal)
                     txtPrimACU.Text = dbProperty.PrimACU
                   ElseIf (Len(ErrorText) = 0) Then

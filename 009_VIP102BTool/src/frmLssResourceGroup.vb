@@ -74,7 +74,7 @@ Friend Class frmLssResourceGroup
                         If (modVIPTool.dbAccess.Boxes_GetItem(BoxItem, m_MacNum) = False) Then
                             bSts = False
                         Else
-                            Dim CheckForScope As Boolean = modVIPTool.DEVINFO.Item(BoxItem.DevType).ScopeDefs.HasFeature(BoxItem.SoftwareMajor, BoxItem.SoftwareMinor)
+                            Dim CheckForScope As Boolean = modVIPTool.DEVINFO.Item(BoxItem.DevType).ScopeDefs.HasFeature(BoxItem.SoftwareMajor, BoxItem.SoftwareMinor, BoxItem.SoftwareBuild)
                             For i As Integer = 0 To GroupList.Count - 1
                                 ' Groups with a nonzero ScopeID are listed only when the device's
                                 ' software version has the scope feature.

@@ -96,7 +96,7 @@ Friend Class frmLssZoneAnnunciators
                     Else
                         'get the device info for this box's device type
                         Dim HasScopeFeature As Boolean
-                        HasScopeFeature = DEVINFO(newGroup.DevType).ScopeDefs.HasFeature(newGroup.SoftwareMajor, newGroup.SoftwareMinor)
+                        HasScopeFeature = DEVINFO(newGroup.DevType).ScopeDefs.HasFeature(newGroup.SoftwareMajor, newGroup.SoftwareMinor, newGroup.SoftwareBuild)
 
                         For x = 0 To newGroupList.Count - 1
                             ' This test reduces to HasScopeFeature Or ScopeID = 0.

@@ -2031,7 +2031,7 @@ Friend Class frmSerialCards
                                                                 End If
 
                                                                 If (Success And (LockdownChanged And Not LockdownSaved)) Then
-                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.Lockdown, LockdownBoxes)) Then Success = False
+                                                                    If (Not dbAccess.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.LockdownList, LockdownBoxes)) Then Success = False
                                                                 End If
 
                                                                 If (Success And (ExtSuperChanged And Not ExtSuperSaved)) Then

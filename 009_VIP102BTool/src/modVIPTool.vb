@@ -1084,26 +1084,26 @@ Module modVIPTool
             'is the meaning of default unchecked here.
 
             'Always include multi-user support data
-            data.Add(DBConvert.DataFlags.MultiUserSupport)
+            data.Add(DBConvert.DataFlags.EncryptCache)
 
             ' Must be Unchecked and Enabled to load
             If Not GetBoolFromReg("AutoClearIgnoreList", True) Then
-                data.Add(DBConvert.DataFlags.IgnoredList)
+                data.Add(DBConvert.DataFlags.IgnoreList)
             End If
 
             ' Must be Unchecked and Enabled to load
             If Not GetBoolFromReg("AutoClearJobInfo", False) Then
-                data.Add(DBConvert.DataFlags.JobList)
+                data.Add(DBConvert.DataFlags.JobInfo)
             End If
 
             ' Must be Unchecked and Enabled to load
             If Not GetBoolFromReg("AutoClearNetworks", False) Then
-                data.Add(DBConvert.DataFlags.AllNetworks)
+                data.Add(DBConvert.DataFlags.Subnets)
             End If
 
             ' Must be Unchecked and Enabled to load
             If Not GetBoolFromReg("AutoClearToolSettings", False) Then
-                data.Add(DBConvert.DataFlags.NetSettings)
+                data.Add(DBConvert.DataFlags.NetOptions)
             End If
 
             ' Must be Unchecked and Enabled to load

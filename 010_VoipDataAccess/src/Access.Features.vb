@@ -701,7 +701,7 @@ Partial Public Class BaseAccess
             TruthOut = False
 
             'Get the condition text for all of the device types
-            Dim DevCondText As String = DevConds_Build(New DevConditionParams("B", DevConditionTypes.Flashers))
+            Dim DevCondText As String = DevConds_Build(New DevConditionParams("B", DevConditionTypes.FlashGroups))
             If String.IsNullOrWhiteSpace(DevCondText) Then Return False
 
             'Get all of the flashers set to use groups

@@ -788,6 +788,11 @@ Public Class AccessHost : Implements IDisposable
         Me.m_TempNeedChanged = False
     End Sub
 
+    ' The LSS screens begin without keeping the ID; they end with the parameterless Commit/Rollback.
+    Public Function Transaction_Begin() As Boolean
+        Dim TransID As String = ""
+        Return Me.Transaction_Begin(TransID)
+    End Function
     Public Function Transaction_Begin(ByRef TransID As String) As Boolean
         Dim AllOk As Boolean = False
         Try
@@ -922,6 +927,10 @@ Public Class AccessHost : Implements IDisposable
     End Function
     Public Function Transaction_Rollback() As Boolean
         Return Me.Transaction_Rollback(Me.m_ActiveTransID)
+    End Function
+    ' The LSS screens pass whether their transaction is open: only an open one is rolled back.
+    Public Function Transaction_Rollback(ByVal InTrans As Boolean) As Boolean
+        Return (Not InTrans) OrElse Me.Transaction_Rollback()
     End Function
     Public Function Transaction_Rollback(ByVal TransID As String) As Boolean
         Dim CmdStr As String

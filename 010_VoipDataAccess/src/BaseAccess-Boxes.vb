@@ -39,7 +39,7 @@ Partial Public Class BaseAccess
 
         Try
 
-            Dim StateConds As String = StateConds_Build(StateConditionTypes.RequiresServiceComm)
+            Dim StateConds As String = StateConds_Build(StateConditionTypes.StateForUpdate)
             ' An empty condition string would leave a dangling AND, so the query is skipped.
             If StateConds.Length > 0 Then
                 CmdText = "SELECT COUNT(*) FROM BOXES WHERE " & _
@@ -246,7 +246,7 @@ Partial Public Class BaseAccess
             Dim CmdText As String
             Dim AnsVal As Boolean = True
             AnyChanged = False
-            Dim DevConds As String = DevConds_Build(New DevConditionParams(DevConditionTypes.NonNeighborBoxes))
+            Dim DevConds As String = DevConds_Build(New DevConditionParams(DevConditionTypes.UsesCodes))
             ' Without device conditions the update would reach every ScanState 4 row, so nothing
             ' is run and False is returned.
             If DevConds.Length = 0 Then

@@ -48,7 +48,7 @@ Partial Public Class BaseAccess
             Dim sc As New BoxConditions  'must have dialcodes downloaded
             sc.UseScanState = True
             sc.ScanState = ScanStates.StateLoaded
-            sc.DevCondition = DevConditionTypes.DialCodesSet
+            sc.DevCondition = DevConditionTypes.CodeList
             Dim Boxes As List(Of dbBox) = Nothing
             If Not Boxes_GetAll(Boxes, sc) Then
                 RetVal = False

@@ -451,7 +451,7 @@ Partial Public Class BaseAccess
    End Function
 
    ''' <summary>
-   ''' Writes one translation to every device that passes the CodeTransChange device condition
+   ''' Writes one translation to every device that passes the CodeTranslation device condition
    ''' and the Offline_PhoneSysOnline state condition. Each device whose translation changes is
    ''' flagged as needing an update. DialCode names the existing code to replace. When it is
    ''' empty, no existing rows are loaded, so every qualifying device gets a new row.
@@ -484,8 +484,8 @@ Partial Public Class BaseAccess
          Dim SaveDestination As String = TransRec.Destination
 
          ' Now get the records depending on whether the device configuration has changed
-         DevCond = DevConds_Build(New DevConditionParams(DevConditionTypes.CodeTransChange))
-         StateCond = StateConds_Build(StateConditionTypes.Offline_PhoneSysOnline)
+         DevCond = DevConds_Build(New DevConditionParams(DevConditionTypes.CodeTranslation))
+         StateCond = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
 
          ' If either condition string is empty, nothing is read or written and the function
          ' returns False.

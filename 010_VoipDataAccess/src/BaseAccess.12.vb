@@ -190,7 +190,7 @@ Partial Public Class BaseAccess
 
          'NOTE : Only VOIP Boxes need to be checked (PPs handled by CODETRANS, not affected by global changes to dial codes)
          Dim DevCondStr As String
-         DevCondStr = DevConds_Build(New DevConditionParams("B", DevConditionTypes.VoipBoxesOnly))
+         DevCondStr = DevConds_Build(New DevConditionParams("B", DevConditionTypes.CodeTranslation))
          ' An empty device condition returns False without touching any box, unlike the "nothing
          ' to do" exits above and below, which return True.
          If DevCondStr.Length = 0 Then

@@ -472,7 +472,7 @@ Partial Public Class BaseAccess
             ConflictItems = New List(Of ConflictTypes)
 
             'Val num codes
-            DialCode = Boxes_ExistForDevCondition(DevConditionTypes.DialList)
+            DialCode = Boxes_ExistForDevCondition(DevConditionTypes.UsesCodes)
 
             'See if we need to check for feature defs
             If CheckFeatures Then
@@ -575,7 +575,7 @@ Partial Public Class BaseAccess
             If DialCode Then
                 'Check for code lists larger than num code length
                 If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                    ' The dial-code checks run only when some box meets the DialList
+                    ' The dial-code checks run only when some box meets the UsesCodes
                     ' condition, which is worked out once before any check. CodeLength is
                     ' passed through unchanged.
                     If Not DialCodes_CheckLengths(CodeLength, True, CodeConflicts) Then Valid = False

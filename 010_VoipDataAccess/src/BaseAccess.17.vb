@@ -315,7 +315,7 @@ Partial Public Class BaseAccess
             PerformCommand(comm)
 
             ' Remove data from lists no longer relevant
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.Groups006Or008) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.StaticCache) Then
                ' This runs without a WHERE clause, so the fixed-MacNum rows go too.
                cmdtext = "DELETE FROM " & "STATICCACHE"  ' Delete all records 
                comm.CommandText = cmdtext
@@ -332,7 +332,7 @@ Partial Public Class BaseAccess
             ' This has no Else branch. When a grouping board exists, RELAYGROUPMEMS and
             ' RELAYGROUP are left as they are. RELAYGROUPENTRY has already been trimmed by the
             ' per-device pass above.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.GroupingBoard24x) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.ControlGroups) Then
                cmdtext = "DELETE FROM " & "RELAYGROUPENTRY"  ' Delete all records 
                comm.CommandText = cmdtext
                PerformCommand(comm)
@@ -346,7 +346,7 @@ Partial Public Class BaseAccess
 
             ' CODELIST is kept, minus off-line entries, only while a chime-pack IP bell device
             ' exists.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.ChimePackIpBell) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.CodeList) Then
                cmdtext = "DELETE FROM " & "CODELIST"  ' Delete all records 
                comm.CommandText = cmdtext
                PerformCommand(comm)
@@ -372,7 +372,7 @@ Partial Public Class BaseAccess
 
             ' With no VoIP device loaded, the address list is emptied. Otherwise only entries
             ' of off-line devices are dropped.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.Voip) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.SIPAddressList) Then
                cmdtext = "DELETE FROM SIPADDRESSLIST"  ' Delete all records 
                comm.CommandText = cmdtext
                PerformCommand(comm)
@@ -382,8 +382,8 @@ Partial Public Class BaseAccess
                PerformCommand(comm)
             End If
 
-            ' The LOCKDOWN table follows the same rule, keyed on the Lockdown condition.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.Lockdown) Then
+            ' The LOCKDOWN table follows the same rule, keyed on the LockdownList condition.
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.LockdownList) Then
                cmdtext = "DELETE FROM LOCKDOWN"  ' Delete all records 
                comm.CommandText = cmdtext
                PerformCommand(comm)
@@ -394,7 +394,7 @@ Partial Public Class BaseAccess
             End If
 
             ' The EXTSUPERLIST table follows the same rule, keyed on extended super pages.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.HasExtendedSuperPages) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.ExtSuperList) Then
                cmdtext = "DELETE FROM EXTSUPERLIST"  ' Delete all records 
                comm.CommandText = cmdtext
                PerformCommand(comm)
@@ -408,10 +408,10 @@ Partial Public Class BaseAccess
             ' GROUPMEMLIST is cleared completely only when neither variable-multiplex nor
             ' conference-keypad devices exist. Otherwise rows owned by off-line devices are
             ' removed. If there is no conference keypad, member entries are removed as well.
-            Dim hasVarMultiplex As Boolean = Boxes_ExistForDevCondition(DevConditionTypes.VariableMultiplex)
+            Dim hasVarMultiplex As Boolean = Boxes_ExistForDevCondition(DevConditionTypes.GroupMemList)
             ' This result is reused below to decide whether member entries for off-line devices
             ' are kept.
-            enableDevLinks = Boxes_ExistForDevCondition(DevConditionTypes.ConferenceKeypad)
+            enableDevLinks = Boxes_ExistForDevCondition(DevConditionTypes.GroupMembers)
             If Not hasVarMultiplex And Not enableDevLinks Then
                cmdtext = "DELETE FROM GROUPMEMLIST"  ' Delete all records 
                comm.CommandText = cmdtext
@@ -423,7 +423,7 @@ Partial Public Class BaseAccess
                ' With a conference keypad present, member entries that point at off-line
                ' devices are kept.
                If Not enableDevLinks Then
-                  ' case with VariableMultiplex: remove all entries with no associated device
+                  ' case with GroupMemList: remove all entries with no associated device
                   cmdtext = "DELETE FROM GROUPMEMLIST WHERE (NOT EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=GROUPMEMLIST.ItemMac) AND (B.ScanState=" & CStr(4) & ")))"
                   comm.CommandText = cmdtext
                   PerformCommand(comm)
@@ -439,7 +439,7 @@ Partial Public Class BaseAccess
 
             ' A failure in Groups_DeleteNonScoped only sets retval to False. The multicast
             ' reset below still runs.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.CanSetGroupNames) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.GroupCache) Then
                ' remove any groups that are not part of the scope device list
                If Not Groups_DeleteNonScoped() Then
                   retval = False
@@ -458,7 +458,7 @@ Partial Public Class BaseAccess
 
             ' This runs after the group deletions, so only surviving groups are reset. The
             ' WHERE clause skips rows that already hold an empty address and port 0.
-            If Not Boxes_ExistForDevCondition(DevConditionTypes.MultiCast) Then
+            If Not Boxes_ExistForDevCondition(DevConditionTypes.GroupMulticast) Then
                cmdtext = "UPDATE GROUPS SET MulticastAddr='', MulticastPort=0 WHERE (MulticastAddr <> '') OR (MulticastPort <> 0)"
                comm.CommandText = cmdtext
                PerformCommand(comm)

@@ -85,7 +85,7 @@ Partial Public Class BaseAccess
                         If RecsChanged Then             'There were updates made in steps (1) or (2)
                             ' Steps 1 to 3 are already written by this point. A False here reports
                             ' that setting the flag failed, but it does not undo those steps.
-                            If Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.BoxListsChanged) Then
+                            If Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.BoxList) Then
                                 Results = False         'Flag an error
                             End If
                         End If                          'We changed something
@@ -172,8 +172,8 @@ Partial Public Class BaseAccess
             Dim DACB As Data.Common.DbDataAdapter
             ' If either builder returns an empty string, nothing is read or written and the
             ' function returns False.
-            Dim DevCond As String = DevConds_Build(New DevConditionParams(DevConditionTypes.BoxListsChanged))
-            Dim StateCond As String = StateConds_Build("B", StateConditionTypes.BoxListsChanged)
+            Dim DevCond As String = DevConds_Build(New DevConditionParams(DevConditionTypes.BoxList))
+            Dim StateCond As String = StateConds_Build("B", StateConditionTypes.StateForBoxListRec)
             '3-2. Was a condition built 
             If DevCond.Length > 0 And StateCond.Length > 0 Then
                 '3-3. Build the Sql

@@ -230,9 +230,9 @@ Partial Public Class BaseAccess
                 End Select
 
                 If UseDevConds Then
-                    ' None adds no device filter. A filter that builds empty counts as a failure
+                    ' AnyDevice adds no device filter. A filter that builds empty counts as a failure
                     ' rather than being dropped, so the query is never widened to all devices.
-                    If CondType <> DevConditionTypes.None Then
+                    If CondType <> DevConditionTypes.AnyDevice Then
                         Condition = ""
                         Condition = DevConds_Build(New DevConditionParams("B", CondType))
                         If Len(Condition) = 0 Then
@@ -259,11 +259,9 @@ Partial Public Class BaseAccess
                     ' before being quoted.
                     Qry = Qry & "AND (" & FullFieldName & " <> '" & FixString(ExcludeStr) & "') "
                 End If
-                ' Channel is the only type whose blank codes stay eligible; for all other types an
-                ' unset code is not treated as a wrong length.
-                If CodeType <> CodeTypes.ChannelCode Then
-                    Qry = Qry & "AND (" & FullFieldName & " <> '') "
-                End If
+                ' An unset (blank) code is not treated as a wrong length, for any type; the
+                ' DialCodes_ClearBadLength methods leave blank codes alone too.
+                Qry = Qry & "AND (" & FullFieldName & " <> '') "
                 ' Secondary keys keep rows for the same code and device adjacent, since the
                 ' non-DISTINCT queries can return duplicates.
                 Qry = Qry & "ORDER BY " & FullFieldName
@@ -735,11 +733,11 @@ EarlyExit:
                                 If j = 1 Then
                                     TableName = "GROUPMEMLIST"
                                     FieldName = "GroupID"
-                                    DevCondType = DevConditionTypes.ActiveAudioGroupMemberships
+                                    DevCondType = DevConditionTypes.GroupMemList
                                 Else
                                     TableName = "GROUPS"
                                     FieldName = "GroupID"
-                                    DevCondType = DevConditionTypes.ActiveAudioGroups
+                                    DevCondType = DevConditionTypes.GroupCache
                                 End If
 
                                 ' Sets is reused, so it is cleared and each delete runs as its own
@@ -809,7 +807,7 @@ EarlyExit:
                             Else
                                 If (UseSecure) Then
                                     If Not _
-                                        SecureBoxes_SetSecureStamp(DevConditionTypes.SecureSystemAudioGroups) Then
+                                        SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest) Then
                                         Success = False
                                     Else
                                         If Not Boxes_SetUpdateRequiredForSecureStamp() Then

@@ -766,7 +766,7 @@ Partial Public Class BaseAccess
 
             ' build device condition
             Conds = DevConds_Build(New DevConditionParams("B",
-                              DeviceEnums.DevConditionTypes.SecurityEncrytion))
+                              DeviceEnums.DevConditionTypes.EncryptComms))
             ' An empty condition would leave "NOT " with nothing after it, so an empty result ends
             ' the check as no conflict.
             If (String.IsNullOrWhiteSpace(Conds) = True) Then Return False
@@ -840,7 +840,7 @@ Partial Public Class BaseAccess
                   "(EncryptGroup <> '') AND " &
                   "(ScanState <> " & 10 & ")"
             If (ExecuteIntQuery(Cmd) > 0) Then Return True
-            If (Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.SecurityEncrytion) = True) Then Return True
+            If (Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.EncryptComms) = True) Then Return True
 
             ' fail
             Return False

@@ -93,10 +93,10 @@ Partial Public Class BaseAccess
 
                     If (Result) Then
                         ' Renaming ItemMac rows, or removing rows that listed boxes, flags every
-                        ' SuperList box for update. A rename that only touches MacNum does not.
+                        ' ExtSuperList box for update. A rename that only touches MacNum does not.
                         If ((UpdateSupers)) Then
                             'Set the UpdateRequired flag for boxes of this type
-                            If (Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SuperList)) Then Result = False
+                            If (Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ExtSuperList)) Then Result = False
                         End If
                     End If
                 End Using
@@ -206,7 +206,7 @@ Partial Public Class BaseAccess
             BoxConds = New BoxConditions
             BoxConds.UseScanState = True
             BoxConds.ScanState = ScanStates.StateLoaded
-            BoxConds.DevCondition = DevConditionTypes.SuperList
+            BoxConds.DevCondition = DevConditionTypes.ExtSuperList
             If (Not Boxes_GetAll(BoxRecs, BoxConds)) Then
                 Result = False
             Else

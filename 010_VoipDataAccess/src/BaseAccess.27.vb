@@ -162,7 +162,7 @@ Partial Public Class BaseAccess
                         ' A non-empty result is appended to the WHERE clause. When it is empty,
                         ' MacUrAlist stays empty and no box can be flagged. Boxes already marked
                         ' UpdateRequired are never listed, so they are not flagged again.
-                        ErrorInfo = DevConds_Build(New DevConditionParams(DevConditionTypes.GroupMemList_FullList))
+                        ErrorInfo = DevConds_Build(New DevConditionParams(DevConditionTypes.GroupMemList))
                         If (ErrorInfo.Length > 0) Then
                             q = "SELECT MacNum, DevType, SoftwareMajor, " +
                                 "SoftwareMinor, SoftwareBuild, UpdateRequired, HasDefaultGroup FROM BOXES " +

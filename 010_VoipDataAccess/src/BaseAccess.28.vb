@@ -84,8 +84,8 @@ Partial Public Class BaseAccess
             MulticastPorta = GroupRec.MulticastPort
             NewScopeID = GroupRec.ScopeID
 
-            StartCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.UsesGroupMacsStart))
-            StateCond = StateConds_Build(DeviceEnums.StateConditionTypes.FullyScanned)
+            StartCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.GroupCache))
+            StateCond = StateConds_Build(DeviceEnums.StateConditionTypes.StateForUpdate)
 
             'if either is empty then there is nothing to do, something is wrong
             If (Len(StartCond) > 0) And (Len(StateCond) > 0) Then

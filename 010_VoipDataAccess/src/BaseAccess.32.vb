@@ -347,7 +347,7 @@ Partial Public Class BaseAccess
             AnyChanged = False
             ' An empty OldCode, or no change, returns True with AnyChanged False and runs nothing.
             If (Len(OldCode) > 0) And (OldCode <> NewCode) Then
-                Dim StateConds As String = StateConds_Build(DeviceEnums.StateConditionTypes.VOXEnabled)
+                Dim StateConds As String = StateConds_Build(DeviceEnums.StateConditionTypes.AllStatesButNotInitialized)
                 ' Without a state condition the BOXES update text would be malformed, so the sync
                 ' reports failure instead.
                 If Len(StateConds) = 0 Then

@@ -474,7 +474,7 @@ Partial Public Class BaseAccess
             RetVal = True
 
             'Get conditions to identify devices relevent to this upgrade
-            DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.G2I_O))
+            DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.UseHuntGroups))
             ' With no device conditions the function returns False without reading or changing any
             ' rows.
             If (DevConds.Length = 0) Then

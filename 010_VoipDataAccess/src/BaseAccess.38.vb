@@ -418,7 +418,7 @@ Partial Public Class BaseAccess
                     If (rsTable.Rows.Count > 0) Then
                         ' Select all of the boxes that are candidates to have their
                         ' Base/Gold address switch settings update.
-                        Dim stateCond As String = StateConds_Build(StateConditionTypes.BoxNeedsCey)
+                        Dim stateCond As String = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
                         ' Without a state condition, nothing is cleared or marked and the call
                         ' returns False.
                         If (VB.Len(stateCond) = 0) Then

@@ -319,7 +319,7 @@ Partial Public Class BaseAccess
             NetRecs = New List(Of dbNetwork)
             ' If the box condition comes back blank, the query is skipped and the function returns
             ' False with an empty list.
-            BoxCondition = DevConds_Build(New DevConditionParams("B", DevConditionTypes.DiscOrNotMine))
+            BoxCondition = DevConds_Build(New DevConditionParams("B", DevConditionTypes.AllowNetChange))
 
             If (String.IsNullOrWhiteSpace(BoxCondition)) Then
                 Result = False

@@ -26,7 +26,7 @@ Partial Public Class BaseAccess
         Dim theSql As String
         Try
             AnyChanged = False
-            Dim CondText As String = DevConds_Build(New DevConditionParams(DevConditionTypes.LocalPolycom))
+            Dim CondText As String = DevConds_Build(New DevConditionParams(DevConditionTypes.Polycom))
             ' An empty condition would leave a dangling AND, so nothing runs and the result stays
             ' False.
             If CondText.Length > 0 Then
@@ -173,18 +173,18 @@ Partial Public Class BaseAccess
                                 End If
                                 If CopyItems.Contains(ItemsToCopy.PropTimeSettings) Then
                                     ' Copy Time Properties...
-                                    If DEVINFO(DestDevType).TimeLevel = TimeLevels.UniSlave Then
+                                    If DEVINFO(DestDevType).TimeLevel = TimeLevels.NamedZones Then
                                         ' Update changed TimeZone...
                                         If (.Item("BoxTimeZone") <> PropsRec.BoxTimeZone) Then
                                             .Item("BoxTimeZone") = PropsRec.BoxTimeZone
                                             RecsChanged = True
                                             DidCopyTimeProps = True
                                         End If
-                                    ElseIf DEVINFO(DestDevType).TimeLevel = TimeLevels.PosixMaster Then
+                                    ElseIf DEVINFO(DestDevType).TimeLevel = TimeLevels.Offsets Then
                                         ' Determine if destination time settings should be changed...
                                         ' Account for differences in sw revisions for members of GDEV...
                                         CopyTimeRev = False
-                                        ' PosixMaster destinations take time settings in three
+                                        ' Offsets destinations take time settings in three
                                         ' cases: the source posix string is blank, the destination
                                         ' revision supports posix, or posix is possible and the
                                         ' destination already holds a non-blank posix string. In
@@ -460,7 +460,7 @@ Partial Public Class BaseAccess
             Dim TrunkMacNum As String
             BoxMacs = New HashSet(Of String)
             ' Search for local boxes marked for SIP enabled trunk operation...
-            CondText = DevConds_Build(New DevConditionParams("B", DevConditionTypes.LocalBox))
+            CondText = DevConds_Build(New DevConditionParams("B", DevConditionTypes.SIPTrunk))
             If Len(CondText) > 0 Then
                 theSql = "SELECT B.MacNum FROM BOXES AS B " &
                          "INNER JOIN PROPERTIES AS P ON B.MacNum=P.MacNum " &

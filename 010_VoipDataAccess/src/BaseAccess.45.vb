@@ -154,10 +154,10 @@ Partial Public Class BaseAccess
             ' SET has no trailing space, because every column fragment below starts with its own
             ' leading space.
             SqlStr = "UPDATE PROPERTIES SET"
-            If DEVINFO(DevType).TimeLevel = TimeLevels.Time24 Then
+            If DEVINFO(DevType).TimeLevel = TimeLevels.NamedZones Then
                 AddComma = True
                 SqlStr = SqlStr & " BoxTimeZone=" & PropsRec.BoxTimeZone
-            ElseIf DEVINFO(DevType).TimeLevel = TimeLevels.PosixTZ Then
+            ElseIf DEVINFO(DevType).TimeLevel = TimeLevels.Offsets Then
                 AddComma = True
                 SqlStr = SqlStr & " TimeOffset=" & PropsRec.TimeOffset & ", UseDST=" & FixBool(PropsRec.UseDST) &
                               ", HoursOffset=" & PropsRec.HoursOffset & ", MinsOffset=" & PropsRec.MinsOffset &
@@ -706,7 +706,7 @@ Partial Public Class BaseAccess
                                 If MemGroups.Count > 0 Then NeedsUpdate = True
 
                                 'If needed, report configuration changed to Relay Control Data on the home tab
-                                If ReportCfgChanged Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RelayCfgChg)
+                                If ReportCfgChanged Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups)
 
                             End Using
                         End Using

@@ -48,7 +48,7 @@ Partial Public Class BaseAccess
             RetVal = True
             Changed = False
 
-            Conds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.HasRelayCtl))
+            Conds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.RelayCtlReset))
             ' With no device condition, the WHERE clause would be empty, so nothing is queried and
             ' the method reports failure.
             If Conds.Length = 0 Then

@@ -713,7 +713,7 @@ Partial Public Class BaseAccess
                   ' nothing when no port has it.
                   If ((ThatID.SecureType = SecureTypes.Dest) Or (ChangedIDs = True)) Then
                     ' Ensure that the secure stamp is updated
-                    If (SecureBoxes_SetSecureStamp(DevConditionTypes.UpdateSecureGroupMap) = False) Then
+                    If (SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest) = False) Then
                       RetVal = False
                     End If
                   ElseIf (ThatID.SecureType = SecureTypes.Source) Then

@@ -186,7 +186,7 @@ Partial Public Class BaseAccess
                             'condition pending
                             If DoCondStamp Then
                                 'set securing condition
-                                UpdateOK = SecureBoxes_SetSecureStamp(DevConditionTypes.ModSecure)
+                                UpdateOK = SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest)
                                 If Not UpdateOK Then
                                     Status = False
                                 End If
@@ -319,7 +319,7 @@ Partial Public Class BaseAccess
                         'condition pending
                         If SecureType = SecureTypes.Group Or MapsAdded Then
                             'set securing condition
-                            UpdateOK = SecureBoxes_SetSecureStamp(DevConditionTypes.ModSecure)
+                            UpdateOK = SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest)
                             If Not UpdateOK Then
                                 Status = False
                             End If
@@ -529,7 +529,7 @@ Partial Public Class BaseAccess
                         If DoTableUpdate Then
                             ' Only added or deleted rows raise the global stamp. A changed bit in
                             ' an existing row is saved above without one.
-                            If Not SecureBoxes_SetSecureStamp(DevConditionTypes.ModSecure) Then
+                            If Not SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest) Then
                                 Status = False
                             End If
                         End If
@@ -834,7 +834,7 @@ Partial Public Class BaseAccess
                         End Using
 
                         'set the condition
-                        If Not SecureBoxes_SetSecureStamp(DevConditionTypes.ModSecure) Then Status = False
+                        If Not SecureBoxes_SetSecureStamp(DevConditionTypes.SecureDest) Then Status = False
                     End If
                 End Using
             End If

@@ -460,12 +460,12 @@ Inherits VoipDataAccess.AccessHost
 				If (ExecuteIntQuery(SQLQuery) > 0) Then
 					' ... Check for non-superuser sources ...
 					SQLQuery = "SELECT COUNT(*) FROM SECUREIDS WHERE " & BoolCond("SuperSource", False) & " AND (SecureType=" & 1 & ")"
-					' If non-superuser type-1 sources exist, only RXOnTranslateForward devices are
+					' If non-superuser type-1 sources exist, only SecureDest devices are
 					' stamped. Otherwise every device with a port for a non-super ID is stamped
 					' one by one.
 					If (ExecuteIntQuery(SQLQuery) > 0) Then
 						' ... Update the minimum boxes if possible ...
-						If (Not SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.RXOnTranslateForward, NewStamp)) Then Success = False
+						If (Not SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest, NewStamp)) Then Success = False
 					Else
 						' ... We will have to update all the boxes we can find ...
 						Dim BoxSQL As String = "SELECT DISTINCT A.MacNum FROM SECUREPORTS AS A INNER JOIN SECUREIDS AS B ON A.SecureID=B.SecureID WHERE " & BoolCond("B.SuperSource", False)
@@ -526,7 +526,7 @@ Inherits VoipDataAccess.AccessHost
 				If (ExecuteIntQuery(SQLQuery) > 0) Then
 					' ... Updates are required, so we will try to limit the boxes that need update ...
 
-					If (Not SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.RXOnTranslateForward, NewStamp)) Then Success = False
+					If (Not SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest, NewStamp)) Then Success = False
 				End If
 
 				SQLQuery = "UPDATE SECUREBOXES SET SecureStamp='" & NewStamp & "' " & _

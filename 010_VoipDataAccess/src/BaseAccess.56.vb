@@ -206,7 +206,7 @@ Partial Public Class BaseAccess
 
             'build CommonCondition to use in both queries
             CommonCond = DevConds_Build(
-                New DevConditionParams("B", DeviceEnums.DevConditionTypes.DCT_SerialCardsDetected))
+                New DevConditionParams("B", DeviceEnums.DevConditionTypes.HasSerialCards))
 
             'get known card types, skipping over net card types
             CardList = New List(Of Integer)

@@ -298,7 +298,7 @@ Partial Public Class BaseAccess
                             ' Devices are flagged by device condition, not just NewMac. A failure
                             ' to flag makes the whole call return False after the table changes
                             ' above have already run.
-                            If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SIPAddrListUpdateFailed) Then BlnSuccess = False
+                            If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.SIPAddressList) Then BlnSuccess = False
                         End If
                     End If
                 End Using
@@ -374,7 +374,7 @@ Partial Public Class BaseAccess
             UpdateBoxes = New List(Of String)
 
             'make sure provided condition set has at least one valid cond.
-            StrDevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.SIPAddrListUpdateFailed))
+            StrDevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.SIPAddressList))
             If (StrDevCond.Length = 0) Then
                 BlnSuccess = False
             Else
@@ -423,7 +423,7 @@ Partial Public Class BaseAccess
                             Next
 
                             'add the SipAddrListUpd override conds
-                            StrDevCond = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.SIPAddrListUpdateOverride))
+                            StrDevCond = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.SIPAddressList))
                             ' The condition is built with alias "B" so that it matches the BOXES
                             ' alias in the EXISTS subquery below.
                             If (StrDevCond.Length = 0) Then

@@ -134,7 +134,7 @@ Partial Public Class BaseAccess
             If (String.IsNullOrWhiteSpace(OldCode)) Then Return Success
             If (OldCode = NewCode) Then Return Success
 
-            State_Cond = StateConds_Build(DeviceEnums.StateConditionTypes.UseChangesOnly)
+            State_Cond = StateConds_Build(DeviceEnums.StateConditionTypes.AllStatesButNotInitialized)
             ' Without a state condition the flag commands cannot be built, so the sync fails
             ' before anything is written.
             If (Len(State_Cond) = 0) Then Return False
@@ -507,7 +507,7 @@ Partial Public Class BaseAccess
                             If (Success) Then
                                 'For safety only, we reset the update required flag for
                                 'box types that could be affected by these table changes.
-                                Success = Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupsChgOnly)
+                                Success = Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.UsesCodes)
                             End If
                         End If
                     End If

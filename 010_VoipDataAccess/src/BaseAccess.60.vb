@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
         Try
             Dim retval As Boolean = True
 
-            CondStr = Me.DevConds_Build(New DevConditionParams("B", DevConditionTypes.SIPConditions))
+            CondStr = Me.DevConds_Build(New DevConditionParams("B", DevConditionTypes.SIPSettings))
             ' An empty condition would leave nothing after the AND, so no delete is run and False
             ' is returned instead.
             If (CondStr.Length = 0) Then

@@ -460,7 +460,7 @@ Partial Public Class BaseAccess
   End Function
 
   ''' <summary>
-  ''' Runs two passes, one per device condition type (PreAnnounce, then NoNightRing). An empty
+  ''' Runs two passes, one per device condition type (PreAnnounce, then SIPPreAnnBasic). An empty
   ''' condition makes the result False but never skips the other pass. AnyChanged is True if any row
   ''' changed in either table, and it can already be True when an exception returns False.
   ''' </summary>
@@ -515,11 +515,11 @@ Partial Public Class BaseAccess
         End If
       End If
 
-      DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.NoNightRing))
+      DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.SIPPreAnnBasic))
       If DevCond.Length = 0 Then
         SIPExtensions_SetPreAnnounce = False
       Else
-        ' The NoNightRing pass has no NightRing filter. Every extension on a matching ScanState 4
+        ' The SIPPreAnnBasic pass has no NightRing filter. Every extension on a matching ScanState 4
         ' box is switched, and those boxes are flagged first for the same reason as above.
         Query = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE " & _
                 BoolCond("UpdateRequired", False) & " AND " & _

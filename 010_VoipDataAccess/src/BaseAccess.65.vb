@@ -746,7 +746,7 @@ Partial Public Class BaseAccess
 			Dim Params As DevConditionParams
 			Dim DevConds As String
 
-			Params = New DevConditionParams(DevConditionTypes.Value_SNMP)
+			Params = New DevConditionParams(DevConditionTypes.SNMP)
 			DevConds = DevConds_Build(Params)
 
 			' If no device conditions are built, nothing is changed and the result is False.

@@ -234,9 +234,9 @@ Partial Public Class BaseAccess
             IPAddrs.Clear()
             ValidCodeLength = Math.Max(ValidCodeLength, 0)
             ChangesMade = False
-            ' If no box meets the HasChildIfValid condition, the cache is emptied and not
+            ' If no box meets the StaticCache condition, the cache is emptied and not
             ' rebuilt.
-            ParentDone = Boxes_ExistForDevCondition(DevConditionTypes.HasChildIfValid)
+            ParentDone = Boxes_ExistForDevCondition(DevConditionTypes.StaticCache)
             If (Rslt) Then
                 'Clear all entries if desired, or if no box has required flag
                 If (ClearFirst) Or (Not ParentDone) Then
@@ -247,7 +247,7 @@ Partial Public Class BaseAccess
                     If (AnyChanged) And (ParentDone) Then
                         ' After a full clear, every qualifying box is flagged at once.
                         ' UpdateAll then skips the per-box flagging at the end.
-                        If Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.HasChildIfValid) Then
+                        If Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.StaticCache) Then
                             UpdateAll = True
                         Else
                             Rslt = False
@@ -564,7 +564,7 @@ Partial Public Class BaseAccess
         Dim Cmd As String, Rslt As Boolean, CondSet As DevConditionParams, CondText As String
         Try
             Rslt = True
-            CondSet = New DevConditionParams("STATICCACHE", DevConditionTypes.IsExcludedFromCache, True)
+            CondSet = New DevConditionParams("STATICCACHE", DevConditionTypes.ExcludeFromCache, True)
             CondText = DevConds_Build(CondSet)
             ' An empty condition is treated as a failure, and nothing is deleted.
             If Len(CondText) = 0 Then

@@ -376,7 +376,7 @@ Partial Public Class BaseAccess
 			Dim ChanList As List(Of DataItems.dbChannel) = Nothing
 			AnyChanged = False
 
-			If Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.DevTypeHasLiveAudio) Then
+			If Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.StaticCache) Then
 				If (Not Channels_GetAll(MacNum, ChanList)) Then
 					RetVal = False
 				Else
@@ -433,7 +433,7 @@ Partial Public Class BaseAccess
 			DevType = ParentType
 
 			'Check whether any live audio channels are present on the network
-			If Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.DevTypeHasLiveAudio) Then
+			If Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.StaticCache) Then
 				'Get a cache rec for the old code (if specified)
 				If (Not String.IsNullOrWhiteSpace(OldCode)) Then
 					' Only the zero-MAC row for OldCode is looked up. Rows under box MACs are

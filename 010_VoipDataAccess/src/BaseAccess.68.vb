@@ -420,7 +420,7 @@ Partial Public Class BaseAccess
             End If
 
             'Build extra conditions if supplied
-            If BoxConds.DevCondition <> VoipDeviceInfo.DeviceEnums.DevConditionTypes.NotSet Then
+            If BoxConds.DevCondition <> VoipDeviceInfo.DeviceEnums.DevConditionTypes.AnyDevice Then
                 DevConds = Me.DevConds_Build(New DevConditionParams(BoxConds.DevCondition))
 
                 'Save appropriate flag if the conditions are non-zero 

@@ -41,7 +41,7 @@ Partial Public Class BaseAccess
 
             Dim V As Boolean               'True if condition is met
             Dim ScanVal As Integer         'Each possible state value
-            ' For the three types set to False below, the list holds the states that do NOT allow
+            ' For the types set to False below, the list holds the states that do NOT allow
             ' the action. The False flag passed with it tells the builder which sense the list
             ' has.
             Dim IsPositive As Boolean = True
@@ -52,6 +52,8 @@ Partial Public Class BaseAccess
                 Case StateConditionTypes.StateForVerifiy
                     IsPositive = False
                 Case StateConditionTypes.StateForBoxListRec
+                    IsPositive = False
+                Case StateConditionTypes.AllStatesButNotInitialized
                     IsPositive = False
 
             End Select
@@ -105,6 +107,9 @@ Partial Public Class BaseAccess
                         V = StateAllowsTimeZone(ScanVal)
                     Case StateConditionTypes.StateForChannelPaging
                         V = StateAllowsChannelPaging(ScanVal)
+                    Case StateConditionTypes.AllStatesButNotInitialized
+                        ' Only a scan state never set (StateUnknown) counts as not initialized.
+                        V = (ScanVal <> ScanStates.StateUnknown)
 
                 End Select
 

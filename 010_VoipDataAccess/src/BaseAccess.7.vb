@@ -282,7 +282,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
             Dim Destination As String = CIDRec.Destination
 
             CharString = DevConds_Build(New DevConditionParams(DevConditionTypes.CIDRinging))
-            QualString = StateConds_Build(StateConditionTypes.CIDRinging)
+            QualString = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
 
             ' If either condition string is empty, nothing is read or written and the result is
             ' False.

@@ -399,8 +399,8 @@ Partial Public Class BaseAccess
             ' select all enabled Documus boxes in the Boxes table that need update
             ' for this row set, read in MacNum and UpdateRequired
 
-            BoxSelStr = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.Documus))
-            StateStr = StateConds_Build(DeviceEnums.StateConditionTypes.StateEnabled)
+            BoxSelStr = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.VolumeOffsets))
+            StateStr = StateConds_Build(DeviceEnums.StateConditionTypes.AllStatesButNotInitialized)
 
             ' If either condition string comes back empty, nothing is read or written and the call
             ' returns False.

@@ -337,7 +337,7 @@ Partial Public Class BaseAccess
 
             ' The "B" alias passed here must match "BOXES AS B" below, because the built condition
             ' refers to the table through it. An empty condition returns False without querying.
-            DevCond = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.BoxMeetsVersion))
+            DevCond = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.DefaultDHCP))
             If DevCond.Length > 0 Then
                 NetCond = "(EXISTS (SELECT N.MacNum" & " FROM " & DbTable_NETWORK & " AS N" &
                           " WHERE (N.MacNum=B.MacNum) AND " & BoolCond("N.EditDHCP", True) & "))"
@@ -411,7 +411,7 @@ Partial Public Class BaseAccess
                 'Flag all boxes with the default group that have no group assigned as set to have the group.
                 'This will prevent the default group from being assigned if it already existed
                 'before this boot and the devices already had groups.
-                DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.NotAssignedGroup))
+                DevCond = DevConds_Build(New DevConditionParams(DeviceEnums.DevConditionTypes.GroupCache))
                 If String.IsNullOrWhiteSpace(DevCond) Then
                     'Something is wrong!!
                     Boxes_FlagAllForDefaultGroup = False

@@ -173,46 +173,46 @@ Partial Public Class BaseAccess
             ' filter unless it is added here.
             Select Case VerifyType
                 Case VerifyTypes.VerifyRecovery
-                    StateCondition = StateConds_Build(StateConditionTypes.RecoveredOnly)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.ProgFirmware, VerifyTypes.FirmwareAndBoot
                     StateCondition = StateConds_Build(StateConditionTypes.StateForFirmware)
 
                 Case VerifyTypes.VerifyIOCards, VerifyTypes.VerifyStreamPorts, VerifyTypes.VerifyADMs
-                    StateCondition = StateConds_Build(StateConditionTypes.Stopped)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.VerifyDinRly, VerifyTypes.VerifyTempChecks, VerifyTypes.StartStopTransmitters
-                    StateCondition = StateConds_Build(StateConditionTypes.Operating)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.VerifyClock, VerifyTypes.VerifySerial
-                    StateCondition = StateConds_Build(StateConditionTypes.OpReInitNR)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.VerifyRealTime, VerifyTypes.ShowRealTime
-                    StateCondition = StateConds_Build(StateConditionTypes.OperatingOnly)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.UploadFiles, VerifyTypes.VerifyUpgradeKey
                     StateCondition = StateConds_Build(StateConditionTypes.StateForUploadFiles)
 
                 Case VerifyTypes.VerifySwitches
-                    StateCondition = StateConds_Build(StateConditionTypes.AnyReInit)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.FactoryDefaults
-                    StateCondition = StateConds_Build(StateConditionTypes.ResetOrReInit)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.VerifyPrograms
-                    StateCondition = StateConds_Build(StateConditionTypes.Programs)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.CheckVoipCalls, VerifyTypes.VerifySipClientStartStop, VerifyTypes.VerifySipTransport
-                    StateCondition = StateConds_Build(StateConditionTypes.VerifySipStartStop)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.ShutdownDevice
-                    StateCondition = StateConds_Build(StateConditionTypes.OpRlyShutNoReInit)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.ShutdownTimes
-                    StateCondition = StateConds_Build(StateConditionTypes.OpRlyNoReInit)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case VerifyTypes.VerifyScheduled
-                    StateCondition = StateConds_Build(StateConditionTypes.Scheduled)
+                    StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
 
                 Case Else
                     StateCondition = StateConds_Build(StateConditionTypes.StateForVerifiy)
@@ -228,7 +228,7 @@ Partial Public Class BaseAccess
             Dim DevCondition As String
             Select Case VerifyType
                 Case VerifyTypes.VerifySipClientStartStop, VerifyTypes.VerifySipTransport
-                    DevCondition = DevConds_Build(New DevConditionParams(DevConditionTypes.SipModuleWithRTP))
+                    DevCondition = DevConds_Build(New DevConditionParams(DevConditionTypes.SIPActive))
 
                 Case Else
                     DevCondition = String.Empty

@@ -74,7 +74,7 @@ Partial Public Class BaseAccess
             Success = False
             NumValues = 0
             DialCodeLength = 0
-            DevCondStr = DevConds_Build(New DevConditionParams(DevConditionTypes.ExcludeLiteOrMater))
+            DevCondStr = DevConds_Build(New DevConditionParams(DevConditionTypes.UsesCodes))
             ' An empty device condition makes this return False rather than run a query with a
             ' dangling AND.
             If (Len(DevCondStr) > 0) Then
@@ -127,10 +127,10 @@ Partial Public Class BaseAccess
 
         Try
             Result = 0
-            Dim DevCondStr As String = DevConds_Build(New DevConditionParams(DevConditionTypes.ExcludeCacheType))
+            Dim DevCondStr As String = DevConds_Build(New DevConditionParams(DevConditionTypes.ExcludeFromCache))
             If (DevCondStr.Length > 0) Then
                 ' The device condition is negated, so this is the largest channel count among
-                ' loaded boxes that do not match ExcludeCacheType. An empty condition gives 0.
+                ' loaded boxes that do not match ExcludeFromCache. An empty condition gives 0.
                 CmdStr = "SELECT MAX(Channels) FROM BOXES " &
                          "WHERE (ScanState=" & ScanStates.StateLoaded & ") AND " &
                          "(NOT " & DevCondStr & ")"
@@ -418,7 +418,7 @@ Partial Public Class BaseAccess
         Try
             Dim DBPlatformCond, NextGenCond, DevCondStr As String
             DBPlatformCond = MiscSupport.BoolCond("UseSecure", UseSecure)
-            DevCondStr = DevConds_Build(New DevConditionParams(DevConditionTypes.AllXcodeTypes))
+            DevCondStr = DevConds_Build(New DevConditionParams(DevConditionTypes.AlwaysSecure))
             Dim NextGenList As List(Of String) = DeviceInfo.GetNextGenPlatforms(False)
             Dim NextGenForSQL As String = Build_ListForSQL(NextGenList)
             ' With no next-gen platforms, NextGenCond repeats the flag test, so the query
@@ -433,7 +433,7 @@ Partial Public Class BaseAccess
                 End If
             End If
             ' UseSecure=True counts a box when any one of three holds: its UseSecure flag is
-            ' set, its PlatformTag is in the next-gen list, or it matches the AllXcodeTypes
+            ' set, its PlatformTag is in the next-gen list, or it matches the AlwaysSecure
             ' condition. UseSecure=False requires all three to fail, so the two counts never
             ' overlap. For example, a box with the flag clear but a next-gen PlatformTag is
             ' counted only for True.

@@ -65,7 +65,7 @@ Partial Public Class BaseAccess
                 Return True
             End If
 
-            Dim SelCondsStr As String = DevConds_Build(New DevConditionParams("B", VoipDeviceInfo.DeviceEnums.DevConditionTypes.VoipBox))
+            Dim SelCondsStr As String = DevConds_Build(New DevConditionParams("B", VoipDeviceInfo.DeviceEnums.DevConditionTypes.CIDRinging))
             ' If no device condition can be built, this is reported as a failure. No enabled box
             ' is checked.
             If SelCondsStr.Length = 0 Then
@@ -424,7 +424,7 @@ Partial Public Class BaseAccess
             RetVal = False
             AnyChanged = False
 
-            Dim SelCondsStr As String = DevConds_Build(New DevConditionParams(VoipDeviceInfo.DeviceEnums.DevConditionTypes.AllCisteras))
+            Dim SelCondsStr As String = DevConds_Build(New DevConditionParams(VoipDeviceInfo.DeviceEnums.DevConditionTypes.Cistera))
             ' With no device condition, nothing is updated and False is returned.
             If SelCondsStr.Length > 0 Then
                 'Create UPDATEREQUIRED updates first...

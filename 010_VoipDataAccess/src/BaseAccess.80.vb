@@ -806,8 +806,8 @@ Partial Public Class BaseAccess
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Boxes_SetUpdateRequiredForDefaultGroup() As Boolean
-        ' With no argument, the condition is DevGroupDefaultGroup.
-        Return Boxes_SetUpdateRequiredForDefaultGroup(DeviceEnums.DevConditionTypes.DevGroupDefaultGroup)
+        ' With no argument, the condition is GroupCache.
+        Return Boxes_SetUpdateRequiredForDefaultGroup(DeviceEnums.DevConditionTypes.GroupCache)
     End Function
 
     Public Function Boxes_SetUpdateRequiredForDefaultGroup(CondType As DeviceEnums.DevConditionTypes) As Boolean

@@ -56,7 +56,7 @@ Partial Public Class BaseAccess
             End If
 
             ' build the update state condition
-            Dim SqlMain As String = StateConds_Build("B", StateConditionTypes.ImportAvailable)
+            Dim SqlMain As String = StateConds_Build("B", StateConditionTypes.AllStatesButNotInitialized)
             ' An empty condition means it could not be built, so nothing is queried.
             If (SqlMain.Length = 0) Then
                 Return False
@@ -132,7 +132,7 @@ Partial Public Class BaseAccess
                 ' so, to avoid unnecessary updates we will only perform this
                 ' if we find at least one - lets start with the easy one - Dev Conditions
                 ' exclude any iphones using default of FALSE
-                If Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.NotPrimaryDevice) Then
+                If Not Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.StaticCache) Then
                     ' A failure here does not stop the method. It makes it return False and skips
                     ' the code map steps below, but the temp tables are still created and filled.
                     Success = False
@@ -142,8 +142,8 @@ Partial Public Class BaseAccess
                 Dim Bc As New BoxConditions
                 Bc.UseUpdateRequired = True
                 Bc.UpdateRequired = False
-                Bc.DevCondition = DevConditionTypes.CodeMapCacheStatic
-                Bc.StateCondition = StateConditionTypes.ImportAvailable
+                Bc.DevCondition = DevConditionTypes.StaticCache
+                Bc.StateCondition = StateConditionTypes.AllStatesButNotInitialized
                 ' The temp tables are built only when at least one box still needs this. Otherwise
                 ' the method returns True without touching the tables.
                 If (Boxes_ExistForConditions(Bc)) Then
@@ -225,9 +225,9 @@ Partial Public Class BaseAccess
 
                             ' build the update device type
                             Dim SqlDev As String
-                            SqlDev = DevConds_Build(New DevConditionParams(DevConditionTypes.CodeMapCacheStatic))
+                            SqlDev = DevConds_Build(New DevConditionParams(DevConditionTypes.StaticCache))
 
-                            Dim SqlState As String = StateConds_Build(StateConditionTypes.ImportAvailable)
+                            Dim SqlState As String = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
                             If (SqlDev.Length = 0 Or SqlState.Length = 0) Then
                                 Return False
                             End If

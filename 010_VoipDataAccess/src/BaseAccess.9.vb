@@ -657,7 +657,7 @@ Partial Public Class BaseAccess
                         ' Update flags are set when the delete or the ItemMac rename changed any
                         ' row.
                         If BoxChg Then
-                            If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.ScanCodeSettings) Then
+                            If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeList) Then
                                 Success = False
                             End If
                         End If
@@ -773,7 +773,7 @@ Partial Public Class BaseAccess
                                 ' If changes are required to Device settings in the scancodes table then set the
                                 ' devices update flags
 
-                                If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.ScanCodeSettings) Then
+                                If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeList) Then
                                     Success = False
                                 End If
 

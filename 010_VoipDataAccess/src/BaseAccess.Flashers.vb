@@ -390,8 +390,8 @@ Partial Public Class BaseAccess
 
             ' If either condition string comes back empty, the method fails before reading or
             ' writing anything.
-            Dim FlashersKey As String = DevConds_Build(New DevConditionParams("B", DevConditionTypes.HasFlashers))
-            Dim NotUpdKey As String = StateConds_Build("B", StateConditionTypes.NotSelectedName2)
+            Dim FlashersKey As String = DevConds_Build(New DevConditionParams("B", DevConditionTypes.FlashGroups))
+            Dim NotUpdKey As String = StateConds_Build("B", StateConditionTypes.AllStatesButNotInitialized)
 
             If Success Then
                 If (Len(FlashersKey) = 0) Or (Len(NotUpdKey) = 0) Then

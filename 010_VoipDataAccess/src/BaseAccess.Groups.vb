@@ -281,13 +281,13 @@ Partial Public Class BaseAccess
                         ' means a multicast pair was filled into a default row. All three are
                         ' raised only after the rows are saved.
                         If DefGroupChanged Then
-                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasNonScopedGroups)
+                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupCache)
                         End If
                         If ScopedGroupAdded Then
-                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasScopedGroups)
+                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.ScopeDefs)
                         End If
                         If NeedsUpdateCmd Then
-                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasGroupMulticast)
+                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMulticast)
                         End If
                     End If
                     '
@@ -382,7 +382,7 @@ Partial Public Class BaseAccess
                 Dim Cmds As New List(Of String)
                 ' The alias C must match the alias of the BOXES subquery in the NOT EXISTS clause
                 ' built below. An empty condition returns False before any statement is built.
-                DevCond = DevConds_Build(New DevConditionParams("C", DeviceEnums.DevConditionTypes.HasScopedGroups))
+                DevCond = DevConds_Build(New DevConditionParams("C", DeviceEnums.DevConditionTypes.ScopeDefs))
                 If Len(DevCond) = 0 Then
                     RetVal = False
                 Else
@@ -550,7 +550,7 @@ Partial Public Class BaseAccess
                         ' non-scoped groups are flagged. The narrower flags for the default group
                         ' and the listed MACs are then skipped.
                         If NonDefGroupChanged Then
-                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasNonScopedGroups)
+                            Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupCache)
                         Else
                             If DefGroupChanged Then
                                 Boxes_SetUpdateRequiredForDefaultGroup()
@@ -608,7 +608,7 @@ Partial Public Class BaseAccess
                 SQL = "DELETE FROM GROUPS WHERE (ScopeID <> 0)"
                 NumRecs = PerformCommand(SQL)
                 If FlagForUpdates And NumRecs > 0 Then
-                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasScopedGroups) Then
+                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.ScopeDefs) Then
                         RetVal = True
                     End If
                 End If
@@ -617,7 +617,7 @@ Partial Public Class BaseAccess
                 SQL = "DELETE FROM GROUPS"
                 NumRecs = PerformCommand(SQL)
                 If FlagForUpdates And NumRecs > 0 Then
-                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HasNonScopedGroups) Then
+                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupCache) Then
                         RetVal = True
                     End If
                 End If
@@ -661,9 +661,9 @@ Partial Public Class BaseAccess
                     ' The scope of the system default row chooses which set of devices is flagged.
                     ' A non-zero ScopeID selects devices with scoped groups.
                     If ExecuteIntQuery(SQL) = 0 Then
-                        UCond = DeviceEnums.DevConditionTypes.HasNonScopedGroups
+                        UCond = DeviceEnums.DevConditionTypes.GroupCache
                     Else
-                        UCond = DeviceEnums.DevConditionTypes.HasScopedGroups
+                        UCond = DeviceEnums.DevConditionTypes.ScopeDefs
                     End If
                     MacCond = Me.StateConds_Build(DeviceEnums.StateConditionTypes.StateForUpdate)
                 End If
@@ -851,7 +851,7 @@ Partial Public Class BaseAccess
             Dim SQL As String = "SELECT COUNT(*) FROM GROUPS WHERE (MulticastAddr <> '') OR (MulticastPort > 0)"
             If ExecuteIntQuery(SQL) > 0 Then
                 RetVal = True
-            ElseIf Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.HasGroupMulticast) Then
+            ElseIf Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.GroupMulticast) Then
                 RetVal = True
             End If
             Return RetVal

@@ -237,7 +237,7 @@ Partial Public Class BaseAccess
 
          Dim SQL As String, WhereClause As String
          If (RemoveAll = True) Or ((Len(OldCode) > 0) And (OldCode <> NewCode)) Then
-            WhereClause = StateConds_Build(StateConditionTypes.BoxHasInput848)
+            WhereClause = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
             If Len(WhereClause) = 0 Then
                ' An empty state condition makes this return False, and no rows are touched.
                Success = False
@@ -528,7 +528,7 @@ Partial Public Class BaseAccess
                   Success = True
 
                   ' If any records were added, set all relay-style controlled boxes to be updated.
-                  If NewCount > 0 Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RELGchg)
+                  If NewCount > 0 Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups)
 
                End If
             End Using
@@ -562,7 +562,7 @@ Partial Public Class BaseAccess
                "AND (DestRelay=" & CStr(RelayNum) & ")"
 
          If PerformCommand(SQL) > 0 Then
-            If Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.RELGchg, MacList) = False Then
+            If Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ControlGroups, MacList) = False Then
                Success = False
             End If
          End If

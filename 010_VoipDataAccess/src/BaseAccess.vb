@@ -356,9 +356,9 @@ Partial Public Class BaseAccess
                         End If
                         RetVal = True
                         ' New shared rows affect every device, so boxes are flagged for a
-                        ' ParamLists update. Rows added only for this device do not set the flag.
+                        ' BoxList update. Rows added only for this device do not set the flag.
                         If act > 0 Then
-                            Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.ParamLists)
+                            Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.BoxList)
                         End If
                     End If ' If RetVal Else
                 End Using ' DetAdp

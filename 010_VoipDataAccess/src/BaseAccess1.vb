@@ -599,7 +599,7 @@ Partial Public Class BaseAccess
                         ' The result of the flagging call does not affect retval.
                         retval = True
                         'There was no master list, so we added some records.
-                        If MasterAddCount > 0 Then Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.UnexpectedCodeListMatches)
+                        If MasterAddCount > 0 Then Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.CodeList)
                     End If
                 End Using
             End Using
@@ -694,7 +694,7 @@ Partial Public Class BaseAccess
                     ' Only removal of a master row triggers the condition-based flagging. If that
                     ' call fails the method returns False, but the deletes above are not undone.
                     If RowCount > 0 Then
-                        If Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.UnexpectedCodeListMatches) Then retval = False
+                        If Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.CodeList) Then retval = False
                     End If
                 End If
             End If
@@ -720,7 +720,7 @@ Partial Public Class BaseAccess
         Try
             retval = True
 
-            DevCondParams = New DevConditionParams("CODELIST", VoipDeviceInfo.DeviceEnums.DevConditionTypes.PointsToExcludedObject, True)
+            DevCondParams = New DevConditionParams("CODELIST", VoipDeviceInfo.DeviceEnums.DevConditionTypes.ExcludeFromCodeList, True)
             FromWhereClause = DevConds_Build(DevCondParams)
             ' An empty clause returns False without running a DELETE.
             If Len(FromWhereClause) = 0 Then

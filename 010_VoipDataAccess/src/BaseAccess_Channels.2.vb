@@ -90,9 +90,9 @@ Partial Public Class BaseAccess
 
             ChanRecs = New List(Of dbChannelVolume)
 
-            tDevConds = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.DeviceIsOubox))
+            tDevConds = DevConds_Build(New DevConditionParams("B", DeviceEnums.DevConditionTypes.ChannelVolumes))
 
-            tStateConds = StateConds_Build("B", DeviceEnums.StateConditionTypes.ToneDetected)
+            tStateConds = StateConds_Build("B", DeviceEnums.StateConditionTypes.StateForVolumeAdjust)
 
             ' With either condition string empty no query runs, and the method returns False with
             ' an empty list.

@@ -107,7 +107,7 @@ Partial Public Class BaseAccess
             MapRecs = New List(Of dbCodeMap)
 
             '**** Build device conditions ****
-            Const Gateway As DevConditionTypes = DevConditionTypes.IsGateway
+            Const Gateway As DevConditionTypes = DevConditionTypes.ServerInputs
             Dim DevConds = DevConds_Build(New DevConditionParams("B", Gateway))
             ' Success is still False here, so when no gateway condition can be built the call
             ' returns False with an empty list.
@@ -157,7 +157,7 @@ Partial Public Class BaseAccess
             ChannelRecs = New List(Of dbChannel)
 
             '**** Build device conditions ****
-            Dim DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.IsPARecorder))
+            Dim DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.OneWayFlag))
             ' With no recorder condition the query cannot be limited to recorders, so the call
             ' fails instead of returning channels of all devices.
             If (DevConds.Length = 0) Then
@@ -203,7 +203,7 @@ Partial Public Class BaseAccess
             CodeRecs = New List(Of dbCodeInfo)
 
             '**** Build device conditions ****
-            DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.IsPanicBox))
+            DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.AutoDestItem))
 
             ' When the panic-box condition is empty, no query runs and the call returns False with
             ' an empty list.
@@ -449,7 +449,7 @@ Partial Public Class BaseAccess
         Try
             ChannelRecs = New List(Of dbChannelInfo)
 
-            Dim DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.CannotBeGrouped))
+            Dim DevConds = DevConds_Build(New DevConditionParams("B", DevConditionTypes.GroupMembers))
             ' Without a grouping condition the call returns False with an empty list.
             If DevConds.Length <= 0 Then Return False
 

@@ -378,9 +378,9 @@ Partial Public Class BaseAccess
          Dim sCondColumn As String = ""
          Dim sMatchCond As String
          Select Case CondType
-            Case DevConditionTypes.HasGMCast
+            Case DevConditionTypes.GMCastActive
                sCondColumn = "GMCastActive"
-            Case DevConditionTypes.HasSIP
+            Case DevConditionTypes.SIPActive
                sCondColumn = "SIPActive"
          End Select
 

@@ -275,7 +275,7 @@ Partial Public Class BaseAccess
             Case 1
               table = "CODELIST"
               field = "DialCode"
-              devcond = DeviceEnums.DevConditionTypes.DevCondition_SL_DialStringChange
+              devcond = DeviceEnums.DevConditionTypes.CodeList
 
               Dim itemtypelist As New List(Of Integer)
               itemtypelist.Add(1)
@@ -296,7 +296,7 @@ Partial Public Class BaseAccess
             Case 2 ' LOCK COMMAND CODES
               table = "LOCKDOWN"
               field = "DialCode"
-              devcond = DeviceEnums.DevConditionTypes.DevCondition_CodeTableChange
+              devcond = DeviceEnums.DevConditionTypes.LockdownList
               sql = String.Format(sqlcmd, FixBool(True), BoolCond("UpdateRequired", False), table, field, condition)
               lcmdlist.Add(sql)
 
@@ -552,7 +552,7 @@ Partial Public Class BaseAccess
           If Not PerformMultiCommands(lcmdlist, prevchanged) Then allok = False
           If prevchanged Then
             AnyChanged = True
-            If allok AndAlso Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.DevCondition_ConfigModification) Then allok = False
+            If allok AndAlso Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.ControlGroups) Then allok = False
           End If
         End If
 
@@ -728,7 +728,7 @@ Partial Public Class BaseAccess
           If Not PerformMultiCommands(lcmdlist, prevchanged) Then allok = False
           If prevchanged Then
             AnyChanged = True
-            If allok AndAlso Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.DevCondition_SL_DialStringChange) Then allok = False
+            If allok AndAlso Not Boxes_SetUpdateRequiredForDevCondition(VoipDeviceInfo.DeviceEnums.DevConditionTypes.CodeList) Then allok = False
           End If
         End If
       End If

@@ -138,7 +138,7 @@ Partial Public Class BaseAccess
                 CurStatement = String.Format(OrigStatement, "ROUTEROUTPUTS")
                 OpenCommand.CommandText = CurStatement
                 PerformCommand(OpenCommand)
-                ' RELAYGROUPENTRY is cleared here for this device, and the ExpandedGroups step
+                ' RELAYGROUPENTRY is cleared here for this device, and the ControlGroups step
                 ' below may empty it completely again.
                 CurStatement = String.Format(OrigStatement, "RELAYGROUPENTRY")
                 OpenCommand.CommandText = CurStatement
@@ -331,8 +331,8 @@ Partial Public Class BaseAccess
                 PerformCommand(OpenCommand)
 
                 'special cases (set data (but not deleted) for update)
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.StaticCacheBad)
-                ' When no box has the StaticCacheBad condition, the whole table is emptied.
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.StaticCache)
+                ' When no box has the StaticCache condition, the whole table is emptied.
                 ' Otherwise only this device's rows are removed, and the rest stay for the boxes
                 ' still awaiting an update. The lists that follow use the same rule, each with its
                 ' own condition.
@@ -345,8 +345,8 @@ Partial Public Class BaseAccess
                     OpenCommand.CommandText = CurStatement
                     PerformCommand(OpenCommand)
                 End If
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.ExpandedGroups)
-                ' There is no Else branch. While any box has the ExpandedGroups condition, the
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.ControlGroups)
+                ' There is no Else branch. While any box has the ControlGroups condition, the
                 ' relay group tables are left untouched, apart from the RELAYGROUPENTRY rows
                 ' removed for this device earlier. Entries and members are deleted before
                 ' RELAYGROUP itself; keep that order when adding related tables.
@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
                     PerformCommand(OpenCommand)
                 End If
 
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.CodeListsBad)
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.CodeList)
                 If Not FoundBoxes Then
                     CurStatement = "DELETE FROM CODELIST"
                     OpenCommand.CommandText = CurStatement
@@ -373,7 +373,7 @@ Partial Public Class BaseAccess
                     PerformCommand(OpenCommand)
                 End If
 
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.BoxListBad)
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.BoxList)
                 If Not FoundBoxes Then
                     CurStatement = "DELETE FROM BOXLIST"
                     OpenCommand.CommandText = CurStatement
@@ -417,10 +417,10 @@ Partial Public Class BaseAccess
                     PerformCommand(OpenCommand)
                 End If
 
-                Dim FoundBoxes1 As Boolean = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.ClockSettings)
-                Dim FoundBoxes2 As Boolean = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.ItemMemberList)
-                ' GROUPMEMLIST is emptied only when no box has either the ClockSettings or the
-                ' ItemMemberList condition. If either condition is found, the rows keyed by this
+                Dim FoundBoxes1 As Boolean = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.GroupMemList)
+                Dim FoundBoxes2 As Boolean = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.GroupMembers)
+                ' GROUPMEMLIST is emptied only when no box has either the GroupMemList or the
+                ' GroupMembers condition. If either condition is found, the rows keyed by this
                 ' MacNum are removed and the rest are kept. Both lookups have already run, so the
                 ' non-short-circuit And adds no extra query.
                 If Not FoundBoxes1 And Not FoundBoxes2 Then
@@ -432,7 +432,7 @@ Partial Public Class BaseAccess
                     OpenCommand.CommandText = CurStatement
                     PerformCommand(OpenCommand)
                     If (Not FoundBoxes2) Then
-                        ' Only reached when no box has the ItemMemberList condition. Rows that
+                        ' Only reached when no box has the GroupMembers condition. Rows that
                         ' list this device as a member are then removed outright instead of being
                         ' kept for a pending update.
                         CurStatement = "DELETE FROM GROUPMEMLIST WHERE ItemMac='" & SafeMacText & "'"
@@ -455,7 +455,7 @@ Partial Public Class BaseAccess
                 OpenCommand.CommandText = CurStatement
                 PerformCommand(OpenCommand)
 
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.MemberGroupListBad)
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.GroupCache)
                 If Not FoundBoxes Then
                     ' This is the only failure in this method that does not throw. It sets Success
                     ' to False, but the multicast step below still runs.
@@ -471,7 +471,7 @@ Partial Public Class BaseAccess
                     PerformCommand(OpenCommand)
                 End If
 
-                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.Groups)
+                FoundBoxes = Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.GroupMulticast)
                 If Not FoundBoxes Then
                     ' This clears the multicast address and port on every group in the table, not
                     ' only groups of the removed device. The WHERE clause limits the update to
@@ -524,7 +524,7 @@ Partial Public Class BaseAccess
                 If Not BoxList_DeleteItems(ItemMac, DidSomething) Then
                     TotalSuccess = False
                 ElseIf DidSomething AndAlso (Not CleanupFlags.BoxListFlagged) Then
-                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.BoxListBad) Then
+                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.BoxList) Then
                         TotalSuccess = False
                     Else
                         CleanupFlags.BoxListFlagged = True
@@ -538,7 +538,7 @@ Partial Public Class BaseAccess
                 If Not CodeList_DeleteItems(ItemMac, DidSomething) Then
                     TotalSuccess = False
                 ElseIf DidSomething AndAlso (Not CleanupFlags.CodeListFlagged) Then
-                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeListsBad) Then
+                    If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.CodeList) Then
                         TotalSuccess = False
                     Else
                         CleanupFlags.CodeListFlagged = True
@@ -556,11 +556,11 @@ Partial Public Class BaseAccess
                 ElseIf ItemMemList IsNot Nothing AndAlso ItemMemList.Count > 0 AndAlso _
                         Not CleanupFlags.GroupMemListFlagged Then
                     ' When the returned set holds "00-00-00-00-00-00",
-                    ' Boxes_SetUpdateRequiredForDevCondition is called for the ItemMemberList
+                    ' Boxes_SetUpdateRequiredForDevCondition is called for the GroupMembers
                     ' condition and the flag is set. Otherwise Boxes_SetUpdateRequired is called
                     ' with only the collected MACs.
                     If ItemMemList.Contains("00-00-00-00-00-00") Then
-                        If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.ItemMemberList) Then
+                        If Not Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.GroupMembers) Then
                             TotalSuccess = False
                         Else
                             CleanupFlags.GroupMemListFlagged = True

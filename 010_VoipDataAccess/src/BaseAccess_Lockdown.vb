@@ -179,11 +179,11 @@ Partial Public Class BaseAccess
       'Next, delete all orphan device records on the table for the item being deleted
       If RetVal Then
         SqlStr = "DELETE FROM LOCKDOWN WHERE " & CondStr
-        ' An orphan row applies to every box, so removing one flags all HSLockdown boxes, not
+        ' An orphan row applies to every box, so removing one flags all LockdownList boxes, not
         ' only those found above.
         If PerformCommand(SqlStr) > 0 Then
           'Set the up flags for other affected boxes. Since there is no channel changed for this particular box, send all updates
-          If Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HSLockdown) = False Then RetVal = False
+          If Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.LockdownList) = False Then RetVal = False
         End If
       End If
 
@@ -554,12 +554,12 @@ Partial Public Class BaseAccess
           PerformCommand(cmd)
         End If
 
-        'Any change to the LOCKDOWN table requires the HSLockdown flag to be reset
+        'Any change to the LOCKDOWN table requires the LockdownList flag to be reset
         'Set the up flags for other affected boxes. Since there is no channel changed for this particular box, send all updates
         If RetVal Then
           If NeedsUpdate Then
-            ' This flags every HSLockdown box, not only those in ChangedMacs.
-            If Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.HSLockdown) = False Then RetVal = False
+            ' This flags every LockdownList box, not only those in ChangedMacs.
+            If Boxes_SetUpdateRequiredForDevCondition(DeviceEnums.DevConditionTypes.LockdownList) = False Then RetVal = False
           End If
         End If
       End Using
@@ -655,8 +655,8 @@ Partial Public Class BaseAccess
       RC = New BoxConditions
       RC.UseScanState = True
       RC.ScanState = DeviceEnums.ScanStates.StateLoaded
-      RC.DevCondition = DeviceEnums.DevConditionTypes.HSLockdown
-      ' Only boxes in the Current scan state with the HSLockdown condition are fetched.
+      RC.DevCondition = DeviceEnums.DevConditionTypes.LockdownList
+      ' Only boxes in the Current scan state with the LockdownList condition are fetched.
       If Boxes_GetAll(AllBoxes, RC) = False Then
         RetVal = False
       ElseIf AllBoxes.Count = 0 Then

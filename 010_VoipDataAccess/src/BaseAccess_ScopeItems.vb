@@ -37,8 +37,8 @@ Partial Public Class BaseAccess
 
 			' If either condition string comes back empty, nothing is read or written and the
 			' method returns False.
-			DevCond = DevConds_Build(New DevConditionParams(DevConditionTypes.SilenceSched))
-			StCond = StateConds_Build(StateConditionTypes.AllNotCalledIn)
+			DevCond = DevConds_Build(New DevConditionParams(DevConditionTypes.ScopeDefs))
+			StCond = StateConds_Build(StateConditionTypes.AllStatesButNotInitialized)
 
 			'Continue only if search criteria exist
 			If (Len(DevCond) > 0) And (Len(StCond) > 0) Then
@@ -388,8 +388,8 @@ Partial Public Class BaseAccess
 						TrueFail = True
 
 						' A new master scope applies to every box, so all devices meeting the
-						' SilenceSched condition are flagged, not only this box.
-						If nAddedMaster > 0 Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.SilenceSched)
+						' ScopeDefs condition are flagged, not only this box.
+						If nAddedMaster > 0 Then Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.ScopeDefs)
 					End If  'If TrueFail
 				End Using
 			End Using

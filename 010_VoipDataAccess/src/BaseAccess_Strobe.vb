@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
 
         Try
             Result = False
-            StrobeCount = Me.Boxes_GetNumForDevCondition(DevConditionTypes.SelectedForStrobe)
+            StrobeCount = Me.Boxes_GetNumForDevCondition(DevConditionTypes.HasStrobeProps)
             If (StrobeCount > 0) Then
                 SyncCount = Me.Boxes_GetNumForDevCondition(DevConditionTypes.SyncLeaderConflict)
                 If (StrobeCount > SyncCount) Then

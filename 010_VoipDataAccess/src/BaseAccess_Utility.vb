@@ -408,21 +408,21 @@ Partial Public Class BaseAccess
             If Not Result Then SyncErrors = True
             ' When Build_List_Single_Only is True for SingleMac and the condition, only that unit
             ' is resynchronized. Otherwise an empty MAC rebuilds the whole list.
-            If Build_List_Single_Only(SingleMac, DevConditionTypes.SocketInstalled_Alias) Then
+            If Build_List_Single_Only(SingleMac, DevConditionTypes.MissingBoxList) Then
                 Result = BoxList_Synchronize(SingleMac)
             Else
                 Result = BoxList_Synchronize("")
             End If
             If Result = False Then SyncErrors = True
 
-            If Build_List_Single_Only(SingleMac, DevConditionTypes.HasPrimaryCode) Then
+            If Build_List_Single_Only(SingleMac, DevConditionTypes.MissingEncList) Then
                 Result = CodeList_Synchronize(SingleMac)
             Else
                 Result = CodeList_Synchronize("")
             End If
             If Not Result Then SyncErrors = True
 
-            If Build_List_Single_Only(SingleMac, DevConditionTypes.CanReceiveIP) Then
+            If Build_List_Single_Only(SingleMac, DevConditionTypes.MissingSipLit) Then
                 Result = SIPAddressList_Synchronize(SingleMac, IPAddedList)
             Else
                 Result = SIPAddressList_Synchronize("", IPAddedList)
@@ -434,7 +434,7 @@ Partial Public Class BaseAccess
             ' built only when it has no entries. If none does, the cache is emptied and not built.
             If ForceCache Then
                 CreateCache = True
-            ElseIf Boxes_ExistForDevCondition(DevConditionTypes.SupportsStatusCache) Then
+            ElseIf Boxes_ExistForDevCondition(DevConditionTypes.StaticCache) Then
                 If StaticCache_GetNumEntries() = 0 Then
                     CreateCache = True
                 End If
@@ -460,7 +460,7 @@ Partial Public Class BaseAccess
             Result = FlashGroups_Validate(True, False)
             If Result = False Then SyncErrors = True
 
-            If Build_List_Single_Only(SingleMac, DevConditionTypes.HasExtendedSuper) Then
+            If Build_List_Single_Only(SingleMac, DevConditionTypes.MissingExtSuperList) Then
                 Result = ExtSuperList_Synchronize(SingleMac)
             Else
                 Result = ExtSuperList_Synchronize()
@@ -468,7 +468,7 @@ Partial Public Class BaseAccess
             If Result = False Then SyncErrors = True
 
 
-            If Build_List_Single_Only(SingleMac, DevConditionTypes.CanHaveLockdown) Then
+            If Build_List_Single_Only(SingleMac, DevConditionTypes.MissingLockdownList) Then
                 Result = Lockdown_Synchronize(SingleMac)
             Else
                 Result = Lockdown_Synchronize()
@@ -579,9 +579,9 @@ Partial Public Class BaseAccess
             ' we update SIPADDRESSES and INPUT/OUTPUT entries
             '-----------------------------------------------------------------
             MadeChange = False
-            ' Only runs when some box meets the SupportsTLS condition. Otherwise the result is
+            ' Only runs when some box meets the RouterVals condition. Otherwise the result is
             ' True and AnyChanged stays False.
-            If Boxes_ExistForDevCondition(DevConditionTypes.SupportsTLS) Then
+            If Boxes_ExistForDevCondition(DevConditionTypes.RouterVals) Then
                 Result = RouterInputs_UpdateRouteAddress(NewAddr, OldAddr, MadeChange)
                 If Not Result Then
                     ReturnVal = False

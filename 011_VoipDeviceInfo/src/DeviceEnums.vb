@@ -1412,14 +1412,6 @@ Public Module DeviceEnums
         HSLockdown
         SilenceSched
         SyncLeaderConflict
-        SelectedForStrobe
-        SocketInstalled_Alias
-        HasPrimaryCode
-        CanReceiveIP
-        SupportsStatusCache
-        HasExtendedSuper
-        CanHaveLockdown
-        SupportsTLS
     End Enum
 
     Public Enum RPDestTypes
@@ -1477,11 +1469,6 @@ Public Module DeviceEnums
         OpRlyNoReInit
         Scheduled
         AllStatesButNotInitialized
-        ImportAvailable
-        NotSelectedName2
-        BoxHasInput848
-        ToneDetected
-        AllNotCalledIn
     End Enum
 
     Public Enum ScanStates
@@ -1885,10 +1872,6 @@ Public Module DeviceEnums
         Offsets
         NamedZones
         ServerOnly
-        UniSlave
-        PosixMaster
-        Time24
-        PosixTZ
     End Enum
 
     Public Enum CacheTypes

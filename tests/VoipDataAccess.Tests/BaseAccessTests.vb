@@ -165,4 +165,30 @@ Public Class BaseAccessTests
         Assert.Equal(0, m_Db.Boxes_GetNumForDevCondition(DevConditionTypes.Built1G))
     End Sub
 
+    <Fact>
+    Public Sub SetUpdateRequiredForDevCondition_MarksMatchingInitializedBoxes()
+        Execute("INSERT INTO DEVCONDS VALUES (@a, @b, 0, 0, 0)", CInt(DevConditionTypes.LockdownList), CInt(DeviceTypes.DevPage))
+        Assert.True(m_Db.Boxes_Add(NewBox("00-11-22-33-44-01", DeviceTypes.DevPage, 3)))
+        Assert.True(m_Db.Boxes_Add(NewBox("00-11-22-33-44-02", DeviceTypes.DevStation, 3)))      'other type
+        Dim Unset As dbBox = NewBox("00-11-22-33-44-03", DeviceTypes.DevPage, 3)
+        Unset.ScanState = ScanStates.StateUnknown                                                 'not initialized
+        Assert.True(m_Db.Boxes_Add(Unset))
+
+        Dim Marked As List(Of String) = Nothing
+        Assert.True(m_Db.Boxes_SetUpdateRequiredForDevCondition(DevConditionTypes.LockdownList, Marked))
+        Assert.Equal({"00-11-22-33-44-01"}, Marked.ToArray)
+        Dim Box As dbBox = Nothing
+        Assert.True(m_Db.Boxes_GetItem(Box, "00-11-22-33-44-01"))
+        Assert.True(Box.UpdateRequired)
+    End Sub
+
+    <Fact>
+    Public Sub DevConds_Synchronize_BuildsRowForDeviceType()
+        'Trunks take CID ringing entries, paging units do not
+        Assert.True(m_Db.DevConds_Synchronize())
+        Assert.True(m_Db.Boxes_Add(NewBox("00-11-22-33-44-01", DeviceTypes.DevTrunk, 3)))
+        Assert.True(m_Db.Boxes_Add(NewBox("00-11-22-33-44-02", DeviceTypes.DevPage, 3)))
+        Assert.Equal(1, m_Db.Boxes_GetNumForDevCondition(DevConditionTypes.CIDRinging))
+    End Sub
+
 End Class

@@ -526,7 +526,7 @@ Namespace My
 
                 If (FileType = DBFileTypes.Legacy) Then
                     sInputFile = OLD_SYSTEM_DB
-                    prvDBtype = VoipDataAccess.DataCommon.DataProviders.JetExternal
+                    prvDBtype = VoipDataAccess.DataCommon.DataProviders.MSAccess
                 Else
                     sInputFile = SYSTEM_DB
                     prvDBtype = VoipDataAccess.DataCommon.DataProviders.SQLite
@@ -538,15 +538,15 @@ Namespace My
                     sErrMsg = "MISSING FILE : " & sInputFile
                 Else
 
-                    Dim converter As New DatabaseConverter
+                    Dim converter As New DBConvert(DEVINFO, False)
 
-                    ' The cancel control is shown only when an external converter runs, and it is
-                    ' hidden again as soon as PerformConversion returns.
-                    If (converter.NeedsExternalConverter(prvDBtype)) Then
+                    ' The cancel control is shown only when a legacy (Access) file is converted,
+                    ' and it is hidden again as soon as ConvertDB returns.
+                    If (prvDBtype = VoipDataAccess.DataCommon.DataProviders.MSAccess) Then
                         SplashManager.ShowCancel(clsCancel)
                     End If
 
-                    Dim bConverted As Boolean = converter.PerformConversion(sInputFile, prvDBtype, sTmpFile, LoadItems, clsCancel.Token, Nothing, sErrMsg)
+                    Dim bConverted As Boolean = converter.ConvertDB(sInputFile, prvDBtype, sTmpFile, DEFAULT_DB, DB_PASSWD, LoadItems, clsCancel.Token, sErrMsg)
                     SplashManager.HideCancel()
 
                     If bConverted Then
