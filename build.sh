@@ -28,10 +28,10 @@ REQUIRED=(
   tests/VoipDataAccess.Tests/VoipDataAccess.Tests.vbproj
   tests/DefaultDatabase.Tests/DefaultDatabase.Tests.vbproj
   tests/LssDataAccess.Tests/LssDataAccess.Tests.vbproj
+  009_VIP102BTool/src/VIP102BTool.vbproj
 )
 PENDING=(
   003_VoipDataConverter/src/VoipDataConverter.vbproj
-  009_VIP102BTool/src/VIP102BTool.vbproj
 )
 
 failed=0
