@@ -164,9 +164,9 @@ Partial Friend Class frmCopySettings
 						   ItemsToCopy.SIPPreAnnounce,
 						   ItemsToCopy.SIPStorePlay,
 						   ItemsToCopy.SIPAskGroup,
-						   ItemsToCopy.SIPNightRingTone,
+						   ItemsToCopy.SIPFwdBusy,
 						   ItemsToCopy.SIPCallPriority,
-						   ItemsToCopy.SIPNightRingOffset
+						   ItemsToCopy.SIPNightRingTone
 
 							bCopySIPSettings = True
 							bCopySIPExt = True

@@ -543,9 +543,14 @@ Partial Friend Class frmCopySettings
                     copyResult = CopyResults.CommitFail
                     RefreshAfterCommitFail(successItems, restoreData)
                 End If
-                ' The main window shows the update-required state of the changed devices.
-                frmMaine.DefInstance.RefreshDisplay(False, True, True, True)
             End If
+        End Try
+
+        Try
+            ' The main window shows the update-required state of the changed devices.
+            If multiStarted Then frmMaine.DefInstance.RefreshDisplay(False, True, True, True)
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
         End Try
 
         Return copyResult

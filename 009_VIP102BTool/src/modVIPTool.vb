@@ -758,7 +758,7 @@ Module modVIPTool
                     Case CodeTypes.GroupCacheCode
                         Res = ("Audio Group Dial Code")
 
-                    Case CodeTypes.Phonebook
+                    Case CodeTypes.StaticCacheCode
                         Res = ("Phone Book Dial Code")
 
                     Case CodeTypes.TranslateCode

@@ -166,10 +166,10 @@ Partial Public Class BaseAccess
 
          Select Case CodeItem.CodeType
 
-            ' Attendant destinations clash by prefix: code "12" matches stored "12" and "123",
+            ' Translation codes clash by prefix: code "12" matches stored "12" and "123",
             ' plus whatever DialCodes_GetCodeCondition adds. The item itself is not excluded in
             ' this case.
-            Case CodeTypes.AutoAttnDest
+            Case CodeTypes.TranslateCode
 
                SQL = SQL & _
                      "((A.DialCode LIKE '" & FixString(CodeItem.DialCode) & "%') OR " & DialCodes_GetCodeCondition("A.DialCode", CodeItem.DialCode) & ")"

@@ -203,7 +203,7 @@ Partial Public Class BaseAccess
                                 version = DEVINFO(devType).StrobeAdvanced.GetVersion
                             Case DE.DevConditionTypes.FlashGroups
                                 version = DEVINFO(devType).FlashGroups.GetVersion
-                            Case DE.DevConditionTypes.IC_Server
+                            Case DE.DevConditionTypes.InformaCast
                                 version = DEVINFO(devType).IC_Main.GetVersion
                             Case DE.DevConditionTypes.SIPPreAnnBasic
                                 ' Only device types at SIPLevels.Basic get this row, even if

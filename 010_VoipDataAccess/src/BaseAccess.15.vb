@@ -414,7 +414,7 @@ Partial Public Class BaseAccess
 
             'Look in the codelist for anything with a channel index
             If Not AnyPresent Then
-                Cmd = "SELECT COUNT(*) FROM CODELIST WHERE (ItemType=" & CInt(CodeTypes.Code_RCAList) & ") AND (ItemIndex >= " & ChannelSize & ")"
+                Cmd = "SELECT COUNT(*) FROM CODELIST WHERE (ItemType=" & CInt(CodeListItemTypes.Channel) & ") AND (ItemIndex >= " & ChannelSize & ")"
                 If ExecuteIntQuery(Cmd) > 0 Then AnyPresent = True
             End If
 

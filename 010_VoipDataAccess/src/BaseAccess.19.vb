@@ -81,7 +81,7 @@ Partial Public Class BaseAccess
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "STATICCACHE", "DialCode", "", CodeTypes.StaticCacheCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table GROUPS field GroupID as target CALLGROUPS
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "GROUPS", "GroupID", "", CodeTypes.FunctionalGroupCodes, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "GROUPS", "GroupID", "", CodeTypes.GroupCacheCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
             'do table CIDRINGING field Destination as target CALLERID
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CIDRINGING", "Destination", "", CodeTypes.CIDDestCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
@@ -107,7 +107,7 @@ Partial Public Class BaseAccess
 
             'do table HYBRIDPROPS field AccessDialCode as HYBRID DIAL
             'not as big of an issue for this one because of number ranges
-            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "HYBRIDPROPS", "AccessDialCode", "", CodeTypes.HybridDialCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
+            If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "HYBRIDPROPS", "AccessDialCode", "", CodeTypes.SystemAccessCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)
 
             'do table CODEMISC field DialCode as CODEMISCCODES/ACTIVATEDIALCODE
             If Not DetectOnly Or DetectOnly And InvalidCodes.Count = 0 Then If Not DialCodes_CheckItemLengths(InvalidCodesTemp, CodeLength, True, "CODEMISC", "DialCode", "", CodeTypes.ActivateDialCode, DevConditionTypes.AnyDevice) Then FoundErrors = True Else If InvalidCodesTemp.Count > 0 Then InvalidCodes.AddRange(InvalidCodesTemp)

@@ -177,7 +177,7 @@ Partial Public Class BaseAccess
                     tmpStr = "SELECT C.MacNum, C.Channel, C.DialCode, B.IPAddress, B.DevType, N.EditDHCP, N.EditIP " &
                              "FROM (CHANNELS AS C INNER JOIN BOXES AS B ON C.MacNum=B.MacNum) " &
                              "INNER JOIN NETWORK AS N ON B.MacNum=N.MacNum WHERE (C.DialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
-                    CodeType = CodeTypes.Unicast
+                    CodeType = CodeTypes.ChannelCode
                 Case 2 ' Static Cache
                     CodesTable = "STATICCACHE"
                     FieldName = "DialCode"
@@ -189,7 +189,7 @@ Partial Public Class BaseAccess
                     CodesTable = "GROUPS"
                     FieldName = "GroupID"
                     tmpStr = "SELECT DISTINCT GroupID FROM GROUPS"
-                    CodeType = CodeTypes.Group
+                    CodeType = CodeTypes.GroupCacheCode
                 Case 4 ' CodeTrans
                     CodesTable = "CODETRANS"
                     FieldName = "DialCode"
@@ -205,13 +205,13 @@ Partial Public Class BaseAccess
                     FieldName = "AccessDialCode"
                     tmpStr = "SELECT A.MacNum, A.AccessDialCode, B.DevType FROM HYBRIDPROPS AS A " &
                              "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.AccessDialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
-                    CodeType = CodeTypes.HybridAccess
+                    CodeType = CodeTypes.SystemAccessCode
                 Case 7 ' Virtual Codes
                     CodesTable = "VIRTCODES"
                     FieldName = "DialCode"
                     tmpStr = "SELECT A.MacNum, A.DialCode, B.DevType FROM VIRTCODES AS A " &
                              "INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE (A.DialCode <> '') AND (B.ScanState=" & ScanStates.StateLoaded & ")"
-                    CodeType = CodeTypes.vircd
+                    CodeType = CodeTypes.VirtRelayCode
                 Case 8 ' CODEMISC
                     CodesTable = "CODEMISC"
                     FieldName = "DialCode"
@@ -262,9 +262,9 @@ Partial Public Class BaseAccess
                                     ItemOne.CurrentCode = tmpStr
                                     ItemOne.CodeType = CodeType
                                     Select Case CodeType
-                                    Case CodeTypes.Unicast ' Channels
+                                    Case CodeTypes.ChannelCode ' Channels
                                         ' Device fields come only from CHANNELS rows; a code list
-                                        ' row resolved to Unicast keeps only its code.
+                                        ' row resolved to ChannelCode keeps only its code.
                                         If String.IsNullOrWhiteSpace(TypeField) Then
                                             MacNum = CStr(RowData("MacNum"))
                                             ItemOne.MacNum = MacNum
@@ -282,14 +282,14 @@ Partial Public Class BaseAccess
                                                 End If
                                             End If
                                         End If
-                                    Case CodeTypes.HybridAccess, CodeTypes.vircd
+                                    Case CodeTypes.SystemAccessCode, CodeTypes.VirtRelayCode
                                         ItemOne.MacNum = CStr(RowData("MacNum"))
                                         ItemOne.DevType = CInt(RowData("DevType"))
                                     Case CodeTypes.SystemsDirector, CodeTypes.SystemsPortal
                                         ItemOne.MacNum = CStr(RowData("MacNum"))
                                         ItemOne.ItemIndex = CInt(RowData("ItemIndex"))
                                         ItemOne.DevType = CInt(RowData("DevType"))
-                                    Case CodeTypes.hd, CodeTypes.CodeListDirector, CodeTypes.CodeListPortal
+                                    Case CodeTypes.CodeListChannelCode, CodeTypes.CodeListDirector, CodeTypes.CodeListPortal
                                         ItemOne.MacNum = CStr(RowData("ItemMac"))
                                         ItemOne.ItemIndex = CInt(RowData("ItemIndex"))
                                         ItemOne.DevType = CInt(RowData("DevType"))
@@ -348,27 +348,27 @@ Partial Public Class BaseAccess
 
                                 If MatchFound Then
                                     ' ItemOne is added once, on the first match only. CountA,
-                                    ' CountB and CountC count the Unicast, StaticCache and hd
-                                    ' members of the run.
+                                    ' CountB and CountC count the ChannelCode, StaticCacheCode
+                                    ' and CodeListChannelCode members of the run.
                                     If Not AllOne Then
                                         AllOne = True
                                         AddCodes.Add(ItemOne)
                                         Select Case ItemOne.CodeType
-                                        Case CodeTypes.Unicast
+                                        Case CodeTypes.ChannelCode
                                             CountA += 1
                                         Case CodeTypes.StaticCacheCode
                                             CountB += 1
-                                        Case CodeTypes.hd
+                                        Case CodeTypes.CodeListChannelCode
                                             CountC += 1
                                         End Select
                                     End If
                                     AddCodes.Add(ItemTwo)
                                     Select Case ItemTwo.CodeType
-                                    Case CodeTypes.Unicast
+                                    Case CodeTypes.ChannelCode
                                         CountA += 1
                                     Case CodeTypes.StaticCacheCode
                                         CountB += 1
-                                    Case CodeTypes.hd
+                                    Case CodeTypes.CodeListChannelCode
                                         CountC += 1
                                     End Select
                                     ' When the run reaches the last item, NextIndex moves there so
@@ -384,12 +384,12 @@ Partial Public Class BaseAccess
                                     Exit For
                                 End If
                             Next ThisOne
-                            ' A run made up only of hd items is never reported.
+                            ' A run made up only of CodeListChannelCode items is never reported.
                             If AddCodes.Count > 0 And AddCodes.Count = CountC Then
                                 AddCodes.Clear()
                             End If
-                            ' Exactly one static cache code plus one Unicast or hd code may be the
-                            ' cache entry for that same device code, so the pair is checked
+                            ' Exactly one static cache code plus one channel or code list channel
+                            ' code may be the cache entry for that same device code, so the pair is checked
                             ' against the cache before being reported. Codes that only share a
                             ' prefix are always reported.
                             If (AddCodes.Count = 2) AndAlso ((CountB = 1) And ((CountA = 1) Or (CountC = 1))) Then
@@ -397,7 +397,7 @@ Partial Public Class BaseAccess
                                 ItemOne = AddCodes(0)
                                 ItemTwo = AddCodes(1)
                                 If ItemOne.DialCode = ItemTwo.DialCode Then
-                                    If (ItemOne.CodeType = CodeTypes.Unicast) Or (ItemOne.CodeType = CodeTypes.hd) Then
+                                    If (ItemOne.CodeType = CodeTypes.ChannelCode) Or (ItemOne.CodeType = CodeTypes.CodeListChannelCode) Then
                                         ConflictDevice = ItemOne.IPAddr
                                         ItemIndex = ItemOne.ItemIndex
                                         FoundDev = ItemOne.DevType
@@ -422,9 +422,10 @@ Partial Public Class BaseAccess
                                         CacheIndex = CInt(RowData("Channel"))
                                         CmpTwo = CInt(RowData("DevType"))
                                         ConflictParent = CStr(RowData("IPAddress"))
-                                        ' For a Unicast code the cache must hold the same channel
-                                        ' index and IP address; for hd only the index is compared,
-                                        ' since hd items carry no IP address here.
+                                        ' For a channel code the cache must hold the same channel
+                                        ' index and IP address; for a code list channel code only
+                                        ' the index is compared, since those items carry no IP
+                                        ' address here.
                                         If (CountA > 0) Then
                                             If (CacheIndex <> ItemIndex) Or (ConflictParent <> ConflictDevice) Then
                                                 UnsafeConflictFound = True

@@ -500,7 +500,7 @@ Partial Public Class BaseAccess
             Conflicts = New List(Of dbCodeItem)
             Conflicts.Clear()
 
-            If CodeItem.CodeType = CodeTypes.Extension Then
+            If CodeItem.CodeType = CodeTypes.TranslateCode Then
                 Query = "SELECT DISTINCT GroupID FROM GROUPS " +
                         "WHERE (GroupID LIKE '" & FixString(CodeItem.DialCode) & "%') OR " +
                         DialCodes_GetCodeCondition("GroupID", CodeItem.DialCode)
@@ -515,13 +515,13 @@ Partial Public Class BaseAccess
                     ' And binds tighter than Or, so this means: not a group code, or a group code
                     ' whose match is not the group's own current code. A group being renumbered
                     ' does not conflict with itself.
-                    If CodeItem.CodeType <> CodeTypes.Group _
-                            Or CodeItem.CodeType = CodeTypes.Group _
+                    If CodeItem.CodeType <> CodeTypes.GroupCacheCode _
+                            Or CodeItem.CodeType = CodeTypes.GroupCacheCode _
                             And NextGroup <> CodeItem.CurrentCode Then
 
                         NextItem = New dbCodeItem
                         NextItem.DialCode = NextGroup
-                        NextItem.CodeType = CodeTypes.Group
+                        NextItem.CodeType = CodeTypes.GroupCacheCode
                         NextItem.CurrentCode = NextGroup
                         Conflicts.Add(NextItem)
                     End If

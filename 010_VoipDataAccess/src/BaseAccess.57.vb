@@ -545,7 +545,7 @@ Partial Public Class BaseAccess
                      If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignTextColor) AndAlso
                            DEVINFO(DestDevType).HasSignTextColor(FeatSet, DestVersion) AndAlso
                            (DataRow("TextColor") <> SignRec.TextColor) Then
-                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.SignTextColors).Contains(SignRec.TextColor) Then
+                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor).Contains(SignRec.TextColor) Then
                            DataRow("TextColor") = SignRec.TextColor
                            RecsChanged = True
                         Else
@@ -556,9 +556,9 @@ Partial Public Class BaseAccess
                      If CopyItems.Contains(DeviceEnums.ItemsToCopy.SignClockColor) AndAlso
                               DEVINFO(DestDevType).Sign_ClockColor.HasFeature(FeatSet, DestVersion) AndAlso
                               (DataRow("ClockColor") <> SignRec.ClockColor) Then
-                        ' Clock color is checked against the same SignTextColors list as text
+                        ' Clock color is checked against the same Sign_ClockColor list as text
                         ' color.
-                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.SignTextColors).Contains(SignRec.ClockColor) Then
+                        If FeatSet.GetFeatStringValues(DeviceEnums.FeatureTypes.Sign_ClockColor).Contains(SignRec.ClockColor) Then
                            DataRow("ClockColor") = SignRec.ClockColor
                            RecsChanged = True
                         Else

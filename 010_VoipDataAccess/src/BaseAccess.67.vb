@@ -154,14 +154,14 @@ Partial Public Class BaseAccess
 			Dim SqlQuery As String = "SELECT * FROM STATICCACHE WHERE (MacNum='00-00-00-00-00-00') "
 
 			Select Case CodeItem.CodeType
-				Case DeviceEnums.CodeTypes.CallSign_1
+				Case DeviceEnums.CodeTypes.ChannelCode
 					Dim DevType As Integer = CodeItem.DevType
 					Dim ParentType As Integer = DevTypes_FindParentType(DevType, DevTypes, True, True)
 
 					SqlQuery &= "AND (DialCode='" & DataSupport.MiscSupport.FixString(CodeItem.DialCode) & "') " & _
 					  "AND ((IPAddress <> '" & DataSupport.MiscSupport.FixString(CodeItem.IPAddr) & "') OR (Channel <> " & CodeItem.ItemIndex & ") "
 
-					' For CallSign codes, a row conflicts if it has the same code but a different
+					' For channel codes, a row conflicts if it has the same code but a different
 					' address, channel or type. The child type and its parent both count as the
 					' same type.
 					If (DevType = ParentType) Then
@@ -170,8 +170,8 @@ Partial Public Class BaseAccess
 						SqlQuery &= "OR ((DevType <> " & DevType & ") AND (DevType <> " & ParentType & ")))"
 					End If
 
-				' SubCode also conflicts with every cached code that starts with it.
-				Case DeviceEnums.CodeTypes.SubCode_4
+				' A translation code also conflicts with every cached code that starts with it.
+				Case DeviceEnums.CodeTypes.TranslateCode
 					SqlQuery &= "AND ((DialCode LIKE '" & DataSupport.MiscSupport.FixString(CodeItem.DialCode) & "%') OR " & _
 					  DialCodes_GetCodeCondition("DialCode", CodeItem.DialCode) & ")"
 
@@ -183,14 +183,14 @@ Partial Public Class BaseAccess
 			Using cacheTable As DataTable = FillDataTable("STATICCACHE", SqlQuery)
 				For Each Row As DataRow In cacheTable.Rows
 					Code = CStr(Row("DialCode"))
-					' Mixer codes do not treat their own current code as a conflict. Every
-					' returned item is marked as a Mixer code.
-					If ((CodeItem.CodeType <> DeviceEnums.CodeTypes.Mixer_2) Or
-					  ((CodeItem.CodeType = DeviceEnums.CodeTypes.Mixer_2) And (Code <> CodeItem.CurrentCode))) Then
+					' Static cache codes do not treat their own current code as a conflict. Every
+					' returned item is marked as a static cache code.
+					If ((CodeItem.CodeType <> DeviceEnums.CodeTypes.StaticCacheCode) Or
+					  ((CodeItem.CodeType = DeviceEnums.CodeTypes.StaticCacheCode) And (Code <> CodeItem.CurrentCode))) Then
 
 						Dim TempItem As New DataItems.dbCodeItem()
 						TempItem.DialCode = Code
-						TempItem.CodeType = DeviceEnums.CodeTypes.Mixer_2
+						TempItem.CodeType = DeviceEnums.CodeTypes.StaticCacheCode
 						TempItem.CurrentCode = Code
 						TempItem.IPAddr = CStr(Row("IPAddress"))
 						TempItem.ItemIndex = CInt(Row("Channel"))

@@ -525,15 +525,15 @@ Partial Public Class BaseAccess
 			SQLstr = "SELECT A.MacNum, A.DialCode, B.DevType" &
 			 " FROM VIRTCODES AS A INNER JOIN BOXES AS B ON A.MacNum=B.MacNum WHERE "
 
-			' Screen codes clash with any virtual code that starts with them (LIKE prefix, so "12"
+			' Translation codes clash with any virtual code that starts with them (LIKE prefix, so "12"
 			' matches "123") or meets the extra DialCodes condition; virtual codes clash only with
 			' the same code on another MacNum, so a device's own code is never reported; any other
 			' type clashes with an exact match, including the same device.
 			Select Case CodeItem.CodeType
-				Case CodeTypes.ctScreen
+				Case CodeTypes.TranslateCode
 					SQLstr &= "((A.DialCode LIKE '" & FixString(CodeItem.DialCode) & "%') OR " &
 					 DialCodes_GetCodeCondition("A.DialCode", CodeItem.DialCode) & ")"
-				Case CodeTypes.ctVirt
+				Case CodeTypes.VirtRelayCode
 					SQLstr &= "(A.DialCode='" & FixString(CodeItem.DialCode) & "') AND (A.MacNum <> '" &
 					 FixString(CodeItem.MacNum) & "')"
 				Case Else
@@ -547,7 +547,7 @@ Partial Public Class BaseAccess
 					objCode.DialCode = DialCode
 					' Every result comes from VIRTCODES, so each is marked as a virtual code
 					' whatever the type of the code being checked.
-					objCode.CodeType = CodeTypes.ctVirt
+					objCode.CodeType = CodeTypes.VirtRelayCode
 					objCode.CurrentCode = DialCode
 					objCode.MacNum = CStr(objRow("MacNum"))
 					objCode.DevType = CInt(objRow("DevType"))

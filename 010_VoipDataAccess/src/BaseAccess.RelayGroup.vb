@@ -148,7 +148,7 @@ Partial Public Class BaseAccess
          Conflicts.Clear()
 
          Select Case CodeItem.CodeType
-            Case CodeTypes.DialCodeRange
+            Case CodeTypes.TranslateCode
                ' For a range, any group code starting with the given code conflicts, as does
                ' anything matched by DialCodes_GetCodeCondition.
                SQL = "SELECT DISTINCT DialCode FROM RELAYGROUP WHERE (DialCode LIKE '" & MiscSupport.FixString(CodeItem.DialCode) & "%') OR " &
@@ -168,14 +168,14 @@ Partial Public Class BaseAccess
             For Each rec In dt.Rows
                DialCode = CStr(rec("DialCode"))
 
-               ' For a FullDatabase item, the group's own current code is skipped, so an item does
+               ' For a control group item, the group's own current code is skipped, so an item does
                ' not conflict with itself. Every other match counts.
-               If (CodeItem.CodeType <> CodeTypes.FullDatabase) Or ((CodeItem.CodeType = CodeTypes.FullDatabase) And (DialCode <> CodeItem.CurrentCode)) Then
+               If (CodeItem.CodeType <> CodeTypes.ControlGroupCode) Or ((CodeItem.CodeType = CodeTypes.ControlGroupCode) And (DialCode <> CodeItem.CurrentCode)) Then
                   ConflictItem = New dbCodeItem
                   ConflictItem.DialCode = DialCode
-                  ' Each conflict is returned as a single FullDatabase code whose CurrentCode is
+                  ' Each conflict is returned as a single control group code whose CurrentCode is
                   ' its own code.
-                  ConflictItem.CodeType = CodeTypes.FullDatabase
+                  ConflictItem.CodeType = CodeTypes.ControlGroupCode
                   ConflictItem.CurrentCode = DialCode
                   Conflicts.Add(ConflictItem)
                End If

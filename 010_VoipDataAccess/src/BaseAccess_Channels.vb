@@ -256,13 +256,13 @@ Partial Public Class BaseAccess
                      "LEFT OUTER JOIN NETWORK AS N ON B.MacNum=N.MacNum "
 
             Select Case CodeItem.CodeType
-                Case CodeTypes.CODE_COMPLETE
+                Case CodeTypes.ChannelCode
                     '** For devices, the codes are compared for an exact match **
                     SqlCmd &= "WHERE (C.DialCode='" & FixString(CodeItem.DialCode) & "') AND " &
                                       "((C.MacNum <> '" & FixString(CodeItem.MacNum) & "') OR " &
                                        "(C.Channel <> " & CodeItem.ItemIndex & "))"
-                Case CodeTypes.CODE_CONTAINER
-                    '** For CODE_CONTAINER, conflict occurs if the prefix is the start of the dial code ***
+                Case CodeTypes.TranslateCode
+                    '** For a translation code, conflict occurs if the prefix is the start of the dial code ***
                     SqlCmd &= "WHERE (C.DialCode LIKE '" & FixString(CodeItem.DialCode) & "%') OR " &
                                       DialCodes_GetCodeCondition("C.DialCode", CodeItem.DialCode)
                 Case Else
@@ -297,7 +297,7 @@ Partial Public Class BaseAccess
                     ' For an IP camera item, a row on the same address and channel is the same
                     ' camera seen through another device. That row is not a conflict when its type
                     ' matches the item's type or the item's type is its parent type.
-                    If (CodeItem.CodeType = CodeTypes.CODE_IPCAMERA) AndAlso (Not String.IsNullOrWhiteSpace(IPCIP)) AndAlso ((IPCIP = CodeItem.IPAddr) And (DuplicateChan = CodeItem.ItemIndex)) Then
+                    If (CodeItem.CodeType = CodeTypes.StaticCacheCode) AndAlso (Not String.IsNullOrWhiteSpace(IPCIP)) AndAlso ((IPCIP = CodeItem.IPAddr) And (DuplicateChan = CodeItem.ItemIndex)) Then
                         If (DuplicateType = CodeItem.DevType) Then
                             ChangeIP = False
                         ElseIf (DevTypes_FindParentType(DuplicateType, DevTypes, True, True) = CodeItem.DevType) Then
@@ -311,7 +311,7 @@ Partial Public Class BaseAccess
                         CheckRec.DialCode = DuplicateCode
                         ' Every conflict is reported as a complete code, and the found code also
                         ' becomes its current code.
-                        CheckRec.CodeType = CodeTypes.CODE_COMPLETE
+                        CheckRec.CodeType = CodeTypes.ChannelCode
                         CheckRec.CurrentCode = DuplicateCode
                         CheckRec.MacNum = IPCMac
                         CheckRec.ItemIndex = DuplicateChan

@@ -801,9 +801,10 @@ Partial Public Class BaseAccess
                                       "(D.ItemType=" & CInt(ItemType) & ") AND " &
                                       "(D.ItemText=C.DialCode)))"
                             LookupFieldName = "DialCode"
-                            FTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.CID)
-                            ' Feature sets are loaded only when the CID group has feature types.
-                            ' Without them DevFeatures stays Nothing for AllowChannelCID.
+                            FTypes = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VPH)
+                            ' Feature sets are loaded only when the VPH group (caller ID besides the model
+                            ' flag) has feature types. Without them DevFeatures stays Nothing for
+                            ' AllowChannelCID.
                             If FTypes.Count > 0 Then
                                 Features_GetMultiSet(Sets, FTypes, Nothing, False)
                             End If

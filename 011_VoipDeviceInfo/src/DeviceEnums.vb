@@ -1676,11 +1676,6 @@ Public Module DeviceEnums
         ctVirt
         idialCodeReplace
         idevResponse
-        DialCodeRange
-        FullDatabase
-        CODE_COMPLETE
-        CODE_CONTAINER
-        CODE_IPCAMERA
     End Enum
 
     Public Enum IP_Precedence

@@ -244,7 +244,7 @@ Partial Public Class DeviceInfo
 			Case DeviceEnums.CodeTypes.CodeListIOCode : Return DeviceEnums.CodeListItemTypes.IOControl
 			Case DeviceEnums.CodeTypes.SystemsDirector : Return DeviceEnums.CodeListItemTypes.SystemsDirector
 			Case DeviceEnums.CodeTypes.SystemsPortal : Return DeviceEnums.CodeListItemTypes.SystemsPortal
-			Case DeviceEnums.CodeTypes.Group : Return DeviceEnums.CodeListItemTypes.Group
+			Case DeviceEnums.CodeTypes.GroupCacheCode : Return DeviceEnums.CodeListItemTypes.Group
 			Case DeviceEnums.CodeTypes.idialCodeReplace : Return DeviceEnums.CodeListItemTypes.idialCodeReplace
 			Case Else : Return DeviceEnums.CodeListItemTypes.Unknown
 		End Select

@@ -33,7 +33,8 @@ Public Class BaseAccessTests
                 "ScanSecondary BOOLEAN, ScanRouter BOOLEAN, UseRangePorts BOOLEAN)",
             "CODETRANS (MacNum TEXT, DialCode TEXT, Destination TEXT, PRIMARY KEY (MacNum, DialCode))",
             "DEVCONDS (CondType INTEGER, DevType INTEGER, VersMajor INTEGER, VersMinor INTEGER, VersBuild INTEGER, PRIMARY KEY (CondType, DevType))",
-            "FEATURES (MacNum TEXT, FeatType INTEGER, FeatState BOOLEAN, FeatData INTEGER, FeatString TEXT, PRIMARY KEY (MacNum, FeatType))"}
+            "FEATURES (MacNum TEXT, FeatType INTEGER, FeatState BOOLEAN, FeatData INTEGER, FeatString TEXT, PRIMARY KEY (MacNum, FeatType))",
+            "CHANNELS (MacNum TEXT, Channel INTEGER, DialCode TEXT, PRIMARY KEY (MacNum, Channel))"}
         SQLiteConnection.CreateFile(m_Path)
         Using Conn As New SQLiteConnection("Data Source=" & m_Path & ";Version=3;")
             Conn.Open()
@@ -180,6 +181,18 @@ Public Class BaseAccessTests
         Dim Box As dbBox = Nothing
         Assert.True(m_Db.Boxes_GetItem(Box, "00-11-22-33-44-01"))
         Assert.True(Box.UpdateRequired)
+    End Sub
+
+    <Fact>
+    Public Sub DialCodes_CheckLengths_SkipsBlankChannelCodes()
+        'A channel without a dial code (as DialCodes_ClearBadLength leaves it) is not a wrong length
+        Assert.True(m_Db.Boxes_Add(NewBox(MAC, DeviceTypes.DevPage, 3)))
+        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '')", 0, 0)
+        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '12')", 1, 0)
+        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '123')", 2, 0)
+        Dim Invalid As List(Of dbCodeItem) = Nothing
+        m_Db.DialCodes_CheckLengths(3, Invalid)                  'False: the other code tables are absent here
+        Assert.Equal({"12"}, Invalid.Select(Function(I) I.DialCode).ToArray)
     End Sub
 
     <Fact>

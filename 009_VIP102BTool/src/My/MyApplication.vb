@@ -71,6 +71,7 @@ Namespace My
                     ' holds this name. AppMutex is kept in a field so it stays alive for the whole
                     ' run.
                     AppMutex = New System.Threading.Mutex(False, "NortavioVIP102BToolMutex", bFoundOK)
+                    If bFoundOK AndAlso Environment.OSVersion.Platform = PlatformID.Unix Then bFoundOK = LockInstanceFile()
                     If bFoundOK Then
                         'Keep Alive
                         GC.KeepAlive(AppMutex)
@@ -493,6 +494,25 @@ Namespace My
                 'ignore...logging failure
             End Try
         End Sub
+
+        Private m_InstanceLock As IO.FileStream
+
+        ''' <summary>
+        ''' Under Mono a named mutex is seen only inside its own process, so there the one-copy rule
+        ''' is kept by a lock on a file in the temp folder, held for the whole run (the system drops
+        ''' it when the process ends). False when another copy holds the lock.
+        ''' </summary>
+        Private Function LockInstanceFile() As Boolean
+            m_InstanceLock = New IO.FileStream(IO.Path.Combine(IO.Path.GetTempPath(), "NortavioVIP102BToolMutex-" & Environment.UserName & ".lock"),
+                                               IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            Try
+                m_InstanceLock.Lock(0, 1)
+                Return True
+            Catch ex As IO.IOException
+                m_InstanceLock.Dispose()
+                Return False
+            End Try
+        End Function
 
         'only clear the active flag if the program database is being shut down for good
         Friend Sub DestoryDataConnection(ByVal ClearActive As Boolean)

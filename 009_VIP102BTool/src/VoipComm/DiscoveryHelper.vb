@@ -137,7 +137,7 @@ Friend Class DiscoveryHelper
                                 ' StateIgnored and keeps UseSecure False. Otherwise a failed
                                 ' tool-version check wins over show-only, show-only wins over
                                 ' needing firmware, and only a device that passes all three is
-                                ' StateScanFound. Reordering these tests changes which state a device that
+                                ' StateVersOK. Reordering these tests changes which state a device that
                                 ' matches several of them ends up with.
                                 If (IgnoreDevice) Then
                                     Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateIgnored
@@ -163,7 +163,7 @@ Friend Class DiscoveryHelper
                                             If (DEVINFO(DevType).NeedsFirmware) Then
                                                 Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateNeedsFirmware
                                             Else
-                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateScanFound
+                                                Box.ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateVersOK
                                             End If
                                         End If
                                     End If
