@@ -29,6 +29,7 @@ REQUIRED=(
   tests/DefaultDatabase.Tests/DefaultDatabase.Tests.vbproj
   tests/LssDataAccess.Tests/LssDataAccess.Tests.vbproj
   009_VIP102BTool/src/VIP102BTool.vbproj
+  tests/VIP102BTool.Tests/VIP102BTool.Tests.vbproj
 )
 PENDING=(
   003_VoipDataConverter/src/VoipDataConverter.vbproj
