@@ -518,7 +518,7 @@ Partial Public Class BaseAccess
                                             End If
                                         End If
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
-                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.StrobeGroup)) Then       'StrobeGroup
+                                            If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputStrobeGroup)) Then       'StrobeGroup
                                                 If (DeviceInfo.InputFuncAllowsStrobeGroup(InputFunc)) AndAlso (DBRow("StrobeGroup") <> InputRec.StrobeGroup) Then
                                                     DBRow("StrobeGroup") = InputRec.StrobeGroup
                                                     RecsChanged = True

@@ -1,0 +1,65 @@
+Imports System.IO
+Imports VoipDataAccess
+Imports VoipDataAccess.DataItems
+Imports VoipDataAccess.DataSupport
+Imports VoipDeviceInfo
+Imports Xunit
+
+''' <summary>
+''' The Copy Settings screen offers its items by their ItemsToCopy values and hands the chosen set
+''' to the BaseAccess copy members. These tests copy with the values the screen offers, on a copy
+''' of the default database.
+''' </summary>
+Public Class CopySettingsTests
+    Implements IDisposable
+
+    Private Const SRC_MAC As String = "00-11-22-33-44-01"
+    Private Const DEST_MAC As String = "00-11-22-33-44-02"
+
+    Private ReadOnly m_DbFile As String = Path.Combine(Path.GetTempPath(), "copyset_" & Guid.NewGuid().ToString("N") & ".db")
+    Private ReadOnly m_Access As BaseAccess
+
+    Public Sub New()
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(CopySettingsTests).Assembly.Location), "VIP102B_Default.db"), m_DbFile)
+        Dim Info As New DeviceInfo
+        Info.InitDeviceInfo()
+        m_Access = New BaseAccess(m_DbFile, "", Info)
+        Dim Connected As Boolean = m_Access.Connect()
+        If Not Connected Then Dispose()
+        Assert.True(Connected)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Access.Disconnect()
+        m_Access.Dispose()
+        System.Data.SQLite.SQLiteConnection.ClearAllPools()
+        File.Delete(m_DbFile)
+    End Sub
+
+    ''' <summary>
+    ''' "Secret" (SIPSecret) copies the channel's secret and nothing else; "Access Passcode"
+    ''' (SIPPassCode, a SIP control item) leaves the channel's secret alone.
+    ''' </summary>
+    <Fact>
+    Public Sub SipSecretItemCopiesOnlyTheSecret()
+        Dim Src As New dbSIPChannel With {.MacNum = SRC_MAC, .Channel = 0, .UserName = "src", .Secret = "new-secret"}
+        Assert.True(m_Access.SIPChannels_AddEdit(Src))
+        Assert.True(m_Access.SIPChannels_AddEdit(New dbSIPChannel With {.MacNum = DEST_MAC, .Channel = 0, .UserName = "dest", .Secret = "old"}))
+        Dim Dest As New CopyDestItem With {.ItemKey = DEST_MAC & ";0", .MacNum = DEST_MAC, .ItemNum = 0,
+                                           .DevType = DeviceEnums.DeviceTypes.DevStation, .VersObj = New Version(1, 0, 0)}
+        Dim Changed, ServerChanged, Skipped As Boolean
+
+        Assert.True(m_Access.SIPChannels_Copy(Src, Dest, Nothing, New HashSet(Of DeviceEnums.ItemsToCopy) From {DeviceEnums.ItemsToCopy.SIPPassCode},
+                                              False, False, False, Changed, ServerChanged, Skipped))
+        Assert.False(Changed)
+
+        Assert.True(m_Access.SIPChannels_Copy(Src, Dest, Nothing, New HashSet(Of DeviceEnums.ItemsToCopy) From {DeviceEnums.ItemsToCopy.SIPSecret},
+                                              False, False, False, Changed, ServerChanged, Skipped))
+        Assert.True(Changed)
+        Dim Result As dbSIPChannel = Nothing
+        Assert.True(m_Access.SIPChannels_GetItem(Result, DEST_MAC, 0))
+        Assert.Equal("new-secret", Result.Secret)
+        Assert.Equal("dest", Result.UserName)
+    End Sub
+
+End Class
