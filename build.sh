@@ -30,9 +30,10 @@ REQUIRED=(
   tests/LssDataAccess.Tests/LssDataAccess.Tests.vbproj
   009_VIP102BTool/src/VIP102BTool.vbproj
   tests/VIP102BTool.Tests/VIP102BTool.Tests.vbproj
+  003_VoipDataConverter/src/VoipDataConverter.vbproj
+  tests/VoipDataConverter.Tests/VoipDataConverter.Tests.vbproj
 )
 PENDING=(
-  003_VoipDataConverter/src/VoipDataConverter.vbproj
 )
 
 failed=0
