@@ -22,6 +22,7 @@ REQUIRED=(
   006_CAPDebugger/src/CAPDebugger.vbproj
   tests/CAPDebugger.Tests/CAPDebugger.Tests.vbproj
   stubs/EnterpriseDT.Net.Ftp/EnterpriseDT.Net.Ftp.vbproj
+  stubs/DeviceStandIn/DeviceStandIn.vbproj
   012_VoipShell/src/VoipShell.vbproj
   tests/VoipShell.Tests/VoipShell.Tests.vbproj
   010_VoipDataAccess/src/VoipDataAccess.vbproj

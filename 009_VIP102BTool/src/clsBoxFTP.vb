@@ -5254,7 +5254,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
                 If IsOrigSacFile Then
                     WorkFile = DataFiles.GetFileName(VoipFiles.SystemAccess) '80
                     WorkPath = LocalDir & WorkFile
-                    ' The dry contacts file is sent only when Dry_Contacts is in FileStoreSet and
+                    ' The dry contacts file is sent only when SystemAccess is in FileStoreSet and
                     ' the file exists locally.
                     If System.IO.File.Exists(WorkPath) Then
                         If Not PerformPutFile(WorkPath, WorkFile) Then

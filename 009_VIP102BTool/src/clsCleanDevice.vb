@@ -1212,7 +1212,7 @@ Class clsCleanDevice
 
             'Remove flasher records from a box if they are not aupported by device
             If ((NumFlashers <= 0) Or (SupFlash = DeviceEnums.FlashStyles.None)) Then
-                ' Example: NumFlashers 3 on a type with FLSH_NONE still clears everything and
+                ' Example: NumFlashers 3 on a type with FlashStyles.None still clears everything and
                 ' sets the stored count to 0. A count of 0 clears everything without writing
                 ' the count.
                 ClearAll = True
@@ -3609,7 +3609,7 @@ Class clsCleanDevice
 
                     If (DEVINFO(DevType).PropType = DeviceEnums.PropTypes.UPI) Then
                         ' The UPI interface mode is read only for UPI property types. Every
-                        ' other type passes OFF when deciding whether auto destinations are
+                        ' other type passes NotSet when deciding whether auto destinations are
                         ' used.
                         DevPropInfo = dbAccess.UPIProps_GetIFMode(MacNum)
                     Else

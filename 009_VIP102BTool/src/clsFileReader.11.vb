@@ -276,7 +276,7 @@ Partial Friend Class clsFileReader
                         Else
                             NetRec.SecSetupPort = 0
                             ' A missing secondaryport is flagged only on devices whose
-                            ' SetupPortType is Supported. A missing routerport, below, is flagged
+                            ' SetupPortType is Secondary. A missing routerport, below, is flagged
                             ' only on devices where it is NotSupported.
                             If (DEVINFO(DevType).SetupPortType = SetupPortTypes.Secondary) Then ReadVals.NeedsUpdate = True
                         End If

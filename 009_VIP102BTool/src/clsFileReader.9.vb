@@ -376,7 +376,7 @@ Partial Friend Class clsFileReader
             Dim MacNum As String = ReadVals.MacNum
 
             If ReadVals.MissingOnly Then Return True
-            ' Hardware settings are read only on a full read and only for UPIProps devices. Rec is
+            ' Hardware settings are read only on a full read and only for UPI devices. Rec is
             ' cleared first so callers see Nothing on every early return.
             If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPI Then
                 Return True
@@ -413,7 +413,7 @@ Partial Friend Class clsFileReader
             Dim Devtype As Integer = ReadVals.DevType
             Dim MacNum As String = ReadVals.MacNum
 
-            ' Only UPIProps devices have this record. For other devices the read counts as success
+            ' Only UPI devices have this record. For other devices the read counts as success
             ' with nothing stored.
             If DEVINFO(Devtype).PropType <> DeviceEnums.PropTypes.UPI Then
                 Return True

@@ -532,7 +532,7 @@ Partial Friend Class clsFileWriter
                     If (BoxData.InputConfig = 254) Then
                         ' Handle different input configuration styles
                         If (InpCfgStyle = DeviceEnums.InputConfigStyles.SingleConfig) Then
-                            ' Hutton style writes the single stored property value instead of one
+                            ' SingleConfig style writes the single stored property value instead of one
                             ' line per channel.
                             FileOut.WriteLine("inputconfiguration" & "=" & Props.InputConfig)
                         ElseIf (UseInpCfg = True) Then

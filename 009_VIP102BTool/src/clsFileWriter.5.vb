@@ -687,7 +687,7 @@ Partial Friend Class clsFileWriter
 
                         If DeviceInfo.IsClockCtrlRelay(RelayStyle, dbR.RelayFunction) Then
                             FSWriter.WriteLine("clocktype=" & dbR.ClockType)
-                            ' Pulse start time and duration are written only for Monitor150, and
+                            ' Pulse start time and duration are written only for ClockOADP, and
                             ' only when the firmware version lists that clock type. The clocktype
                             ' line itself is written for every clock control relay.
                             If dbR.ClockType = RelayClockTypes.ClockOADP AndAlso ClockTypes.Contains(CType(dbR.ClockType, RelayClockTypes)) Then

@@ -121,7 +121,7 @@ Partial Friend Class clsFileWriter
                 End If
             End If
 
-            'perhaps Manager record is not available
+            'perhaps EncryptVoip record is not available
             '==================================================================================
             If bWorking Then
                 If modVIPTool.dbAccess.EncryptComms_Exists(MacNum, DeviceEnums.EncryptRecTypes.EncryptVoip) Then

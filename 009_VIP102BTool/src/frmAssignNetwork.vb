@@ -878,7 +878,7 @@ Friend Class frmAssignNetwork
 
 					'Create the current box search conditions
 					Dim bConds As New BoxConditions
-					' Only devices whose identify scan state is Success are listed.
+					' Only devices whose scan state is StateLoaded are listed.
 					bConds.UseScanState = True
 					bConds.ScanState = ScanStates.StateLoaded
 

@@ -47,7 +47,7 @@ Partial Friend Class frmChannels
 
             'Make certain we have a codec list.
             If CodecList Is Nothing Then CodecList = New List(Of VoipDeviceInfo.DeviceEnums.Codecs)
-            ' An empty list passed in gets the None entry added to the caller's own list object.
+            ' An empty list passed in gets the CODEC_UNDEF entry added to the caller's own list object.
             If CodecList.Count = 0 Then CodecList.Add(VoipDeviceInfo.DeviceEnums.Codecs.CODEC_UNDEF)
 
             'Now fill the list.

@@ -380,7 +380,7 @@ LabelVOXChecksDone:
 
                 If (DEVINFO(DevType).HasChannelCodec = True) Then
                     If (cboCodecType.SelectedItem Is Nothing) Then
-                        ' With no codec selected, MuLaw is stored.
+                        ' With no codec selected, G711 is stored.
                         channelInfo.CodecType() = Codecs.G711
                     Else
                         channelInfo.CodecType() = CType(cboCodecType.SelectedItem, clsItemForList).ItemVal

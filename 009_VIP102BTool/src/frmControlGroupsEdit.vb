@@ -187,7 +187,7 @@ Friend Class frmControlGroupsEdit
                         If ItemIndex >= 0 Then
                             ' An exact code and format match only selects the existing member.
                             ' When the code matches with another format, the existing member is
-                            ' removed only if it has Server format and the new entry does not. In
+                            ' removed only if it has Device format and the new entry does not. In
                             ' every other case both entries stay, and the new one is still added
                             ' below.
                             If CodeMatch = True Then

@@ -209,7 +209,7 @@ Partial Friend Class frmCopySettings
             If CopyItemList.Count > 0 Then
                 For Each CopyItem As ItemsToCopy In CopyItemList
                     ' Every flasher item sets CopyItemOpt, which gates loading the source flasher.
-                    ' FlasherOptions maps to the use-groups setting and ItemOptions to flash on
+                    ' FlasherUseGroups maps to the use-groups setting and FlasherOnCalls to flash on
                     ' calls.
                     Select Case CopyItem
                         Case ItemsToCopy.FlasherUseGroups
@@ -522,7 +522,7 @@ Partial Friend Class frmCopySettings
             If CopyItemList.Count > 0 Then
                 For Each CopyItem As ItemsToCopy In CopyItemList
                     Select Case CopyItem
-                        ' ConfigBoardSettings maps to the number of flashers. Every item here sets
+                        ' HwOptionFlasher maps to the number of flashers. Every item here sets
                         ' CopyConfigs, which gates all source reads.
                         Case ItemsToCopy.HwOptionFlasher
                             CopyConfigs = True

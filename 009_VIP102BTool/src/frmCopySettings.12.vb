@@ -44,7 +44,7 @@ Partial Friend Class frmCopySettings
 
             CopyCistItems = CopyItems.ToList
 
-            ' Only Cistera_Address and Cistera_Volume are acted on. If neither is selected, no
+            ' Only CisteraAddrPort and CisteraVolume are acted on. If neither is selected, no
             ' transaction is opened and every target is reported as Success with nothing written.
             If (CopyCistItems.Count > 0) Then
                 For Each Item In CopyCistItems
@@ -360,7 +360,7 @@ Partial Friend Class frmCopySettings
                                         End If
                                     End If
 
-                                    ' CopyItemsList is shared by all targets, so IC_ExtServer must
+                                    ' CopyItemsList is shared by all targets, so IC_Servers must
                                     ' be re-added or removed here for every target before
                                     ' ICMain_CopySettings sees the set. Skipping this would let
                                     ' one target's decision carry into the next.
@@ -371,7 +371,7 @@ Partial Friend Class frmCopySettings
                                     End If
                                 End If
 
-                                ' If IC_ExtServer was the only selected item and was just removed,
+                                ' If IC_Servers was the only selected item and was just removed,
                                 ' the set is empty and no transaction is opened. The target's
                                 ' result then comes from DevIncomplete alone. For example, an
                                 ' SNMP-traps source and a manual target give Incomplete with
@@ -814,7 +814,7 @@ Partial Friend Class frmCopySettings
 
             StringList = CopyItems.ToList()
 
-            ' Any selected item other than SignCD_Remaining or Sign_Brightness is treated as a
+            ' Any selected item other than SignCountdown or SignBrightTiming is treated as a
             ' sign-record field and copied through Signs_CopySettings.
             If (StringList.Count > 0) Then
                 For Each TempItem In StringList

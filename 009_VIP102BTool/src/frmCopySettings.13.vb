@@ -99,9 +99,9 @@ Partial Friend Class frmCopySettings
 
                 'get features and properties table values
                 For Each CopyItem As ItemsToCopy In CopySettings
-                    ' TimeOptions drives the time-server copy, and NtpProperties and NtpCorrect
-                    ' drive the sign record copy. Every other item, including ActiveTime and
-                    ' Format24Hour, drives the property-table copy. Any item at all sets VipFeat.
+                    ' NetTimeServer drives the time-server copy, and SignClockColor and SignClockFormat
+                    ' drive the sign record copy. Every other item, including PropTimeSettings and
+                    ' PropFmt24Hour, drives the property-table copy. Any item at all sets VipFeat.
                     Select Case CopyItem
                         Case ItemsToCopy.NetTimeServer
                             VipFeat = True
@@ -239,7 +239,7 @@ Partial Friend Class frmCopySettings
                     If Not Failed Then
                         InitOutCorr = False
                         ' These defaults are used when the source record supplies nothing. The
-                        ' interval is only read back for ClockGateway devices with Periodic
+                        ' interval is only read back for ClockGW devices with Interval
                         ' correction.
                         InitHour = 2
                         InitMin = 45
@@ -260,7 +260,7 @@ Partial Friend Class frmCopySettings
                                         InitHour = CurClkGwyRec.NTPHour
                                         InitMin = CurClkGwyRec.NTPMinutes
                                     ElseIf InitNtpType = NtpCorrectTypes.Interval Then
-                                        ' A Daily or Periodic correction type selects which fields
+                                        ' A TimeBased or Interval correction type selects which fields
                                         ' are taken. Hybrid records supply no interval.
                                         InitInt = CurClkGwyRec.NTPSynchInt
                                     End If
@@ -403,7 +403,7 @@ Partial Friend Class frmCopySettings
                                             'set copy to active if indicated
                                             If Not UseServerTime AndAlso
                                             CopyItems.Contains(ItemsToCopy.PropTimeSettings) Then
-                                                ' ActiveTime is copied only when both the source and
+                                                ' PropTimeSettings is copied only when both the source and
                                                 ' the destination are at TimeLevels.Offsets.
                                                 If DEVINFO(m_DevType).TimeLevel = TimeLevels.Offsets And
                                                     DEVINFO(NextVipType).TimeLevel = TimeLevels.Offsets Then
@@ -413,7 +413,7 @@ Partial Friend Class frmCopySettings
 
                                             'see if copy format 24 hour
                                             If CopyItems.Contains(ItemsToCopy.PropFmt24Hour) Then
-                                                ' Format24Hour goes through the property table only
+                                                ' PropFmt24Hour goes through the property table only
                                                 ' when the destination lacks Sign_Main or lacks
                                                 ' Sign_ClockFormat.
                                                 If DEVINFO(NextVipType).Fmt24Hour.HasFeature(NextVipVers) Then
@@ -758,7 +758,7 @@ Partial Friend Class frmCopySettings
             'see if we are copying anything
             If CopyItems.Count > 0 Then
                 ' GroupTLI controls the primary threat-level copy. It is false only when
-                ' ThreatGroup is the sole item, and then only the groups are copied.
+                ' TLI_ActGroups is the sole item, and then only the groups are copied.
                 PrimaryTLI = True
                 GroupTLI = True
                 If CopyItems.Contains(ItemsToCopy.TLI_ClearGroup) Then

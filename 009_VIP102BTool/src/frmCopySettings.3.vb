@@ -325,8 +325,8 @@ Partial Friend Class frmCopySettings
 
                                     ' The 24-hour format is considered only when the sign lacks
                                     ' the clock-format feature (timeRev False). A sign with that
-                                    ' feature is judged only by Sign_SetClockFmt, so copying just
-                                    ' System_Set24HrFormat never qualifies it.
+                                    ' feature is judged only by SignClockFormat, so copying just
+                                    ' PropFmt24Hour never qualifies it.
                                     If legalDest = False And timeRev = False Then
                                         If copyItemSet.Contains(ItemsToCopy.PropFmt24Hour) Then
                                             If DEVINFO(dType).Fmt24Hour.HasFeature(devVersion) = True Then

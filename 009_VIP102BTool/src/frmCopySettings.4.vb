@@ -728,7 +728,7 @@ Partial Friend Class frmCopySettings
                     eInStyle = DEVINFO(m_DevType).InputStyle
                     eInType = DeviceInfo.GetInputType(m_DevType, m_FromConfigStyle, m_InputConfig, m_ItemNum)
 
-                    ' A None input type fails the fill without reading the input.
+                    ' An Unknown input type fails the fill without reading the input.
                     If (eInType = DeviceEnums.InputTypes.Unknown) Then
                         bRetVal = False
                     ElseIf Not dbAccess.Inputs_GetItem(dbInp, Me.m_MacNum, m_BaseIndex, m_ItemNum) Then
@@ -1067,7 +1067,7 @@ Partial Friend Class frmCopySettings
                     Me.Text = "Copy SIP Extension"
                     clbFrom.Visible = True  'horizontal oriented list
 
-                    ' Extensions are listed only at SIP level Two. At any other level the list
+                    ' Extensions are listed only at SIP level Advanced. At any other level the list
                     ' stays empty and the return value stays True.
                     If eSIPLevel = DeviceEnums.SIPLevels.Advanced Then
                         If Not dbAccess.SIPExtensions_GetItem(dbSIPExt, m_MacNum, 9999, m_ItemNum) Then

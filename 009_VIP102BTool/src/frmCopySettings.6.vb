@@ -667,7 +667,7 @@ Partial Friend Class frmCopySettings
                                 Dim DestInputStyle As InputStyles = DEVINFO(DestDevType).InputStyle
                                 DestConfigStyle = DEVINFO(DestDevType).GetInputConfigStyle(DestFeatureSet, DestVersObj)
 
-                                ' Config copy is limited to InputSupervision devices with a
+                                ' Config copy is limited to Standard input-style devices with a
                                 ' SingleConfig or MultiConfig config style; all others
                                 ' fail.
                                 If DestInputStyle <> InputStyles.Standard Then

@@ -754,7 +754,7 @@ Partial Friend Class frmCopySettings
                                             ItemFailed = True
                                         End If
                                         If CopyOK Then
-                                            ' WiFi and AccessPoint both enable the Wi-Fi block,
+                                            ' WiFi_Main and WiFi_AP both enable the Wi-Fi block,
                                             ' but each copies only its own fields. Access point
                                             ' fields go only to destinations with access point
                                             ' support.

@@ -510,7 +510,7 @@ Friend Class frmDeviceCleanup
                                 Case DeviceEnums.CodeListItemTypes.Input848  'keycodes, input 1-4 and set area = 0
                                     ItemDetail = "Input " & (ItemIndex + 1)
 
-                                ' Relay and Relay2 share the label "Relay n". The key above still
+                                ' Relay848 and RelayStnd share the label "Relay n". The key above still
                                 ' includes the type number, so both appear as separate rows.
                                 Case DeviceEnums.CodeListItemTypes.Relay848, DeviceEnums.CodeListItemTypes.RelayStnd  'relay codes
                                     ItemDetail = "Relay " & (ItemIndex + 1)

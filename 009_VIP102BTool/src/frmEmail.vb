@@ -253,7 +253,7 @@ Friend Class frmEmail
             InitDeviceSettings = True
             verified = False
 
-            ' The style stays None when the device record cannot be read, and that value then
+            ' The style stays AddrStyle_NoAddress when the device record cannot be read, and that value then
             ' drives the server length limit and key filter.
             m_AddrStyle = AddrStyles.AddrStyle_NoAddress
             If Not dbAccess.Boxes_GetItem(box, m_MacNum) Then

@@ -2991,7 +2991,7 @@ Friend Class frmFirmware
                   If dbAccess.Boxes_GetItem(dbBX, boxParams.ProgMac) Then
                      '*** Make sure not to operate on a replaced box object here ***
                      If (dbBX.ScanState <> ScanStates.StateRemoved) Then
-                        ' Records in the Replaced state are left untouched.
+                        ' Records in the StateRemoved state are left untouched.
                         iOldType = dbBX.DevType
                         sDoneMac = dbBX.MacNum
                         '*** Trigger the extra conflict processing if necessary ***

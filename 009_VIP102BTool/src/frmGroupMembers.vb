@@ -530,7 +530,7 @@ Friend Class frmGroupMembers
 
                             If Len(BoxName) = 0 Then BoxName = MacNum
 
-                            ' NotPresent types are never listed. Conditional types are listed only
+                            ' NeverShow types are never listed. ShowWhenMembers types are listed only
                             ' when some group already has members of that device type. All other
                             ' types are listed.
                             Select Case ObjState

@@ -258,7 +258,7 @@ Friend Class frmHwOptions
                                 End Select
                                 ' Boxes_SetUpdateRequired runs at most once per save, because
                                 ' RecsXtend latches after the first success. It runs only for a
-                                ' Polycom, Cistera or Revolution change. Flasher leaves ModPresent
+                                ' Polycom, Cistera or SynApps change. Flasher leaves ModPresent
                                 ' False, so a flasher change never marks the device as needing an
                                 ' update.
                                 If RetStat And ModPresent And SpecResult And Not RecsXtend Then

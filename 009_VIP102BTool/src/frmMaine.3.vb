@@ -442,8 +442,9 @@ Partial Friend Class frmMaine
             ' Only execute once
             TimerStartup.Enabled = False
 
-            ' Close the splash form
-            SplashManager.CloseSplash()
+            ' Close the splash form now: the start is over, and a deferred close (the splash's
+            ' own timer) never comes under Mono, whose live splash loop then stalls this window
+            SplashManager.CloseSplash(True)
 
             ' Check if we need to display the startup form
             If GetBoolFromReg("StartScreen", True) Then

@@ -1217,7 +1217,7 @@ Friend Class frmPagingDiag
                 'An error occurred.
                 Success = False
             End If
-            ' The Sample Page button is shown only when the database holds at least one sample
+            ' The Sample Page button is shown only when the database holds at least one StateGotFiles
             ' device.
             If (dbAccess.Boxes_GetNumState(VoipDeviceInfo.DeviceEnums.ScanStates.StateGotFiles, True) > 0) Then
                 cmdSample.Visible = True

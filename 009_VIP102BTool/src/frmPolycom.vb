@@ -979,7 +979,7 @@ Friend Class frmPolycom
 
                 ' This runs only when memberships changed and no group was created. When a group
                 ' was created, Polycom has already flagged the devices, so
-                ' Group_Member_Modified is not raised as well. The device is added to ChangedMacs
+                ' the Polycom condition is not raised again. The device is added to ChangedMacs
                 ' so the main list marks it after commit.
                 If bSuccess Then
                     If Not dbAccess.Boxes_SetUpdateRequired(True, Me.m_MacNum) Then

@@ -97,8 +97,9 @@ Friend Class frmReset
                 Conds.UseResetRequired = True
                 Conds.ResetRequired = True
             Case ResetModes.Selected
-                ' An empty selection selects nothing rather than every device.
-                Conds.SelectedMacs = If(SelectedMacs, New HashSet(Of String))
+                ' An empty selection selects nothing rather than every device: Boxes_GetAll keeps
+                ' every device for an empty set, so a blank MAC, which no device has, stands in.
+                Conds.SelectedMacs = If(SelectedMacs IsNot Nothing AndAlso SelectedMacs.Count > 0, SelectedMacs, New HashSet(Of String) From {""})
         End Select
         Return Conds
     End Function

@@ -132,7 +132,7 @@ Partial Friend Class frmSIP
                 m_MaxStorePlay = DEVINFO(m_DevType).MaxStorePlay
                 m_HasScope = DEVINFO(m_DevType).ScopeDefs.HasFeature(m_VersObj)
 
-                'Need more info for UPIPage:
+                'Need more info for UPI:
                 If DEVINFO(m_DevType).PropType = PropTypes.UPI Then
                     ' If the UPI properties can't be read, IFMode and StoreFwd keep their zero
                     ' defaults for the channel count below.

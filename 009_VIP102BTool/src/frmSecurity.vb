@@ -1554,7 +1554,7 @@ Friend Class frmSecurity
                         If (AllowSecureUserType(nType)) Then
                             'Create and add item
                             cboDefUserType.Items.Add(New clsItemForList(nType, strType))
-                            ' Normal is preselected. If it is not offered, the first entry is used
+                            ' PinOnly is preselected. If it is not offered, the first entry is used
                             ' instead.
                             If (nType = DeviceEnums.UserTypes.PinOnly) Then
                                 cboDefUserType.SelectedIndex = cboDefUserType.Items.Count - 1

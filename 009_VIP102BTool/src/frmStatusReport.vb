@@ -142,7 +142,7 @@ Friend Class frmStatusReport
             Dim KeyAscii As Integer = AscW(e.KeyChar)
 
             ' The style is read at each key press, so host name characters are allowed only for
-            ' non-IPAddr devices.
+            ' non-IPOnly devices.
             If m_AddrStyle = DeviceEnums.AddrStyles.IPOnly Then
                 modUtility.Allow_IPDigits_Only(KeyAscii)
             Else

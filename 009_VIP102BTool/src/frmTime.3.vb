@@ -351,7 +351,7 @@ Partial Class frmTime
 
     Private Function HasGatewayValues() As Boolean
         Try
-            ' Gateway intervals apply only when the property type is Gateway.
+            ' Gateway intervals apply only when the property type is ClockGW.
             Return (m_PropType = PropTypes.ClockGW)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

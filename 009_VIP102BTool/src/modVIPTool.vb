@@ -91,7 +91,7 @@ Module modVIPTool
         (ByVal hwnd As Integer, ByVal nCmdShow As Integer) As Integer
 
     ''' <summary>
-    ''' Normal and Degraded users are always allowed. Installer is allowed when it is the system's
+    ''' PinOnly and PinPasswd users are always allowed. HotpTime is allowed when it is the system's
     ''' default user type or at least one installer account exists. Any other type, and any
     ''' exception, returns False.
     ''' </summary>

@@ -182,7 +182,7 @@ Partial Public Class BaseAccess
 
                ' When the code type maps to a list item type, the item's own row (same MacNum,
                ' ItemIndex and ItemType) is excluded so it does not clash with itself. With
-               ' None, every exact match is kept.
+               ' Unknown, every exact match is kept.
                ItemType = DeviceInfo.GetCodeListItemType(CodeItem.CodeType)
                If ItemType <> CodeListItemTypes.Unknown Then
                   SQL = SQL & _

@@ -197,7 +197,7 @@ Partial Public Class BaseAccess
             Return Success
          End If
 
-         'NOTE : Only need to check VOIP boxes whose Scan State is "SCANCODETRANS"
+         'NOTE : Only need to check VOIP boxes whose Scan State is "StateLoaded"
          SqlStr = "SELECT B.MacNum, (SELECT COUNT(*) FROM CODETRANS AS C WHERE C.MacNum=B.MacNum) AS NumEntries " &
                   "FROM BOXES AS B WHERE " & DevCondStr & " AND " &
                   "(B.ScanState=" & CInt(ScanStates.StateLoaded) & ") ORDER BY B.MacNum"

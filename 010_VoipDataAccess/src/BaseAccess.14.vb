@@ -150,7 +150,7 @@ Partial Public Class BaseAccess
                             Case DE.DevConditionTypes.SIPAddressList
                                 version = DEVINFO(devType).SIPAddressList.GetVersion
                             Case DE.DevConditionTypes.SIPAdvanced
-                                ' Only SIPLevels.Advanced qualifies here, while SIPofNLP below
+                                ' Only SIPLevels.Advanced qualifies here, while SIPSettings below
                                 ' accepts any level except None.
                                 If (DEVINFO(devType).SIPLevel = DE.SIPLevels.Advanced) Then
                                     version = DEVINFO(devType).SIPSettings.GetVersion

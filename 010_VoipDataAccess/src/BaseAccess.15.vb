@@ -553,7 +553,7 @@ Partial Public Class BaseAccess
 
             'Now, check for the existence of RelayGroup records
             If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
-                ' All three relay-group problems report RelayGroupMissing, and only the first
+                ' All three relay-group problems report ConflictControlGroup, and only the first
                 ' one found is added.
                 If RelayGroup_DataConflictsExist() Then
                     ConflictItems.Add(ConflictTypes.ConflictControlGroup)

@@ -245,7 +245,7 @@ Partial Public Class BaseAccess
 
                 If GotPhoneBookCode Then
                     ItemType = DeviceInfo.GetCodeListItemType(CodeType)
-                    ' Items of devices in the Removed scan state are skipped. A null ScanState
+                    ' Items of devices in the StateRemoved scan state are skipped. A null ScanState
                     ' means no BOXES row matched, and such an item is kept.
                     Qry = Qry & "AND (A.ItemType=" & CType(ItemType, Integer) & ") AND ((B.ScanState IS Null) OR (B.ScanState <> " & CType(ScanStates.StateRemoved, Integer) & ")) "
                 End If

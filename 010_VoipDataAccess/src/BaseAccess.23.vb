@@ -717,7 +717,7 @@ Partial Public Class BaseAccess
       Result = True
       Recs = New List(Of dbExtSuperList)
 
-      ' An item counts as missing when it has no BOXES row or its box is in the MissingBoard
+      ' An item counts as missing when it has no BOXES row or its box is in the StateRemoved
       ' state. An empty ItemMac returns missing rows for all items.
       SQL = "SELECT A.* FROM EXTSUPERLIST AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
         "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & DeviceEnums.ScanStates.StateRemoved & ")) "

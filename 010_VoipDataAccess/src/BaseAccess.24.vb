@@ -298,7 +298,7 @@ Partial Public Class BaseAccess
             SyslogChanged = False
             DupRowFound = False
 
-            ' Only ActIfOK inputs on boxes whose ScanState is Found are considered, optionally
+            ' Only ExtSupervision inputs on boxes whose ScanState is StateLoaded are considered, optionally
             ' narrowed to one MAC, channel and input.
             CmdStr = "SELECT I.* FROM INPUTS AS I WHERE (I.[function]=" & CInt(InputFuncsStnd.ExtSupervision) _
                    & ") AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=I.MacNum) AND " _
@@ -580,8 +580,8 @@ Partial Public Class BaseAccess
             ListChanged = False
             HasBaseInput = False
 
-            ' This selects rows whose box is Found but whose input is no longer an ActIfOK input
-            ' with a channel >= 0 and a non-empty message. Rows for boxes that are not Found are
+            ' This selects rows whose box is StateLoaded but whose input is no longer an ExtSupervision input
+            ' with a channel >= 0 and a non-empty message. Rows for boxes that are not StateLoaded are
             ' left in place.
             CmdStr = "SELECT A.* FROM " &
                         "EXTSUPERLIST AS A WHERE " &

@@ -722,7 +722,7 @@ Partial Public Class BaseAccess
       RecsChanged = False
 
       ' Removes this device's group selections whose input no longer exists or no longer has the
-      ' AudioGroupSelect function.
+      ' GroupSelect function.
       q = "DELETE FROM GROUPSELECT WHERE (MacNum='" & FixString(MacNum) & "') AND " & "(NOT EXISTS (SELECT B.MacNum FROM INPUTS AS B " &
         "WHERE (B.MacNum=GROUPSELECT.MacNum) " & "AND (B.BaseIndex=GROUPSELECT.BaseIndex) AND " &
         "(B.InputNum=GROUPSELECT.InputNum) AND (B.function=" & CInt(InputFuncsStnd.GroupSelect) & ")" & "))"

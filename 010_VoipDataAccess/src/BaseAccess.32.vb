@@ -376,9 +376,9 @@ Partial Public Class BaseAccess
                                 " FROM {0} AS A WHERE (A.MacNum=BOXES.MacNum) AND {1}))"
                     UpdateText = "UPDATE {0} SET {1}='" & FixString(NewCode) & "' WHERE ({1}='" & FixString(OldCode) & "')"
                     RelayConds = "(A.FollowFormat=" & DeviceEnums.CodeMapFormats.DialCodeOnly & ")"
-                    ' When forced, or when OldCode is not used elsewhere, Programming-format
+                    ' When forced, or when OldCode is not used elsewhere, HybridSysFollow-format
                     ' relays whose FollowRelay is any HybridSysFollowFuncs value are moved too.
-                    ' Otherwise only FromSystemCode relays are moved.
+                    ' Otherwise only DialCodeOnly relays are moved.
                     If ForceSync Or Not AlreadySynced Then
                         Dim FollowVals As Integer() = [Enum].GetValues(GetType(DeviceEnums.HybridSysFollowFuncs))
                         Dim FuncCond As String = Build_FieldMatchCond("A.FollowRelay", FollowVals.ToList)
@@ -391,7 +391,7 @@ Partial Public Class BaseAccess
                     RelayConds = Replace(RelayConds, "A.FollowFormat", "FollowFormat")
                     RelayConds = Replace(RelayConds, "A.FollowRelay", "FollowRelay")
                     ' With an empty new code the matching relays are switched off (FollowCode
-                    ' 'OFF', FollowRelay 0, format None), not pointed at an empty code.
+                    ' 'OFF', FollowRelay 0, format Unknown), not pointed at an empty code.
                     If Len(NewCode) = 0 Then
                         CmdText = "UPDATE RELAYS848 SET FollowCode='OFF', FollowRelay=0, FollowFormat=" & DeviceEnums.CodeMapFormats.Unknown &
                             " WHERE (FollowCode='" & FixString(OldCode) & "') AND " & RelayConds

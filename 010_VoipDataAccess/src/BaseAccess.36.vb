@@ -93,7 +93,7 @@ Partial Public Class BaseAccess
             ElseIf (CopyItems.Count = 0) Then
                 OK = False
             Else
-                ' AllSettings makes every individual item check below pass.
+                ' InputConfigFull makes every individual item check below pass.
                 AllItems = CopyItems.Contains(DeviceEnums.ItemsToCopy.InputConfigFull)
             End If
 
@@ -152,7 +152,7 @@ Partial Public Class BaseAccess
                             cFunction = DBRow("function")
                             cChannel = DBRow("channel")
                             cSyslogMsg = DBRow("SyslogMsg")
-                            ' An input type of None fails the call after the row was read, so
+                            ' An input type of Unknown fails the call after the row was read, so
                             ' nothing is written.
                             InputType = DeviceInfo.GetInputType(DevType, clsConfig, InputConfig, InputNum)
                             Dim AvailFunctions As List(Of Integer) =
@@ -234,10 +234,10 @@ Partial Public Class BaseAccess
                                                         End Select
                                                     End If
                                                     ' When every setting is copied, a function the
-                                                    ' destination cannot use is replaced by NoFunction
+                                                    ' destination cannot use is replaced by NotActive
                                                     ' rather than skipped. For example, copying Push To
                                                     ' Page onto firmware without that feature writes
-                                                    ' NoFunction and still sets AnySkipped.
+                                                    ' NotActive and still sets AnySkipped.
                                                     If (Not OkForGrp) And (AllItems) Then
                                                         OkForGrp = True
                                                         InputFunc = DeviceEnums.InputFuncsStnd.NotActive
@@ -291,7 +291,7 @@ Partial Public Class BaseAccess
                                                         End If
                                                         If (Not DeviceInfo.InputFuncAllowsStrobeGroup(InputFunc)) Then DBRow("StrobeGroup") = ""
                                                         ' Without an Activate On option, the activation type
-                                                        ' falls back to Makes.
+                                                        ' falls back to Normal.
                                                         If (Not DeviceInfo.InputFuncAllowsActivateOn(InputFunc)) Then DBRow("type") = DeviceEnums.InputTypes.Normal
                                                         If (Not DeviceInfo.InputFuncAllowsAccessLevel(IsSerCard, InputFunc)) Then
                                                             DBRow("AccessLevel") = DeviceEnums.AccessLevels.Normal
@@ -446,7 +446,7 @@ Partial Public Class BaseAccess
                                         If (InputType = DeviceEnums.InputTypes.Normal) Then
                                             If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDestCode)) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputSyslog)) Then
                                                 ' DestCode and SyslogMsg are only copied while the
-                                                ' resulting function is ExtSupervisor. Any other
+                                                ' resulting function is ExtSupervision. Any other
                                                 ' function clears them above.
                                                 If (InputFunc = DeviceEnums.InputFuncsStnd.ExtSupervision) Then      'Ext Supervisor
                                                     If (AllItems) OrElse (CopyItems.Contains(DeviceEnums.ItemsToCopy.InputDestCode)) Then       'Add Dest Code
@@ -653,7 +653,7 @@ Partial Public Class BaseAccess
                                         If (Not AllItems) Then
                                             ' A change of syslog text alone also triggers the
                                             ' external supervisor resync, as long as the old or
-                                            ' new function is ExtSupervisor.
+                                            ' new function is ExtSupervision.
                                             If (cFunction <> InputFunc) Or (inChannel <> cChannel) Or (StrComp(cSyslogMsg, tgt_MsgVal) <> 0) Then
                                                 If (InputFunc = DeviceEnums.InputFuncsStnd.ExtSupervision) Or (cFunction = DeviceEnums.InputFuncsStnd.ExtSupervision) Then
                                                     If (Not ExtSuperList_Synchronize(MacNum, BaseIndex, InputNum)) Then

@@ -153,7 +153,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
             InputRecs = New List(Of dbInput)
 
             ' The inner join drops inputs whose device row is missing or whose ScanState is not
-            ' ScanMatch.
+            ' StateLoaded.
             Cmd = "SELECT A.* FROM INPUTS AS A INNER JOIN " & _
                     "BOXES AS B ON A.MacNum=B.MacNum " & _
                   "WHERE " & _
@@ -620,7 +620,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
         Try
             RecsChanged = False
 
-            ' Inputs whose function is DND_option keep their DND values. All other inputs are
+            ' Inputs whose function is DoNotDisturb keep their DND values. All other inputs are
             ' cleared.
             Cmd = "UPDATE INPUTS SET " & _
                         "DNDPriority=0, " & _
@@ -653,7 +653,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
         Try
             RecsChanged = False
 
-            ' Inputs whose function is Extended keep DestCode and SyslogMsg. All other inputs are
+            ' Inputs whose function is ExtSupervision keep DestCode and SyslogMsg. All other inputs are
             ' cleared.
             Cmd = "UPDATE INPUTS SET " & _
                         "DestCode='', " & _

@@ -210,7 +210,7 @@ Partial Public Class BaseAccess
 								' setting or if the destinations are already blank.
 								If CopyItems.Contains(ItemsToCopy.ChnlAutoDest) Or (AuxInputChanged And AuxLimitsApply) Then
 									' This block also runs when AuxInput was just turned on under
-									' aux limits, even if CH_AutoDestination was not requested.
+									' aux limits, even if ChnlAutoDest was not requested.
 									' That way a newly limited channel always has its auto
 									' destination cleared.
 									If AuxLimitsApply Then
@@ -289,7 +289,7 @@ Partial Public Class BaseAccess
 
 #Region "VOX"
 
-								' VOX is forced off under aux limits even when CH_VOX was not
+								' VOX is forced off under aux limits even when ChnlVOX was not
 								' requested. On devices without channel VOX, a requested copy
 								' writes False.
 								If CopyItems.Contains(ItemsToCopy.ChnlVOX) Or (AuxInputChanged And AuxLimitsApply) Then

@@ -318,7 +318,7 @@ Partial Public Class BaseAccess
             SecRecs = New List(Of dbSecureBox)
 
             ' A box counts as missing when it has no BOXES row or its scan state is
-            ' MissingFromPdc. The OR is wrapped in parentheses so the MAC filter below applies to
+            ' StateRemoved. The OR is wrapped in parentheses so the MAC filter below applies to
             ' both cases.
             SelQuery = "SELECT A.* FROM SECUREBOXES AS A LEFT OUTER JOIN BOXES AS B ON A.MacNum=B.MacNum " & _
                     "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateRemoved & ")) "

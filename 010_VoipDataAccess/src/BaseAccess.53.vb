@@ -99,7 +99,7 @@ Partial Public Class BaseAccess
           AddedDestID = False
           WasDropped = False
 
-          ' Only boxes whose ScanState is Completed are synchronised. With a MAC given, only that
+          ' Only boxes whose ScanState is StateLoaded are synchronised. With a MAC given, only that
           ' device and its secure rows are loaded.
           If String.IsNullOrWhiteSpace(SingleMac) = False Then
             BoxCondition = "SELECT * FROM BOXES WHERE " &

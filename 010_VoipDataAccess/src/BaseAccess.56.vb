@@ -213,7 +213,7 @@ Partial Public Class BaseAccess
             CardArray = [Enum].GetValues(GetType(VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes))
             If CardArray.Length > 0 Then
 
-                ' CT_NONE and CT_NET_4_PORT are excluded, so only the remaining card types count
+                ' CardTypes.None and CardTypes.Unknown are excluded, so only the remaining card types count
                 ' as known.
                 For Each CardType In CardArray
                     Select Case CardType
@@ -312,7 +312,7 @@ Partial Public Class BaseAccess
                                     DataRow("MacNum") = MacNum
                                     DataRow("CardNum") = CardNum
                                     ' A new row records only the side being set; the other type
-                                    ' starts as CT_NONE.
+                                    ' starts as CardTypes.None.
                                     If ForDetected Then
                                         'user is setting detected card types
                                         DataRow("CardType") = VoipDeviceInfo.VCSDevice.VCSDeviceInfo.CardTypes.None

@@ -199,9 +199,9 @@ Partial Public Class BaseAccess
                 End If
 
                 'INPUTS table (Rev A.7+)
-                '   Can't use secure code for Command input functions that match the new group number.
+                '   Can't use secure code for CallSwitch input functions that match the new group number.
                 If (Not IsVirtual) Then
-                    ' Only inputs whose function is Command carry a dial code in DestCode. Other
+                    ' Only inputs whose function is CallSwitch carry a dial code in DestCode. Other
                     ' functions use the field differently and are left alone.
                     UpdCmd = String.Format("(A.DestCode='{0}') AND (A.function=" & DeviceEnums.InputFuncsStnd.CallSwitch & ")", OldCode)
                     UpdCmd = String.Format(FlagCmd, "INPUTS", UpdCmd)
@@ -403,7 +403,7 @@ Partial Public Class BaseAccess
                 RelayOption_Cond = Replace(RelayOption_Cond, "A.DestFormat", "DestFormat")
 
                 ' A blank new code clears the destination completely: empty code, relay 0, not a
-                ' group, format None.
+                ' group, format Unknown.
                 If (Len(NewCode) = 0) Then
                     UpdCmd = "UPDATE INPUTS848 SET DestCode='', DestRelay=0, DestGroup=" & FixBool(False) & ", DestFormat=" & DeviceEnums.CodeMapFormats.Unknown & " WHERE (DestCode='" & OldCode & "') AND " & BoolCond("DestGroup", False) & " AND " & RelayOption_Cond
                 Else

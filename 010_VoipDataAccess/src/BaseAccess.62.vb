@@ -92,7 +92,7 @@ Partial Public Class BaseAccess
                             CurField = "ExtensionID"
                         End If
 
-                    ' Only SIPNumber builds a query. Any other category leaves curSQL blank and
+                    ' Only SIPPhoneNum builds a query. Any other category leaves curSQL blank and
                     ' returns True with an empty list.
                     Case Else
                         CurField = ""
@@ -104,7 +104,7 @@ Partial Public Class BaseAccess
                     ' Both SELECTs must return the same columns in the same order under the same
                     ' aliases for UNION ALL to line up. The LEFT joins let rows through without
                     ' PROPERTIES or UPIPROPS, which is why those columns are tested for DBNull
-                    ' below. Deleted boxes are filtered out.
+                    ' below. StateRemoved boxes are filtered out.
                     NewSQL = "SELECT C.MacNum AS MacNum, C.Channel AS Channel, C." & CurField & " AS SearchValue, " &
                       "P.SIPTrunk AS SIPTrunk, B.IPAddress AS IPAddress, B.BoxName AS BoxName, B.DevType AS DevType, " &
                       "B.Channels AS Channels, B.SoftwareMajor AS SoftwareMajor, " &

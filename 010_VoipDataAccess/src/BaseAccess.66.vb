@@ -272,7 +272,7 @@ Partial Public Class BaseAccess
                                 Adapt.FillSchema(Tbl, SchemaType.Source)
                                 Adapt.Fill(Tbl)
                                 ' Only channels with a dial code on boxes whose scan state is
-                                ' NoProblem are used. For a shared dial code, each later row
+                                ' StateLoaded are used. For a shared dial code, each later row
                                 ' overwrites or deletes the main entry that an earlier row
                                 ' wrote.
                                 Cmd = "SELECT C.MacNum, C.Channel, C.DialCode, B.DevType, B.SoftwareMajor, B.SoftwareMinor, B.SoftwareBuild, " &

@@ -19,7 +19,7 @@ Partial Public Class BaseAccess
             If ActiveOnly Then SqlText &= " WHERE " & DataSupport.MiscSupport.BoolCond("Active", True)
 
             SqlText &= " ORDER BY "
-            ' Any sort type other than ByName falls back to sequence order.
+            ' Any sort type other than Description falls back to sequence order.
             If SortType = VoipDeviceInfo.DeviceEnums.SubnetSortTypes.Description Then
                 SqlText &= "Description, SeqNum, CIDR"
             Else

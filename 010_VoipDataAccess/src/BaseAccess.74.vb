@@ -168,7 +168,7 @@ Partial Public Class BaseAccess
                                 End If
                             End If
 
-                            ' KeypadTimeouts covers both the first-key and inter-key timeouts.
+                            ' VPHKeyTimeouts covers both the first-key and inter-key timeouts.
                             If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHKeyTimeouts) Then
                                 If (VoipPhoneRow("FirstKeyTimeout") <> Rec.FirstKeyTimeout) Then
                                     VoipPhoneRow("FirstKeyTimeout") = Rec.FirstKeyTimeout
@@ -181,7 +181,7 @@ Partial Public Class BaseAccess
                                 End If
                             End If
 
-                            ' RelayActivation also carries StartKey and all three Switch fields,
+                            ' VPHCtrlKeys also carries StartKey and all three Switch fields,
                             ' not only the Relay ones.
                             If CopyItems.Contains(DeviceEnums.ItemsToCopy.VPHCtrlKeys) Then
 

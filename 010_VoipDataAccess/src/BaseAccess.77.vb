@@ -94,7 +94,7 @@ Partial Public Class BaseAccess
         Try
             Dim CommandText As String
 
-            ' Only a box at this address that is also in the IgnoredIP state is moved to 0.0.0.0.
+            ' Only a box at this address that is also in the StateIgnored state is moved to 0.0.0.0.
             ' Other boxes at the same address keep it.
             CommandText = "UPDATE BOXES SET IPAddress='0.0.0.0' WHERE " &
                           "(IPAddress='" & FixString(IPAddr) & "') AND " &
@@ -416,7 +416,7 @@ Partial Public Class BaseAccess
                     'Something is wrong!!
                     Boxes_FlagAllForDefaultGroup = False
                 Else
-                    ' Only boxes in the CanBeUpdated state with no group assigned are flagged.
+                    ' Only boxes in the StateLoaded state with no group assigned are flagged.
                     CommandText = "UPDATE BOXES SET HasDefaultGroup=" & FixBool(True) &
                                   " WHERE (ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded).ToString & ")" &
                                   " AND " & DevCond
@@ -512,10 +512,10 @@ Partial Public Class BaseAccess
             End Using
 
             ' With no shared addresses the list is built only from rows already flagged
-            ' IPConflict. With shared addresses every row not set to IgnoredIP is read, and BoxIPs
+            ' IPConflict. With shared addresses every row not set to StateIgnored is read, and BoxIPs
             ' decides which of them count.
             If BoxIPs.Count > 0 Then
-                'Don't include boxes set as 'IgnoredIP' when checking boxes with the same ip.
+                'Don't include boxes set as 'StateIgnored' when checking boxes with the same ip.
                 CommandText = "SELECT * FROM AllIPSettings WHERE (ScanState <> " & _
                               CInt(DeviceEnums.ScanStates.StateIgnored).ToString & ")"
             Else

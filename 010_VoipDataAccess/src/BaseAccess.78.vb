@@ -146,7 +146,7 @@ Partial Public Class BaseAccess
             ' Macs starting with FF-FF-FF are never returned for any verify type.
             Dim SQL As String = "SELECT * FROM BOXES WHERE (MacNum NOT LIKE 'FF-FF-FF%') "
 
-            ' AllAddresses, FirmwareAndBoot and VerifyFirmware get no WasVerified filter here. The
+            ' AllAddresses, FirmwareAndBoot and ProgFirmware get no WasVerified filter here. The
             ' firmware types apply IncludeVerified per row instead, and AllAddresses always
             ' includes verified boxes.
             If (VerifyType <> VerifyTypes.AllAddresses) And
@@ -287,7 +287,7 @@ Partial Public Class BaseAccess
                                 Case VerifyTypes.ProgFirmware, VerifyTypes.FirmwareAndBoot
                                     ' This is where IncludeVerified takes effect for firmware,
                                     ' since the SQL skipped the WasVerified filter. A replaced box
-                                    ' qualifies only when it is not Operating.
+                                    ' qualifies only when it is not StateLoaded.
                                     If DEVINFO(DevType).AllowProgramFirmware AndAlso
                                        (Not WasReplaced Or Not (ScanState = ScanStates.StateLoaded)) AndAlso
                                        (Not WasVerified Or IncludeVerified) Then
@@ -307,7 +307,7 @@ Partial Public Class BaseAccess
                                     If DEVINFO(DevType).HasSerialCards Then AddThis = True
 
                                 Case VerifyTypes.FactoryDefaults
-                                    ' The SQL state condition alone is not enough. Operating boxes
+                                    ' The SQL state condition alone is not enough. StateLoaded boxes
                                     ' are excluded here as well.
                                     If DEVINFO(DevType).AllowClearDNS AndAlso
                                        (ScanState <> ScanStates.StateLoaded) Then AddThis = True
@@ -327,7 +327,7 @@ Partial Public Class BaseAccess
 
                             End Select
 
-                            ' This runs after the type checks, so HideBadPasswd drops BadPassword
+                            ' This runs after the type checks, so HideBadPasswd drops StateBadPasswd
                             ' boxes for every verify type.
                             If AddThis AndAlso (HideBadPasswd And (ScanState = ScanStates.StateBadPasswd)) Then AddThis = False
 
@@ -529,7 +529,7 @@ Partial Public Class BaseAccess
             Result = True
             BoxRecs = New List(Of dbBoxBasic)
 
-            ' For any condition other than AllDevices, an empty built condition fails the call
+            ' For any condition other than AnyDevice, an empty built condition fails the call
             ' without querying. The "B" alias ties the condition to the BOXES alias used below.
             If CondType <> DevConditionTypes.AnyDevice Then
                 DevCond = DevConds_Build(New DevConditionParams("B", CondType))

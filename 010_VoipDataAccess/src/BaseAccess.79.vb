@@ -634,7 +634,7 @@ Partial Public Class BaseAccess
     End Function
 
     ''' <summary>
-    ''' Every box in PasswordFailure moves to PasswdFailLocked in one statement. The result is
+    ''' Every box in StateBadPasswd moves to StateBadPasswdLocked in one statement. The result is
     ''' True even when no rows change.
     ''' </summary>
     Public Function Boxes_PrepareBadPasswdForFTP() As Boolean
@@ -664,7 +664,7 @@ Partial Public Class BaseAccess
             Dim Success As Boolean = False
             CmdStr = "UPDATE BOXES SET "
             If (UseDHCP = False) Then CmdStr &= "IPAddress='" & MiscSupport.FixString(IPAddr) & "', "
-            ' The status flags are cleared and the box drops back to Pingable, so it must be
+            ' The status flags are cleared and the box drops back to StateRescan, so it must be
             ' scanned and verified again.
             CmdStr &= "WasVerified=" & FixBool(False) & ", " &
                       "ResetRequired=" & FixBool(False) & ", " &

@@ -219,7 +219,7 @@ Partial Public Class BaseAccess
                         ' failed, Success is false and this block is skipped.
                         If (Success And num > 0) Then
                             ' we care if something is mapped - so we update firmware UpdateRequired for
-                            ' devices not primary with a status of ImportAvailable
+                            ' devices not primary with a status of AllStatesButNotInitialized
                             ' this is now similar - delete from boxes table if no state
                             ' and they match the dev type and that have an update device type
 

@@ -249,7 +249,7 @@ Partial Public Class BaseAccess
 
                     ParType = DeviceInfo.GetCodeListItemType(CodeItem.CodeType)
                     ' The row being checked is excluded from its own conflicts only when a parent
-                    ' item type exists. With inone no exclusion is added.
+                    ' item type exists. With Unknown no exclusion is added.
                     If Not ParType = DeviceEnums.CodeListItemTypes.Unknown Then
                         Cmd &= " AND ((A.ItemMac <> '" & FixString(CodeItem.MacNum) & "') OR (A.ItemIndex <> " & CodeItem.ItemIndex & ") OR (A.ItemType <> " & ParType & "))"
                     End If

@@ -72,7 +72,7 @@ Partial Public Class BaseAccess
             Dim MapRec As dbCodeMap
             For Each rec In dt.Rows
                MapRec = New dbCodeMap
-               ' Every row is tagged as the RelayGroup format. Member and conflict counts are not
+               ' Every row is tagged as the CtrlGroup format. Member and conflict counts are not
                ' read for the map.
                MapRec.MapFormat = CodeMapFormats.CtrlGroup
                MapRec.DialCode = CStr(rec("DialCode"))

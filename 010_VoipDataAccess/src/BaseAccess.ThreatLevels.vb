@@ -273,7 +273,7 @@ Partial Public Class BaseAccess
                             End If
 
 
-                            ' ThreatPriority copies MinPriority and MaxPriority together, keeping
+                            ' TLI_Priority copies MinPriority and MaxPriority together, keeping
                             ' the range as a pair.
                             If CopyItems.Contains(ItemsToCopy.TLI_Priority) Then
                                 If dbRow("MinPriority") <> MainRec.MinPriority Then

@@ -439,7 +439,7 @@ Partial Public Class BaseAccess
                         OpenCommand.CommandText = CurStatement
                         PerformCommand(OpenCommand)
                         ' This sweep is not limited to the removed device. It drops every
-                        ' membership row whose ItemMac has no BOXES row in the PresentInDb scan
+                        ' membership row whose ItemMac has no BOXES row in the StateLoaded scan
                         ' state, so rows for devices in any other scan state are removed too.
                         CurStatement = "DELETE FROM GROUPMEMLIST WHERE (NOT EXISTS " & _
                             "(SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=GROUPMEMLIST.ItemMac) AND " & _

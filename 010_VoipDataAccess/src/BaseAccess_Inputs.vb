@@ -257,7 +257,7 @@ Partial Public Class BaseAccess
             Dim DevType As Integer
             Dim StndFuncDefault As Integer
             Dim devVer As Version
-            ' Rows given defaults get ToolFlag = NotDef, which equals this value, so they always
+            ' Rows given defaults get ToolFlag = Unknown, which equals this value, so they always
             ' pass the re-sync check further down.
             Const ToolFlag_ClearVal As Integer = CInt(InputConfigs.Unknown)
             Dim DoCleanup As Boolean
@@ -278,7 +278,7 @@ Partial Public Class BaseAccess
             DevType = box.DevType
             devVer = box.GetVersion
             InputConfigStyle = DEVINFO(DevType).GetInputConfigStyle(FeatSet, devVer)
-            ' Only BoardLevel and ByChannel are handled. Any other style leaves the table
+            ' Only SingleConfig and MultiConfig are handled. Any other style leaves the table
             ' untouched.
             If (InputConfigStyle <> InputConfigStyles.SingleConfig And InputConfigStyle <> InputConfigStyles.MultiConfig) Then
                 Return True    'Not a supported device at this time. Just return
@@ -372,7 +372,7 @@ Partial Public Class BaseAccess
                                         ConfigValid = False
                                     End If
                                 End If
-                                ' VolumeControl needs the VolumeUpDown feature for this feature
+                                ' VolumeUpDown needs the VolumeUpDown feature for this feature
                                 ' set and version.
                                 If (ConfigValid And InputConfig = InputConfigs.VolumeUpDown) Then    'new selection must only apply to supported base indicies
                                     If (Not DEVINFO(DevType).Inputs_VolumeUpDown.HasFeature(FeatSet, devVer)) Then
@@ -389,7 +389,7 @@ Partial Public Class BaseAccess
                                 TB_IN_Count = Math.Max(TB_IN_Count, 1)
 
                                 ' Only for a sample device whose configuration is already set, and
-                                ' only in BoardLevel style, is the box's input count rewritten to
+                                ' only in SingleConfig style, is the box's input count rewritten to
                                 ' match the configuration. If that fails, the whole sync fails.
                                 If (InputIsSingle And Not InConfig) Then
                                     If (InputConfigStyle = InputConfigStyles.SingleConfig) Then
@@ -440,7 +440,7 @@ Partial Public Class BaseAccess
                                         Else
                                             dr = Rows(0)
                                             ' Defaults are reapplied when the configuration is
-                                            ' NotDef, or when the input lies past the
+                                            ' Unknown, or when the input lies past the
                                             ' terminal-block count. With TB_IN_Count = 2 and
                                             ' CurInputs = 4, inputs 2 and 3 are reset.
                                             If (InputConfig = InputConfigs.Unknown) Then
@@ -455,7 +455,7 @@ Partial Public Class BaseAccess
                                             ' values happened to match already.
                                             NeedsSave = True    ' make sure this gets saved in all cases
                                             If (InputConfigStyle = InputConfigStyles.MultiConfig) Then
-                                                ' ByChannel rows map to their base index, BoardLevel
+                                                ' MultiConfig rows map to their base index, SingleConfig
                                                 ' rows to their input number. Either falls back to 0
                                                 ' when past the channel count. With CurChannels = 2
                                                 ' and BaseIndex 3, channel becomes 0.
@@ -519,7 +519,7 @@ Partial Public Class BaseAccess
                                             Select Case Input_Type
                                                 Case InputTypes.Normal
                                                     ' A contact function not in the device's standard
-                                                    ' list, or set to Disabled, falls back to the
+                                                    ' list, or set to NotActive, falls back to the
                                                     ' default. Types without a case keep their stored
                                                     ' function.
                                                     If (Not DeviceInfo.GetStndInputFunctions(DevType, Input_Type, FeatSet).Contains(Func)) Then

@@ -656,7 +656,7 @@ Partial Public Class BaseAccess
       RC.UseScanState = True
       RC.ScanState = DeviceEnums.ScanStates.StateLoaded
       RC.DevCondition = DeviceEnums.DevConditionTypes.LockdownList
-      ' Only boxes in the Current scan state with the LockdownList condition are fetched.
+      ' Only boxes in the StateLoaded scan state with the LockdownList condition are fetched.
       If Boxes_GetAll(AllBoxes, RC) = False Then
         RetVal = False
       ElseIf AllBoxes.Count = 0 Then

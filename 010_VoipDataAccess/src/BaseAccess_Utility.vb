@@ -211,7 +211,7 @@ Partial Public Class BaseAccess
                     End Select
 
                     CommState = CInt(DEVINFO.GetCommState(DevType, BoxRec.PlatformTag, ScanStates.StateScanFound, Nothing))
-                    ' A CommStarted state is stored as Incomplete. Any other state from
+                    ' An Unknown state is stored as Indeterminate. Any other state from
                     ' GetCommState is stored unchanged.
                     If CommState = CommStates.Unknown Then
                         CommState = CommStates.Indeterminate

@@ -113,7 +113,7 @@ Partial Public Class DeviceInfo
   ''' <summary>
   ''' Directories the tool uses on a device of this type. Types without a device file system of
   ''' their own (the Windows-hosted soft page and the web-only feature server) get empty
-  ''' settings. No login name or password is filled in here; those come from the user.
+  ''' settings. No password is filled in here; those come from the user.
   ''' </summary>
   Private Function GetCommSettings(ByVal DevType As DeviceEnums.DeviceTypes) As DeviceEnums.COMM_SETTINGS
     Dim Comm As New DeviceEnums.COMM_SETTINGS
@@ -123,6 +123,8 @@ Partial Public Class DeviceInfo
         Return Comm
     End Select
 
+    ' The tool logs in to the devices' administrator account.
+    Comm.UserName = "root"
     Comm.TempDir = "/tmp"
     Comm.StorageDir = "/data"
     Comm.VariableDir = "/var"

@@ -24,7 +24,7 @@ Public Class ShellSettings
     Public Property PlatformTag As String = ""
     'Keep the session open between the commands of one CommandShell
     Public Property KeepOpen As Boolean = False
-    Public Property UserName As String = "root"
+    Public Property UserName As String = ""
     'Device command that resets it; blank uses reboot
     Public Property ResetCommand As String = ""
     'Flush the file systems (sync) after files have changed

@@ -53,7 +53,7 @@ Public Class CommTests
         Using Dev As New UdpClient
             ' Type 99 is not a known device type, so the filter drops that beacon.
             For Each DevType As String In {"99", "34"}
-                Dim Data As String = "1,127.0.0.1,Lobby," & DevType & ",2,6,3,00:1a:2b:3c:4d:5e,1,0,B,255.0.0.0,0.0.0.0,4097,239.1.1.5,P2,10.0.0.7,12"
+                Dim Data As String = "1,127.0.0.1,Lobby," & DevType & ",2,6,3,00:1a:2b:3c:4d:5e,1,0,B,255.0.0.0,0.0.0.0,4097,192.0.2.5,P2,192.0.2.7,12"
                 Dim Bytes As Byte() = Packet("493,0,0,128,0", Data)
                 Dev.Send(Bytes, Bytes.Length, New IPEndPoint(IPAddress.Loopback, m_Port))
             Next
@@ -65,7 +65,7 @@ Public Class CommTests
         Assert.Equal(BeaconCommTypes.Multicast, Item.CommType)
         Assert.Equal("127.0.0.1", Item.IPAddr)
         Assert.Equal("Lobby", Item.BoxName)
-        Assert.Equal("10.0.0.7", Item.DebugIP)
+        Assert.Equal("192.0.2.7", Item.DebugIP)
         Assert.Equal(12, Item.SoftwareBuild)
         Assert.Equal("OW Spkr Plus IC", Info.GetDevTypeDesc(CType(Item.DevType, clsDeviceInfo.DEVICE_TYPES)))
         Assert.Equal("Unknown Type 99", Info.GetDevTypeDesc(CType(99, clsDeviceInfo.DEVICE_TYPES)))
@@ -76,8 +76,8 @@ Public Class CommTests
         Dim Msg As New clsBoxMessage
         Msg.MacNum = "00-1A-2B-3C-4D-5E"
         Msg.IPAddr = "127.0.0.1"
-        Assert.False(Msg.SetParameter(VIP_MSG_PARAMS.Undefined, "10.0.0.9"))
-        Assert.True(Msg.SetParameter(VIP_MSG_PARAMS.DebugIP, "10.0.0.9"))
+        Assert.False(Msg.SetParameter(VIP_MSG_PARAMS.Undefined, "192.0.2.9"))
+        Assert.True(Msg.SetParameter(VIP_MSG_PARAMS.DebugIP, "192.0.2.9"))
 
         Using Dev As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             Dev.Client.ReceiveTimeout = 3000
@@ -97,7 +97,7 @@ Public Class CommTests
             Assert.True(m_Comm.SendMessageToDevices(VIP_MSG_TYPES.SetDebugIP, Items))
             DevThread.Join()
             Assert.StartsWith("11002,0,", Encoding.ASCII.GetString(Received, 0, 64))
-            Assert.Equal("00:1A:2B:3C:4D:5E,10.0.0.9," & m_Port & vbNullChar, Encoding.ASCII.GetString(Received, 64, Received.Length - 64))
+            Assert.Equal("00:1A:2B:3C:4D:5E,192.0.2.9," & m_Port & vbNullChar, Encoding.ASCII.GetString(Received, 64, Received.Length - 64))
             Assert.True(Msg.Result)
         End Using
     End Sub

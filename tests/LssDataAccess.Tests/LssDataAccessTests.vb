@@ -43,10 +43,11 @@ Public Class LssDataAccessTests
     End Sub
 
     ''' <summary>Runs SQL straight on the test database (rows no BaseAccess method writes, and counts).</summary>
-    Private Function RunSql(SQL As String) As Long
+    Private Function RunSql(SQL As String, Optional MacValue As String = MAC) As Long
         Using Conn As New System.Data.SQLite.SQLiteConnection("Data Source=" & m_DbFile & ";Version=3;")
             Conn.Open()
             Using Cmd As New System.Data.SQLite.SQLiteCommand(SQL, Conn)
+                Cmd.Parameters.AddWithValue("@mac", MacValue)
                 If SQL.StartsWith("SELECT") Then Return CLng(Cmd.ExecuteScalar())
                 Return Cmd.ExecuteNonQuery()
             End Using
@@ -69,7 +70,7 @@ Public Class LssDataAccessTests
         AssertSameFields(Props, ReadBack)
 
         Assert.True(m_Access.LssInputs_Add(New List(Of dbLSSInput) From {New dbLSSInput With {.MacNum = MAC, .AccessoryNum = 3, .ResourceIndex = 2}}))
-        RunSql("INSERT INTO SCENARIOENTRYS (MacNum, Scenario, EntryIndex, SourceDialCode, ItemMac) VALUES ('AA-AA-AA-AA-AA-AA', 1, 1, '00010300002', '" & MAC & "')")
+        RunSql("INSERT INTO SCENARIOENTRYS (MacNum, Scenario, EntryIndex, SourceDialCode, ItemMac) VALUES ('AA-AA-AA-AA-AA-AA', 1, 1, '00010300002', @mac)")
         Assert.True(m_Access.LssModuleNum_AddEdit(New dbLSSModuleNum With {.MacNum = MAC, .EndPointNum = 1}))
         Assert.True(m_Access.LssModuleNum_AddEdit(New dbLSSModuleNum With {.MacNum = MAC, .EndPointNum = 12}))
         Dim Endpoints As Dictionary(Of String, Integer) = Nothing
@@ -191,14 +192,14 @@ Public Class LssDataAccessTests
         Assert.True(m_Access.LssGroupMemList_GetMembers(MAC, 1, Relay, 2, Groups))
         Assert.Equal({"0003"}, Groups)
 
-        RunSql("INSERT INTO AUDIOFILES (MacNum, MessageID, Filename, Description, RepeatMode, Priority) VALUES ('" & MAC & "', 2, 'b.wav', 'Evacuate', 1, 5), ('" & MAC & "', 1, 'a.wav', 'Alert', 0, 1), ('AA-AA-AA-AA-AA-AA', 3, 'c.wav', 'Other', 0, 0)")
+        RunSql("INSERT INTO AUDIOFILES (MacNum, MessageID, Filename, Description, RepeatMode, Priority) VALUES (@mac, 2, 'b.wav', 'Evacuate', 1, 5), (@mac, 1, 'a.wav', 'Alert', 0, 1), ('AA-AA-AA-AA-AA-AA', 3, 'c.wav', 'Other', 0, 0)")
         Dim Files As List(Of dbAudioFile) = Nothing
         Assert.True(m_Access.AudioFiles_GetAllForBox(MAC, Files))
         Assert.Equal({1, 2}, Files.Select(Function(F) F.MessageID))
         AssertSameFields(New dbAudioFile With {.MacNum = MAC, .MessageID = 2, .Filename = "b.wav", .Description = "Evacuate", .RepeatMode = 1, .Priority = 5}, Files(1))
 
-        RunSql("INSERT INTO SCENARIOS (MacNum, ScenarioID, Description, Stateful) VALUES ('" & MAC & "', 1, 'Fire', 1), ('" & MAC & "', 2, '', 0)")
-        RunSql("INSERT INTO SCENARIOENTRYS (MacNum, Scenario, EntryIndex, SourceDialCode, ItemMac) VALUES ('" & MAC & "', 1, 2, '00010100002', '" & MAC & "'), ('" & MAC & "', 1, 1, '00010100001', '" & MAC & "')")
+        RunSql("INSERT INTO SCENARIOS (MacNum, ScenarioID, Description, Stateful) VALUES (@mac, 1, 'Fire', 1), (@mac, 2, '', 0)")
+        RunSql("INSERT INTO SCENARIOENTRYS (MacNum, Scenario, EntryIndex, SourceDialCode, ItemMac) VALUES (@mac, 1, 2, '00010100002', @mac), (@mac, 1, 1, '00010100001', @mac)")
         Dim Scenarios As List(Of dbScenario) = Nothing
         Assert.True(m_Access.Scenarios_GetAllForBox(MAC, False, True, Scenarios))
         Assert.Equal({"Fire"}, Scenarios.Select(Function(S) S.ToString))
@@ -216,13 +217,13 @@ Public Class LssDataAccessTests
         For Each BoxMac As String In {MAC, Other}
             Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = BoxMac, .IPAddr = "127.0.0.1", .DevType = DeviceEnums.DeviceTypes.DevVEM}))
             For Each Table As String In Tables
-                RunSql("INSERT INTO " & Table & " (MacNum) VALUES ('" & BoxMac & "')")
+                RunSql("INSERT INTO " & Table & " (MacNum) VALUES (@mac)", BoxMac)
             Next
         Next
         Assert.True(m_Access.Boxes_Delete(MAC))
         For Each Table As String In Tables
-            Assert.True(0 = RunSql("SELECT COUNT(*) FROM " & Table & " WHERE MacNum='" & MAC & "'"), Table)
-            Assert.True(1 = RunSql("SELECT COUNT(*) FROM " & Table & " WHERE MacNum='" & Other & "'"), Table)
+            Assert.True(0 = RunSql("SELECT COUNT(*) FROM " & Table & " WHERE MacNum=@mac"), Table)
+            Assert.True(1 = RunSql("SELECT COUNT(*) FROM " & Table & " WHERE MacNum=@mac", Other), Table)
         Next
     End Sub
 

@@ -62,6 +62,7 @@ Public Class BaseAccessTests
             Using Cmd As New SQLiteCommand(Sql, Conn)
                 Cmd.Parameters.AddWithValue("@a", P1)
                 Cmd.Parameters.AddWithValue("@b", P2)
+                Cmd.Parameters.AddWithValue("@mac", MAC)
                 Cmd.ExecuteNonQuery()
             End Using
         End Using
@@ -187,9 +188,9 @@ Public Class BaseAccessTests
     Public Sub DialCodes_CheckLengths_SkipsBlankChannelCodes()
         'A channel without a dial code (as DialCodes_ClearBadLength leaves it) is not a wrong length
         Assert.True(m_Db.Boxes_Add(NewBox(MAC, DeviceTypes.DevPage, 3)))
-        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '')", 0, 0)
-        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '12')", 1, 0)
-        Execute("INSERT INTO CHANNELS VALUES ('" & MAC & "', @a, '123')", 2, 0)
+        Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '')", 0, 0)
+        Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '12')", 1, 0)
+        Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '123')", 2, 0)
         Dim Invalid As List(Of dbCodeItem) = Nothing
         m_Db.DialCodes_CheckLengths(3, Invalid)                  'False: the other code tables are absent here
         Assert.Equal({"12"}, Invalid.Select(Function(I) I.DialCode).ToArray)

@@ -50,7 +50,7 @@ Friend Class AudioPageInfo
                 Else
                     'see if the one codec chosen requires an ID
                     For Each VoipCodec As CodecInfo In CodecList
-                        ' A single codec still needs the assignment message unless it is None; an
+                        ' A single codec still needs the assignment message unless it is CODEC_UNDEF; an
                         ' empty list never does.
                         If VoipCodec.Codec <> DeviceEnums.Codecs.CODEC_UNDEF Then
                             Return True
