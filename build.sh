@@ -65,7 +65,8 @@ for p in "${REQUIRED[@]}"; do
     dlls+=("$(dirname "$p")/bin/Debug/$name.dll");;
   esac
 done
-mono "$runner" "${dlls[@]}" -noappdomain -noshadow -parallel none 2>&1 | tee /tmp/tests.$$.log
+# A test that hangs (e.g. on a dialog) ends the run after 20 minutes instead of holding CI.
+timeout 1200 mono "$runner" "${dlls[@]}" -noappdomain -noshadow -parallel none 2>&1 | tee /tmp/tests.$$.log
 rc=${PIPESTATUS[0]}
 python3 - /tmp/tests.$$.log <<'PY'
 import re, sys
