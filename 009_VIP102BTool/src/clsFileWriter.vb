@@ -1196,6 +1196,8 @@ Partial Friend Class clsFileWriter
 
         Try
             blnResult = True
+            'Entry names are built from this path; "\" is a separator only where the system says so
+            sourceDirectory = sourceDirectory.Replace("\"c, Path.DirectorySeparatorChar)
 
             'Remove the file if it exists
             If Not FileControl.RemoveFile(FileName) Then
