@@ -942,6 +942,9 @@ Partial Friend Class frmMaine
                 If (Not SameFormType) AndAlso CurrentTab IsNot Nothing And m_CurrentForm IsNot Nothing Then
                     If m_CurrentForm.AutoScroll Then
                         CurrentTab.AutoScroll = False
+                        ' Mono's Show scrolls the page to its first control's right edge; the page
+                        ' starts at its top left, as under Windows
+                        m_CurrentForm.AutoScrollPosition = Point.Empty
                     Else
                         CurrentTab.AutoScroll = True
                     End If
