@@ -127,6 +127,9 @@ Partial Friend Class frmMaine
         Try
             If ((Len(TabKey) > 0) AndAlso (MainTabControl.TabPages.ContainsKey(TabKey))) Then
                 Dim Page As TabPage = MainTabControl.TabPages(TabKey)
+                ' Mono's TabControl reads its old selected index while the selected page goes
+                ' (index out of range), so the first page is selected before.
+                If MainTabControl.SelectedTab Is Page Then MainTabControl.SelectedIndex = 0
                 MainTabControl.TabPages.Remove(Page)
             End If
 

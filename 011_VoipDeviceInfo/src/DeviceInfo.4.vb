@@ -92,16 +92,14 @@ Partial Public Class DeviceInfo
 	End Function
 
 	''' <summary>
-	''' Number of SIP channels that may be active at once: none without the SIP active feature,
-	''' otherwise the SIP channels of the device, limited to the store and play maximum when
-	''' StoreFwdType is StoreAndPlay.
+	''' Number of SIP channels that may be active at once: the SIP channels of the device, limited
+	''' to the store and play maximum when StoreFwdType is StoreAndPlay.
 	''' </summary>
 	Public Function GetNumSIPActive(ByVal DevType As Integer, ByVal FeatSet As FeatureSet, ByVal VersObj As Version,
 									ByVal ChanLimit As Integer, ByVal TranPerMode As Integer, ByVal StoreFwdType As Integer) As Integer
 		Try
 			If Not IsValidDevice(DevType) Then Return 0
 			Dim Feats As DeviceFeatures = Item(DevType)
-			If Not Feats.SIPActive.HasFeature(FeatSet, VersObj) Then Return 0
 
 			Dim NumSIP As Integer = GetNumSIPChannels(DevType, FeatSet, VersObj, ChanLimit)
 			If (StoreFwdType = DeviceEnums.StoreFwdTypes.StoreAndPlay) AndAlso (Feats.MaxStorePlay > 0) Then
