@@ -582,6 +582,7 @@ Public Class MiniShell
                     Return ChangePassword(If(Args.Count > 1, Args(1), m_Device.UserName), Out, Err)
                 Case "reboot", "poweroff", "halt"
                     m_Device.Log("shell: " & String.Join(" ", Args))
+                    If Args(0) = "reboot" Then m_Device.Restarted()
                     Return 0
                 Case "sh"
                     If Args.Count > 2 AndAlso Args(1) = "-c" Then Return RunText(Args(2), Args.Skip(3).ToList, Out, Err)

@@ -141,6 +141,7 @@ Public Class SetupPort
         Select Case MsgID
             Case MSG_RESET
                 m_Device.Log(String.Format("reset (defaults={0}) from {1}", ValueAt(Values, 1), Source))
+                m_Device.Restarted()
                 Ack(CallID, Source)
             Case MSG_SET_IPDATA
                 m_Device.Log(String.Format("set IP: dhcp={0} ip={1} mask={2} gateway={3} dns1={4} dns2={5} from {6}",

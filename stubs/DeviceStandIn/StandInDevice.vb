@@ -209,6 +209,24 @@ Public Class StandInDevice
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' A restart applies the settings the tool sent: the reset the tool asked for in
+    ''' /data/tooldata.ini is then done.
+    ''' </summary>
+    Public Sub Restarted()
+        Try
+            Dim FilePath As String = LocalPath("/data/tooldata.ini")
+            If Not File.Exists(FilePath) Then Exit Sub
+            Dim Lines As String() = File.ReadAllLines(FilePath)
+            For i As Integer = 0 To Lines.Length - 1
+                If Lines(i).Trim.StartsWith("resetrequired=", StringComparison.OrdinalIgnoreCase) Then Lines(i) = "resetrequired=0"
+            Next
+            File.WriteAllLines(FilePath, Lines)
+        Catch ex As Exception
+            Log("error restarting: " & ex.Message)
+        End Try
+    End Sub
+
 #End Region
 
 #Region " Log "
