@@ -3,92 +3,30 @@ Option Explicit On
 Option Infer On
 
 Imports System.Text.RegularExpressions
+Imports VoipDeviceInfo
 
 ''' <summary>
-''' The device types this tool knows, as numbered in the beacon's device type field, with the text
+''' The device types this tool knows (011's DeviceTypes, numbered as the beacon's device type field), with the text
 ''' shown in the Type column and the syslog tag each type writes its debug lines under. The text
 ''' and the tag are both built from the type's name: "DevOWSpkrPlusIC" shows as "OW Spkr Plus IC"
 ''' and tags its lines "OWSPKRPLUSIC".
 ''' </summary>
 Friend Class clsDeviceInfo
 
-    '----- Device types, in the numbering the devices report -----
-    Friend Enum DEVICE_TYPES
-        DevPage
-        DevStation
-        DevTrunk
-        DevOWSpkr
-        DevTBSpkr
-        DevTieLine
-        DevIOUnit
-        DevFeatureServer
-        DevPagingServer
-        DevAppServer
-        DevDistrict
-        DevSoftPage
-        DevGeneric
-        DevNortelStn
-        DevNortelTrunk
-        DevCisco
-        DevDigitalClock
-        DevAnalogClock
-        DevSpkrPlus
-        DevVCSHybrid
-        DevTBGateway
-        DevVEM
-        DevAppServerPro
-        DevRouter
-        DevELaunch
-        DevRGM
-        DevAEM
-        DevPhoneServer
-        DevSign
-        DevClockCtrl
-        DevPageIC
-        DevSpkrPlusIC
-        DevMailServer
-        DevOWSpkrPlus
-        DevOWSpkrPlusIC
-        DevEmergTower
-        DevVCSAdmin
-        DevPageAmped
-        DevSignIC
-        DevSignSpkr
-        DevSignSpkrIC
-        DevVideoDoor
-        DevVCSExpand
-        DevCCServer
-        DevSerialGW
-        DevStrobe
-        DevStnPgCtl
-        DevVAlert
-        DevEmergTowerIC
-        DevIPConsole
-        DevSipCtl
-        DevRCA
-        DevTLI
-        DevDualSignSpkr
-        DevClockGW
-        DevIPHeadend
-        DevOWSignSpkr
-        DevOWDualSignSpkr
-        DevSiteManager
-    End Enum
-
     Private Const TYPE_PREFIX As String = "Dev"
 
-    Private m_TypeDescs As Dictionary(Of DEVICE_TYPES, String)
-    Private m_SyslogTags As Dictionary(Of DEVICE_TYPES, String)
+    Private m_TypeDescs As Dictionary(Of DeviceEnums.DeviceTypes, String)
+    Private m_SyslogTags As Dictionary(Of DeviceEnums.DeviceTypes, String)
 
     Public Sub New()
         Dim StrName As String
 
-        m_TypeDescs = New Dictionary(Of DEVICE_TYPES, String)
-        m_SyslogTags = New Dictionary(Of DEVICE_TYPES, String)
+        m_TypeDescs = New Dictionary(Of DeviceEnums.DeviceTypes, String)
+        m_SyslogTags = New Dictionary(Of DeviceEnums.DeviceTypes, String)
         Try
-            For Each DevType As DEVICE_TYPES In [Enum].GetValues(GetType(DEVICE_TYPES))
+            For Each DevType As DeviceEnums.DeviceTypes In [Enum].GetValues(GetType(DeviceEnums.DeviceTypes))
                 '----- Drop the prefix, then split the words at each change of case -----
-                StrName = Mid([Enum].GetName(GetType(DEVICE_TYPES), DevType), Len(TYPE_PREFIX) + 1)
+                StrName = Mid([Enum].GetName(GetType(DeviceEnums.DeviceTypes), DevType), Len(TYPE_PREFIX) + 1)
                 m_TypeDescs.Add(DevType, Regex.Replace(StrName, "(?<=[a-z])(?=[A-Z])|(?<=[A-Z])(?=[A-Z][a-z])", " "))
                 m_SyslogTags.Add(DevType, UCase(StrName))
             Next
@@ -99,7 +37,7 @@ Friend Class clsDeviceInfo
     End Sub
 
     ''' <summary>
-    ''' Returns the reported device type corrected for this tool. Every type in DEVICE_TYPES keeps
+    ''' Returns the reported device type corrected for this tool. Every type in DeviceTypes keeps
     ''' its number in all firmware versions, so the reported type is returned as it is.
     ''' </summary>
     Public Shared Function TranslateDeviceType(ByVal DevType As Integer, ByVal VersMajor As Integer,
@@ -108,9 +46,9 @@ Friend Class clsDeviceInfo
     End Function
 
     ''' <summary>
-    ''' A number outside DEVICE_TYPES is shown as "Unknown Type" and its number.
+    ''' A number outside DeviceTypes is shown as "Unknown Type" and its number.
     ''' </summary>
-    Public Function GetDevTypeDesc(ByVal DevType As DEVICE_TYPES) As String
+    Public Function GetDevTypeDesc(ByVal DevType As DeviceEnums.DeviceTypes) As String
         Try
             If m_TypeDescs.ContainsKey(DevType) Then Return m_TypeDescs(DevType)
             Return "Unknown Type " & CStr(CInt(DevType))
@@ -128,7 +66,7 @@ Friend Class clsDeviceInfo
         Dim HashTypes As New HashSet(Of Integer)
 
         Try
-            For Each DevType As DEVICE_TYPES In m_TypeDescs.Keys
+            For Each DevType As DeviceEnums.DeviceTypes In m_TypeDescs.Keys
                 HashTypes.Add(CInt(DevType))
             Next
         Catch ex As Exception

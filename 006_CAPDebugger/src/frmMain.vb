@@ -946,7 +946,7 @@ Partial Friend Class frmMain
                                 '----- Compare the DevType -----
                                 If (ObjNet.BeaconItem.DevType <> BeaconItem.DevType) Then
                                     '----- Set the display to a descriptive text -----
-                                    .Cells(dgcDevType.Index).Value = m_DeviceInfo.GetDevTypeDesc(CType(BeaconItem.DevType, clsDeviceInfo.DEVICE_TYPES))
+                                    .Cells(dgcDevType.Index).Value = m_DeviceInfo.GetDevTypeDesc(CType(BeaconItem.DevType, VoipDeviceInfo.DeviceEnums.DeviceTypes))
                                     '----- Set the resort flag if this column was sorted -----
                                     If dgDevice.SortedColumn.Index = dgcDevType.Index Then BoolResort = True
                                 End If
@@ -997,7 +997,7 @@ Partial Friend Class frmMain
                                 .Cells(dgcDevName.Index).Value = BeaconItem.BoxName
 
                                 '----- Update the Type -----
-                                .Cells(dgcDevType.Index).Value = m_DeviceInfo.GetDevTypeDesc(CType(BeaconItem.DevType, clsDeviceInfo.DEVICE_TYPES))
+                                .Cells(dgcDevType.Index).Value = m_DeviceInfo.GetDevTypeDesc(CType(BeaconItem.DevType, VoipDeviceInfo.DeviceEnums.DeviceTypes))
 
                                 '----- Set the IP Address -----
                                 StrSortOrder = BuildIPSeq(BeaconItem.IPAddr)

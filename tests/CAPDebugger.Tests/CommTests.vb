@@ -67,8 +67,8 @@ Public Class CommTests
         Assert.Equal("Lobby", Item.BoxName)
         Assert.Equal("192.0.2.7", Item.DebugIP)
         Assert.Equal(12, Item.SoftwareBuild)
-        Assert.Equal("OW Spkr Plus IC", Info.GetDevTypeDesc(CType(Item.DevType, clsDeviceInfo.DEVICE_TYPES)))
-        Assert.Equal("Unknown Type 99", Info.GetDevTypeDesc(CType(99, clsDeviceInfo.DEVICE_TYPES)))
+        Assert.Equal("OW Spkr Plus IC", Info.GetDevTypeDesc(CType(Item.DevType, VoipDeviceInfo.DeviceEnums.DeviceTypes)))
+        Assert.Equal("Unknown Type 99", Info.GetDevTypeDesc(CType(99, VoipDeviceInfo.DeviceEnums.DeviceTypes)))
     End Sub
 
     <Fact>
