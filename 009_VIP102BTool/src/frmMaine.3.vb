@@ -1094,17 +1094,17 @@ Partial Friend Class frmMaine
 
     End Sub
 
-    Private Sub StatusLabelProtocols_MouseHover(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseHover
+    Private Sub StatusLabel_MouseHover(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseHover, StatusLabelSecure.MouseHover
 
         Try
-            ShowStatusToolTip(StatusLabelProtocols)
+            ShowStatusToolTip(CType(sender, ToolStripStatusLabel))
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
 
     End Sub
 
-    Private Sub StatusLabelProtocols_MouseLeave(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseLeave
+    Private Sub StatusLabel_MouseLeave(sender As Object, e As EventArgs) Handles StatusLabelProtocols.MouseLeave, StatusLabelSecure.MouseLeave
 
         Try
             StatusToolTip.Hide(MainStatusStrip)
@@ -1119,26 +1119,6 @@ Partial Friend Class frmMaine
         Try
             StatusToolTip.Hide(MainStatusStrip)
             mnuSecureComm_Click(sender, e)
-        Catch ex As Exception
-            Trace.WriteLine(ex.ToString)
-        End Try
-
-    End Sub
-
-    Private Sub StatusLabelSecure_MouseHover(sender As Object, e As EventArgs) Handles StatusLabelSecure.MouseHover
-
-        Try
-            ShowStatusToolTip(StatusLabelSecure)
-        Catch ex As Exception
-            Trace.WriteLine(ex.ToString)
-        End Try
-
-    End Sub
-
-    Private Sub StatusLabelSecure_MouseLeave(sender As Object, e As EventArgs) Handles StatusLabelSecure.MouseLeave
-
-        Try
-            StatusToolTip.Hide(MainStatusStrip)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
