@@ -334,6 +334,19 @@ Friend Class clsPassTrack
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Drops every extra password, accepted or not.
+    ''' </summary>
+    Public Sub RemoveAllExtraPasswd()
+        Try
+            SyncLock m_Lock
+                m_ExtraPasswds.Clear()
+            End SyncLock
+        Catch ex As Exception
+            Trace.WriteLine(ex.ToString)
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Password Prompt"

@@ -1317,7 +1317,7 @@ Partial Friend Class frmMaine
                 mnuHidePasswd.Checked = PASS_TRACK.HideBadPasswd
                 SaveBoolToReg(REG_KEY_HIDE_PASSWD, PASS_TRACK.HideBadPasswd)
                 ' Devices with an invalid password leave or join the tree
-                RefreshDisplay(False, True, True, True)
+                RefreshDisplay(True, True, True, True)
             End If
 
         Catch ex As Exception
@@ -1489,7 +1489,7 @@ Partial Friend Class frmMaine
                       "Only the factory default passwords will be tried afterwards.", MsgBoxStyle.Question + MsgBoxStyle.YesNo + _
                       MsgBoxStyle.DefaultButton2, "Remove Tool Passwords") <> MsgBoxResult.Yes Then Exit Sub
 
-            PASS_TRACK.RemoveExtraPasswdNotUsed()
+            PASS_TRACK.RemoveAllExtraPasswd()
             If Not PASS_TRACK.UpdateToolPassword("", False, True) Then
                 MsgBox("The tool passwords could not be removed.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Password Error")
             End If

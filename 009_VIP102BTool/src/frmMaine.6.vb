@@ -957,6 +957,7 @@ Partial Friend Class frmMaine
 
     Public Sub RefreshSecureComm(Optional ByVal SkipSummary As Boolean = False)
 
+        USE_SECURE_COMM = GetBoolFromReg(REG_KEY_SECURE_COMM, REG_DEF_SECURE_COMM)
         RefreshSecureCommExt(SkipSummary)
 
     End Sub

@@ -180,6 +180,7 @@ Module modRegSettings
             ElseIf (Len(RetStr) = 0) AndAlso (Not SaveBoolToReg(REG_KEY_SCAN_PROMPT, REG_DEF_SCAN_PROMPT)) Then
                 RetValue = False
             End If
+            USE_SECURE_COMM = GetBoolFromReg(REG_KEY_SECURE_COMM, REG_DEF_SECURE_COMM)
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

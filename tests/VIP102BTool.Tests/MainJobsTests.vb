@@ -106,4 +106,28 @@ Public Class MainJobsTests
         Assert.Empty(TreeMacs())
     End Sub
 
+    <Fact>
+    Public Sub RemoveAllToolPasswordsLeavesOnlyTheFactoryDefault()
+        ' A remembered main password, an extra one a device accepted and one no device accepted.
+        Dim Track As clsPassTrack = modVIPTool.PASS_TRACK
+        Track.InitFromFiles(Path.Combine(VoipShared.PATH_DATA, "VIP102Info.txt"), Path.Combine(VoipShared.PATH_DATA, "VIP102Info_Backup.txt"),
+                            Path.Combine(VoipShared.PATH_DATA, "VIP102Info_Change.txt"))
+        Assert.True(Track.UpdateToolPassword("main-pw", True))
+        Track.AddExtraPasswd("accepted-pw")
+        Track.SetPasswdUsed(False, "accepted-pw")
+        Track.AddExtraPasswd("unused-pw")
+
+        ' The question is answered Yes, as the user would.
+        Using Answer As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler Answer.Tick, Sub()
+                                        For Each Box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(F) F IsNot m_Main).ToList()
+                                            Box.DialogResult = DialogResult.Yes
+                                        Next
+                                    End Sub
+            CallMain("mnuPasswdRemove_Click", m_Main, EventArgs.Empty)
+        End Using
+
+        Assert.Equal({"factory-pw"}, Track.GetPasswdsAsStrings("factory-pw"))
+    End Sub
+
 End Class

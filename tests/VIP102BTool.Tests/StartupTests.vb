@@ -154,4 +154,19 @@ Public Class StartupTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub StartReadsBackTheRequireSecureCommSetting()
+        ' Manage Secure Communications stores the option; the next start puts it in force.
+        Dim Saved As Boolean = modRegSettings.GetBoolFromReg(modRegSettings.REG_KEY_SECURE_COMM, False)
+        Try
+            Assert.True(modRegSettings.SaveBoolToReg(modRegSettings.REG_KEY_SECURE_COMM, True))
+            modVIPTool.USE_SECURE_COMM = False
+            modRegSettings.InitRegistryValues()
+            Assert.True(modVIPTool.USE_SECURE_COMM)
+        Finally
+            modRegSettings.SaveBoolToReg(modRegSettings.REG_KEY_SECURE_COMM, Saved)
+            modVIPTool.USE_SECURE_COMM = False
+        End Try
+    End Sub
+
 End Class
