@@ -519,9 +519,9 @@ Partial Public Class BaseAccess
                 ' Both the missing-description and equal-data errors report the same conflict
                 ' type, so callers cannot tell them apart.
                 If CodeTrans_DataConflictsExist() Then
-                    ConflictItems.Add(ConflictTypes.CodeTransMissing)
+                    ConflictItems.Add(ConflictTypes.ConflictCodeTrans)
                 ElseIf CodeTrans_DataEqualErrors() Then
-                    ConflictItems.Add(ConflictTypes.CodeTransMissing)
+                    ConflictItems.Add(ConflictTypes.ConflictCodeTrans)
                 End If
             End If
 
@@ -588,7 +588,7 @@ Partial Public Class BaseAccess
                 If Not DetectOnly Or (DetectOnly And ConflictItems.Count = 0) Then
                     If Not DialCodes_GetAllConflicts(True, TransConflicts) Then Valid = False
                     If TransConflicts IsNot Nothing AndAlso TransConflicts.Count > 0 Then
-                        ConflictItems.Add(ConflictTypes.ConflictCodeTrans)
+                        ConflictItems.Add(ConflictTypes.ConflictDialCode)
                     End If
                 End If
             End If

@@ -462,7 +462,6 @@ Public Module DeviceEnums
         ConflictFlashGroups
         ConflictFeatureDefs
         ConflictEncryptComms
-        CodeTransMissing
     End Enum
 
     Public Enum FeatureStates
