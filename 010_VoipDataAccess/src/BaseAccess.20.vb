@@ -259,9 +259,11 @@ Partial Public Class BaseAccess
                     ' before being quoted.
                     Qry = Qry & "AND (" & FullFieldName & " <> '" & FixString(ExcludeStr) & "') "
                 End If
-                ' An unset (blank) code is not treated as a wrong length, for any type; the
-                ' DialCodes_ClearBadLength methods leave blank codes alone too.
-                Qry = Qry & "AND (" & FullFieldName & " <> '') "
+                ' Channel is the only type whose blank codes stay eligible; for all other types an
+                ' unset code is not treated as a wrong length.
+                If CodeType <> CodeTypes.ChannelCode Then
+                    Qry = Qry & "AND (" & FullFieldName & " <> '') "
+                End If
                 ' Secondary keys keep rows for the same code and device adjacent, since the
                 ' non-DISTINCT queries can return duplicates.
                 Qry = Qry & "ORDER BY " & FullFieldName

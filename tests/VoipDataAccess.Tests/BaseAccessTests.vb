@@ -185,15 +185,15 @@ Public Class BaseAccessTests
     End Sub
 
     <Fact>
-    Public Sub DialCodes_CheckLengths_SkipsBlankChannelCodes()
-        'A channel without a dial code (as DialCodes_ClearBadLength leaves it) is not a wrong length
+    Public Sub DialCodes_CheckLengths_ReportsBlankChannelCodes()
+        'A channel without a dial code is reported: Channel is the only type whose blank codes stay eligible
         Assert.True(m_Db.Boxes_Add(NewBox(MAC, DeviceTypes.DevPage, 3)))
         Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '')", 0, 0)
         Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '12')", 1, 0)
         Execute("INSERT INTO CHANNELS VALUES (@mac, @a, '123')", 2, 0)
         Dim Invalid As List(Of dbCodeItem) = Nothing
         m_Db.DialCodes_CheckLengths(3, Invalid)                  'False: the other code tables are absent here
-        Assert.Equal({"12"}, Invalid.Select(Function(I) I.DialCode).ToArray)
+        Assert.Equal({"", "12"}, Invalid.Select(Function(I) I.DialCode).ToArray)
     End Sub
 
     <Fact>
