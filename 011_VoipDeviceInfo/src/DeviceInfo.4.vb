@@ -183,6 +183,7 @@ Partial Public Class DeviceInfo
 				Case DeviceEnums.FeatureGroups.VolumeOffset : Prefix = "VolOffset_"
 				Case DeviceEnums.FeatureGroups.VPH : Prefix = "VPH_"
 				Case DeviceEnums.FeatureGroups.UTM : Prefix = "UTM_"
+				Case DeviceEnums.FeatureGroups.ChHost : RetList.Add(DeviceEnums.FeatureTypes.ChannelHost)
 				Case DeviceEnums.FeatureGroups.VolumeControls
 					RetList.AddRange({DeviceEnums.FeatureTypes.GB_VolumeControls, DeviceEnums.FeatureTypes.GB_RecVol,
 									  DeviceEnums.FeatureTypes.GB_XmtVol, DeviceEnums.FeatureTypes.GB_ChnlPageVol,

@@ -48,4 +48,11 @@ Public Class DeviceInfoCallerTests
         Assert.Equal("ALL_BLACKFIN", DeviceInfo.TranslatePlatform("ALL_BLKFIN"))
         Assert.Equal("", DeviceInfo.TranslatePlatform(" "))
     End Sub
+
+    <Fact>
+    Public Sub ChannelHostGroupCarriesItsFeature()
+        ' The group BaseAccess reads a renamed box's features with
+        Dim Types As List(Of DeviceEnums.FeatureTypes) = DeviceInfo.GetFeatureTypesForGroups(New List(Of DeviceEnums.FeatureGroups) From {DeviceEnums.FeatureGroups.ChHost})
+        Assert.Equal({DeviceEnums.FeatureTypes.ChannelHost}, Types.ToArray)
+    End Sub
 End Class
