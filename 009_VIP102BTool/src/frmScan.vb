@@ -145,6 +145,20 @@ Friend Class frmScan
         Return LostMacs
     End Function
 
+    ''' <summary>
+    ''' Readies the stored devices for a scan, so that the devices it loads are read anew: a scan
+    ''' of all devices resets every device, a scan for missing devices those not loaded, a selected
+    ''' scan the devices in ScanMacs and loading found devices those found (ScanMacs). The data of
+    ''' the devices reset is removed.
+    ''' </summary>
+    Friend Shared Function PrepareForScan(ByVal Mode As ScanModes, ByVal ScanMacs As HashSet(Of String)) As Boolean
+        Select Case Mode
+            Case ScanModes.Selected : Return dbAccess.Devices_PrepareSelectedForScan(ScanMacs, True)
+            Case ScanModes.Prescanned : Return dbAccess.Devices_PrepareSelectedForScan(ScanMacs, False)
+            Case Else : Return dbAccess.Devices_PrepareAllForScan(Mode = ScanModes.Missing)
+        End Select
+    End Function
+
 #End Region
 
 #Region " Form Events "
@@ -274,6 +288,10 @@ Friend Class frmScan
                 ErrorMsg = "Unable to retrieve the current devices.  The scan cannot continue."
                 Exit Function
             End If
+            If Not PrepareForScan(m_Mode, If(m_Mode = ScanModes.Prescanned, New HashSet(Of String)(m_Prescanned.Keys), m_SelectedMacs)) Then
+                ErrorMsg = "Unable to prepare the current devices.  The scan cannot continue."
+                Exit Function
+            End If
 
             '--- Find the devices ---
             If m_Mode = ScanModes.Prescanned Then
@@ -284,9 +302,12 @@ Friend Class frmScan
                 Dim EncryptKeys As List(Of String) = Nothing
                 dbAccess.EncryptCache_GetAllKeys(EncryptKeys)
                 ' A selected scan looks for the given devices only. The others look for all, less
-                ' the devices listed: for a scan of missing devices, those already loaded.
+                ' the devices listed: those on the ignore list and, for a scan of missing devices,
+                ' those already loaded.
                 Dim ScanMacs As New HashSet(Of String)
+                Dim IgnoredMacs As HashSet(Of String) = Nothing
                 If m_Mode = ScanModes.Selected AndAlso m_SelectedMacs IsNot Nothing Then ScanMacs.UnionWith(m_SelectedMacs)
+                If m_Mode <> ScanModes.Selected AndAlso dbAccess.IgnoreList_GetMacs(IgnoredMacs) Then ScanMacs.UnionWith(IgnoredMacs)
                 If m_Mode = ScanModes.Missing Then
                     For Each Known As dbBox In KnownBoxes.Values
                         If Known.ScanState = ScanStates.StateLoaded Then ScanMacs.Add(Known.MacNum)
