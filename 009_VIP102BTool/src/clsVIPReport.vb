@@ -126,6 +126,15 @@ Friend Class clsVIPReport
             MyBase.OnPrintPage(e)
             Dim g As Graphics = e.Graphics
             g.PageUnit = GraphicsUnit.Inch
+            ' Mono's libgdiplus ignores the page unit for text: it measures and places text in units
+            ' of 1/96 in (fonts sized for a 96 dpi screen) and draws them as units of the surface
+            ' below, points when printing and pixels in preview. There measured text is divided by
+            ' TextScale, and DrawText scales text boxes by it and the drawing by TextZoom.
+            Dim TextScale As Single = 1.0!, TextZoom As Single = 1.0!
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                TextScale = 96.0!
+                TextZoom = If(PrintController.IsPreview, g.DpiX, 72.0!) / TextScale
+            End If
             Dim PrintWidth As Single, PrintHeight As Single
             Dim LeftMargin As Single = CSng(e.MarginBounds.Left / 100)
             Dim RightMargin As Single = CSng(e.MarginBounds.Right / 100)
@@ -156,7 +165,7 @@ Friend Class clsVIPReport
             ' Measured once per job, since OnBeginPrint resets it to 0. Only the page number
             ' changes from page to page.
             If m_PageHeaderHeight = 0.0! Then
-                m_PageHeaderHeight = g.MeasureString(PageHead, m_PageHeaderFont).Height
+                m_PageHeaderHeight = g.MeasureString(PageHead, m_PageHeaderFont).Height / TextScale
             End If
             If m_PageHeaderHeight > 0.0! Then
                 ' Pushes the tables below the header when the top margin is too small. For
@@ -186,7 +195,7 @@ Friend Class clsVIPReport
 
                 CurrReport = m_Reports(m_Index)
                 m_TablePrinter.InitBounds(g, PrintWidth, PrintHeight, LeftMargin, RightMargin, TopMargin, _
-                                          BottomMargin, CurrPosition)
+                                          BottomMargin, CurrPosition, TextScale, TextZoom)
                 ' A report continuing from the previous page is already set up. The Setup
                 ' functions run only on a report's first page, because they reset the table and
                 ' would restart it at row 0.
@@ -227,8 +236,8 @@ Friend Class clsVIPReport
                             SF.FormatFlags = (StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit)
                             SF.Trimming = StringTrimming.None
                             SF.Alignment = StringAlignment.Near
-                            g.DrawString(PageHead & CStr(m_PageNum), m_PageHeaderFont, Brushes.Black, _
-                                         PageBox, SF)
+                            DrawText(g, PageHead & CStr(m_PageNum), m_PageHeaderFont, Brushes.Black, _
+                                     PageBox, SF, TextScale, TextZoom)
                         End If
                         m_PageNum += 1
                     End If
@@ -258,6 +267,21 @@ Friend Class clsVIPReport
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Draws text into a box given in inches. With a TextScale other than 1 (Mono, see
+    ''' OnPrintPage) the box cannot clip, as libgdiplus clips to the box converted by the page unit.
+    ''' </summary>
+    Private Shared Sub DrawText(g As Graphics, Text As String, TextFont As Font, TextBrush As Brush, _
+                                Box As RectangleF, SF As StringFormat, TextScale As Single, TextZoom As Single)
+        If TextScale <> 1.0! Then
+            Box = New RectangleF(Box.X * TextScale, Box.Y * TextScale, Box.Width * TextScale, Box.Height * TextScale)
+            SF.FormatFlags = SF.FormatFlags Or StringFormatFlags.NoClip
+            g.ScaleTransform(TextZoom, TextZoom)
+        End If
+        g.DrawString(Text, TextFont, TextBrush, Box, SF)
+        If TextScale <> 1.0! Then g.ResetTransform()
     End Sub
 
     Private Function SetupGroupNamesReport() As Boolean
@@ -747,6 +771,8 @@ Friend Class clsVIPReport
         Private m_TopMargin As Single = 0.0!
         Private m_BottomMargin As Single = 0.0!
         Private m_CurrPosition As Single = 0.0!
+        Private m_TextScale As Single = 1.0!
+        Private m_TextZoom As Single = 1.0!
 
         Private m_AllRowsFirst As Boolean = True
         Private m_FullRowLines As Boolean = True
@@ -781,11 +807,13 @@ Friend Class clsVIPReport
         End Sub
 
         ''' <summary>
-        ''' Called on every page, because each page brings a new Graphics. All values are in inches.
+        ''' Called on every page, because each page brings a new Graphics. All values but the last two
+        ''' (see OnPrintPage) are in inches.
         ''' </summary>
         Public Function InitBounds(myGraph As Graphics, myWidth As Single, myHeight As Single, _
                                    myLeft As Single, myRight As Single, myTop As Single, _
-                                   myBottom As Single, myCurrPosition As Single) As Boolean
+                                   myBottom As Single, myCurrPosition As Single, myTextScale As Single, _
+                                   myTextZoom As Single) As Boolean
             Dim result As Boolean
             Try
                 g = myGraph
@@ -796,6 +824,8 @@ Friend Class clsVIPReport
                 m_TopMargin = myTop
                 m_BottomMargin = myBottom
                 m_CurrPosition = myCurrPosition
+                m_TextScale = myTextScale
+                m_TextZoom = myTextZoom
                 result = True
             Catch ex As Exception
                 Trace.WriteLine(ex.ToString)
@@ -815,7 +845,7 @@ Friend Class clsVIPReport
                 If Len(m_Title) = 0 Then
                     m_TitleHeight = 0.0!
                 Else
-                    m_TitleHeight = g.MeasureString(m_Title, m_TitleFont).Height
+                    m_TitleHeight = g.MeasureString(m_Title, m_TitleFont).Height / m_TextScale
                 End If
 
                 Dim CI As ColumnInfo, TestStr As String, TxtSpec As New StringBuilder(100)
@@ -836,7 +866,7 @@ Friend Class clsVIPReport
                             MyFont = CI.HeaderFont
                         End If
 
-                        HeadHeight = Math.Max(g.MeasureString(ColHead, MyFont).Height, HeadHeight)
+                        HeadHeight = Math.Max(g.MeasureString(ColHead, MyFont).Height / m_TextScale, HeadHeight)
 
                         ' Width 0 means size to the header: the measured width plus 0.2 in, so a
                         ' header 0.3 in wide gives 0.5. An empty header or a zero measure gives 1
@@ -845,7 +875,7 @@ Friend Class clsVIPReport
                             If Len(ColHead) = 0 Then
                                 m_Columns(NumCols).Width = 1.0!
                             Else
-                                ColWidth = g.MeasureString(ColHead, MyFont).Width
+                                ColWidth = g.MeasureString(ColHead, MyFont).Width / m_TextScale
                                 If ColWidth = 0.0! Then
                                     ColWidth = 1.0!
                                 Else
@@ -860,7 +890,7 @@ Friend Class clsVIPReport
                         Else
                             MyFont = CI.DetailFont
                         End If
-                        DetailHeight = Math.Max(g.MeasureString(TestStr, MyFont).Height, DetailHeight)
+                        DetailHeight = Math.Max(g.MeasureString(TestStr, MyFont).Height / m_TextScale, DetailHeight)
                     Next
 
                     m_HeaderRowHeight = HeadHeight
@@ -1382,7 +1412,7 @@ Friend Class clsVIPReport
                             If HeadPos.X + HeadPos.Width > m_RightMargin Then
                                 FoundErrors = True
                             Else
-                                g.DrawString(CellText, MyFont, MyBrush, HeadPos, SF)
+                                DrawText(g, CellText, MyFont, MyBrush, HeadPos, SF, m_TextScale, m_TextZoom)
                                 printed = True
                                 LastColumn = CurrCol
                                 HeadPos.X += HeadPos.Width
@@ -1464,7 +1494,7 @@ Friend Class clsVIPReport
                             If HeadPos.X + HeadPos.Width > m_RightMargin Then
                                 FoundErrors = True
                             Else
-                                g.DrawString(CellText, MyFont, MyBrush, HeadPos, SF)
+                                DrawText(g, CellText, MyFont, MyBrush, HeadPos, SF, m_TextScale, m_TextZoom)
                                 printed = True
                                 LastColumn = CurrCol
                                 HeadPos.X += HeadPos.Width
@@ -1496,7 +1526,7 @@ Friend Class clsVIPReport
                     SF.FormatFlags = (StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit)
                     SF.Trimming = StringTrimming.None
                     SF.Alignment = m_TitleAlign
-                    g.DrawString(m_Title, m_TitleFont, m_TitleBrush, HeadPos, SF)
+                    DrawText(g, m_Title, m_TitleFont, m_TitleBrush, HeadPos, SF, m_TextScale, m_TextZoom)
                     printed = True
                 End If
                 result = printed

@@ -33,7 +33,6 @@ Partial Class frmPrint
         Me.cmdPreview = New System.Windows.Forms.Button()
         Me.cmdClose = New System.Windows.Forms.Button()
         Me.PPD1 = New System.Windows.Forms.PrintPreviewDialog()
-        Me.PrintDialog1 = New System.Windows.Forms.PrintDialog()
         Me.PSD1 = New System.Windows.Forms.PageSetupDialog()
         Me.cmdSetup = New System.Windows.Forms.Button()
         Me.txtDesc = New System.Windows.Forms.TextBox()
@@ -137,10 +136,6 @@ Partial Class frmPrint
         Me.PPD1.Icon = CType(resources.GetObject("PPD1.Icon"), System.Drawing.Icon)
         Me.PPD1.Name = "PPD1"
         Me.PPD1.Visible = False
-        '
-        'PrintDialog1
-        '
-        Me.PrintDialog1.UseEXDialog = True
         '
         'PSD1
         '

@@ -92,6 +92,12 @@ Friend Class frmPrint
             If Not InitReportDocumnet() Then
                 MsgBox("An error occurred and the selected reports cannot be printed at this time.", MsgBoxStyle.Exclamation, "Error")
             Else
+                ' Made here, not with the form: Mono's PrintDialog throws when the printer it knew
+                ' has gone, and then the form would not open at all.
+                If PrintDialog1 Is Nothing Then PrintDialog1 = New PrintDialog With {.UseEXDialog = True}
+                ' Mono's preview leaves its preview controller on the kept document, so a print
+                ' after a preview would go there instead of to the printer.
+                If m_PrintDoc.PrintController.IsPreview Then m_PrintDoc.PrintController = New StandardPrintController
                 PrintDialog1.Document = m_PrintDoc
                 PrintDialog1.AllowPrintToFile = False
                 If PrintDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
