@@ -233,8 +233,9 @@ Partial Public Class BaseAccess
 
                     ' When the type changes, the WHERE also requires the stored type to equal
                     ' OldDevType. A unit stored with any other type matches no row, the count is
-                    ' 0, and the method returns False. The other tables have already been moved to
-                    ' the new MAC at that point. A False result only skips the steps that follow.
+                    ' 0, and the method returns False. The lists above have already been moved to
+                    ' the new MAC at that point; the per-device tables follow this row through their
+                    ' foreign key to BOXES. A False result only skips the steps that follow.
                     CmdText &= " WHERE (MacNum=" & "'" & SqlOldMac & "')"
 
                     If ChangeDevType Then

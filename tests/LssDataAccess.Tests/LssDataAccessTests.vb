@@ -56,6 +56,7 @@ Public Class LssDataAccessTests
 
     <Fact>
     Public Sub PropertiesRoundTripAndEndpointRenumbersResourceAndScenarioCodes()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = MAC, .DevType = DeviceEnums.DeviceTypes.DevVEM}))
         Dim Props As New dbLSSProperty With {.MacNum = MAC, .PanelInterface = 3, .PanelProtocol = 2, .PanelIP = "127.0.0.1",
             .PanelPort = 8080, .PanelSerialFormat = "9600,n,8,1", .EvacAllMsgID = 4, .EvacAllAudioGrp = "0007",
             .TrackPanelSilence = True, .UseKeyDisableSwitch = True, .EndpointFunction = 1, .StopStreamOnPage = True,
@@ -91,6 +92,7 @@ Public Class LssDataAccessTests
 
     <Fact>
     Public Sub AccessoriesAndTypesRoundTripAndRemovingResourcesEmptiesTheAccessory()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = MAC, .DevType = DeviceEnums.DeviceTypes.DevVEM}))
         Dim Types As List(Of dbAccessoryType) = Nothing
         Assert.True(m_Access.AccessoryTypes_GetAll(Types))
         Dim TypeMap As Dictionary(Of Integer, dbAccessoryType) = Nothing
@@ -137,6 +139,7 @@ Public Class LssDataAccessTests
 
     <Fact>
     Public Sub EachResourceKindIsAddedEditedAndReadBack()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = MAC, .DevType = DeviceEnums.DeviceTypes.DevVEM}))
         Dim Input As New dbLSSInput With {.MacNum = MAC, .AccessoryNum = 1, .ResourceIndex = 1, .DialCode = "00010100001", .Description = "Zone 1", .InputMode = 2, .AlarmZone = 12}
         Dim Relay As New dbLSSRelay With {.MacNum = MAC, .AccessoryNum = 1, .ResourceIndex = 1, .Description = "R", .RelayMode = 1, .ActivateScenarioID = 3, .TrackScenario = True, .PulseSecs = 5, .OffScenarioID = 4}
         Dim AudioIn As New dbLSSAudioInput With {.MacNum = MAC, .AccessoryNum = 1, .ResourceIndex = 1, .InputType = 3, .IsManPage = True, .AntiFeedback = True, .InVol = -12, .Vox = True}
@@ -180,6 +183,7 @@ Public Class LssDataAccessTests
 
     <Fact>
     Public Sub GroupMembershipsAudioFilesAndScenariosAreReadForTheirResourceAndBox()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = MAC, .DevType = DeviceEnums.DeviceTypes.DevVEM}))
         Dim Relay As Integer = LSSDeviceInfo.LSSResourceTypes.Relay
         Dim Mem = Function(Index As Integer, Group As String) New dbLSSGroupMemList With {.MacNum = MAC, .AccessoryNum = 1, .ResourceType = Relay, .ResourceIndex = Index, .GroupID = Group}
         Assert.True(m_Access.LssGroupMemList_Add(New List(Of dbLSSGroupMemList) From {Mem(1, "0002"), Mem(1, "0001"), Mem(2, "0003")}))

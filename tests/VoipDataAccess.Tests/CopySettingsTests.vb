@@ -43,6 +43,8 @@ Public Class CopySettingsTests
     <Fact>
     Public Sub SipSecretItemCopiesOnlyTheSecret()
         Dim Src As New dbSIPChannel With {.MacNum = SRC_MAC, .Channel = 0, .UserName = "src", .Secret = "new-secret"}
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = SRC_MAC}))
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = DEST_MAC}))
         Assert.True(m_Access.SIPChannels_AddEdit(Src))
         Assert.True(m_Access.SIPChannels_AddEdit(New dbSIPChannel With {.MacNum = DEST_MAC, .Channel = 0, .UserName = "dest", .Secret = "old"}))
         Dim Dest As New CopyDestItem With {.ItemKey = DEST_MAC & ";0", .MacNum = DEST_MAC, .ItemNum = 0,
