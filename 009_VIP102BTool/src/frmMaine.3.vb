@@ -1664,7 +1664,7 @@ Partial Friend Class frmMaine
 
             If Replaced Then
                 SetSaveRequired(True)
-                RefreshDisplay(False, True, True, True)
+                RefreshDisplay(True, True, True, True)
 
                 If UpdateAll AndAlso dbAccess.Boxes_AnyRequireUpdate(False, True) Then
                     PerformSystemUpdate(UpdateTypes.UpdateChanged, Nothing, False, True, True, DoCancel, SaveStopped, ResetShown)

@@ -253,6 +253,8 @@ Friend Class frmRecovery
 
                 If DeviceInfo.StateAllowsGettingFiles(NewBox.ScanState) Then
                     SetItemStatus(MacNum, "Loading...", WORK_COLOR)
+                    ' The rows of the device's earlier load are cleared, so that its files are read in anew.
+                    dbAccess.Devices_RemoveBoxData(MacNum, False)
                     If frmScan.LoadDeviceFiles(NewBox, m_SecureTracker, m_Token.Token, Me, StatusMsg) = ScanStates.StateLoaded Then
                         dbAccess.Boxes_SetWasRecovered(MacNum, True)
                         NumRecovered += 1
