@@ -162,7 +162,7 @@ Public Class SetupPort
                 Ack(CallID, Source)
             Case MSG_SET_DEBUG_IP
                 SetDebugTarget(ValueAt(Values, 1), CInt(Val(ValueAt(Values, 2))), Source)
-                Ack(CallID, Source)
+                Ack(CallID, DebugAckTarget(ValueAt(Values, 1), CInt(Val(ValueAt(Values, 2))), Source))
             Case MSG_GET_DATETIME
                 SendDateTime(CallID, Source)
             Case MSG_SET_DATETIME
@@ -334,6 +334,17 @@ Public Class SetupPort
         End If
         m_Device.Log(String.Format("set debug IP {0} port {1} from {2}", DebugIP, Port, Source))
     End Sub
+
+    ''' <summary>
+    ''' CAPDebugger reads the acknowledgement of its debug address on its debug socket: the
+    ''' address and port the message names. The sender's address stands in for a debug address
+    ''' that Send does not reach (0.0.0.0 of a clear, or this machine's network address).
+    ''' </summary>
+    Private Shared Function DebugAckTarget(ByVal DebugIP As String, ByVal Port As Integer, ByVal Source As IPEndPoint) As IPEndPoint
+        Dim Addr As IPAddress = Nothing
+        If Not IPAddress.TryParse(DebugIP, Addr) OrElse Not IPAddress.IsLoopback(Addr) Then Addr = Source.Address
+        Return New IPEndPoint(Addr, If(Port > 0, Port, Source.Port))
+    End Function
 
     ''' <summary>
     ''' Data: MAC, error flag, local date and time (with the offset a set date/time left).
