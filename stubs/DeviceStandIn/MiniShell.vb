@@ -6,7 +6,8 @@
 ' $name, * and ? in the last part of a path, redirections (> >> 2> 2>&1 <), and the commands
 ' echo, cat, readlink, cd, find, ln -sf, rm, mkdir -p, cp -f (one or more sources),
 ' tar -x[z][m]f file -C dir, sync, sleep, test/[ ], passwd, sh, true, false, break, reboot,
-' poweroff, and device scripts (files in the device folder, run by this shell).
+' poweroff, and device scripts (files in the device folder, run by this shell). `sh` of the
+' tool's certificate request file (csr_gen.ini) makes the device's request (MakeCertRequest).
 ' Every path is a device path mapped into the device's folder (StandInDevice.LocalPath): nothing
 ' is read or written outside that folder; tar only extracts plain files and folders.
 
@@ -16,6 +17,11 @@ Imports ICSharpCode.SharpZipLib.Tar
 Public Class MiniShell
 
     Private Const MAX_SLEEP_SECS As Integer = 10
+    'certificate request: the fields the tool uploads, the request it fetches from the same
+    'folder, the device's private key
+    Private Const CSR_INFO_FILE As String = "csr_gen.ini"
+    Private Const CSR_FILE As String = "devicecert.csr"
+    Private Const CSR_KEY_FILE As String = "/data/devicecert.key"
 
     Private ReadOnly m_Device As StandInDevice
     Private ReadOnly m_ReadInput As Func(Of String)
@@ -587,6 +593,7 @@ Public Class MiniShell
                 Case "sh"
                     If Args.Count > 2 AndAlso Args(1) = "-c" Then Return RunText(Args(2), Args.Skip(3).ToList, Out, Err)
                     If Args.Count < 2 Then Return 0
+                    If Path.GetFileName(Args(1)) = CSR_INFO_FILE Then Return MakeCertRequest(Args(1), Err)
                     Return RunScript(Args(1), Args.Skip(2).ToList, Out, Err)
             End Select
 
@@ -618,6 +625,50 @@ Public Class MiniShell
             m_Positional = Saved
             ExitRequested = False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The device's certificate signing request: from the fields of the tool's csr_gen.ini
+    ''' (CN, O, OU, L, ST, C; SAN a list of names or addresses) openssl makes a new key
+    ''' (CSR_KEY_FILE) and the request, written as devicecert.csr beside the ini file. The fields
+    ''' reach openssl as its configuration on standard input.
+    ''' </summary>
+    Private Function MakeCertRequest(ByVal IniPath As String, ByVal Err As TextWriter) As Integer
+        Dim Subject As New StringBuilder
+        Dim AltNames As New List(Of String)
+        Dim Escape = Function(Text As String) RegularExpressions.Regex.Replace(Text, "[\\$#""']", "\$0")
+        For Each Line As String In File.ReadAllLines(Local(IniPath))
+            Dim EqPos As Integer = Line.IndexOf("="c)
+            If EqPos <= 0 Then Continue For
+            Dim Key As String = Line.Substring(0, EqPos).Trim.ToUpperInvariant
+            Dim Value As String = Line.Substring(EqPos + 1).Trim
+            If Value.Length = 0 Then Continue For
+            If Key = "SAN" Then
+                For Each Name As String In Value.Split(New Char() {","c, ";"c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim Addr As IPAddress = Nothing
+                    AltNames.Add(If(Name.Contains(":"c), Name, If(IPAddress.TryParse(Name, Addr), "IP:", "DNS:") & Name))
+                Next
+            ElseIf {"CN", "O", "OU", "L", "ST", "C"}.Contains(Key) Then
+                Subject.Append(Key & " = " & Escape(Value) & vbLf)
+            End If
+        Next
+        Dim Config As String = "[req]" & vbLf & "prompt = no" & vbLf & "distinguished_name = dn" & vbLf &
+                               If(AltNames.Count > 0, "req_extensions = ext" & vbLf, "") & "[dn]" & vbLf & Subject.ToString &
+                               If(AltNames.Count > 0, "[ext]" & vbLf & "subjectAltName = " & Escape(String.Join(",", AltNames)) & vbLf, "")
+        Dim RequestPath As String = IniPath.Substring(0, IniPath.LastIndexOf("/"c) + 1) & CSR_FILE
+        Dim Arguments As String = String.Format("req -new -newkey rsa:2048 -nodes -keyout ""{0}"" -out ""{1}"" -config /dev/stdin",
+                                                Local(CSR_KEY_FILE), Local(RequestPath))
+        Dim Info As New ProcessStartInfo("openssl", Arguments) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardError = True}
+        Using Openssl As Process = Process.Start(Info)
+            Openssl.StandardInput.Write(Config)
+            Openssl.StandardInput.Close()
+            Dim Errors As String = Openssl.StandardError.ReadToEnd
+            Openssl.WaitForExit()
+            m_Device.Log(String.Format("certificate request {0} for {1}{2}: exit {3}", RequestPath, Subject.ToString.Replace(vbLf, "; "),
+                                       If(AltNames.Count > 0, "SAN " & String.Join(",", AltNames), ""), Openssl.ExitCode))
+            If Openssl.ExitCode <> 0 Then Err.Write(Errors)
+            Return Openssl.ExitCode
+        End Using
     End Function
 
     Private Function Test(ByVal Words As List(Of String)) As Boolean
