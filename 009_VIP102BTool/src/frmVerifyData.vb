@@ -532,9 +532,9 @@ Friend Class frmVerifyData
             newCol.HeaderCell.Style = middleStyle
             newCol.DefaultCellStyle = checkFont
             dg1.Columns.Add(newCol)
-            ' Zero width and hidden: the column only stores the Replaced flag for the handlers and
+            ' Hidden: the column only stores the Replaced flag for the handlers and
             ' RowEnter.
-            newCol = New DataGridViewTextBoxColumn With {.Width = 0, .AutoSizeMode = DataGridViewAutoSizeColumnMode.None,
+            newCol = New DataGridViewTextBoxColumn With {.AutoSizeMode = DataGridViewAutoSizeColumnMode.None,
                                                          .SortMode = DataGridViewColumnSortMode.NotSortable}
             newCol.HeaderText = "Replaced"
             newCol.ValueType = GetType(Boolean)
