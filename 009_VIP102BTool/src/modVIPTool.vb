@@ -1275,7 +1275,7 @@ Module modVIPTool
 
         Try
             ProcName = "SyslogViewer"
-            AppName = Path.Combine(PATH_APP, "SyslogViewer.exe")
+            AppName = Path.Combine(My.Application.Info.DirectoryPath, "SyslogViewer.exe")
 
             'Verify the viewer application exists
             If Not File.Exists(AppName) Then
