@@ -331,15 +331,15 @@ Partial Public Class DeviceInfo
 	''' <param name="ScanState">Scan State for device (Initial state parameter is the dialog state)</param>
 	''' <returns>True Allows function</returns>
 	Public Shared Function StateAllowsAssignIP(ByVal ScanState As Integer) As Boolean
-		' This is an allow-list check: only StateScanFound, StateVersOK and StateNeedsFirmware permit
+		' This is an allow-list check: only StateLoaded, StateGotFiles and StateIPConflict permit
 		' assigning an IP. Because the parameter is an Integer, values outside ScanStates return
 		' False.
 		Dim RetVal As Boolean
 
 		Try
-			If (ScanState = DeviceEnums.ScanStates.StateScanFound Or
-				ScanState = DeviceEnums.ScanStates.StateVersOK Or
-				ScanState = DeviceEnums.ScanStates.StateNeedsFirmware) Then
+			If (ScanState = DeviceEnums.ScanStates.StateLoaded Or
+				ScanState = DeviceEnums.ScanStates.StateGotFiles Or
+				ScanState = DeviceEnums.ScanStates.StateIPConflict) Then
 
 				RetVal = True
 			Else

@@ -84,7 +84,7 @@ Public Class SharedHelperTests
         Assert.True(DeviceInfo.StateAllowsUpdate(Loaded))
         Assert.False(DeviceInfo.StateAllowsUpdate(DeviceEnums.ScanStates.StateVersOK))
         ' Allow lists refuse undefined states; deny lists pass them.
-        Assert.True(DeviceInfo.StateAllowsAssignIP(NeedsFirm))
+        Assert.True(DeviceInfo.StateAllowsAssignIP(Loaded))
         Assert.False(DeviceInfo.StateAllowsAssignIP(99))
         Assert.False(DeviceInfo.StateAllowsSelectScan(Rescan))
         Assert.True(DeviceInfo.StateAllowsSelectScan(99))
