@@ -9,27 +9,7 @@ Imports Xunit
 ''' opens each type's own editor, on a copy of the default database.
 ''' </summary>
 Public Class AllConflictsTests
-    Implements IDisposable
-
-    Private ReadOnly m_DbFile As String = Path.Combine(Path.GetTempPath(), "allconf_" & Guid.NewGuid().ToString("N") & ".db")
-    Private ReadOnly m_Access As BaseAccess
-
-    Public Sub New()
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(AllConflictsTests).Assembly.Location), "VIP102B_Default.db"), m_DbFile)
-        Dim Info As New DeviceInfo
-        Info.InitDeviceInfo()
-        m_Access = New BaseAccess(m_DbFile, "", Info)
-        Dim Connected As Boolean = m_Access.Connect()
-        If Not Connected Then Dispose()
-        Assert.True(Connected)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Access.Disconnect()
-        m_Access.Dispose()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        File.Delete(m_DbFile)
-    End Sub
+    Inherits DefaultDatabaseCopy
 
     ''' <summary>Two devices whose channels share dial code 301 are a Dial Code Conflict.</summary>
     <Fact>

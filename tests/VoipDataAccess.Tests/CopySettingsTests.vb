@@ -11,30 +11,10 @@ Imports Xunit
 ''' of the default database.
 ''' </summary>
 Public Class CopySettingsTests
-    Implements IDisposable
+    Inherits DefaultDatabaseCopy
 
     Private Const SRC_MAC As String = "00-11-22-33-44-01"
     Private Const DEST_MAC As String = "00-11-22-33-44-02"
-
-    Private ReadOnly m_DbFile As String = Path.Combine(Path.GetTempPath(), "copyset_" & Guid.NewGuid().ToString("N") & ".db")
-    Private ReadOnly m_Access As BaseAccess
-
-    Public Sub New()
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(CopySettingsTests).Assembly.Location), "VIP102B_Default.db"), m_DbFile)
-        Dim Info As New DeviceInfo
-        Info.InitDeviceInfo()
-        m_Access = New BaseAccess(m_DbFile, "", Info)
-        Dim Connected As Boolean = m_Access.Connect()
-        If Not Connected Then Dispose()
-        Assert.True(Connected)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Access.Disconnect()
-        m_Access.Dispose()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        File.Delete(m_DbFile)
-    End Sub
 
     ''' <summary>
     ''' "Secret" (SIPSecret) copies the channel's secret and nothing else; "Access Passcode"

@@ -9,30 +9,10 @@ Imports Xunit
 ''' Devices_ReplaceDevice. The test runs it on a copy of the default database.
 ''' </summary>
 Public Class ReplaceDeviceTests
-    Implements IDisposable
+    Inherits DefaultDatabaseCopy
 
     Private Const OLD_MAC As String = "00-11-22-33-44-01"
     Private Const NEW_MAC As String = "00-11-22-33-44-02"
-
-    Private ReadOnly m_DbFile As String = Path.Combine(Path.GetTempPath(), "replace_" & Guid.NewGuid().ToString("N") & ".db")
-    Private ReadOnly m_Access As BaseAccess
-
-    Public Sub New()
-        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(ReplaceDeviceTests).Assembly.Location), "VIP102B_Default.db"), m_DbFile)
-        Dim Info As New DeviceInfo
-        Info.InitDeviceInfo()
-        m_Access = New BaseAccess(m_DbFile, "", Info)
-        Dim Connected As Boolean = m_Access.Connect()
-        If Not Connected Then Dispose()
-        Assert.True(Connected)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Access.Disconnect()
-        m_Access.Dispose()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        File.Delete(m_DbFile)
-    End Sub
 
     <Fact>
     Public Sub ReplacedDeviceSettingsAreFoundUnderTheNewMac()
