@@ -35,6 +35,18 @@ Public Class MainJobsTests
         Return GetType(frmMaine).GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m_Main, Args)
     End Function
 
+    ''' <summary>Runs a menu handler; the question it asks is answered Yes, as the user would.</summary>
+    Private Sub CallMainAnsweringYes(Name As String)
+        Using Answer As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler Answer.Tick, Sub()
+                                        For Each Box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(F) F IsNot m_Main).ToList()
+                                            Box.DialogResult = DialogResult.Yes
+                                        Next
+                                    End Sub
+            CallMain(Name, m_Main, EventArgs.Empty)
+        End Using
+    End Sub
+
     Private Shared Function BoxMacs() As HashSet(Of String)
         Dim Macs As HashSet(Of String) = Nothing
         Assert.True(modVIPTool.dbAccess.Boxes_GetMacs(Macs, New BoxConditions With {.IncludeIgnored = True}))
@@ -92,15 +104,7 @@ Public Class MainJobsTests
         m_Main.RefreshDisplay(True, True, True, True)
         Assert.Equal(2, TreeMacs().Count)
 
-        ' The confirmation is answered Yes, as the user would.
-        Using Answer As New Timer With {.Interval = 200, .Enabled = True}
-            AddHandler Answer.Tick, Sub()
-                                        For Each Box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(F) F IsNot m_Main).ToList()
-                                            Box.DialogResult = DialogResult.Yes
-                                        Next
-                                    End Sub
-            CallMain("mnuRemoveAll_Click", m_Main, EventArgs.Empty)
-        End Using
+        CallMainAnsweringYes("mnuRemoveAll_Click")
 
         Assert.Empty(BoxMacs())
         Assert.Empty(TreeMacs())
@@ -117,15 +121,7 @@ Public Class MainJobsTests
         Track.SetPasswdUsed(False, "accepted-pw")
         Track.AddExtraPasswd("unused-pw")
 
-        ' The question is answered Yes, as the user would.
-        Using Answer As New Timer With {.Interval = 200, .Enabled = True}
-            AddHandler Answer.Tick, Sub()
-                                        For Each Box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(F) F IsNot m_Main).ToList()
-                                            Box.DialogResult = DialogResult.Yes
-                                        Next
-                                    End Sub
-            CallMain("mnuPasswdRemove_Click", m_Main, EventArgs.Empty)
-        End Using
+        CallMainAnsweringYes("mnuPasswdRemove_Click")
 
         Assert.Equal({"factory-pw"}, Track.GetPasswdsAsStrings("factory-pw"))
     End Sub
