@@ -241,7 +241,7 @@ Friend Class frmSyslog
                         'Cancel selected
                         Exit Do
                     Else
-                        If SFD1.FileName = ErrorLog.LogFile Then
+                        If SFD1.FileName = ErrorLog.LogFile.Replace("\"c, Path.DirectorySeparatorChar) Then
                             SFD1.InitialDirectory = ""
                             MsgStr = "The selected file is used by the tool and cannot be overwritten.  " _
                                 & "Please select a different file."
@@ -377,11 +377,13 @@ Friend Class frmSyslog
                 ' visible.
                 If rtb1.Lines.GetLength(0) > MAX_NUM_ITEMS Then
                     'Remove the first line from the text box
-                    Dim LineLength As Integer = rtb1.Lines(0).Length
+                    ' Mono keeps the length of the last selection and applies it again when
+                    ' SelectionStart is set, so it is cleared first.
+                    rtb1.SelectionLength = 0
                     rtb1.SelectionStart = 0
-                    ' The extra character removes the line break after the first line along with
-                    ' its text.
-                    rtb1.SelectionLength = LineLength + 1
+                    ' Up to the start of the second line, so the line break after the first line
+                    ' (LF on Windows, CR+LF under Mono) goes along with its text.
+                    rtb1.SelectionLength = rtb1.GetFirstCharIndexFromLine(1)
                     rtb1.SelectedText = ""
                 End If
                 rtb1.AppendText(msgStr & vbCrLf)

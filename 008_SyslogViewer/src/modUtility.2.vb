@@ -14,10 +14,10 @@ Partial Module modUtility
         Try
 
             If (Len(FilePath) > 0) Then
-                'get the position of the last backslash
-                lPos = InStrRev(FilePath, "\")
-                ' Both checks are needed: no backslash gives "" rather than the whole string, and
-                ' a trailing backslash gives "". Example: "C:\logs\a.txt" has its last backslash
+                'get the position of the last separator (a backslash on Windows)
+                lPos = InStrRev(FilePath, IO.Path.DirectorySeparatorChar)
+                ' Both checks are needed: no separator gives "" rather than the whole string, and
+                ' a trailing separator gives "". Example: "C:\logs\a.txt" has its last backslash
                 ' at 8, so the result is "a.txt".
                 If ((lPos > 0) And (lPos < Len(FilePath))) Then
                     sTemp = Mid(FilePath, lPos + 1)
@@ -150,11 +150,11 @@ Partial Module modUtility
             Dim lPos As Integer
 
             If (Len(FileName) > 0) Then
-                'get the position of the last backslash
-                lPos = InStrRev(FileName, "\")
+                'get the position of the last separator (a backslash on Windows)
+                lPos = InStrRev(FileName, IO.Path.DirectorySeparatorChar)
                 If lPos > 0 Then
-                    ' The trailing backslash is kept, so "C:\logs\a.txt" saves "C:\logs\". A name
-                    ' with no backslash saves nothing but still returns True.
+                    ' The trailing separator is kept, so "C:\logs\a.txt" saves "C:\logs\". A name
+                    ' with no separator saves nothing but still returns True.
                     FilePath = Mid(FileName, 1, lPos)
                     SaveSetting(My.Application.Info.Title, REG_KEY_SETTINGS, PathKey, FilePath)
                 End If

@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
@@ -52,5 +53,55 @@ Public Class SyslogViewerTests
             Assert.NotNull(F.picIcon.Image)
             Assert.StartsWith("Version:  ", F.lblVersion.Text)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub DisplayKeepsTheLast1500Messages()
+        Dim Title As String = Nothing
+        Try
+            Using Frm As New frmSyslog, Sender As New UdpClient
+                Frm.Show()
+                Title = Frm.Text
+                ' One message at a time, so that none is dropped while the window is busy.
+                For i As Integer = 1 To 1510
+                    Dim Msg As Byte() = Encoding.ASCII.GetBytes("m" & i)
+                    Sender.Send(Msg, Msg.Length, "127.0.0.1", 514)
+                    Dim Deadline As Date = Now.AddSeconds(5)
+                    Do Until Frm.rtb1.Text.TrimEnd().EndsWith("m" & i) OrElse Now > Deadline
+                        Application.DoEvents()
+                    Loop
+                Next
+                Dim Shown As String() = Frm.rtb1.Lines
+                ' Closed before the checks: a form left open keeps its receive thread running.
+                Frm.Close()
+                ' 1500 messages and the empty entry after the last line break.
+                Assert.Equal("m11", Shown(0))
+                Assert.Equal("m1510", Shown(1499))
+                Assert.Equal(1501, Shown.Length)
+            End Using
+        Finally
+            Try
+                If Not String.IsNullOrEmpty(Title) Then DeleteSetting(Title)
+            Catch ex As Exception
+            End Try
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LogFileNameAndFolderComeFromAPathWithSlashes()
+        Dim Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "syslogviewer-test")).FullName
+        Try
+            Dim LogFile As String = Folder & "/viewer.log"
+            Assert.Equal("viewer.log", ExtractFileName(LogFile))
+            SaveFilePathToReg("TestLogPath", LogFile)
+            ' The next Log to File dialog opens in the remembered folder instead of the default.
+            Assert.StartsWith(Folder & "/", GetFilePathFromReg("TestLogPath", ""))
+        Finally
+            Try
+                DeleteSetting(SyslogViewer.My.Application.Info.Title, REG_KEY_SETTINGS, "TestLogPath")
+            Catch ex As Exception
+            End Try
+            Directory.Delete(Folder)
+        End Try
     End Sub
 End Class
