@@ -37,12 +37,11 @@ Friend Class clsDeviceInfo
     End Sub
 
     ''' <summary>
-    ''' Returns the reported device type corrected for this tool. Every type in DeviceTypes keeps
-    ''' its number in all firmware versions, so the reported type is returned as it is.
+    ''' Returns the reported device type corrected for this tool, as 011's DeviceInfo translates it.
     ''' </summary>
     Public Shared Function TranslateDeviceType(ByVal DevType As Integer, ByVal VersMajor As Integer,
                                                ByVal VersMinor As Integer, ByVal VersBuild As Integer) As Integer
-        Return DevType
+        Return DeviceInfo.TranslateDeviceType(DevType, VersMajor, VersMinor, VersBuild)
     End Function
 
     ''' <summary>

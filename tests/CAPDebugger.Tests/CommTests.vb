@@ -43,24 +43,26 @@ Public Class CommTests
     Public Sub BeaconOfAKnownTypeBecomesADeviceItem()
         Dim Info As New clsDeviceInfo
         Dim Items As New List(Of clsBeaconItem)
-        Dim Arrived As New ManualResetEvent(False)
+        Dim Arrived As New CountdownEvent(2)
         AddHandler m_Comm.BeaconPresent, Sub(s, e)
                                              Items.Add(e.BeaconItem)
-                                             Arrived.Set()
+                                             Arrived.Signal()
                                          End Sub
         Assert.True(m_Comm.StartNetworkDiag(Info.GetAllDeviceTypes))
 
         Using Dev As New UdpClient
-            ' Type 99 is not a known device type, so the filter drops that beacon.
-            For Each DevType As String In {"99", "34"}
+            ' Type 99 is not a known device type, so the filter drops that beacon. Type 5 (Tie Line)
+            ' reports firmware 6, from which on it is a TB Gateway.
+            For Each DevType As String In {"99", "34", "5"}
                 Dim Data As String = "1,127.0.0.1,Lobby," & DevType & ",2,6,3,00:1a:2b:3c:4d:5e,1,0,B,255.0.0.0,0.0.0.0,4097,192.0.2.5,P2,192.0.2.7,12"
                 Dim Bytes As Byte() = Packet("493,0,0,128,0", Data)
                 Dev.Send(Bytes, Bytes.Length, New IPEndPoint(IPAddress.Loopback, m_Port))
             Next
         End Using
 
-        Assert.True(Arrived.WaitOne(3000))
-        Dim Item As clsBeaconItem = Assert.Single(Items)
+        Assert.True(Arrived.Wait(3000))
+        Assert.Equal(2, Items.Count)
+        Dim Item As clsBeaconItem = Items(0)
         Assert.Equal("00-1A-2B-3C-4D-5E", Item.ItemKey)
         Assert.Equal(BeaconCommTypes.Multicast, Item.CommType)
         Assert.Equal("127.0.0.1", Item.IPAddr)
@@ -68,6 +70,7 @@ Public Class CommTests
         Assert.Equal("192.0.2.7", Item.DebugIP)
         Assert.Equal(12, Item.SoftwareBuild)
         Assert.Equal("OW Spkr Plus IC", Info.GetDevTypeDesc(CType(Item.DevType, VoipDeviceInfo.DeviceEnums.DeviceTypes)))
+        Assert.Equal("TB Gateway", Info.GetDevTypeDesc(CType(Items(1).DevType, VoipDeviceInfo.DeviceEnums.DeviceTypes)))
         Assert.Equal("Unknown Type 99", Info.GetDevTypeDesc(CType(99, VoipDeviceInfo.DeviceEnums.DeviceTypes)))
     End Sub
 
