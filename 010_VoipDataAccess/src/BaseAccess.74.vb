@@ -741,15 +741,15 @@ Partial Public Class BaseAccess
 
             ' first make sure we're selecting a correct type of volume offset to read in
             Select Case PriorityType
-                Case PotsPriorities.Low
+                Case Priorities.Low
                     OffType = "VolOffLow"
-                Case PotsPriorities.Medium
+                Case Priorities.Medium
                     OffType = "VolOffMed"
-                Case PotsPriorities.High
+                Case Priorities.High
                     OffType = "VolOffHigh"
-                Case PotsPriorities.Emergency
+                Case Priorities.Emergency
                     OffType = "VolOffEmerg"
-                Case PotsPriorities.Absolute
+                Case Priorities.Absolute
                     OffType = "VolOffAbs"
                 Case Else
                     OffType = ""

@@ -2194,8 +2194,14 @@ Public Module DeviceEnums
         Low = 20
         Medium = 35
         High = 50
-        Emergency
-        Absolute
+    End Enum
+
+    Public Enum Priorities
+        Low = 10
+        Medium = 20
+        High = 30
+        Emergency = 40
+        Absolute = 50
     End Enum
 
     Public Enum PropTypes
