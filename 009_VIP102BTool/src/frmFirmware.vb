@@ -1620,9 +1620,9 @@ Friend Class frmFirmware
                            objProg.VersObj = liBox.GetVersion()
                         End If
                         '*** Check if the replacement processing should be verified by a scan later ***
-                        If (liBox.WasReplaced = True) AndAlso (liBox.ScanState = ScanStates.StateReplaced) AndAlso (liBox.WasVerified = False) Then
-                           ' A scan before programming is needed only for a replaced device found
-                           ' in conflict that is not yet verified. That scan may change the
+                        If (liBox.WasReplaced = True) AndAlso (liBox.ScanState = ScanStates.StateLoaded) AndAlso (liBox.WasVerified = False) Then
+                           ' A scan before programming is needed only for a replaced device still
+                           ' in StateLoaded that is not yet verified. That scan may change the
                            ' device's address, version and platform tag.
                            objProg.CheckByScan = True
                         End If
@@ -1699,7 +1699,7 @@ Friend Class frmFirmware
    ''' <summary>
    ''' Rebuilds m_BoxRecs and the secure tracker together, using only devices that can be programmed
    ''' now. The type and state must allow firmware. The box must be a pending replacement in
-   ''' StateReplaced, or be verified. It must not have been programmed in this session. When
+   ''' StateLoaded, or be verified. It must not have been programmed in this session. When
    ''' AllowedMacs is non-empty, the MAC must be listed there; a Nothing or empty AllowedMacs places
    ''' no restriction.
    ''' </summary>
@@ -1744,7 +1744,7 @@ Friend Class frmFirmware
                   '*** Only devices that allow firmware programming in their current state ***
                   If DEVINFO.Item(iDevType).AllowProgramFirmware AndAlso DeviceInfo.StateAllowsFirmware(alBoxRecs(iRow).ScanState) Then
                      '*** If REGISTERED or Pending Replacement ok to program firmware ***
-                     If (bReplace And iState = ScanStates.StateReplaced) Then
+                     If (bReplace And iState = ScanStates.StateLoaded) Then
                         bAddIt = True
                      ElseIf bVerifyReg Then
                         bAddIt = True

@@ -841,7 +841,7 @@ Friend Class frmSummary
 					LinkConfigure.Visible = False
 					LinkStatus.Visible = False
 
-				Case ScanStates.StateReplaced
+				Case ScanStates.StateLoaded
 
 					If blnWasReplaced Then
 						strWarning = "An unfinished replacement is pending for this device.  " & _
