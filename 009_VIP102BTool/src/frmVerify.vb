@@ -391,6 +391,8 @@ Friend Class frmVerify
         Try
             If VerData.UseAllDevice Then
                 SetItemStatus(MacNum, "Loading the device settings...", WORK_COLOR)
+                ' The rows of the device's earlier load are cleared, so that its files are read in anew.
+                dbAccess.Devices_RemoveBoxData(MacNum, False)
                 If frmScan.LoadDeviceFiles(BoxRec, m_SecureTracker, m_Token.Token, Me, StatusMsg) <> ScanStates.StateLoaded Then
                     SetItemStatus(MacNum, StatusMsg, FAIL_COLOR)
                     Return False
