@@ -759,8 +759,8 @@ Partial Friend Class frmChannels
 
             Me.Cursor = Cursors.WaitCursor
 
-            ModeIsBest = (ChannelMode = ChannelModes.Talkback)
-            ModeIsSend = (ChannelMode = ChannelModes.OneWay)
+            ModeIsBest = (ChannelMode = ChannelModes.OneWay)
+            ModeIsSend = (ChannelMode = ChannelModes.LineLevel)
 
             ' Page-only channels and calls with no valid channel are refused without any database
             ' access.
@@ -823,7 +823,7 @@ Partial Friend Class frmChannels
                                 AnythingChanged = False
 
                                 ' The one-way flag is written when the device allows the toggle,
-                                ' or when the target mode is not bidirectional.
+                                ' or when the target mode is not one-way.
                                 If (OneWayToggle Or Not ModeIsBest) Then
 
                                     If (PerformModeSwitch) Then
