@@ -717,10 +717,10 @@ Partial Public Class BaseAccess
       Result = True
       Recs = New List(Of dbExtSuperList)
 
-      ' An item counts as missing when it has no BOXES row or its box is in the StateRemoved
+      ' An item counts as missing when it has no BOXES row or its box is in the StateIgnored
       ' state. An empty ItemMac returns missing rows for all items.
       SQL = "SELECT A.* FROM EXTSUPERLIST AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
-        "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & DeviceEnums.ScanStates.StateRemoved & ")) "
+        "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & DeviceEnums.ScanStates.StateIgnored & ")) "
       If (Not String.IsNullOrWhiteSpace(ItemMac)) Then SQL &= "AND (A.ItemMac='" & FixString(ItemMac) & "') "
       SQL &= "ORDER BY A.ItemMac, A.BaseIndex, A.InputNum, A.MacNum"
 

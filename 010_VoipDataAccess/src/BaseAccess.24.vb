@@ -26,7 +26,7 @@ Partial Public Class BaseAccess
                             "EXTSUPERLIST AS A LEFT OUTER JOIN BOXES AS B " &
                             "ON A.ItemMac=B.MacNum " &
                             "WHERE (B.MacNum IS Null) OR " &
-                            "(B.ScanState=" & CInt(ScanStates.StateUnknown) & "))"
+                            "(B.ScanState=" & CInt(ScanStates.StateIgnored) & "))"
             DupCount = ExecuteIntQuery(CmdStr)
             If (DupCount > 0) Then
                 Result = True

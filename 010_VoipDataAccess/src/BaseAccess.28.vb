@@ -797,7 +797,7 @@ Partial Public Class BaseAccess
             Qry = "SELECT COUNT(*) FROM " _
                     & "(SELECT DISTINCT A.ItemMac FROM GROUPMEMLIST AS A LEFT OUTER JOIN " _
                     & "BOXES AS B ON A.ItemMac=B.MacNum WHERE (B.MacNum IS Null) OR " _
-                    & "(B.ScanState=" & CInt(ScanStates.StateRemoved) & "))"
+                    & "(B.ScanState=" & CInt(ScanStates.StateIgnored) & "))"
             Recs = ExecuteIntQuery(Qry)
             If (Recs > 0) Then Status = True
 
@@ -832,7 +832,7 @@ Partial Public Class BaseAccess
             'get all member groups that don't exist or are marked as missing in the devices file
             Qry = "SELECT DISTINCT A.ItemMac, A.GroupID FROM " _
                     & "GROUPMEMLIST AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " _
-                    & "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanStates.StateRemoved) & ")) "
+                    & "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanStates.StateIgnored) & ")) "
             If (Len(ItemMac) > 0) Then
                 Qry = Qry & "AND (A.ItemMac='" & FixString(ItemMac) & "') "
             End If

@@ -318,10 +318,10 @@ Partial Public Class BaseAccess
             SecRecs = New List(Of dbSecureBox)
 
             ' A box counts as missing when it has no BOXES row or its scan state is
-            ' StateRemoved. The OR is wrapped in parentheses so the MAC filter below applies to
+            ' StateIgnored. The OR is wrapped in parentheses so the MAC filter below applies to
             ' both cases.
             SelQuery = "SELECT A.* FROM SECUREBOXES AS A LEFT OUTER JOIN BOXES AS B ON A.MacNum=B.MacNum " & _
-                    "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateRemoved & ")) "
+                    "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateIgnored & ")) "
             ' An empty ItemMac returns every missing box.
             If Len(ItemMac) > 0 Then
                 SelQuery &= "AND (A.MacNum='" & FixString(ItemMac) & "') "
@@ -448,7 +448,7 @@ Partial Public Class BaseAccess
             IsAvailable = False
 
             SelQuery = "SELECT COUNT(*) FROM (SELECT A.MacNum FROM SECUREBOXES AS A LEFT OUTER JOIN BOXES AS B ON A.MacNum=B.MacNum " & _
-                "WHERE (B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateRemoved & "))"
+                "WHERE (B.MacNum IS Null) OR (B.ScanState=" & ScanStates.StateIgnored & "))"
             NumRecs = ExecuteIntQuery(SelQuery)
 
             If NumRecs > 0 Then IsAvailable = True

@@ -504,7 +504,7 @@ Partial Public Class BaseAccess
             CmdStr = "SELECT MacNum FROM BOXES " &
                      "WHERE (IPAddress='" & MiscSupport.FixString(SourceRec.PeerIP) & "') AND " &
                      "(DevType=" & SourceRec.DevType & ") AND " &
-                     "(ScanState=" & ScanStates.StateRemoved & ") AND " &
+                     "(ScanState=" & ScanStates.StateRescan & ") AND " &
                      "(MacNum <> '" & MiscSupport.FixString(SourceRec.MacNum) & "') " &
                      "ORDER BY MacNum"
             Using DataTab As DataTable = Me.FillDataTable("BOXES", CmdStr)

@@ -531,7 +531,7 @@ Partial Public Class BaseAccess
             Dim fromStr As String = "SELECT A.* FROM BOXLIST AS A " & _
                 "LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " & _
                 "WHERE ((B.MacNum IS Null) " & _
-                "OR (B.ScanState=" & CStr(VoipDeviceInfo.ScanStates.StateRemoved) & ")) "
+                "OR (B.ScanState=" & CStr(VoipDeviceInfo.ScanStates.StateIgnored) & ")) "
             ' An empty ItemMac returns missing rows for every box, one row per MacNum that lists
             ' it.
             If Len(ItemMac) > 0 Then
@@ -573,7 +573,7 @@ Partial Public Class BaseAccess
                 "SELECT DISTINCT A.ItemMac FROM BOXLIST AS A " & _
                 "LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " & _
                 "WHERE (B.MacNum IS Null) " & _
-                "OR (B.ScanState=" & CStr(VoipDeviceInfo.ScanStates.StateRemoved) & "))"
+                "OR (B.ScanState=" & CStr(VoipDeviceInfo.ScanStates.StateIgnored) & "))"
             If ExecuteIntQuery(SqlStr) > 0 Then RetVal = True
             Return RetVal
         Catch ex As Exception

@@ -382,7 +382,7 @@ Partial Public Class BaseAccess
       Recs = New List(Of dbLockdown)
       ' The LEFT OUTER JOIN with B.MacNum IS Null picks records whose ItemMac has no BOXES row
       ' at all.
-      SqlStr = "SELECT A.* FROM LOCKDOWN AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateRemoved) & ")) "
+      SqlStr = "SELECT A.* FROM LOCKDOWN AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateIgnored) & ")) "
       If String.IsNullOrWhiteSpace(ItemMac) = False Then
         SqlStr &= "AND (A.ItemMac='" & FixString(ItemMac) & "') "
       End If
@@ -496,7 +496,7 @@ Partial Public Class BaseAccess
     Try
       ' This counts distinct ItemMac values. A failed query returns False, the same as when
       ' nothing is orphaned.
-      SqlStr = "SELECT COUNT(*) FROM (SELECT DISTINCT A.ItemMac FROM LOCKDOWN AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum WHERE (B.MacNum IS Null) OR (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateRemoved) & "))"
+      SqlStr = "SELECT COUNT(*) FROM (SELECT DISTINCT A.ItemMac FROM LOCKDOWN AS A LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum WHERE (B.MacNum IS Null) OR (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateIgnored) & "))"
       If ExecuteIntQuery(SqlStr) > 0 Then RetVal = True
 
       Return RetVal
