@@ -3187,7 +3187,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'Get the Button Pad Files
                     If Not GetPre Then
-                        If DEVINFO(m_DevType).PropType = PropTypes.Secondary Then
+                        If DEVINFO(m_DevType).PropType = PropTypes.Admin Then
                             WorkFile = DataFiles.GetFileName(VoipFiles.AdminProps) '52
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3196,7 +3196,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'Get the Propagator + Button Pad files
                     If Not GetPre Then
-                        If DEVINFO(m_DevType).PropType = PropTypes.Propagitor Then
+                        If DEVINFO(m_DevType).PropType = PropTypes.ClockGW Then
                             WorkFile = DataFiles.GetFileName(VoipFiles.ClockGW) '91
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3205,7 +3205,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'Get the Strobe files
                     If Not GetPre Then
-                        If DEVINFO(m_DevType).PropType = PropTypes.Strobe Then
+                        If DEVINFO(m_DevType).PropType = PropTypes.RCA Then
                             WorkFile = DataFiles.GetFileName(VoipFiles.RCAProps) '81
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -3214,7 +3214,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
                     'Get the Table + Strobe files
                     If Not GetPre Then
-                        If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then
+                        If DEVINFO(m_DevType).PropType = PropTypes.UPI Then
                             WorkFile = DataFiles.GetFileName(VoipFiles.UPIProps) '89
                             WorkPath = LocalDir & WorkFile
                             If Not PerformGetFile(WorkPath, WorkFile, MissingFile) Then GetPre = True
@@ -4029,7 +4029,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Get the Propagitor + Primex tables if present
             If GetPre Then
-                If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then
+                If DEVINFO(m_DevType).PropType = PropTypes.UPI Then
                     WorkFile = DataFiles.GetFileName(VoipFiles.HWSettings) '88
                     WorkPath = LocalDir & WorkFile
                     'Make sure that this file does not exist in the local directory and if it does, delete it.
@@ -4670,7 +4670,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Internal Propagator
             If Not GetPre Then
-                If DEVINFO(m_DevType).PropType = PropTypes.Secondary Then 'Propagator Layout File
+                If DEVINFO(m_DevType).PropType = PropTypes.Admin Then 'Propagator Layout File
                     WorkFile = DataFiles.GetFileName(VoipFiles.AdminProps) '52
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4679,7 +4679,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'External Propagator + Button Pad
             If Not GetPre Then
-                If DEVINFO(m_DevType).PropType = PropTypes.Propagitor Then 'Propagator + Button Pad File
+                If DEVINFO(m_DevType).PropType = PropTypes.ClockGW Then 'Propagator + Button Pad File
                     WorkFile = DataFiles.GetFileName(VoipFiles.ClockGW) '91
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4688,7 +4688,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Table + Strobe (Multi-Props)
             If Not GetPre Then
-                If DEVINFO(m_DevType).PropType = PropTypes.Strobe Then 'Table + Strobe File
+                If DEVINFO(m_DevType).PropType = PropTypes.RCA Then 'Table + Strobe File
                     WorkFile = DataFiles.GetFileName(VoipFiles.RCAProps) '81
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True
@@ -4697,7 +4697,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
 
             'Table + Strobe (V2.2 Touch Screen)
             If Not GetPre Then
-                If DEVINFO(m_DevType).PropType = PropTypes.Table_Strobe Then 'Table + Strobe File
+                If DEVINFO(m_DevType).PropType = PropTypes.UPI Then 'Table + Strobe File
                     WorkFile = DataFiles.GetFileName(VoipFiles.UPIProps) '89
                     WorkPath = LocalDir & WorkFile
                     If Not PerformPutFile(WorkPath, WorkFile) Then GetPre = True

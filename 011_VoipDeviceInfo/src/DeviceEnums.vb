@@ -2213,10 +2213,6 @@ Public Module DeviceEnums
         ClockGW
         LongAuxiliaryTones
         DACU2
-        Secondary
-        Propagitor
-        Strobe
-        Table_Strobe
     End Enum
 
     Public Enum SIPAddressType
