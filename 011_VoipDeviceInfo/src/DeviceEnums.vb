@@ -1779,10 +1779,11 @@ Public Module DeviceEnums
 
     ''' <summary>
     ''' Timeout mode of the absolute and silence timeouts in the UPI hardware settings. The
-    ''' hardware default of 0 means the device has no editable timeout.
+    ''' hardware default of 0 means the device has no editable timeout. Flags 0 (Base), 1 (Ext8) and
+    ''' 2 (Ext4) give fixed timeouts; 3 (Use Absolute Timeout) uses the stored ones.
     ''' </summary>
     Public Enum PhoneTimeouts
-        Timeout = 1
+        Timeout = 3
     End Enum
 
     Public Enum ClockFormats
