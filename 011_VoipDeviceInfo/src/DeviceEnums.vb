@@ -1043,14 +1043,14 @@ Public Module DeviceEnums
         CallAnswer = 20
         DoNotDisturb = 21
         SiteManager = 22
+        Strobe = StrobeTimer
+        CallerAction = ExtSupervision
+        AnnounceRemote = SiteManager
         NotActive = &HFF
-        Strobe
         Silence
         AnalogCapable
         PwrLoss
         BlockingErr
-        CallerAction
-        AnnounceRemote
         Monitor
     End Enum
 
@@ -1944,9 +1944,9 @@ Public Module DeviceEnums
         ''' </summary>
         UserDefined = &HFE
         Unknown = &HFF
-        InConfig
-        RLYX_Keypad
-        BasedOnJP1_Jp2
+        InConfig = UserDefined
+        RLYX_Keypad = CountdownTimer
+        BasedOnJP1_Jp2 = UserDefined
     End Enum
 
     Public Enum InputTypes

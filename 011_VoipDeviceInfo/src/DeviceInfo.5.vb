@@ -328,13 +328,10 @@ Partial Public Class DeviceInfo
 					Case DeviceEnums.InputFuncsStnd.DoNotDisturb : Return "Do Not Disturb"
 					Case DeviceEnums.InputFuncsStnd.SiteManager : Return "Site Manager"
 					Case DeviceEnums.InputFuncsStnd.NotActive : Return "Not Active"
-					Case DeviceEnums.InputFuncsStnd.Strobe : Return "Strobe"
 					Case DeviceEnums.InputFuncsStnd.Silence : Return "Silence"
 					Case DeviceEnums.InputFuncsStnd.AnalogCapable : Return "Analog Capable"
 					Case DeviceEnums.InputFuncsStnd.PwrLoss : Return "Power Loss"
 					Case DeviceEnums.InputFuncsStnd.BlockingErr : Return "Blocking Error"
-					Case DeviceEnums.InputFuncsStnd.CallerAction : Return "Caller Action"
-					Case DeviceEnums.InputFuncsStnd.AnnounceRemote : Return "Announce Remote"
 					Case DeviceEnums.InputFuncsStnd.Monitor : Return "Monitor"
 				End Select
 		End Select
