@@ -68,6 +68,36 @@ Friend Class ToolData
         Return Added
     End Function
 
+    ''' <summary>
+    ''' Serves the device folder Dir (data/, tmp/, …) over FTP on port 21 of Address (Debian's
+    ''' python3-pyftpdlib) with the user of DevType and the password Passwd, which the tool is given
+    ''' as the user's extra password. The caller kills the returned server.
+    ''' </summary>
+    Public Shared Function ServeDevice(Address As String, Dir As String, DevType As DeviceTypes, Passwd As String) As Process
+        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i {0} -p 21 -w -d ""{1}"" -u {2} -P {3}", Address, Dir,
+                                                                           modVIPTool.DEVINFO(DevType).CommSettings.UserName, Passwd))
+        Info.UseShellExecute = False
+        Info.RedirectStandardError = True
+        Info.RedirectStandardOutput = True
+        Dim Server As Process = Process.Start(Info)
+        Server.BeginErrorReadLine()
+        Server.BeginOutputReadLine()
+        Dim Limit As DateTime = DateTime.Now.AddSeconds(10)
+        Do
+            Try
+                Using Client As New Net.Sockets.TcpClient(Address, 21)
+                End Using
+                Exit Do
+            Catch ex As Net.Sockets.SocketException
+                If DateTime.Now > Limit Then Throw
+                Threading.Thread.Sleep(100)
+            End Try
+        Loop
+        modVIPTool.PASS_TRACK = New clsPassTrack(modVIPTool.DEVINFO.GetAllDefaultPasswords())
+        modVIPTool.PASS_TRACK.AddExtraPasswd(Passwd)
+        Return Server
+    End Function
+
 End Class
 
 ''' <summary>

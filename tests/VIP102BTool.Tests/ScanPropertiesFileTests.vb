@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net.Sockets
 Imports System.Threading
 Imports VoipDataAccess.DataItems
 Imports VoipDeviceInfo.DeviceEnums
@@ -7,7 +6,7 @@ Imports Xunit
 
 ''' <summary>
 ''' A scan (frmScan.LoadDeviceFiles, clsBoxFTP.GetAllFilesFromBox) fetches the properties file of
-''' a device whose type has one, here a Clock GW's vccg.ini, from the stand-in's FTP server.
+''' a device whose type has one, here a Clock GW's vccg.ini, from its FTP server.
 ''' </summary>
 <Collection("Program globals")>
 Public Class ScanPropertiesFileTests
@@ -27,7 +26,7 @@ Public Class ScanPropertiesFileTests
 
     <Fact>
     Public Sub ScanOfAClockGWFetchesItsPropertiesFile()
-        ' The lobby device's files, as a Clock GW with its properties file, served by the stand-in's FTP.
+        ' The lobby device's files, as a Clock GW with its properties file, served over FTP.
         Const Mac As String = "00-1A-2B-3C-00-54"
         Dim StandIn As String = Path.Combine(Path.GetDirectoryName(GetType(ScanPropertiesFileTests).Assembly.Location), "..", "..", "..", "..", "stubs", "DeviceStandIn")
         Directory.CreateDirectory(Path.Combine(m_Device, "data"))
@@ -36,22 +35,7 @@ Public Class ScanPropertiesFileTests
         Next
         File.WriteAllText(Path.Combine(m_Device, "data", "factory.ini"), "macaddr=00:1A:2B:3C:00:54" & vbLf)
         File.WriteAllText(Path.Combine(m_Device, "data", "vccg.ini"), "ntpDaemon_enable=1" & vbLf & "location=Clock Room" & vbLf)
-        File.WriteAllText(Path.Combine(m_Device, "standin.ini"), "IPAddr=" & DEVICE_IP & vbLf & "FtpPort=21" & vbLf & "UserName=root" & vbLf & "Password=standin" & vbLf)
-        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("""{0}"" ""{1}""", Path.Combine(StandIn, "ftp_server.py"), m_Device)) With {.UseShellExecute = False}
-        Info.EnvironmentVariables("STANDIN_FTP_LOG") = "WARNING"
-        m_Server = Process.Start(Info)
-        For Tries As Integer = 1 To 50
-            Try
-                Using Client As New TcpClient(DEVICE_IP, 21)
-                End Using
-                Exit For
-            Catch ex As SocketException
-                Thread.Sleep(100)
-            End Try
-        Next
-
-        modVIPTool.PASS_TRACK = New clsPassTrack(modVIPTool.DEVINFO.GetAllDefaultPasswords())
-        modVIPTool.PASS_TRACK.AddExtraPasswd("standin")
+        m_Server = ToolData.ServeDevice(DEVICE_IP, m_Device, DeviceTypes.DevClockGW, "standin")
         Dim BoxRec As New dbBox With {.MacNum = Mac, .IPAddr = DEVICE_IP, .DevType = DeviceTypes.DevClockGW, .ScanState = ScanStates.StateVersOK, .SoftwareMajor = 5, .SoftwareMinor = 2}
         Assert.True(modVIPTool.dbAccess.Boxes_AddEdit(New List(Of dbBox) From {BoxRec}, False))
 

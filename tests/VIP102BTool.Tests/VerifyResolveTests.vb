@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports VoipDataAccess.DataItems
 Imports VoipDeviceInfo.DeviceEnums
@@ -48,27 +47,7 @@ Public Class VerifyResolveTests
             File.Copy(FileName, Path.Combine(m_DeviceDir, "data", Path.GetFileName(FileName)))
         Next
         File.WriteAllText(Path.Combine(m_DeviceDir, "data", "system.ini"), File.ReadAllText(Path.Combine(Lobby, "system.ini")).Replace("boxname=Lobby Paging", "boxname=Lobby Renamed"))
-        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i {0} -p 21 -d ""{1}"" -u {2} -P {3}", Address, m_DeviceDir,
-                                                                           modVIPTool.DEVINFO(DeviceTypes.DevPage).CommSettings.UserName, Passwd))
-        Info.UseShellExecute = False
-        Info.RedirectStandardError = True
-        Info.RedirectStandardOutput = True
-        m_Server = Process.Start(Info)
-        m_Server.BeginErrorReadLine()
-        m_Server.BeginOutputReadLine()
-        Dim Limit As DateTime = DateTime.Now.AddSeconds(10)
-        Do
-            Try
-                Using Client As New TcpClient(Address, 21)
-                End Using
-                Exit Do
-            Catch ex As SocketException
-                If DateTime.Now > Limit Then Throw
-                Threading.Thread.Sleep(100)
-            End Try
-        Loop
-        modVIPTool.PASS_TRACK = New clsPassTrack(modVIPTool.DEVINFO.GetAllDefaultPasswords())
-        modVIPTool.PASS_TRACK.AddExtraPasswd(Passwd)
+        m_Server = ToolData.ServeDevice(Address, m_DeviceDir, DeviceTypes.DevPage, Passwd)
 
         ' OK in Verify Settings with "Use All Device Settings" marked.
         Dim BoxRec As dbBox = Nothing
