@@ -11,13 +11,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class ChannelModeTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     ''' <summary>A sample device of DevType with its first channel.</summary>
     Private Shared Function AddWithChannel(DevType As DeviceTypes) As String

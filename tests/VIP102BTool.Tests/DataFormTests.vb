@@ -10,13 +10,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class DataFormTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     Private Shared Function Shown(Of T As Form)(F As T) As T
         F.Show()

@@ -9,16 +9,16 @@ Imports VoipDeviceInfo.DeviceEnums
 Imports Xunit
 
 ''' <summary>
-''' A data folder of its own holding a copy of the default database, opened on dbAccess and DEVINFO
-''' as the program's start opens them (My.Application Startup).
+''' A test class's data folder of its own holding a copy of the default database, opened on
+''' dbAccess and DEVINFO as the program's start opens them (My.Application Startup).
 ''' </summary>
-Friend Class ToolData
+Public MustInherit Class ToolData
     Implements IDisposable
 
     Private ReadOnly m_Home As String = Path.Combine(Path.GetTempPath(), "viptool_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly m_OldHome As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
 
-    Public Sub New()
+    Protected Sub New()
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", m_Home)
         Assert.True(modVIPTool.InitSysOptions())
         Assert.True(VoipShared.InitApplicationPaths(True))
@@ -35,7 +35,7 @@ Friend Class ToolData
                           .Invoke(New Global.VIP102BTool.My.MyApplication, Nothing)))
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         modVIPTool.dbAccess.Disconnect(True)
         modVIPTool.dbAccess.Dispose()
         modVIPTool.dbAccess = Nothing
@@ -69,13 +69,11 @@ Friend Class ToolData
     End Function
 
     ''' <summary>
-    ''' Serves the device folder Dir (data/, tmp/, …) over FTP on port 21 of Address (Debian's
-    ''' python3-pyftpdlib) with the user of DevType and the password Passwd, which the tool is given
-    ''' as the user's extra password. The caller kills the returned server.
+    ''' Serves Dir over FTP on Address:Port (Debian's python3-pyftpdlib) to User with Passwd and
+    ''' returns once the server answers. The caller kills the returned server.
     ''' </summary>
-    Public Shared Function ServeDevice(Address As String, Dir As String, DevType As DeviceTypes, Passwd As String) As Process
-        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i {0} -p 21 -w -d ""{1}"" -u {2} -P {3}", Address, Dir,
-                                                                           modVIPTool.DEVINFO(DevType).CommSettings.UserName, Passwd))
+    Public Shared Function StartFtpServer(Address As String, Port As Integer, Dir As String, User As String, Passwd As String) As Process
+        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i {0} -p {1} -w -d ""{2}"" -u {3} -P {4}", Address, Port, Dir, User, Passwd))
         Info.UseShellExecute = False
         Info.RedirectStandardError = True
         Info.RedirectStandardOutput = True
@@ -85,7 +83,7 @@ Friend Class ToolData
         Dim Limit As DateTime = DateTime.Now.AddSeconds(10)
         Do
             Try
-                Using Client As New Net.Sockets.TcpClient(Address, 21)
+                Using Client As New Net.Sockets.TcpClient(Address, Port)
                 End Using
                 Exit Do
             Catch ex As Net.Sockets.SocketException
@@ -93,6 +91,16 @@ Friend Class ToolData
                 Threading.Thread.Sleep(100)
             End Try
         Loop
+        Return Server
+    End Function
+
+    ''' <summary>
+    ''' Serves the device folder Dir (data/, tmp/, …) over FTP on port 21 of Address with the user
+    ''' of DevType and the password Passwd, which the tool is given as the user's extra password.
+    ''' The caller kills the returned server.
+    ''' </summary>
+    Public Shared Function ServeDevice(Address As String, Dir As String, DevType As DeviceTypes, Passwd As String) As Process
+        Dim Server As Process = StartFtpServer(Address, 21, Dir, modVIPTool.DEVINFO(DevType).CommSettings.UserName, Passwd)
         modVIPTool.PASS_TRACK = New clsPassTrack(modVIPTool.DEVINFO.GetAllDefaultPasswords())
         modVIPTool.PASS_TRACK.AddExtraPasswd(Passwd)
         Return Server
@@ -106,14 +114,9 @@ End Class
 ''' </summary>
 <Collection("Program globals")>
 Public Class DeviceOperationTests
-    Implements IDisposable
+    Inherits ToolData
 
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_Sample As String = ToolData.AddSamples(DeviceTypes.DevPage, 1)(0)
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
 
     ''' <summary>Stores a found device as the scan stores it (Boxes_AddEdit) and returns it.</summary>
     Private Shared Function Store(Mac As String, State As ScanStates, Optional Verified As Boolean = True,

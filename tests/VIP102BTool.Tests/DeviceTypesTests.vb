@@ -11,13 +11,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class DeviceTypesTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     <Fact>
     Public Sub FreshDatabaseHoldsEveryDeviceType()

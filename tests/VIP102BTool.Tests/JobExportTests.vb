@@ -29,24 +29,7 @@ Public Class JobExportTests
         m_Port = CType(Probe.LocalEndpoint, IPEndPoint).Port
         Probe.Stop()
 
-        Dim Info As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u {2} -P {3}", m_Port, m_ServerDir, FTP_USER, FTP_PASSWD))
-        Info.UseShellExecute = False
-        Info.RedirectStandardError = True
-        Info.RedirectStandardOutput = True
-        m_Server = Process.Start(Info)
-        m_Server.BeginErrorReadLine()
-        m_Server.BeginOutputReadLine()
-        Dim Limit As DateTime = DateTime.Now.AddSeconds(10)
-        Do
-            Try
-                Using Client As New TcpClient("127.0.0.1", m_Port)
-                End Using
-                Exit Do
-            Catch ex As SocketException
-                If DateTime.Now > Limit Then Throw
-                Threading.Thread.Sleep(100)
-            End Try
-        Loop
+        m_Server = ToolData.StartFtpServer("127.0.0.1", m_Port, m_ServerDir, FTP_USER, FTP_PASSWD)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -12,9 +12,8 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class MainJobsTests
-    Implements IDisposable
+    Inherits ToolData
 
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_Main As New frmMaine
     Private ReadOnly m_File As String = Path.Combine(Path.GetTempPath(), "mainjob_" & Guid.NewGuid().ToString("N"))
 
@@ -25,9 +24,9 @@ Public Class MainJobsTests
         m_Main.TimerStartup.Enabled = False
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         m_Main.Dispose()
-        m_Data.Dispose()
+        MyBase.Dispose()
         If File.Exists(m_File) Then File.Delete(m_File)
     End Sub
 

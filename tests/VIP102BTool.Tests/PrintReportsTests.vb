@@ -8,13 +8,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class PrintReportsTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     ''' <summary>Runs the first page of a print job as the print controller does.</summary>
     Private Class Report

@@ -9,9 +9,8 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class SampleDefaultsTests
-    Implements IDisposable
+    Inherits ToolData
 
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_OldApp As String = VoipShared.PATH_APP
 
     Public Sub New()
@@ -19,9 +18,9 @@ Public Class SampleDefaultsTests
         VoipShared.PATH_APP = Path.GetDirectoryName(GetType(clsFileReader).Assembly.Location) & "\"
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         VoipShared.PATH_APP = m_OldApp
-        m_Data.Dispose()
+        MyBase.Dispose()
     End Sub
 
     <Fact>

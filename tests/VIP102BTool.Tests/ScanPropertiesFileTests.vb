@@ -10,18 +10,17 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class ScanPropertiesFileTests
-    Implements IDisposable
+    Inherits ToolData
 
     Private Const DEVICE_IP As String = "127.0.54.2"
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_Device As String = Path.Combine(Path.GetTempPath(), "clockgw_" & Guid.NewGuid().ToString("N"))
     Private m_Server As Process
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         If m_Server IsNot Nothing AndAlso Not m_Server.HasExited Then m_Server.Kill()
         If m_Server IsNot Nothing Then m_Server.WaitForExit()
         If Directory.Exists(m_Device) Then Directory.Delete(m_Device, True)
-        m_Data.Dispose()
+        MyBase.Dispose()
     End Sub
 
     <Fact>

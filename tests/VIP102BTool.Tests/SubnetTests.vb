@@ -7,13 +7,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class SubnetTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     <Fact>
     Public Sub NewSubnetGetsItsRangeAndIsSaved()

@@ -7,14 +7,9 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class SystemPropsTests
-    Implements IDisposable
+    Inherits ToolData
 
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_Mac As String = ToolData.AddSamples(DeviceTypes.DevVCSHybrid, 1)(0)
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
 
     Private Function ShowTab() As frmSystemProps
         Dim F As New frmSystemProps With {.MacNum = m_Mac}

@@ -9,13 +9,7 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class UPITimeoutEditTests
-    Implements IDisposable
-
-    Private ReadOnly m_Data As New ToolData
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Data.Dispose()
-    End Sub
+    Inherits ToolData
 
     <Fact>
     Public Sub OnlyTheUseAbsoluteTimeoutFlagLetsATimeoutBeEdited()

@@ -10,14 +10,13 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class UpdateTarTests
-    Implements IDisposable
+    Inherits ToolData
 
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_Tar As String = Path.Combine(Path.GetTempPath(), "update_" & Guid.NewGuid().ToString("N") & ".tar")
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         File.Delete(m_Tar)
-        m_Data.Dispose()
+        MyBase.Dispose()
     End Sub
 
     <Fact>

@@ -11,19 +11,18 @@ Imports Xunit
 ''' </summary>
 <Collection("Program globals")>
 Public Class VerifyResolveTests
-    Implements IDisposable
+    Inherits ToolData
 
     Private Const Mac As String = "00-1A-2B-3C-00-02"
     Private Const Address As String = "127.0.0.33"
     Private Const Passwd As String = "standin"
-    Private ReadOnly m_Data As New ToolData
     Private ReadOnly m_DeviceDir As String = Path.Combine(Path.GetTempPath(), "vipdevice_" & Guid.NewGuid().ToString("N"))
     Private m_Server As Process
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         If m_Server IsNot Nothing AndAlso Not m_Server.HasExited Then m_Server.Kill()
         If Directory.Exists(m_DeviceDir) Then Directory.Delete(m_DeviceDir, True)
-        m_Data.Dispose()
+        MyBase.Dispose()
     End Sub
 
     <Fact>
