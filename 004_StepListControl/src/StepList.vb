@@ -104,6 +104,11 @@ Public Class StepList
         m_ItemsForm = Nothing
       End If
 
+      'Stop listening to any previously saved parent form
+      If (Not m_OwnerForm Is Nothing) Then
+        RemoveHandler m_OwnerForm.Activated, AddressOf OwnerForm_Activated
+      End If
+
       'Save off this parent form
       m_OwnerForm = Me.FindForm
 
@@ -338,14 +343,20 @@ Public Class StepList
       lblStepNum.Margin = New Padding(0)
       lblStepNum.AutoSize = False
       lblStepNum.TextAlign = ContentAlignment.MiddleCenter
-      lblStepNum.Font = New Font("Arial", 9.75, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+      If (lblStepNum.Font.Name <> "Arial" OrElse lblStepNum.Font.Size <> 9.75F OrElse
+          lblStepNum.Font.Style <> FontStyle.Bold OrElse lblStepNum.Font.Unit <> GraphicsUnit.Point) Then
+        lblStepNum.Font = New Font("Arial", 9.75, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+      End If
       lblStepNum.ForeColor = TEXT_COLOR
 
       'Step "Message" -- The step "Heading"
       lblStepMsg.Margin = New Padding(0)
       lblStepMsg.AutoSize = True
       lblStepMsg.TextAlign = ContentAlignment.MiddleCenter
-      lblStepMsg.Font = New Font("Arial", 8.25, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+      If (lblStepMsg.Font.Name <> "Arial" OrElse lblStepMsg.Font.Size <> 8.25F OrElse
+          lblStepMsg.Font.Style <> FontStyle.Bold OrElse lblStepMsg.Font.Unit <> GraphicsUnit.Point) Then
+        lblStepMsg.Font = New Font("Arial", 8.25, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+      End If
       lblStepMsg.ForeColor = ACTIVE_COLOR
 
       'Are we to form a concept of "current step"?
