@@ -10,6 +10,8 @@ Friend Class frmListItems
     Private m_FormWidth As Integer = 386            ' Form width
     Private m_ItemHeight As Integer = 32            ' Default item height
     Private m_ScaleHeight As Integer = 0            ' Low DPI scaling fix 0 = not set
+    Private m_ScaleFactor As Single = 0             ' First height scaling factor, 0 = not set
+    Private m_ItemFonts As New List(Of Font)        ' Fonts created by BuildForm
     Private m_CurrentItem As Integer = -1           ' Current list item highlighted with green
     Private m_ItemStrings As List(Of String) = Nothing ' List of the strings to be displayed
     Private ReadOnly TEXT_COLOR As Color = Color.Black  ' Item text color
@@ -27,11 +29,10 @@ Friend Class frmListItems
     Protected Overrides Sub ScaleControl(factor As System.Drawing.SizeF, specified As System.Windows.Forms.BoundsSpecified)
         Try
             Call MyBase.ScaleControl(factor, specified)
-            ' Only the first scaling is kept, taken from the item height at that moment. Once set,
-            ' BuildForm uses it instead of ItemHeight. For example, a height factor of 1.5 with
-            ' the default 32 gives 48.
-            If m_ScaleHeight = 0 Then
-                m_ScaleHeight = CInt(m_ItemHeight * factor.Height)
+            ' Only the first scaling factor is kept. BuildForm applies it to ItemHeight at build
+            ' time. For example, a height factor of 1.5 with the default 32 gives 48.
+            If m_ScaleFactor = 0 Then
+                m_ScaleFactor = factor.Height
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -66,8 +67,17 @@ Friend Class frmListItems
     ''' <param name="e"></param>
     Private Sub frmListItems_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         Try
-            ' Removes the labels added in BuildForm.
+            ' Removes and disposes the labels and fonts added in BuildForm.
+            Dim itemControls(TLP1.Controls.Count - 1) As Control
+            TLP1.Controls.CopyTo(itemControls, 0)
             TLP1.Controls.Clear()
+            For Each ctl As Control In itemControls
+                ctl.Dispose()
+            Next
+            For Each itemFont As Font In m_ItemFonts
+                itemFont.Dispose()
+            Next
+            m_ItemFonts.Clear()
             RemoveHandler Me.Click, AddressOf HandleItemClick
             RemoveHandler TLP1.Click, AddressOf HandleItemClick
         Catch ex As Exception
@@ -176,7 +186,10 @@ Friend Class frmListItems
             If m_ItemStrings IsNot Nothing Then
                 Dim numItems As Integer = m_ItemStrings.Count
                 If numItems > 0 Then
-                    ' A later ItemHeight change is ignored once a scaled height exists.
+                    ' The scaled height follows ItemHeight at build time.
+                    If m_ScaleFactor > 0 Then
+                        m_ScaleHeight = CInt(m_ItemHeight * m_ScaleFactor)
+                    End If
                     Dim theHeight As Integer = If(m_ScaleHeight > 0, m_ScaleHeight, m_ItemHeight)
                     ' Each single cell border adds one pixel, and n rows have n + 1 border lines.
                     ' For example, 3 items of 32 give 96 + 3 + 1 = 100.
@@ -194,6 +207,9 @@ Friend Class frmListItems
                     Dim lblStepNumFont As New Font("Arial", 9.75F, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
                     Dim lblStepMsgFont As New Font("Arial", 8.25F, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                     Dim lblStepMsgFontBold As New Font("Arial", 8.25F, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+                    m_ItemFonts.Add(lblStepNumFont)
+                    m_ItemFonts.Add(lblStepMsgFont)
+                    m_ItemFonts.Add(lblStepMsgFontBold)
                     For i As Integer = 0 To numItems - 1
                         Dim lblStepNum As New Label
                         lblStepNum.Name = "lblStepNum" & i
