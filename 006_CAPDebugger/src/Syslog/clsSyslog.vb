@@ -240,8 +240,8 @@ Friend Class clsSyslog
             End SyncLock
             '
             If Me.m_TagFilter IsNot Nothing Then
-                ' These are the caller's sets, held by reference from InitCommunications, so
-                ' clearing them here empties them for the caller as well.
+                ' These are copies of the caller's sets made in InitCommunications, so
+                ' clearing them here leaves the caller's sets intact.
                 Me.m_TagFilter.Clear()
                 Me.m_TagFilter = Nothing
             End If
@@ -290,8 +290,8 @@ Friend Class clsSyslog
             ' Filters are assigned after CloseCommunications, because that call sets both filter
             ' fields to Nothing and UseFilters to False.
             Me.m_UseFilters = False
-            Me.m_TagFilter = TagFilter
-            Me.m_FacilityFilter = FacilityFilter
+            If TagFilter IsNot Nothing Then Me.m_TagFilter = New HashSet(Of String)(TagFilter, TagFilter.Comparer)
+            If FacilityFilter IsNot Nothing Then Me.m_FacilityFilter = New HashSet(Of FACILITY_TYPES)(FacilityFilter, FacilityFilter.Comparer)
             If TagFilter IsNot Nothing AndAlso TagFilter.Count > 0 Then Me.m_UseFilters = True
             If FacilityFilter IsNot Nothing AndAlso FacilityFilter.Count > 0 Then Me.m_UseFilters = True
             '
@@ -545,7 +545,7 @@ Friend Class clsSyslog
                                 MsgReceived.MsgDateTime.Year.ToString &
                                 Mid(MsgTimeStamp, 7)
                     '
-                    If Not Date.TryParse(valueText, dblMsgdate) Then
+                    If Not Date.TryParse(valueText, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dblMsgdate) Then
                         ParsedOK = False
                     End If
                 End If
