@@ -566,6 +566,9 @@ Namespace Contacts
                 WriteToLog(ex.Message)
                 Trace.WriteLine(ex.ToString)
             Finally
+                If StopSignal Is Nothing AndAlso Not HandleList(1) Is Nothing Then
+                    HandleList(1).Close()
+                End If
                 If Success Then
                     WriteToLog("Connection to upload server successful")
                 Else
@@ -660,6 +663,7 @@ Namespace Contacts
         Private Function SendFileFTP(FileName As String, RemoteName As String) As Boolean
             Dim Success As Boolean = False
             Dim OriginalTimeout As Integer = m_FTP.Timeout
+            Dim HandleList(1) As WaitHandle
 
             Try
                 Success = False
@@ -667,7 +671,6 @@ Namespace Contacts
                 Dim TransferredCount As Long
                 Dim StopFlag As Boolean
                 Dim UploadAR As IAsyncResult
-                Dim HandleList(1) As WaitHandle
                 Dim UploadFile As Boolean
 
                 SetFtpTimeout(0)
@@ -743,6 +746,9 @@ Namespace Contacts
                 WriteToLog(ex.Message)
                 Trace.WriteLine(ex.ToString)
             Finally
+                If StopSignal Is Nothing AndAlso Not HandleList(1) Is Nothing Then
+                    HandleList(1).Close()
+                End If
                 SetFtpTimeout(OriginalTimeout)
             End Try
 
