@@ -313,6 +313,7 @@ Class GuiScaler
 					gr.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
 					gr.DrawImage(OldImage, drawX, drawY, drawWidth, drawHeight)
 				End Using
+				OldImage.Dispose()
 				newList.Images.Add(ImageKey, NewImage)
 			Next
 
