@@ -598,6 +598,8 @@ Namespace My
             Finally
                 Nortavio.Common.FileControl.RemoveFile(sTmpFile)
 
+                SplashManager.HideCancel()
+
                 If clsCancel IsNot Nothing Then
                     clsCancel.Dispose()
                     clsCancel = Nothing
