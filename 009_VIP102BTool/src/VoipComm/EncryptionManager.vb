@@ -94,7 +94,7 @@ Friend Class EncryptionManager
                                         m_GroupLookup.Add(sKeyGroup, TempEncryptor)
 
                                         'Set the Primary key
-                                        m_PrimaryKey = If(m_KeyLookup.Count = 1, sKey, String.Empty)
+                                        m_PrimaryKey = If(m_KeyLookup.Count = 1, sKey, m_PrimaryKey)
 
                                         bSuccess = True
                                     End If
@@ -165,20 +165,22 @@ Friend Class EncryptionManager
             If String.IsNullOrWhiteSpace(EncryptKey) Then
                 If SrcBytes IsNot Nothing Then EncryptCtrl = SrcBytes.ToArray()
             Else
-                'If this key has not yet been added, try to add it.
-                If Not (m_KeyLookup.TryGetValue(EncryptKey, TempEncryptor)) Then
-                    Dim KnownKeys As New List(Of String)
-                    KnownKeys.Add(EncryptKey)
-                    If (CreateEncryptors(KnownKeys)) Then
-                        If Not (m_KeyLookup.TryGetValue(EncryptKey, TempEncryptor)) Then
-                            TempEncryptor = Nothing
+                SyncLock (m_Lock)
+                    'If this key has not yet been added, try to add it.
+                    If Not (m_KeyLookup.TryGetValue(EncryptKey, TempEncryptor)) Then
+                        Dim KnownKeys As New List(Of String)
+                        KnownKeys.Add(EncryptKey)
+                        If (CreateEncryptors(KnownKeys)) Then
+                            If Not (m_KeyLookup.TryGetValue(EncryptKey, TempEncryptor)) Then
+                                TempEncryptor = Nothing
+                            End If
                         End If
                     End If
-                End If
-                If (TempEncryptor IsNot Nothing) And (Not m_Disposed) Then
-                    'Encrypt the message.
-                    EncryptCtrl = TempEncryptor.EncryptCtrl(SrcBytes)
-                End If
+                    If (TempEncryptor IsNot Nothing) And (Not m_Disposed) Then
+                        'Encrypt the message.
+                        EncryptCtrl = TempEncryptor.EncryptCtrl(SrcBytes)
+                    End If
+                End SyncLock
             End If
 
         Catch oExc As Exception
@@ -196,12 +198,14 @@ Friend Class EncryptionManager
         Dim TempEncryptor As VoipEncryptor = Nothing
         Try
             Dim sGroupID As String = VoipEncryptor.GetGroupHexFromPacket(SrcBytes)
-            If (m_GroupLookup.TryGetValue(sGroupID, TempEncryptor)) Then
-                If (TempEncryptor IsNot Nothing) And (Not m_Disposed) Then
-                    'Decrypt the message.
-                    DecryptCtrl = TempEncryptor.DecryptCtrl(SrcBytes)
+            SyncLock (m_Lock)
+                If (m_GroupLookup.TryGetValue(sGroupID, TempEncryptor)) Then
+                    If (TempEncryptor IsNot Nothing) And (Not m_Disposed) Then
+                        'Decrypt the message.
+                        DecryptCtrl = TempEncryptor.DecryptCtrl(SrcBytes)
+                    End If
                 End If
-            End If
+            End SyncLock
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
