@@ -1523,7 +1523,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
             Select Case ReqClient
 
                 Case ClientStyles.TcpBased
-                    If m_TcpClient IsNot Nothing Then Exit Try
+                    If m_TcpClient IsNot Nothing Then DestroyTcpClient()
 
                     LogStr = "Launching TCP File Client..."
                     WriteToLog(LogStr)
