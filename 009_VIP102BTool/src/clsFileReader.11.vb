@@ -33,8 +33,9 @@ Partial Friend Class clsFileReader
         Dim CheckIt As Boolean, ClearDefaults As Boolean, NewServerRec As dbTimeServer, UseWiFiDefaults As Boolean
 
         Try
-            ' These flags are reset once, before the loop, and not between passes. A setupport key
-            ' found in the first file still counts as found during the second pass.
+            ' These flags are reset once, before the loop, and not between passes. A setupport or
+            ' setupmcast key found in the first file still counts as found during the second pass,
+            ' unless that pass reads the setup values again and finds none.
             File1Read = True : SetupPortFound = False : SetupMcastFound = False
             '--
             Dim HasDebugPorts As Boolean, HasWiFi As Boolean
@@ -135,6 +136,7 @@ Partial Friend Class clsFileReader
                     If (Index = 1 Or ((Index = 2) And (ReadVals.SavedItems.SetupValues = False))) Then
                         ItemVal = GetItemValue(Results, "setupport")
                         If Len(ItemVal) = 0 Then
+                            SetupPortFound = False
                             ReadVals.NeedsUpdate = True
                             ItemVal = GetItemValue(Results, "v2ctlport")
                             If Len(ItemVal) = 0 Then
@@ -155,6 +157,7 @@ Partial Friend Class clsFileReader
                     If (Index = 1 Or ((Index = 2) And (ReadVals.SavedItems.SetupValues = False))) Then
                         ItemVal = GetItemValue(Results, "setupmcast")
                         If Len(ItemVal) = 0 Then
+                            SetupMcastFound = False
                             ReadVals.NeedsUpdate = True
                             ItemVal = GetItemValue(Results, "v2ctlmcast")
                             If Len(ItemVal) = 0 Then
