@@ -166,7 +166,7 @@ Partial Friend Class clsFileReader
 					iPos = InStr(TempStr, "=")
 					If iPos > 1 Then
 						' might be a valid line
-						RecType = LCase(Mid(TempStr, 1, iPos - 1))
+						RecType = LCase(Trim(Mid(TempStr, 1, iPos - 1)))
 						' An "=" at the end of the line leaves Value empty, and the line is
 						' skipped below.
 						If iPos < Len(TempStr) Then Value = Trim(Mid(TempStr, iPos + 1))
