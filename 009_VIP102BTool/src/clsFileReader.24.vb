@@ -454,10 +454,10 @@ Partial Friend Class clsFileReader
                 ' overrides the one found here.
                 If ReadCompleteFile(DebugFile, DebugVal) Then
                     Dim ItemRead As String = GetItemValue(DebugVal, "rtptimeout", FoundIt)
-                    If FoundIt And Not String.IsNullOrWhiteSpace(ItemRead) Then
-                        ' CInt raises on a non-numeric string, which lands in the Catch and makes
-                        ' the whole read return False.
-                        MainRec.RtpTimeout = CInt(ItemRead)
+                    Dim RtpVal As Integer
+                    If FoundIt AndAlso Integer.TryParse(ItemRead, RtpVal) Then
+                        ' A value that is not a valid Integer is ignored and the default remains.
+                        MainRec.RtpTimeout = RtpVal
                     End If
                 End If
             End If
@@ -528,10 +528,12 @@ Partial Friend Class clsFileReader
                                         MainRec.ConfigSIP = StringToBool(SubValue)
 
                                     Case "rtptimeout"
-                                        ' This value has no digit check, unlike the neighbouring
-                                        ' numeric keys. A non-numeric value raises, and the whole
-                                        ' read returns False with MainRec only partly filled.
-                                        MainRec.RtpTimeout = CInt(SubValue)
+                                        ' A value that is not a valid Integer is ignored and the
+                                        ' default remains.
+                                        Dim RtpVal As Integer
+                                        If Integer.TryParse(SubValue, RtpVal) Then
+                                            MainRec.RtpTimeout = RtpVal
+                                        End If
 
                                     Case "informacastfont"
                                         If IsDigitString(SubValue) Then
