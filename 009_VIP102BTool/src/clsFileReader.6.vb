@@ -1212,10 +1212,9 @@ Partial Friend Class clsFileReader
                                     'sync relay door unlock values
                                     'only use full read-in definitions
                                     If ReadOk And IsStndStyle Then
-                                        ' The return value is not used, so ReadOk does not depend
-                                        ' on it. This runs for standard relays on both full and
-                                        ' missing-only reads.
-                                        dbAccess.Relays_SynchDoorUnlockValues(MacNum, DevType, FeatSet, DevVers)
+                                        ' A failed sync sets ReadOk to False. This runs for
+                                        ' standard relays on both full and missing-only reads.
+                                        If Not dbAccess.Relays_SynchDoorUnlockValues(MacNum, DevType, FeatSet, DevVers) Then ReadOk = False
                                     End If
 
                                 End If
