@@ -31,9 +31,9 @@ Friend Class clsListItemTracker
     Public Function AddItem(ByVal Item As ListViewItem) As Boolean
         Try
             Dim Result As Boolean = False
-            ' Item names must be non-blank and unique. A Nothing item, or a name already tracked,
-            ' throws; the exception is caught and False is returned.
-            If Not String.IsNullOrWhiteSpace(Item.Name) Then
+            ' Item names must be non-blank and unique. A Nothing item throws; the exception is
+            ' caught and False is returned. A name already tracked also returns False.
+            If Not String.IsNullOrWhiteSpace(Item.Name) AndAlso Not m_Items.ContainsKey(Item.Name) Then
                 m_ListView.Items.Add(Item)
                 m_Items.Add(Item.Name, Item)
                 Result = True
@@ -91,7 +91,7 @@ Friend Class clsListItemTracker
     Public Function InsertItem(ByVal Index As Integer, ByVal Item As ListViewItem) As Boolean
         Try
             Dim Result As Boolean = False
-            If Not String.IsNullOrWhiteSpace(Item.Name) Then
+            If Not String.IsNullOrWhiteSpace(Item.Name) AndAlso Not m_Items.ContainsKey(Item.Name) Then
                 ' An out-of-range Index throws from Insert before the dictionary is touched, so
                 ' nothing is tracked and False is returned.
                 m_ListView.Items.Insert(Index, Item)
