@@ -238,6 +238,7 @@ Friend Class clsVIPReport
                             SF.Alignment = StringAlignment.Near
                             DrawText(g, PageHead & CStr(m_PageNum), m_PageHeaderFont, Brushes.Black, _
                                      PageBox, SF, TextScale, TextZoom)
+                            SF.Dispose()
                         End If
                         m_PageNum += 1
                     End If
@@ -256,6 +257,13 @@ Friend Class clsVIPReport
                 If HasData Then
                     m_Index += 1
                     m_TablePrinter.InitTableSettings()
+                    If PrintOK Then
+                        ' Following reports with nothing to print are skipped now, so another page
+                        ' is requested only when a report is ready to print on it.
+                        Do While m_Index <= m_Reports.Count - 1 AndAlso Not SetupReport(m_Reports(m_Index))
+                            m_Index += 1
+                        Loop
+                    End If
                     If m_Index > m_Reports.Count - 1 Then
                         PageDone = True
                     ElseIf PrintOK Then
@@ -283,6 +291,20 @@ Friend Class clsVIPReport
         g.DrawString(Text, TextFont, TextBrush, Box, SF)
         If TextScale <> 1.0! Then g.ResetTransform()
     End Sub
+
+    Private Function SetupReport(TypeToPrint As ReportTypes) As Boolean
+        Select Case TypeToPrint
+            Case ReportTypes.Hardware
+                Return SetupHardwareReport()
+            Case ReportTypes.DialPlan
+                Return SetupDialPlanReport()
+            Case ReportTypes.AudioGroupNames
+                Return SetupGroupNamesReport()
+            Case ReportTypes.AudioGroupMems
+                Return SetupGroupMembersReport()
+        End Select
+        Return False
+    End Function
 
     Private Function SetupGroupNamesReport() As Boolean
         Dim result As Boolean, CurrCol As Integer, FieldName As String = ""
@@ -1423,6 +1445,7 @@ Friend Class clsVIPReport
 
                         If FoundErrors Then Exit For
                     Next
+                    SF.Dispose()
                 End If
                 result = printed
             Catch ex As Exception
@@ -1504,6 +1527,7 @@ Friend Class clsVIPReport
 
                         If FoundErrors Then Exit For
                     Next
+                    SF.Dispose()
                 End If
                 result = printed
             Catch ex As Exception
@@ -1527,6 +1551,7 @@ Friend Class clsVIPReport
                     SF.Trimming = StringTrimming.None
                     SF.Alignment = m_TitleAlign
                     DrawText(g, m_Title, m_TitleFont, m_TitleBrush, HeadPos, SF, m_TextScale, m_TextZoom)
+                    SF.Dispose()
                     printed = True
                 End If
                 result = printed
