@@ -1049,7 +1049,7 @@ Partial Friend Class frmAddSampleDevices
                                                         Else
 
                                                             '--- Add Successful So Increment And Track Added ---
-                                                            Item.TotalAdded += 1
+                                                            Me.Invoke(New MethodInvoker(Sub() Item.TotalAdded += 1))
                                                             AddedMacs.Add(SortMac)
                                                         End If
                                                     End If
