@@ -37,7 +37,11 @@ Friend Class frmAdvNetwork
             cboMultiCtl.SelectedIndex = 0
 			
 			'populate the form with the data
-			LoadData()
+			If Not LoadData() Then
+				MsgBox("The Advanced Network Settings could not be read at this time.", _
+					MsgBoxStyle.Exclamation, "Data Error")
+				cmdOK.Enabled = False
+			End If
 			
 		Catch ex As Exception
 			
@@ -333,15 +337,14 @@ Friend Class frmAdvNetwork
 		
 		Try
 			
-			' A failed settings read does not stop the subnet list from loading; the result is
-			' False if either read failed.
+			' A device without a settings record (a sample device, say) shows the defaults, and
+			' AdvNetwork_Update adds the record on save; the result is False if the subnet list fails.
 			bSuccess = True
 			     
             'Read in the settings
             If Not dbAccess.AdvNetwork_GetItem(AdvNetwork, m_MacNum) Then
 
-                'failure
-                bSuccess = False
+                'no record yet: the defaults stay
 
             Else
 
