@@ -2036,7 +2036,7 @@ Friend Class frmAssignIP
       Dim sSendString As String
       Dim SendArr() As Byte
       Dim PingRet As Net.NetworkInformation.PingReply
-      Dim myPing As Net.NetworkInformation.Ping
+      Dim myPing As Net.NetworkInformation.Ping = Nothing
 
       Try
          Dim PingOK As Boolean = False
@@ -2074,6 +2074,10 @@ Friend Class frmAssignIP
       Catch ex As Exception
          Trace.WriteLine(ex.ToString)
          RetVal = False
+      Finally
+         If myPing IsNot Nothing Then
+            myPing.Dispose()
+         End If
       End Try
 
       Return RetVal
