@@ -168,7 +168,7 @@ Friend Class frmAssignNames
                 End If
                 'complete action if valid info
                 If ValsOk Then
-                    If MsgBox("Names will be assigned to selected devices.  Do you want to continue?", vbQuestion + vbYesNo + vbCritical, "Assign Names") = vbYes Then
+                    If MsgBox("Names will be assigned to selected devices.  Do you want to continue?", vbQuestion + vbYesNo, "Assign Names") = vbYes Then
                         'assign names in background
                         SetEnvironmentWorking()
                         ' Result colors and fonts from a previous run are cleared before the new
