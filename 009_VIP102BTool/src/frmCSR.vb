@@ -87,6 +87,7 @@ Friend Class frmCSR
 	''' Holds 12-character upper-case MACs that have a .csr file in the current location.
 	''' </summary>
 	Private m_FileMacSet As HashSet(Of String) 'File set containing available files
+	Private ReadOnly m_FileMacLock As New Object 'Lock for the file set
 	''' <summary>
 	''' Kept in a field because GenerateAllComplete must call EndInvoke on the same delegate.
 	''' </summary>
@@ -901,15 +902,17 @@ CleanUp:
 		Dim RetVal As Boolean
 
 		Try
-			If (m_FileMacSet Is Nothing) Then
-				m_FileMacSet = New HashSet(Of String)
-			End If
+			SyncLock m_FileMacLock
+				If (m_FileMacSet Is Nothing) Then
+					m_FileMacSet = New HashSet(Of String)
+				End If
 
-			' Returns True only when the MAC normalizes and was not already in the set.
-			FileMac = CSR_Support.BuildFileMac(MacNum)
-			If Not String.IsNullOrWhiteSpace(FileMac) Then
-				RetVal = m_FileMacSet.Add(FileMac)
-			End If
+				' Returns True only when the MAC normalizes and was not already in the set.
+				FileMac = CSR_Support.BuildFileMac(MacNum)
+				If Not String.IsNullOrWhiteSpace(FileMac) Then
+					RetVal = m_FileMacSet.Add(FileMac)
+				End If
+			End SyncLock
 
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
@@ -1722,14 +1725,16 @@ CleanUp:
 		Dim RetVal As Integer = IMG_BLANK
 
 		Try
-			If (m_FileMacSet IsNot Nothing) AndAlso (m_FileMacSet.Count > 0) Then
-				FileMac = CSR_Support.BuildFileMac(MacNum)
-				If Not String.IsNullOrWhiteSpace(FileMac) Then
-					If m_FileMacSet.Contains(FileMac) Then
-						RetVal = IMG_CERT
+			SyncLock m_FileMacLock
+				If (m_FileMacSet IsNot Nothing) AndAlso (m_FileMacSet.Count > 0) Then
+					FileMac = CSR_Support.BuildFileMac(MacNum)
+					If Not String.IsNullOrWhiteSpace(FileMac) Then
+						If m_FileMacSet.Contains(FileMac) Then
+							RetVal = IMG_CERT
+						End If
 					End If
 				End If
-			End If
+			End SyncLock
 
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
