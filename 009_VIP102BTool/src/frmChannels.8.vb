@@ -450,6 +450,7 @@ Partial Friend Class frmChannels
         Dim Selected As Integer
         Dim DataGood As Boolean
         Dim Success As Boolean
+        Dim UpdateEnded As Boolean
 
         Try
 
@@ -553,6 +554,7 @@ Partial Friend Class frmChannels
             End If
 
             cboCardNum.EndUpdate()
+            UpdateEnded = True
 
             If cboCardNum.Items.Count > 0 Then
                 cboCardNum.SelectedIndex = Selected
@@ -567,7 +569,7 @@ Partial Friend Class frmChannels
 
         Finally
 
-            cboCardNum.EndUpdate()
+            If Not UpdateEnded Then cboCardNum.EndUpdate()
             ' Navigation buttons and control positions are refreshed on every exit, including
             ' after an error.
             SetNavButtonStates()
