@@ -54,7 +54,11 @@ Friend Class frmControlGroupsEdit
             txtName.MaxLength = 30
             txtDialCode.Text = m_CurrCode
             txtName.Text = m_CurrName
-            FillMemberLists()
+            If Not FillMemberLists() AndAlso Len(m_CurrCode) > 0 Then
+                cmdOK.Enabled = False
+                MsgBox("The members of this group could not be read. Changes cannot be saved at this time.",
+                       MsgBoxStyle.Exclamation, "Data Error")
+            End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         Finally
