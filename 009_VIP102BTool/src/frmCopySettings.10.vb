@@ -659,6 +659,8 @@ Partial Friend Class frmCopySettings
                                                 FlashData.MacNum = destmac
                                                 If Not dbAccess.Flashers_SetOption(FlashData, NumFlashers, DoUpdate) Then
                                                     Rollback = True
+                                                ElseIf DoUpdate Then
+                                                    UpdateReq = True
                                                 End If
                                             End If
                                         End If
