@@ -145,7 +145,7 @@ Partial Friend Class frmCopySettings
 									' If the VideoVersion entry doesn't exist, we reject this attempt.  It should get caught and
 									' corrected by the RescanFirmware method.  We're checking for the existence of its data, not for
 									' the validity of its contents at this point.
-									If Not bSourceFailed AndAlso String.IsNullOrWhiteSpace(dbAccess.VideoVersion_GetVersion(MacNum)) Then
+									If Not bSourceFailed AndAlso String.IsNullOrWhiteSpace(dbAccess.VideoVersion_GetVersion(sDestMac)) Then
 										bSourceFailed = True
 									End If
 
