@@ -156,14 +156,14 @@ Partial Friend Class frmCopySettings
                             needChanFunc = True
                             needRawCrossPoint = True
 
-                        Case ItemsToCopy.AudioPattern1
+                        Case ItemsToCopy.AudioPattern1, _
+                             ItemsToCopy.AudioPattern3
 
                             needChannels = True
                             needChanFunc = True
                             needAudioPatterns1_3 = True
 
-                        Case ItemsToCopy.AudioPattern3, _
-                             ItemsToCopy.AudioPattern4, _
+                        Case ItemsToCopy.AudioPattern4, _
                              ItemsToCopy.AudioPattern5, _
                              ItemsToCopy.AudioPattern6
 
