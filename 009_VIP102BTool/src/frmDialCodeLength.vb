@@ -116,7 +116,7 @@ Friend Class frmDialCodeLength
                     results = vbYes
                 Else
                     msg = "Set all devices to have a dial code length of " & len & " ?"
-                    results = MsgBox(msg, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Set Dial Code Length")
+                    results = MsgBox(msg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Set Dial Code Length")
                 End If
 
                 If results = vbYes Then
