@@ -368,6 +368,7 @@ Friend Class frmEndpointNum
 
                             If Not dbAccess.Transaction_Begin Then
                                 bSuccess = False
+                                bRes = True
                             Else
                                 bDidTrans = True
 
