@@ -113,6 +113,7 @@ Friend Class frmFeatureDefs
             Me.lvDetails.Columns(Me.chValue.Index).Width = -2
             Me.DetailSorter.ColumnForSort = Me.chCategory.Index
             Me.DetailSorter.OrderForSort = System.Windows.Forms.SortOrder.Ascending
+            Call Me.DetailSorter.SortListView(Me.lvDetails)
         Catch exp As Exception
             Trace.WriteLine(exp.ToString())
         Finally
