@@ -309,6 +309,7 @@ Friend Class frmFirmware
                            End If
                         End If
                      Next liDev
+                     If m_ProgListSorter.DidColumnSort Then m_ProgListSorter.SortListView(lvProgram)
                      '*** Auto-size the status column and update the device column without vers text ***
                      lvProgram.Columns(chProgStatus.Index).Width = -2
                      ' A width of -2 sizes a column to fit both its header and its contents.
@@ -390,6 +391,7 @@ Friend Class frmFirmware
                      liProg.SubItems.Add(CStr(iVal))                         '* 5 DevType
                      liProg.SubItems.Add(sDefFile)                           '* 6 Full File Path
                      m_ProgTrack.AddItem(liProg)
+                     If m_ProgListSorter.DidColumnSort Then m_ProgListSorter.SortListView(lvProgram)
                      SetProgramState()
                      '*** Auto-size the status column and clear the IP text box ***
                      lvProgram.Columns(chProgStatus.Index).Width = -2
@@ -492,7 +494,7 @@ Friend Class frmFirmware
                          "the indicated file.  Please select a different file or device as needed.",
                          MsgBoxStyle.Information, "File Already Set")
                ElseIf MsgBox("Change the selected devices to be programmed with the " &
-                             "indicated file?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical,
+                             "indicated file?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question,
                              "Change File") = MsgBoxResult.Yes Then
                   '*** Update the program list ***
                   For Each liItem In lvProgram.SelectedItems
@@ -2122,6 +2124,8 @@ Friend Class frmFirmware
          Return psResult
       Catch ex As Exception
          Trace.WriteLine(ex.ToString)
+         If oShell IsNot Nothing Then oShell.Dispose()
+         If ftpBox IsNot Nothing Then ftpBox.Dispose()
          Return psResult
       End Try
    End Function
