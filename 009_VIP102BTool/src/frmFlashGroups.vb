@@ -209,12 +209,12 @@ Friend Class frmFlashGroups
                         End If
 
                         If (lngUsed > 0) Then
-                            ' Only a count of exactly 1 in Counts with none in NotCounts shows as
-                            ' Checked. Any other positive count shows as Indeterminate: for
-                            ' example used=2, not=0, or used=1, not=3. A used count of 0 leaves
+                            ' Any positive count in Counts with none in NotCounts shows as
+                            ' Checked. A positive count with some in NotCounts shows as
+                            ' Indeterminate: for example used=1, not=3. A used count of 0 leaves
                             ' the box Unchecked whatever NotCounts holds.
-                            ChkState = If(lngUsed = 1 And lngNotUsed = 0, CheckState.Checked,
-                                                                          CheckState.Indeterminate)
+                            ChkState = If(lngNotUsed = 0, CheckState.Checked,
+                                                          CheckState.Indeterminate)
                             If (ChkState = CheckState.Indeterminate) Then
                                 HasMixed = True
                             End If
