@@ -1171,7 +1171,7 @@ Friend Class frmGroupCache
                                 End If
 
                                 'Set secure stamp on all related boxes
-                                If GoodUpd And (CurrentID <> GroupID) Then
+                                If GoodUpd Then
                                     If Not dbAccess.SecureBoxes_SetSecureStamp(DeviceEnums.DevConditionTypes.SecureDest) Then
                                         GoodUpd = False
                                     End If
@@ -2038,6 +2038,7 @@ Friend Class frmGroupCache
                             End If
                         Next
                         Me.lvCodes.EndUpdate()
+                        ChangedState = False
                     End If
                 End If
             End If
@@ -2384,7 +2385,11 @@ Friend Class frmGroupCache
                     End If
 
                     If m_AllowMulticast Then
-                        Me.txtMulticastAddr.Text = lvItem.SubItems(CodeAddrCol).Text
+                        If lvItem.SubItems(CodeAddrCol).Text = ConflictStr Then
+                            Me.txtMulticastAddr.Text = ""
+                        Else
+                            Me.txtMulticastAddr.Text = lvItem.SubItems(CodeAddrCol).Text
+                        End If
                         If lvItem.SubItems(CodePortCol).Text = ConflictStr Then
                             Me.txtMulticastPort.Text = ""
                         Else
