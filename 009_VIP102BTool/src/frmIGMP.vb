@@ -224,7 +224,7 @@ Friend Class frmIGMP
                                        " is used by other system features and is" & _
                                        " not recommended.  Do you want to" & _
                                        " continue to use this port?", Rec.KAPort), _
-                                       MsgBoxStyle.YesNo Or MsgBoxStyle.Critical _
+                                       MsgBoxStyle.YesNo _
                                        Or MsgBoxStyle.Question _
                                        Or MsgBoxStyle.DefaultButton2, "Port In Use") <> _
                                        MsgBoxResult.Yes) Then
