@@ -153,7 +153,7 @@ Partial Friend Class frmInputs
             Else
                 ' No DNDNotify, uncheck the control and set to default
                 chkDNDNotify.Checked = False
-                dpDNDNotify.Duration = CONTROL_SPACE
+                dpDNDNotify.Duration = 10
             End If
 
         Catch ex As Exception
@@ -988,7 +988,7 @@ Partial Friend Class frmInputs
                             enableCtrl = False
                         Else
                             'Flag for no load of data
-                            retVal = True
+                            retVal = False
                         End If
 
                     End If
@@ -1135,7 +1135,7 @@ Partial Friend Class frmInputs
                             enableCtrl = False
                         Else
                             'Flag for no load of data
-                            retVal = True
+                            retVal = False
                         End If
 
                     End If
@@ -1176,7 +1176,7 @@ Partial Friend Class frmInputs
                             enableCtrl = False
                         Else
                             'Flag for no load of data
-                            retVal = True
+                            retVal = False
                         End If
 
                     End If
