@@ -530,8 +530,9 @@ Partial Friend Class frmInputs
                         ' card used on this same box is reselected.
                         If (Me.m_InitCardNum <> -1) And (nCardNum = Me.m_InitCardNum) Then
                             nItemIndex = nItem
+                            bHasMatch = True
 
-                        ElseIf ((Me.m_MacNum = Me.m_LastMacNum) And (nCardNum = Me.m_LastCardNum)) Then
+                        ElseIf (Not bHasMatch) And ((Me.m_MacNum = Me.m_LastMacNum) And (nCardNum = Me.m_LastCardNum)) Then
                             nItemIndex = nItem
                         End If
                     Next eItem
