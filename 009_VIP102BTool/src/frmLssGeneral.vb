@@ -340,7 +340,7 @@ Friend Class frmLssGeneral
             IgnoreSwitch = False
           Else                    'Unable to save data, prompt to continue without changes.
             Dim MsgText As String = "The data for the current settings could not be saved.  Do you want to continue?"
-            Dim Result As Integer = MsgBox(MsgText, MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Data Error")
+            Dim Result As Integer = MsgBox(MsgText, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Data Error")
 
             ' True lets the tab switch proceed. Answering No keeps the user on the tab with the
             ' edits intact.
