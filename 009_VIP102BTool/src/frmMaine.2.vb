@@ -401,7 +401,7 @@ Partial Friend Class frmMaine
                             ' security data changed. A Nothing flags object skips this step.
                             If allGood AndAlso cleanupFlags IsNot Nothing AndAlso cleanupFlags.SecurityChanged Then
                                 If Not dbAccess.Security_Synchronize("", True) Then
-                                    allGood = True
+                                    allGood = False
                                 End If
                             End If
                         End If
@@ -525,7 +525,7 @@ Partial Friend Class frmMaine
                             End If
                             If allGood AndAlso cleanupFlags IsNot Nothing AndAlso cleanupFlags.SecurityChanged Then
                                 If Not dbAccess.Security_Synchronize("", True) Then
-                                    allGood = True
+                                    allGood = False
                                 End If
                             End If
                         End If
