@@ -646,7 +646,7 @@ Partial Class frmMaine
                                                     ' The box's children are collected before the box is
                                                     ' removed, and they are re-attached under the box
                                                     ' once it is re-added to its new parent below.
-                                                    For Each mvtNode In nodeBox.Nodes
+                                                    For Each mvtNode In nodeBox.Nodes.Cast(Of TreeNode)().ToList()
                                                         moveChilds.Add(mvtNode)
                                                         If Not m_TreeNodes.RemoveNode(mvtNode) Then
                                                             Result = False
