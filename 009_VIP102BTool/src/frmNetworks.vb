@@ -288,6 +288,7 @@ Friend Class frmNetworks
                             Try
 								m_IgnoreClicks = True
 								SetRowValues(SelRow, ResultObj)
+								SortGrid()
                                 ' Same rule as after Add: an inactive result unchecks the header
                                 ' box without touching the other rows.
                                 If ResultObj.Active = False Then chkActive.Checked = False
