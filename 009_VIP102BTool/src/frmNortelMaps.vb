@@ -281,10 +281,10 @@ Friend Class frmNortelMaps
                 If Not NortelMaps Is Nothing AndAlso NortelMaps.ContainsKey(i) Then
                     GroupID = NortelMaps(i).GroupID
 
-                    ' A saved group that is no longer offered (deleted, or scoped on a box without
-                    ' HasIP) is shown as None, because a combo cell value missing from the items
-                    ' raises DataError.
-                    If Not GroupLookup.Contains(GroupID) Then
+                    ' When the groups were read, a saved group that is no longer offered (deleted,
+                    ' or scoped on a box without HasIP) is shown as None, because a combo cell
+                    ' value missing from the items raises DataError.
+                    If GoodSoFar AndAlso Not GroupLookup.Contains(GroupID) Then
                         GroupID = ""
                         rtn = True
                     End If
