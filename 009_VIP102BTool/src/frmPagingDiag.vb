@@ -576,7 +576,7 @@ Friend Class frmPagingDiag
                 AddHandler m_UDPComm.PageMsgReceived, AddressOf Me.ProcessPagingItem
             Else
                 'Close the connection(s) and flush all information.
-                Call m_UDPComm.CloseCommunications()
+                If (m_UDPComm IsNot Nothing) Then Call m_UDPComm.CloseCommunications()
                 Call m_AudioTrack.StopTracking()
                 Dim ErrorStr As String
                 ErrorStr = "Paging Diagnositics could " & _
