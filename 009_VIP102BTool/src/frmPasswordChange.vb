@@ -396,7 +396,7 @@ Friend Class frmPasswordChange
             If okay Then
 
                 If MsgBox("Are you sure you want to change the password in the selected devices?", _
-                             MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, _
+                             MsgBoxStyle.YesNo Or MsgBoxStyle.Question, _
                              "Change Passwords?") = MsgBoxResult.Yes Then
 
                     '   SET ENVIRONMENT...
