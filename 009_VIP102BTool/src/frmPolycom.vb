@@ -303,7 +303,11 @@ Friend Class frmPolycom
 			If Not m_IgnoreClicks And CanChannelChange Then
 				' Memberships are reloaded only for a user-driven change that was allowed. Loaders
 				' reload them themselves.
-				LoadGroupSettings(True)
+				If SavedDataRestored Then
+					LoadData(False)
+				Else
+					LoadGroupSettings(True)
+				End If
 			End If
 			
 		Catch excep As Exception
