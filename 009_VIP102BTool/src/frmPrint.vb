@@ -107,6 +107,8 @@ Friend Class frmPrint
                     Me.Close()
                 End If
             End If
+        Catch ex As System.Drawing.Printing.InvalidPrinterException
+            MsgBox("An error occurred and the selected reports cannot be printed at this time.", MsgBoxStyle.Exclamation, "Error")
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
