@@ -480,6 +480,7 @@ Partial Friend Class frmRelays
             End If
 
         Catch ex As Exception
+            bVal = False
             dbAccess.Transaction_Rollback(sErr)
             Trace.WriteLine(ex.ToString)
         Finally
