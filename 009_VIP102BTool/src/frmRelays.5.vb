@@ -268,7 +268,7 @@ Partial Friend Class frmRelays
                 Else
                     RemoveMissingFollow()
 
-                    If oItem.FollowCode.Length > 0 Then
+                    If Len(oItem.FollowCode) > 0 Then
                         ' A stored follow target that is not in the list is appended as its own
                         ' entry and selected, so it still shows and can be saved back. Its index
                         ' is remembered so a later load can remove it.
