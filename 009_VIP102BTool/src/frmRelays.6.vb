@@ -23,6 +23,7 @@ Partial Friend Class frmRelays
 		Dim HasGroup As Boolean
 		Dim lockObj As String = ""
 		Dim mSecs As Integer
+		Dim monTotal As Double
 		Dim RelayDesc As String = ""
 		Dim NeedsUpdate As Boolean
 		Dim r As Integer
@@ -68,24 +69,24 @@ Partial Friend Class frmRelays
 			End If
 			
 			'''MON INTERVAL
-			mSecs = 0
+			monTotal = 0
 			' The interval is summed in milliseconds, then clamped. Example: 1 h, 2 min, 3 s and
 			' 500 ms gives 3,600,000 + 120,000 + 3,000 + 500 = 3,723,500.
-			mSecs = mSecs + (3600000 * Val(txtMonHours.Text))
-			mSecs = mSecs + (60000 * Val(txtMonMins.Text))
-			mSecs = mSecs + (1000 * Val(txtMonSecs.Text))
+			monTotal = monTotal + (3600000 * Val(txtMonHours.Text))
+			monTotal = monTotal + (60000 * Val(txtMonMins.Text))
+			monTotal = monTotal + (1000 * Val(txtMonSecs.Text))
 			If (cboMonMS.SelectedIndex >= 0) Then
-				mSecs = mSecs + Val(cboMonMS.SelectedItem)
+				monTotal = monTotal + Val(cboMonMS.SelectedItem)
 			End If
 			
 			' The allowed range is 250 ms up to 86,400,000 ms, which is 24 hours.
-			If (mSecs < 250) Then
-				mSecs = 250
-			ElseIf (mSecs > 86400000) Then
-				mSecs = 86400000
+			If (monTotal < 250) Then
+				monTotal = 250
+			ElseIf (monTotal > 86400000) Then
+				monTotal = 86400000
 			End If
 			
-			Rel848.MonitorInterval = mSecs
+			Rel848.MonitorInterval = CInt(monTotal)
 			
 			
 			'''BLINK ON
