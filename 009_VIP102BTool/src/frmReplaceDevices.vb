@@ -441,6 +441,11 @@ Friend Class frmReplaceDevices
             Trace.WriteLine(ex.ToString)
         Finally
             If SetCursor Then
+                If Not m_FindComm Is Nothing Then
+                    RemoveHandler m_FindComm.ScanStatusChanged, AddressOf UpdateScanStatus
+                    m_FindComm.Dispose()
+                    m_FindComm = Nothing
+                End If
                 lvReplace.EndUpdate()
                 Call SetButtonsForFind(False)
                 Me.Cursor = Cursors.Default
@@ -1998,18 +2003,23 @@ Friend Class frmReplaceDevices
 
                 ' Security data is synchronized once, in its own transaction, after all items.
                 If OneDone Then
+                    Dim SyncGood As Boolean = False
                     Try
                         StartedTrans = ""
                         If Not dbAccess.Transaction_Begin(StartedTrans) Then
                             HadErrors = True
                         ElseIf Not dbAccess.Security_Synchronize("", True) Then
                             HadErrors = True
+                        Else
+                            SyncGood = True
                         End If
                     Catch ex As Exception
                         HadErrors = True
                         Trace.WriteLine(ex.ToString)
                     Finally
-                        If Not dbAccess.Transaction_Commit(StartedTrans) Then
+                        If Not SyncGood Then
+                            Call dbAccess.Transaction_Rollback(StartedTrans)
+                        ElseIf Not dbAccess.Transaction_Commit(StartedTrans) Then
                             HadErrors = True
                         End If
                     End Try
