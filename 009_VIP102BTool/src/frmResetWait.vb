@@ -189,7 +189,7 @@ Friend Class frmResetWait
         Try
             If Not m_Done Then
                 If MsgBox("This option will disable waiting in the future, " & _
-                          "but can be turned back on from the File / Options menu.  Do you want to continue?", vbYesNo Or vbQuestion Or vbCritical, _
+                          "but can be turned back on from the File / Options menu.  Do you want to continue?", vbYesNo Or vbQuestion, _
                           "Disable Waiting") = vbYes Then
                     ' Only the stored setting changes. This wait still ends without completion.
                     Call modRegSettings.SaveBoolToReg("WaitForReset", False)
