@@ -597,10 +597,10 @@ Friend Class frmRouterWizard
                             ElseIf Not AllDigits(CheckVal) Then
                                 CheckVal = CStr(RtrDefault)
                             Else
-                                TempVal = CInt(Val(CheckVal))
-                                If TempVal < 1 Or TempVal > 65535 Then
+                                If Val(CheckVal) < 1 Or Val(CheckVal) > 65535 Then
                                     CheckVal = CStr(RtrDefault)
                                 Else
+                                    TempVal = CInt(Val(CheckVal))
                                     CheckVal = CStr(TempVal)
                                 End If
                             End If
