@@ -360,7 +360,7 @@ Partial Friend Class frmSIP
         ' DefaultButton2 makes No the default answer, so pressing Enter keeps the current values.
         If MsgBox("Restore all SIP fields to the default values?", _
                   CType(MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + _
-                  MsgBoxStyle.Question + MsgBoxStyle.Critical, MsgBoxStyle), _
+                  MsgBoxStyle.Question, MsgBoxStyle), _
                   "Restore Defaults") <> MsgBoxResult.Yes Then Exit Sub
 
         Dim DiffServ As Integer
@@ -526,13 +526,13 @@ Partial Friend Class frmSIP
                     AskMsg = "Delete the extension '" & ExtTracker & "' from this device?"
                     Response = MsgBox(AskMsg, _
                               CType(MsgBoxStyle.YesNo + _
-                              MsgBoxStyle.Question + MsgBoxStyle.Critical, MsgBoxStyle), _
+                              MsgBoxStyle.Question, MsgBoxStyle), _
                               "Delete Extension")
                 Else
                     AskMsg = "Delete the selected extensions from this device?"
                     Response = MsgBox(AskMsg, _
                               CType(MsgBoxStyle.YesNo + _
-                              MsgBoxStyle.Question + MsgBoxStyle.Critical, MsgBoxStyle), _
+                              MsgBoxStyle.Question, MsgBoxStyle), _
                               "Delete Extensions")
                 End If
 
@@ -756,10 +756,10 @@ Partial Friend Class frmSIP
 
             If Not ApplyChanges() Then Exit Sub
 
-            If lbExtensions.Items.Count >= 0 Then
+            If lbExtensions.Items.Count > 0 Then
                 Response = MsgBox("Delete all the extensions from this device?", _
                                   MsgBoxStyle.YesNo + MsgBoxStyle.Question + _
-                                  MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Critical, _
+                                  MsgBoxStyle.DefaultButton2, _
                                   "Delete All Extensions")
 
                 If Response = MsgBoxResult.Yes Then
