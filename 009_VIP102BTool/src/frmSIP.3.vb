@@ -37,6 +37,7 @@ Partial Friend Class frmSIP
         Dim dbTmp As VoipDataAccess.DataItems.dbSIPExtension
         Dim editObj As frmSIPExtension = Nothing
         Dim extRecs As List(Of VoipDataAccess.DataItems.dbSIPExtension)
+        Dim inUpdate As Boolean = False
 
         Try
 
@@ -87,6 +88,7 @@ Partial Friend Class frmSIP
 
                                 'we can get away with just updating the item in the listbox
                                 lbExtensions.BeginUpdate()
+                                inUpdate = True
                                 ' Sorting is switched off so the edited record replaces the item
                                 ' at ndx in place. Switching it back on sorts the changed
                                 ' extension number into its position.
@@ -113,9 +115,9 @@ Partial Friend Class frmSIP
             ' After any failure the list is reloaded so it cannot show a half-updated item.
             FillExtensions()
         Finally
-            ' Runs on every path so the list repaints after the in-place replace, even if that
-            ' replace throws.
-            lbExtensions.EndUpdate()
+            ' Runs on every path that began an update so the list repaints after the in-place
+            ' replace, even if that replace throws.
+            If inUpdate Then lbExtensions.EndUpdate()
             SetNumExtensions()
             Me.Cursor = Cursors.Default
         End Try
@@ -615,6 +617,8 @@ Partial Friend Class frmSIP
                         If Strings.Len(newVal) = 0 Then
                             newVal = CStr(defPort)
                         ElseIf Not AllDigits(newVal) Then
+                            newVal = CStr(defPort)
+                        ElseIf Val(newVal) > 65535 Then
                             newVal = CStr(defPort)
                         Else
                             tmpPort = CInt(Val(newVal))
