@@ -790,6 +790,7 @@ Friend Class frmSerialProps
                     NewText = AdjustConnectionTimeout(NewText)
                 End If
                 If StrComp(cboConnectionTimeout.Text, NewText, CompareMethod.Binary) <> 0 Then cboConnectionTimeout.Text = NewText
+                NewText = ""
             End If
             If Len(NewText) = 0 And MsgShown = False Then
 
