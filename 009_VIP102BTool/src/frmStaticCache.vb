@@ -1117,7 +1117,9 @@ Friend Class frmStaticCache
 
                     'Set all boxes matching the deleted codes to update
                     If modifiedBoxes.Count > 0 Then
-                        dbAccess.Boxes_SetUpdateRequiredForStaticCache(modifiedBoxes)
+                        If Not dbAccess.Boxes_SetUpdateRequiredForStaticCache(modifiedBoxes) Then
+                            bFailure = True
+                        End If
                     End If
 
                 Catch ex As System.Exception
