@@ -47,7 +47,10 @@ Friend Class frmSupervision
             m_IgnoreClicks = True
             Me.Icon = My.Resources.BoxGray
             InitControls()
-            LoadData()
+            If Not LoadData() Then
+                cmdOK.Enabled = False
+                MsgBox("The Supervision Settings could not be loaded.", MsgBoxStyle.Exclamation, "Data Error")
+            End If
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -322,11 +325,9 @@ Friend Class frmSupervision
                     End If
             End Select
             If m_SelfSupervision Then
-                ' A test time that LoadTimeField does not accept makes the whole load report
-                ' failure.
-                If Not LoadTimeField(TestTime, "0333", dtpTestTime) Then
-                    RetVal = False
-                End If
+                ' A test time that LoadTimeField does not accept, such as the default blank one,
+                ' shows as 03:33 and is no load failure.
+                LoadTimeField(TestTime, "0333", dtpTestTime)
             Else
                 ' With no stored interval the text stays "0" and the unit last saved in this
                 ' session is selected, if there is one.
