@@ -109,7 +109,7 @@ Friend Class frmSyslogHistory
 
                 ' DefaultButton2 makes No the default, so pressing Enter does not clear the device
                 ' history.
-                If MsgBox("Clear all saved syslog messages from the device?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Clear History") = MsgBoxResult.Yes Then
+                If MsgBox("Clear all saved syslog messages from the device?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "Clear History") = MsgBoxResult.Yes Then
                     Try
                         SetActive()
 
