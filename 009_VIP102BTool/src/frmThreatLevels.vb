@@ -80,7 +80,7 @@ Friend Class frmThreatLevels
             ' Disable reentrancy
             m_IgnoreClicks = True
             ' Reset for safety
-            m_LastText = String.Empty
+            If m_LastText Is Nothing Then m_LastText = String.Empty
             ' This is a 7-bit ASCII field on the device. NOT Unicode!
             txtDescription.MaxLength = 30
             ' Set up the list tracker first
