@@ -576,6 +576,8 @@ Partial Friend Class frmTime
                     End If
                 End If
 
+                SetChangedState(True)
+
             Catch ex As Exception
 
                 Trace.WriteLine(ex.ToString)
