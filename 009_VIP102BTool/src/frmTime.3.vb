@@ -136,11 +136,11 @@ Partial Class frmTime
                                         DtDayLight = New Date(CurrentDate.Year, TStart.Month, TStart.Day)
                                         DtStandard = New Date(CurrentDate.Year, TEnd.Month, TEnd.Day)
                                         ' Fixed dates are written as ",n/hh:mm", where n is this
-                                        ' year's DayOfYear. The number can therefore shift between
+                                        ' year's DayOfYear less one. The number can therefore shift between
                                         ' leap and non-leap years.
-                                        StartDateString = String.Format(",{0}/{1:D2}:{2:D2}", DtDayLight.DayOfYear, _
+                                        StartDateString = String.Format(",{0}/{1:D2}:{2:D2}", DtDayLight.DayOfYear - 1, _
                                                                         TStart.TimeOfDay.Hour, TStart.TimeOfDay.Minute)
-                                        EndDateString = String.Format(",{0}/{1:D2}:{2:D2}", DtStandard.DayOfYear, TEnd.TimeOfDay.Hour, TEnd.TimeOfDay.Minute)
+                                        EndDateString = String.Format(",{0}/{1:D2}:{2:D2}", DtStandard.DayOfYear - 1, TEnd.TimeOfDay.Hour, TEnd.TimeOfDay.Minute)
                                     Else
                                         ' Floating rules use ",Mm.w.d/hh:mm". DayOfWeek casts to 0
                                         ' for Sunday through 6 for Saturday. Week 5 in a
