@@ -609,7 +609,7 @@ Partial Friend Class frmTime
 
                     If m_ShowClockFormat Then
                         m_CurrFormat = SignRec.ClockFormat
-                        If SelectClockFormat(SignRec.ClockFormat) Then
+                        If Not SelectClockFormat(SignRec.ClockFormat) Then
                             RetState = False
                         End If
                     End If
