@@ -271,7 +271,7 @@ Friend Class frmTimeZone
                 ErrDisplay &= TimeZoneString & vbNewLine & vbNewLine
                 ErrDisplay &= "Do you want to continue?"
                 ' Any answer but Yes returns before the GUI is locked, so nothing needs restoring.
-                If (MsgBox(ErrDisplay, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question,
+                If (MsgBox(ErrDisplay, MsgBoxStyle.Critical Or MsgBoxStyle.YesNo,
                            "Confirm Time Zone") <> MsgBoxResult.Yes) Then Return
 
                 Try
