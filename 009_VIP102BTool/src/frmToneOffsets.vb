@@ -429,9 +429,11 @@ Friend Class frmToneOffsets
     Dim RetVal As Boolean
     Dim CurVal As Integer
     Dim lblFont As Font
+    Dim oldFont As Font
 
     Try
       CurVal = CType(tbCtrl.Value, Integer)
+      oldFont = lblVal.Font
       ' Positive values get a plus sign: 3 shows "+3", 0 shows "0", -4 shows "-4".
       If CurVal > 0 Then
         lblVal.Text = "+" & CurVal
@@ -449,6 +451,8 @@ Friend Class frmToneOffsets
         lblFont = New Font(lblVal.Font, FontStyle.Regular)
         lblVal.Font = lblFont
       End If
+      ' The replaced font is released unless it is the one inherited from the parent.
+      If lblVal.Parent IsNot Nothing AndAlso oldFont IsNot lblVal.Parent.Font Then oldFont.Dispose()
       ' Any slider change enables Refresh, even a move back to the initial value.
       cmdRefresh.Enabled = True
 
