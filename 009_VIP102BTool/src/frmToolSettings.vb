@@ -492,6 +492,10 @@ Error_Handler:
 								ctl = txtFTPTimeout
 							End If
 						End If
+					Else
+						sMsg = "A valid FTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsgHdr = "Invalid Data"
+						ctl = txtFTPTimeout
 					End If
 				End If
 			End If
@@ -515,6 +519,10 @@ Error_Handler:
 								ctl = txtSCPTimeout
 							End If
 						End If
+					Else
+						sMsg = "A valid SCP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsgHdr = "Invalid Data"
+						ctl = txtSCPTimeout
 					End If
 				End If
 			End If
@@ -537,6 +545,10 @@ Error_Handler:
 								ctl = txtSFTPTimeout
 							End If
 						End If
+					Else
+						sMsg = "A valid SFTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsgHdr = "Invalid Data"
+						ctl = txtSFTPTimeout
 					End If
 				End If
 			End If
@@ -559,6 +571,10 @@ Error_Handler:
 								ctl = txtSSHTimeout
 							End If
 						End If
+					Else
+						sMsg = "A valid SSH connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsgHdr = "Invalid Data"
+						ctl = txtSSHTimeout
 					End If
 				End If
 			End If
