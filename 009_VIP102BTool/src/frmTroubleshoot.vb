@@ -552,7 +552,9 @@ Friend Class frmTroubleshoot
             'The link event are setup on the link labels, so need to unsubscribe to them.
             'In this case, the labels are cleared and destroyed when the buttons are cleared.
             Dim ctlItem As Control
-            For Each ctlItem In PanelLinks.Controls
+            Dim ctlItems(PanelLinks.Controls.Count - 1) As Control
+            PanelLinks.Controls.CopyTo(ctlItems, 0)
+            For Each ctlItem In ctlItems
                 ' Each removal has its own Try so one failing label does not stop the others from
                 ' being detached.
                 Try
@@ -566,6 +568,9 @@ Friend Class frmTroubleshoot
 
             'Clear the links and hide the container
             PanelLinks.Controls.Clear()
+            For Each ctlItem In ctlItems
+                ctlItem.Dispose()
+            Next
             PanelLinks.Visible = False
 
         Catch ex As Exception
