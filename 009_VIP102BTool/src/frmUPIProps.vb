@@ -924,7 +924,7 @@ Friend Class frmUPIProps
             txtPassCode.Text = Rec.PassCode
             txtPageSecCode.Text = Rec.PageSecCode
             txtAbsoluteTimeout.Text = CStr(Rec.AbsoluteSecs(m_HWSettings.AbsoluteTimeout))
-            txtSilenceTimeout.Text = CStr(Rec.SilenceSecs(m_HWSettings.AbsoluteTimeout))
+            txtSilenceTimeout.Text = CStr(Rec.SilenceSecs(m_HWSettings.SilenceTimeout))
             txtAutoDTMF.Text = Rec.AutoDTMF
             txtFXOAutoDest.Text = Rec.FXOAutoDest
             txtFXOOutHookDelay.Text = CStr(Rec.FXOOutHookDelay)
