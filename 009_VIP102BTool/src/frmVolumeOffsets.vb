@@ -399,6 +399,7 @@ Friend Class frmVolumeOffsets
     Private Function UpdateSliderInfo(ByRef tb1 As TrackBar, ByRef lblVal As Label, ByVal InitValue As Integer) As Boolean
 
         Dim f As Drawing.Font
+        Dim oldFont As Drawing.Font = Nothing
 
         Try
             Dim i As Integer
@@ -411,6 +412,7 @@ Friend Class frmVolumeOffsets
                     lblVal.Text = i
                 End If
 
+                oldFont = lblVal.Font
                 If i = InitValue Then
                     lblVal.ForeColor = InitColor
                     f = New Drawing.Font(lblVal.Font, Drawing.FontStyle.Bold)
@@ -419,6 +421,9 @@ Friend Class frmVolumeOffsets
                     lblVal.ForeColor = BaseColor
                     f = New Drawing.Font(lblVal.Font, Drawing.FontStyle.Regular)
                     lblVal.Font = f
+                End If
+                If oldFont IsNot Nothing AndAlso lblVal.Parent IsNot Nothing AndAlso oldFont IsNot lblVal.Parent.Font Then
+                    oldFont.Dispose()
                 End If
 
                 ' This is enabled even when the slider returns to its initial value.
