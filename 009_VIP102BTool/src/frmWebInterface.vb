@@ -366,7 +366,7 @@ Friend Class frmWebInterface
                             ' Answering Yes clears the hash so the other settings still save
                             ' without a password change. Answering No fails the save and sets
                             ' MsgShown so the generic error is not shown as well.
-                            If MsgBox("The password cannot be changed at this time.  Continue to save the other settings?", vbYesNo Or vbQuestion Or vbCritical, "Password Error") = vbYes Then
+                            If MsgBox("The password cannot be changed at this time.  Continue to save the other settings?", vbYesNo Or vbCritical, "Password Error") = vbYes Then
                                 NewPassHash = String.Empty
                             Else
                                 ReturnVal = False
