@@ -18,21 +18,27 @@ Public Module FileControl
         Dim IsOkay As Boolean = False
         Try
             ' already know these print the same file.
-            If StrComp(src, dest, CompareMethod.Text) = 0 Then ' comparison should be case insensive
+            If StrComp(Path.GetFullPath(src), Path.GetFullPath(dest), CompareMethod.Text) = 0 Then ' comparison should be case insensive
                 IsOkay = False
                 Exit Try
             End If
 
             ' A missing source returns False and leaves dest untouched.
             If (File.Exists(src)) Then
-                ' File.Copy without overwrite throws if dest exists, so dest is removed first; a
-                ' read-only dest with ReplaceReadOnly False makes this return False.
-                If (RemoveFile(dest, ReplaceReadOnly)) Then
-                    ' At this point the dst file will have been removed.
-                    File.Copy(src, dest)
-                    ' Success is judged by dest existing afterwards, not by the copy call alone.
-                    IsOkay = File.Exists(dest)
-                End If
+                ' The copy goes to a temporary file beside dest first, so a failed copy leaves dest
+                ' as it was; a read-only dest with ReplaceReadOnly False makes this return False.
+                Dim tmp As String = dest & "." & System.Guid.NewGuid().ToString("N") & ".tmp"
+                Try
+                    File.Copy(src, tmp)
+                    If (RemoveFile(dest, ReplaceReadOnly)) Then
+                        ' At this point the dst file will have been removed.
+                        File.Move(tmp, dest)
+                        ' Success is judged by dest existing afterwards, not by the copy call alone.
+                        IsOkay = File.Exists(dest)
+                    End If
+                Finally
+                    If File.Exists(tmp) Then RemoveFile(tmp, True)
+                End Try
             End If
             Return IsOkay
         Catch ex As Exception
@@ -122,7 +128,7 @@ Public Module FileControl
         Dim IsOkay As Boolean = False
         Try
             ' already know these print the same file.
-            If StrComp(src, dest, CompareMethod.Text) = 0 Then ' comparison should be case insensive
+            If StrComp(Path.GetFullPath(src), Path.GetFullPath(dest), CompareMethod.Text) = 0 Then ' comparison should be case insensive
                 ' Unlike CopyFile, a move onto the same path counts as success and nothing moves.
                 IsOkay = True
                 Return IsOkay
