@@ -631,6 +631,10 @@ Partial Public Class BaseAccess
                         DR("DownWarn") = Rec.DownWarn
                         RecsChanged = True
                      End If
+                     If DR("DownVerbosity") <> Rec.DownVerbosity Then
+                        DR("DownVerbosity") = Rec.DownVerbosity
+                        RecsChanged = True
+                     End If
                      If DR("DownBuzzZero") <> Rec.DownBuzzZero Then
                         DR("DownBuzzZero") = Rec.DownBuzzZero
                         RecsChanged = True
