@@ -560,7 +560,7 @@ Partial Public Class BaseAccess : Inherits AccessHost
 
                 ' The ranges are written before IPPOOL is cleared, so a failure while building
                 ' them leaves the pool rows in place.
-                If Not IPRanges_Add(RangeRecs) Then RetVal = False
+                If Not IPRanges_Add(RangeRecs) Then Return False
             End If
 
             '-delete all the old database recs
