@@ -551,9 +551,9 @@ Partial Public Class BaseAccess
     Catch ex As Exception
 
       Trace.WriteLine(ex.ToString)
-      ' Returns what was found before the error. A False here can mean the search stopped early,
-      ' not that the code is unused.
-      Return Found
+      ' The search stopped early, so the remaining tables were not checked. The code is reported
+      ' as in use.
+      Return True
 
     End Try
 
