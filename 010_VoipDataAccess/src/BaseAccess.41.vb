@@ -119,7 +119,7 @@ Partial Public Class BaseAccess
                                     'Set the box number and channel
                                     MacNum = CType(BoxesRecord.Item("MacNum"), String)
                                     ChanNum = CType(BoxesRecord.Item("Channel"), Integer)
-                                    DialCode = CType(BoxesRecord.Item("dialcode"), String)
+                                    DialCode = If(BoxesRecord.IsNull("dialcode"), "", CType(BoxesRecord.Item("dialcode"), String))
                                     ' Rows with a blank MAC or a negative channel are skipped and
                                     ' leave their lockdown records untouched.
                                     If Not String.IsNullOrWhiteSpace(MacNum) And ChanNum >= 0 Then
