@@ -14,6 +14,7 @@ Partial Public Class BaseAccess
     ''' returned.
     ''' </summary>
     Public Function SIPControl_GetItem(ByRef Rec As dbSIPControl, MacNum As String, Channel As Integer) As Boolean
+        Dim OrigRec As dbSIPControl = Rec
         Try
             Dim SqlCmd As String
             Dim Tbl As DataTable
@@ -42,6 +43,7 @@ Partial Public Class BaseAccess
             End Using
 
         Catch ex As Exception
+            Rec = OrigRec
             Trace.WriteLine(ex.ToString)
         End Try
 
