@@ -123,8 +123,8 @@ Partial Public Class BaseAccess
                             cRec = New dbChannelVolume
                             cRec.MacNum = tmpRow.Item("MacNum")
                             cRec.Channel = tmpRow.Item("Channel")
-                            cRec.DialCode = tmpRow.Item("dialcode")
-                            cRec.Description = tmpRow.Item("Description")
+                            cRec.DialCode = tmpRow.Item("dialcode").ToString()
+                            cRec.Description = tmpRow.Item("Description").ToString()
                             cRec.RecVol = CInt(tmpRow.Item("recvol"))
                             cRec.XmtVol = CInt(tmpRow.Item("xmtvol"))
                             cRec.PageVol = CInt(tmpRow.Item("PageVol"))
