@@ -166,6 +166,7 @@ Partial Public Class BaseAccess
                                                 ChangeSBoxes = True  '#### Mark that we had altered a record in the secureboxes table ####
                                             End If
                                             'SecureStamp if it's the same device type but was not set / NULL after an upgrade
+                                            InsertSBoxRec = IsDBNull(drSBox.Item("SecureStamp")) OrElse String.IsNullOrEmpty(CStr(drSBox.Item("SecureStamp")))
                                             If InsertSBoxRec = True Then
                                                 drSBox.Item("SecureStamp") = SecureStamp
                                                 ChangeSBoxes = True  '#### Mark that we had altered a record in the secureboxes table ####
