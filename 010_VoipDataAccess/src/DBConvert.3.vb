@@ -663,10 +663,10 @@ Partial Public Class DBConvert
                                         nRow("MonitorPort") = oRow("MonitorPort")
 
                                         'Added new Dynamic NTP Setting field
-                                        If OldDBVersion >= 137 Then
+                                        If fOldTable.Columns.Contains("DynNtpSetting") Then
                                             nRow("DynNtpSetting") = oRow("DynNtpSetting")
                                         Else
-                                            ' Versions below the threshold tested here get
+                                            ' Old tables without the DynNtpSetting column get
                                             ' DynNtpSetting False.
                                             nRow("DynNtpSetting") = False
                                         End If
