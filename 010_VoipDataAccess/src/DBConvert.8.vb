@@ -113,8 +113,8 @@ Partial Public Class DBConvert
 										newRow("HoursOffset") = row("HoursOffset")
 										newRow("MinsOffset") = row("MinsOffset")
 									Else
-										If (TimeOffset Mod VERS_ROUTER = 0) Then
-											newRow("HoursOffset") = TimeOffset \ VERS_ROUTER
+										If (TimeOffset Mod 60 = 0) Then
+											newRow("HoursOffset") = TimeOffset \ 60
 											newRow("MinsOffset") = 0
 										Else
 											newRow("HoursOffset") = 0
