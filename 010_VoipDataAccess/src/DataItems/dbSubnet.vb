@@ -355,9 +355,9 @@ Namespace DataItems
             Try
                 If Not String.IsNullOrWhiteSpace(AddrString) Then
                     Dim Legacy As String = Me.LegacyData
-                    ' Matches when the legacy prefix appears anywhere in the address, compared
+                    ' Matches when the address starts with the legacy prefix, compared
                     ' case-sensitively; an empty prefix never matches.
-                    If Not String.IsNullOrWhiteSpace(Legacy) AndAlso InStr(1, AddrString, Legacy, CompareMethod.Binary) > 0 Then
+                    If Not String.IsNullOrWhiteSpace(Legacy) AndAlso InStr(1, AddrString, Legacy, CompareMethod.Binary) = 1 Then
                         Result = True
                     End If
                 End If
