@@ -174,9 +174,8 @@ Public Class DevConditionParams
 		' TypeID replaces the zero CondType assigned just above.
 		Me.CondType = TypeID
 
-		' A blank, whitespace-only or Nothing table is stored as an empty string. It does not
-		' fall back to DEFAULT_TABLE, because this line overwrites the default set above.
-		MainTable = If(String.IsNullOrWhiteSpace(Table), "", Table)
+		' A blank, whitespace-only or Nothing table falls back to DEFAULT_TABLE.
+		MainTable = If(String.IsNullOrWhiteSpace(Table), DEFAULT_TABLE, Table)
 	End Sub
 
 	''' <summary>
