@@ -41,7 +41,7 @@ Public Module LSSDialCodeSupport
             Dim currStr As New StringBuilder(LSSDialCodeSupport.LSS_CODE_LENGTH)
 
             'validate each part
-            If ((EndpointNum >= 0) And (EndpointNum <= LSSDialCodeSupport.LSS_ENDPOINT_MAX)) AndAlso _
+            If ((EndpointNum >= LSSDialCodeSupport.LSS_ENDPOINT_MIN) And (EndpointNum <= LSSDialCodeSupport.LSS_ENDPOINT_MAX)) AndAlso _
             ((AccessoryNum >= 0) And (AccessoryNum <= LSSDialCodeSupport.LSS_ACCESSORY_MAX)) AndAlso _
             ((AddressNum >= 0) And (AddressNum <= LSSDialCodeSupport.LSS_ADDRESS_MAX)) Then
 
