@@ -28,6 +28,18 @@ Public Class FileControlTests
     End Sub
 
     <Fact>
+    Public Sub CopyOrMoveOntoTheSameFileByAnotherSpellingKeepsIt()
+        Assert.True(FileControl.EnsurePathExists(Path.Combine(m_Dir, "sub")))
+        Dim Src As String = Path.Combine(m_Dir, "a.txt")
+        Dim SameFile As String = Path.Combine(m_Dir, "sub", "..", "a.txt")
+        File.WriteAllText(Src, "only copy")
+
+        Assert.False(FileControl.CopyFile(SameFile, Src))
+        Assert.True(FileControl.MoveFile(SameFile, Src))
+        Assert.Equal("only copy", File.ReadAllText(Src))
+    End Sub
+
+    <Fact>
     Public Sub RemoveFileAndClearReadOnly()
         Directory.CreateDirectory(m_Dir)
         Dim F As String = Path.Combine(m_Dir, "ro.txt")
