@@ -71,6 +71,19 @@ Public Class SyslogAndSettingsTests
     End Sub
 
     <Fact>
+    Public Sub TimestampIsReadUnderAnArabicCulture()
+        Dim Saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ar-SA")
+            Dim Msg As clsSyslogMsg = Parse("<163>Dec 15 05:20:00 lobby PAGE: A|1|text")
+            Assert.NotNull(Msg)
+            Assert.Equal(New Date(Now.Year, 12, 15, 5, 20, 0), Msg.TimeValue)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Saved
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SettingsTakePorts1024To65535AndMulticast224_0_1_0To239()
         Assert.False(ValidPort("1023"))
         Assert.True(ValidPort("1024"))
