@@ -68,17 +68,14 @@ Partial Friend Class frmMaine
             Try
                 Dim Succeeded As Boolean = False
 
-                ' A node with an empty name is neither added to the tree nor tracked, and the
-                ' function returns False.
-                If (Len(Node.Name) > 0) Then
+                ' A node with an empty name, or a name already tracked, is neither added to the
+                ' tree nor tracked, and the function returns False.
+                If (Len(Node.Name) > 0) AndAlso Not m_Nodes.ContainsKey(Node.Name) Then
                     If (Parent Is Nothing) Then
                         m_Tree.Nodes.Add(Node)
                     Else
                         Parent.Nodes.Add(Node)
                     End If
-                    ' The node goes into the tree before the dictionary add. A duplicate name
-                    ' therefore throws after the node is already in the tree, and the function
-                    ' returns False.
                     m_Nodes.Add(Node.Name, Node)
                     Succeeded = True
                 End If
