@@ -39,4 +39,18 @@ Public Class PrintReportsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NoPageFollowsTheLastReportThatHasData()
+        ToolData.AddSamples(DeviceTypes.DevPage, 2)
+        Using Doc As New Report With {.PrintController = New PreviewPrintController},
+              Page As New Bitmap(816, 1056), g As Graphics = Graphics.FromImage(Page)
+            Assert.True(Doc.AddReportType(clsVIPReport.ReportTypes.Hardware))
+            ' The new database has no audio groups, so this report has nothing to print.
+            Assert.True(Doc.AddReportType(clsVIPReport.ReportTypes.AudioGroupNames))
+            Dim e As New PrintPageEventArgs(g, New Rectangle(50, 50, 750, 1000), New Rectangle(0, 0, 850, 1100), New PageSettings)
+            Doc.DrawFirstPage(e)
+            Assert.False(e.HasMorePages)
+        End Using
+    End Sub
+
 End Class
