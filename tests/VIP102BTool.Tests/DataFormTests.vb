@@ -119,6 +119,27 @@ Public Class DataFormTests
     End Sub
 
     <Fact>
+    Public Sub CopiedFlasherCountMarksTheDestinationForUpdate()
+        Dim Macs As List(Of String) = ToolData.AddSamples(DeviceTypes.DevSpkrPlus, 2)
+        Assert.True(modVIPTool.dbAccess.Boxes_SetNumFlashers(Macs(0), 1))
+        Assert.False(GetBox(Macs(1)).UpdateRequired)
+
+        Using F As frmCopySettings = Shown(New frmCopySettings With {.CopyType = frmCopySettings.CopyTypes.CopyHwOptions, .MacNum = Macs(0)})
+            For i As Integer = 0 To F.clbFrom.Items.Count - 1
+                F.clbFrom.SetItemChecked(i, DirectCast(F.clbFrom.Items(i), clsItemForList).ItemVal = ItemsToCopy.HwOptionFlasher)
+            Next
+            F.cmdToAll.PerformClick()
+            F.cmdCopy.PerformClick()
+            Dim Until As Date = Date.Now.AddSeconds(30)
+            While Not F.cmdContinue.Visible AndAlso Date.Now < Until
+                Application.DoEvents()
+            End While
+        End Using
+        Assert.Equal(1, GetBox(Macs(1)).Flashers)
+        Assert.True(GetBox(Macs(1)).UpdateRequired)
+    End Sub
+
+    <Fact>
     Public Sub CodeErrorsListsBothDevicesOfASharedDialCode()
         For Each Mac As String In ToolData.AddSamples(DeviceTypes.DevPage, 2)
             Dim Chan As New dbChannel
