@@ -192,6 +192,8 @@ Partial Friend Class frmSIP
     Private Sub cmdAdd_Click(sender As Object, _
                              e As EventArgs) Handles cmdAdd.Click
 
+        Dim inUpdate As Boolean = False
+
         Try
 
             ' Pending edits must apply before the dialog opens; if applying fails, the add is
@@ -218,6 +220,7 @@ Partial Friend Class frmSIP
                     ElseIf NewExts.Count = 1 Then
                         With lbExtensions
                             .BeginUpdate()
+                            inUpdate = True
                             .Sorted = False
                             .SelectedItems.Clear()
                             .Items.Add(NewExts(0))
@@ -237,7 +240,7 @@ Partial Friend Class frmSIP
             ' stored.
             FillExtensions()
         Finally
-            lbExtensions.EndUpdate()
+            If inUpdate Then lbExtensions.EndUpdate()
             SetNumExtensions()
             Me.Cursor = Cursors.Default
         End Try
@@ -246,6 +249,8 @@ Partial Friend Class frmSIP
 
     Private Sub cmdAddRange_Click(sender As Object, _
                                   e As EventArgs) Handles cmdAddRange.Click
+
+        Dim inUpdate As Boolean = False
 
         Try
 
@@ -266,6 +271,7 @@ Partial Friend Class frmSIP
                     If NewExts.Count > 0 Then
                         With lbExtensions
                             .BeginUpdate()
+                            inUpdate = True
                             .Sorted = False
                             For I = 0 To NewExts.Count - 1
                                 .Items.Add(NewExts(I))
@@ -288,7 +294,7 @@ Partial Friend Class frmSIP
             Trace.WriteLine(ex.ToString)
             FillExtensions()
         Finally
-            lbExtensions.EndUpdate()
+            If inUpdate Then lbExtensions.EndUpdate()
             SetNumExtensions()
             Me.Cursor = Cursors.Default
         End Try
