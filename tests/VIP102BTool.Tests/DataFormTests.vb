@@ -101,6 +101,33 @@ Public Class DataFormTests
     End Sub
 
     <Fact>
+    Public Sub PolycomChannelChangeAfterAFailedSaveShowsTheStoredAddress()
+        Dim Mac As String = ToolData.AddSamples(DeviceTypes.DevPage, 1)(0)
+        Assert.True(modVIPTool.dbAccess.Polycom_Add(New dbPolycom With {.MacNum = Mac, .PolyEnabled = True, .PolyMCast = "239.1.1.1", .PolyPort = 5000}))
+
+        Using F As frmPolycom = Shown(New frmPolycom With {.MacNum = Mac})
+            F.txtAddr.Text = "239.9.9.9" : F.txtPort.Text = "5002"
+
+            ' An open transaction makes the save fail without a message; the user then continues
+            ' to channel 2, and the unsaved address is discarded.
+            Dim Trans As String = ""
+            Assert.True(modVIPTool.dbAccess.Transaction_Begin(Trans))
+            Using Answer As New Timer With {.Interval = 200, .Enabled = True}
+                AddHandler Answer.Tick, Sub()
+                                            For Each Box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(B) B IsNot F).ToList()
+                                                Box.DialogResult = DialogResult.Yes
+                                            Next
+                                        End Sub
+                F.cboChannel.SelectedIndex = 1
+            End Using
+            Assert.True(modVIPTool.dbAccess.Transaction_Rollback(Trans))
+
+            Assert.Equal({"239.1.1.1", "5000"}, {F.txtAddr.Text, F.txtPort.Text})
+            Assert.False(F.cmdApply.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ContactDefaultsAreKeptInTheAddressBook()
         Dim BookFile As String = Path.Combine(VoipShared.PATH_DATA, "contacts.xml")
         Dim Book As New Contacts.ManagedAddressBook(BookFile)
