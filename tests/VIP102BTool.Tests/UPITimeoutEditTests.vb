@@ -26,4 +26,23 @@ Public Class UPITimeoutEditTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheSilenceTimeoutShowsTheSecondsOfTheSilenceFlag()
+        Dim Mac As String = ToolData.AddSamples(DeviceTypes.DevStnPgCtl, 1)(0)
+        Dim HWRec As New dbHWSettings
+        InitDefaults(HWRec)
+        HWRec.MacNum = Mac : HWRec.AbsoluteTimeout = 0 : HWRec.SilenceTimeout = 3
+        Assert.True(modVIPTool.dbAccess.HWSettings_AddEdit(HWRec))
+        Dim Rec As New dbUPIProps
+        InitDefaults(Rec)
+        Rec.MacNum = Mac : Rec.SilenceTimeout = 30
+        Assert.True(modVIPTool.dbAccess.UPIProps_AddEdit(Rec))
+
+        Using F As New frmUPIProps With {.MacNum = Mac}
+            F.Show()
+            Assert.Equal("128", F.txtAbsoluteTimeout.Text)
+            Assert.Equal("30", F.txtSilenceTimeout.Text)
+        End Using
+    End Sub
+
 End Class
