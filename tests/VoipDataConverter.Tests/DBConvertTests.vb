@@ -73,6 +73,21 @@ Public Class DBConvertTests
     End Sub
 
     <Fact>
+    Public Sub AClockTableWithoutTheDynamicNtpColumnIsConverted()
+        ' Databases from before the dynamic NTP setting (v5.1.23) have no DynNtpSetting column.
+        Query(m_Src, "DROP TABLE CLOCKINFO")
+        Query(m_Src, "CREATE TABLE CLOCKINFO (MacNum TEXT PRIMARY KEY, MCastCtlAddr TEXT, MCastCtlPort INTEGER, MonitorAddr TEXT, MonitorPort INTEGER, NTPErrorRate INTEGER, NTPRate INTEGER, ServerMode BOOLEAN)")
+        Query(m_Src, "INSERT INTO BOXES (MacNum, BoxName, DevType, OrigType) VALUES (?, ?, 0, 0)", "00-11-22-33-44-55", "Lobby")
+        Query(m_Src, "INSERT INTO CLOCKINFO VALUES (?, ?, 4100, '', 0, 5, 60, 1)", "00-11-22-33-44-55", "239.1.1.1")
+
+        Dim ErrorMsg As String = Nothing
+        Assert.True(Convert(ErrorMsg), ErrorMsg)
+
+        Assert.Equal(60L, Query(m_Dst, "SELECT NTPRate FROM CLOCKINFO WHERE MacNum = ?", "00-11-22-33-44-55"))
+        Assert.False(CBool(Query(m_Dst, "SELECT DynNtpSetting FROM CLOCKINFO WHERE MacNum = ?", "00-11-22-33-44-55")))
+    End Sub
+
+    <Fact>
     Public Sub ASourceNewerThan271IsRefusedAndNoDestinationWritten()
         Query(m_Src, "UPDATE DBVERSION SET DBVersion = 272, ToolVers = ?", "9.9")
 
