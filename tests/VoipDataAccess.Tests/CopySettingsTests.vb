@@ -44,4 +44,25 @@ Public Class CopySettingsTests
         Assert.Equal("dest", Result.UserName)
     End Sub
 
+    ''' <summary>
+    ''' "Sign Countdown" (SignCountdown) copies every countdown setting, the verbosity among them.
+    ''' </summary>
+    <Fact>
+    Public Sub SignCountdownItemCopiesTheVerbosity()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = DEST_MAC}))
+        Assert.True(m_Access.Countdown_Add(New dbCountdown With {.MacNum = DEST_MAC, .DownVerbosity = 0}))
+        Dim Feats As New FeatureSet(DEST_MAC)
+        Feats.Add(DeviceEnums.FeatureTypes.SignCD_Main, 1, True)
+        Dim Dest As New CopyDestItem With {.ItemKey = DEST_MAC, .MacNum = DEST_MAC,
+                                           .DevType = DeviceEnums.DeviceTypes.DevSign, .VersObj = New Version(1, 0, 0)}
+        Dim Changed As Boolean
+
+        Assert.True(m_Access.Countdown_CopySettings(New dbCountdown With {.MacNum = SRC_MAC, .DownVerbosity = 1}, Dest, Feats,
+                                                    New HashSet(Of DeviceEnums.ItemsToCopy) From {DeviceEnums.ItemsToCopy.SignCountdown}, Changed))
+        Assert.True(Changed)
+        Dim Result As dbCountdown = Nothing
+        Assert.True(m_Access.Countdown_GetItem(DEST_MAC, Result))
+        Assert.Equal(1, Result.DownVerbosity)
+    End Sub
+
 End Class
