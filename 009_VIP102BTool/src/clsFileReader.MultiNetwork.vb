@@ -10,7 +10,7 @@ Imports VoipDeviceInfo.DeviceEnums
 
 #End Region '###########################################################################################################################################
 
-#Region "clsFileReader class [part 11]"
+#Region "clsFileReader class [MultiNetwork]"
 
 Partial Friend Class clsFileReader
 
