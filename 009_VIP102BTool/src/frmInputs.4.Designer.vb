@@ -1,4 +1,0 @@
-Partial Class frmInputs
-    Inherits System.Windows.Forms.Form
-
-End Class
