@@ -148,7 +148,7 @@ Partial Public Class DBConvert
                                         If OldDBVersion >= 11 Then
                                             nRow("dndoverride") = oRow("dndoverride")
                                         Else
-                                            nRow("dndoverride") = VERS_DEBUG_PORTS
+                                            nRow("dndoverride") = VoipDeviceInfo.DefaultConstants.DEF_DND_OVERRIDE
                                         End If
 
                                         'Added PreAnnounce at Rel 1.0.6 (DBVersion 11)

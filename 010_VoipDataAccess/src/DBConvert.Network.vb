@@ -91,9 +91,7 @@ Partial Public Class DBConvert
                                     If OldDBVersion >= 240 Then
                                         rowNew.Item("BootDelay") = rowOld.Item("BootDelay")
                                     Else
-                                        ' The default written here is the value of VERS_ROUTER,
-                                        ' which is 60.
-                                        rowNew.Item("BootDelay") = VERS_ROUTER
+                                        rowNew.Item("BootDelay") = DefaultConstants.DEF_SW_BOOT_DELAY
                                     End If
                                     If OldDBVersion >= VERS_VALIDITY_DELAY_848 Then
                                         rowNew.Item("ValidityDelay") = rowOld.Item("ValidityDelay")
