@@ -1,3 +1,0 @@
-Partial Class frmSIP
-    Inherits System.Windows.Forms.Form
-End Class
