@@ -6,7 +6,8 @@ Imports Xunit
 
 ''' <summary>
 ''' Runs BaseAccess against a small SQLite database made here with just the tables the tested
-''' methods use (the full default database comes from its own issue).
+''' methods use (the full default database, VIP102B_Default.db, is built from
+''' 010_VoipDataAccess/schema).
 ''' </summary>
 Public Class BaseAccessTests
     Implements IDisposable
