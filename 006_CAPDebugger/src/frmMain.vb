@@ -519,8 +519,8 @@ Partial Friend Class frmMain
                             StrCurrAddress = m_UDPComm.MulticastAddress
                             ' These defaults must match those in StartCommunications, or a missing
                             ' registry value would look like a changed setting.
-                            IntStoredPort = CInt(GetStringFromReg("SecDebugPort", CStr(4122)))
-                            StrStoredAddress = GetStringFromReg("DebugAddress", "239.1.1.5")
+                            IntStoredPort = CInt(GetStringFromReg("SecDebugPort", CStr(DEF_NET_DEBUG_PORT)))
+                            StrStoredAddress = GetStringFromReg("DebugAddress", DEF_NET_DEBUG_MCAST)
 
                             '----- Mark if communications have changed -----
                             If IntCurrPort <> IntStoredPort Then CommChanged = True
@@ -673,7 +673,7 @@ Partial Friend Class frmMain
             BoxItems = New Dictionary(Of String, VIPComm.clsBoxMessage)
 
             '----- Get Primary Setup Port to send to, at least for now -----
-            IntRemotePort = CInt(GetStringFromReg("PriSetupPort", CStr(4097)))
+            IntRemotePort = CInt(GetStringFromReg("PriSetupPort", CStr(DEF_NET_SETUP_PORT)))
 
             '----- Build list of devices to set depending on current diagnostic settings -----
             SyncLock m_DeviceLock
@@ -697,16 +697,16 @@ Partial Friend Class frmMain
                                 StrNewDebugIP = m_LocalIP
                             ElseIf BeaconItem.DebugIP = m_LocalIP Then
                                 '----- If not selected but set to a current address, clear it -----
-                                StrNewDebugIP = "0.0.0.0"
+                                StrNewDebugIP = EMPTY_IP
                             End If
 
                         Case DEBUG_SEND_TYPE.SendStop
                             '----- If set to our address, clear the debug -----
-                            If BeaconItem.DebugIP = m_LocalIP Then StrNewDebugIP = "0.0.0.0"
+                            If BeaconItem.DebugIP = m_LocalIP Then StrNewDebugIP = EMPTY_IP
 
                         Case DEBUG_SEND_TYPE.SendStopAll
                             '----- If set to anything other than zero, set new zero -----
-                            If IsDefinedIP(BeaconItem.DebugIP) Then StrNewDebugIP = "0.0.0.0"
+                            If IsDefinedIP(BeaconItem.DebugIP) Then StrNewDebugIP = EMPTY_IP
 
                     End Select
 
@@ -896,8 +896,8 @@ Partial Friend Class frmMain
 
                                 '----- Set the Debug column -----
                                 StrDebugIP = CStr(.Cells(dgcDevDest.Index).Value)
-                                StrDebugIP = If(Len(StrDebugIP) > 0, StrDebugIP, "0.0.0.0")
-                                StrTag = If(Len(BeaconItem.DebugIP) > 0, BeaconItem.DebugIP, "0.0.0.0")
+                                StrDebugIP = If(Len(StrDebugIP) > 0, StrDebugIP, EMPTY_IP)
+                                StrTag = If(Len(BeaconItem.DebugIP) > 0, BeaconItem.DebugIP, EMPTY_IP)
                                 .Cells(dgcDevDebug.Index).Value = GetDebugIcon(StrTag)
 
                                 ' StrComp returns -1, 0 or 1, and any non-zero value converts to
@@ -907,7 +907,7 @@ Partial Friend Class frmMain
                                     StrSortOrder = BuildIPSeq(StrTag)
 
                                     '----- Update the debug IP -----
-                                    .Cells(dgcDevDest.Index).Value = If(StrTag = "0.0.0.0", "", StrTag)
+                                    .Cells(dgcDevDest.Index).Value = If(StrTag = EMPTY_IP, "", StrTag)
                                     ' The sort handler compares this tag, not the cell text. If
                                     ' BuildIPSeq returns nothing, the raw address is used so the
                                     ' tag is never empty.
@@ -984,9 +984,9 @@ Partial Friend Class frmMain
                                 End If
 
                                 '----- Set the debug destination value -----
-                                StrTag = If(Len(BeaconItem.DebugIP) > 0, BeaconItem.DebugIP, "0.0.0.0")
+                                StrTag = If(Len(BeaconItem.DebugIP) > 0, BeaconItem.DebugIP, EMPTY_IP)
                                 StrSortOrder = BuildIPSeq(StrTag)
-                                .Cells(dgcDevDest.Index).Value = If(StrTag = "0.0.0.0", "", StrTag)
+                                .Cells(dgcDevDest.Index).Value = If(StrTag = EMPTY_IP, "", StrTag)
                                 .Cells(dgcDevDest.Index).Tag = If(Len(StrSortOrder) > 0, StrSortOrder, StrTag)
                                 .Cells(dgcDevDebug.Index).Value = GetDebugIcon(StrTag)
 
@@ -1088,7 +1088,7 @@ Partial Friend Class frmMain
                         '----- Test the IP Address, substitute all zeros if needed -----
                         StrSrcIP = SyslogMsg.SourceIP
                         If Len(StrSrcIP) = 0 Then
-                            StrSortOrder = BuildIPSeq("0.0.0.0")
+                            StrSortOrder = BuildIPSeq(EMPTY_IP)
                         Else
                             StrSortOrder = BuildIPSeq(StrSrcIP)
                         End If
@@ -1546,10 +1546,10 @@ Partial Friend Class frmMain
             End If
 
             '----- Open the proper ports based on settings -----
-            IntExpDebugPort = CInt(GetStringFromReg("SecDebugPort", CStr(4122)))
+            IntExpDebugPort = CInt(GetStringFromReg("SecDebugPort", CStr(DEF_NET_DEBUG_PORT)))
             ' These registry defaults must match those in tsbSettings_Click, or the settings
             ' dialog will see a change and restart communications when nothing changed.
-            StrDebugAddr = GetStringFromReg("DebugAddress", "239.1.1.5")
+            StrDebugAddr = GetStringFromReg("DebugAddress", DEF_NET_DEBUG_MCAST)
 
             '----- Test checking the return value -----
             If Len(StrDebugAddr) = 0 Or IntExpDebugPort = 0 Then

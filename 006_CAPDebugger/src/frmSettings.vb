@@ -45,9 +45,9 @@ Friend Class frmSettings
         Try
             ' These must match the defaults in LoadSettings. Setting Text marks the form as
             ' edited, so OK will validate and save them.
-            Me.txtSetupPort.Text = CStr(4097)
-            Me.txtDebugPort.Text = CStr(4122)
-            Me.txtDebugMcast.Text = "239.1.1.5"
+            Me.txtSetupPort.Text = CStr(DEF_NET_SETUP_PORT)
+            Me.txtDebugPort.Text = CStr(DEF_NET_DEBUG_PORT)
+            Me.txtDebugMcast.Text = DEF_NET_DEBUG_MCAST
         Catch ex As Exception
             ErrorLog.WriteException(ex)
         End Try
@@ -125,14 +125,14 @@ Friend Class frmSettings
 
         Try
             ' Display program settings
-            txtSetupPort.MaxLength = Len(CStr(65535))
+            txtSetupPort.MaxLength = Len(CStr(MAX_PORT))
             ' Five characters is the number of digits in 65535, the largest port.
-            txtDebugPort.MaxLength = Len(CStr(65535))
+            txtDebugPort.MaxLength = Len(CStr(MAX_PORT))
             ' Stored values are not validated when loaded; they are only checked when the user
             ' saves.
-            txtSetupPort.Text = GetStringFromReg(REG_KEY_SETUP_PORT, CStr(4097))
-            txtDebugPort.Text = GetStringFromReg(REG_KEY_DEBUG_PORT, CStr(4122))
-            txtDebugMcast.Text = GetStringFromReg(REG_KEY_DEBUG_MCAST, "239.1.1.5")
+            txtSetupPort.Text = GetStringFromReg(REG_KEY_SETUP_PORT, CStr(DEF_NET_SETUP_PORT))
+            txtDebugPort.Text = GetStringFromReg(REG_KEY_DEBUG_PORT, CStr(DEF_NET_DEBUG_PORT))
+            txtDebugMcast.Text = GetStringFromReg(REG_KEY_DEBUG_MCAST, DEF_NET_DEBUG_MCAST)
             Return True
         Catch ex As Exception
             ErrorLog.WriteException(ex)
@@ -176,7 +176,7 @@ Friend Class frmSettings
                         SetupPort = CInt(Val(tmpStr))
                         txtSetupPort.Text = CStr(SetupPort)
                     Else
-                        MsgStr = "A Primary Setup Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+                        MsgStr = "A Primary Setup Port between " & CStr(MIN_PORT) & " and " & CStr(MAX_PORT) & " is required."
                         ErrTitle = "Invalid Port"
                         ErrCtl = txtSetupPort
                     End If
@@ -189,7 +189,7 @@ Friend Class frmSettings
                         DebugPort = CInt(Val(tmpStr))
                         txtDebugPort.Text = CStr(DebugPort)
                     Else
-                        MsgStr = "A Secondary Debug Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+                        MsgStr = "A Secondary Debug Port between " & CStr(MIN_PORT) & " and " & CStr(MAX_PORT) & " is required."
                         ErrTitle = "Invalid Port"
                         ErrCtl = txtDebugPort
                     End If
