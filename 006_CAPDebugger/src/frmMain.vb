@@ -214,11 +214,11 @@ Partial Friend Class frmMain
                m_FormTracker.Initialized Then
 
                 '----- Save the window state and sizing info before closing -----
-                SaveStringToReg("MainWidth", CStr(m_FormTracker.Width))
-                SaveStringToReg("MainHeight", CStr(m_FormTracker.Height))
-                SaveStringToReg("MainLeft", CStr(m_FormTracker.Left))
-                SaveStringToReg("MainTop", CStr(m_FormTracker.Top))
-                SaveStringToReg("MainWinState", CStr(CInt(m_FormTracker.WindowState)))
+                SaveStringToReg(REG_KEY_MAIN_WIDTH, CStr(m_FormTracker.Width))
+                SaveStringToReg(REG_KEY_MAIN_HEIGHT, CStr(m_FormTracker.Height))
+                SaveStringToReg(REG_KEY_MAIN_LEFT, CStr(m_FormTracker.Left))
+                SaveStringToReg(REG_KEY_MAIN_TOP, CStr(m_FormTracker.Top))
+                SaveStringToReg(REG_KEY_MAIN_STATE, CStr(CInt(m_FormTracker.WindowState)))
 
                 '----- Stop tracking changes -----
                 m_FormTracker.HaltTracker()
@@ -226,7 +226,7 @@ Partial Friend Class frmMain
                 '----- Save the window splitter settings -----
                 If (Me.WindowState <> FormWindowState.Minimized) AndAlso
                    (SCMain.SplitterDistance > 0 And SCMain.SplitterDistance < Me.Height) Then
-                    SaveStringToReg("MainSplitDist", CStr(SCMain.SplitterDistance))
+                    SaveStringToReg(REG_KEY_MAIN_SPLIT_DIST, CStr(SCMain.SplitterDistance))
                 End If
 
             End If
@@ -519,8 +519,8 @@ Partial Friend Class frmMain
                             StrCurrAddress = m_UDPComm.MulticastAddress
                             ' These defaults must match those in StartCommunications, or a missing
                             ' registry value would look like a changed setting.
-                            IntStoredPort = CInt(GetStringFromReg("SecDebugPort", CStr(DEF_NET_DEBUG_PORT)))
-                            StrStoredAddress = GetStringFromReg("DebugAddress", DEF_NET_DEBUG_MCAST)
+                            IntStoredPort = CInt(GetStringFromReg(REG_KEY_DEBUG_PORT, CStr(DEF_NET_DEBUG_PORT)))
+                            StrStoredAddress = GetStringFromReg(REG_KEY_DEBUG_MCAST, DEF_NET_DEBUG_MCAST)
 
                             '----- Mark if communications have changed -----
                             If IntCurrPort <> IntStoredPort Then CommChanged = True
@@ -673,7 +673,7 @@ Partial Friend Class frmMain
             BoxItems = New Dictionary(Of String, VIPComm.clsBoxMessage)
 
             '----- Get Primary Setup Port to send to, at least for now -----
-            IntRemotePort = CInt(GetStringFromReg("PriSetupPort", CStr(DEF_NET_SETUP_PORT)))
+            IntRemotePort = CInt(GetStringFromReg(REG_KEY_SETUP_PORT, CStr(DEF_NET_SETUP_PORT)))
 
             '----- Build list of devices to set depending on current diagnostic settings -----
             SyncLock m_DeviceLock
@@ -1446,19 +1446,19 @@ Partial Friend Class frmMain
             With m_FormTracker
 
                 '----- Set the initial default values -----
-                .Width = CInt(GetStringFromReg("MainWidth", CStr(Me.Width)))
-                .Height = CInt(GetStringFromReg("MainHeight", CStr(Me.Height)))
+                .Width = CInt(GetStringFromReg(REG_KEY_MAIN_WIDTH, CStr(Me.Width)))
+                .Height = CInt(GetStringFromReg(REG_KEY_MAIN_HEIGHT, CStr(Me.Height)))
                 ' The default centres the form in the primary working area. For example, a
                 ' 1920-wide area and a 900-wide form give (1920 - 900) / 2 = 510.
-                .Left = CInt(GetStringFromReg("MainLeft", CStr((Screen.PrimaryScreen.WorkingArea.Width - .Width) / 2)))
-                .Top = CInt(GetStringFromReg("MainTop", CStr((Screen.PrimaryScreen.WorkingArea.Height - .Height) / 2)))
-                .WindowState = CInt(GetStringFromReg("MainWinState", "0"))
+                .Left = CInt(GetStringFromReg(REG_KEY_MAIN_LEFT, CStr((Screen.PrimaryScreen.WorkingArea.Width - .Width) / 2)))
+                .Top = CInt(GetStringFromReg(REG_KEY_MAIN_TOP, CStr((Screen.PrimaryScreen.WorkingArea.Height - .Height) / 2)))
+                .WindowState = CInt(GetStringFromReg(REG_KEY_MAIN_STATE, "0"))
 
                 '----- Initialize the form-specific settings -----
                 If .InitializeForm(Me) = False Then BoolSuccess = False
 
                 '----- Get the splitter distance -----
-                IntTempVal = CInt(GetStringFromReg("MainSplitDist", CStr(SCMain.SplitterDistance)))
+                IntTempVal = CInt(GetStringFromReg(REG_KEY_MAIN_SPLIT_DIST, CStr(SCMain.SplitterDistance)))
                 ' A stored distance of 0 or less, or one not smaller than the form height, is
                 ' ignored and the designer value is kept.
                 If (IntTempVal > 0 And IntTempVal < Me.Height) Then SCMain.SplitterDistance = IntTempVal
@@ -1546,10 +1546,10 @@ Partial Friend Class frmMain
             End If
 
             '----- Open the proper ports based on settings -----
-            IntExpDebugPort = CInt(GetStringFromReg("SecDebugPort", CStr(DEF_NET_DEBUG_PORT)))
+            IntExpDebugPort = CInt(GetStringFromReg(REG_KEY_DEBUG_PORT, CStr(DEF_NET_DEBUG_PORT)))
             ' These registry defaults must match those in tsbSettings_Click, or the settings
             ' dialog will see a change and restart communications when nothing changed.
-            StrDebugAddr = GetStringFromReg("DebugAddress", DEF_NET_DEBUG_MCAST)
+            StrDebugAddr = GetStringFromReg(REG_KEY_DEBUG_MCAST, DEF_NET_DEBUG_MCAST)
 
             '----- Test checking the return value -----
             If Len(StrDebugAddr) = 0 Or IntExpDebugPort = 0 Then
