@@ -108,11 +108,11 @@ Friend Class frmSyslog
 
                     Dim AppName As String = My.Application.Info.Title
 
-                    SaveSetting(AppName, "Settings", REG_KEY_MAIN_WIDTH, CStr(m_FormTracker.Width))
-                    SaveSetting(AppName, "Settings", REG_KEY_MAIN_HEIGHT, CStr(m_FormTracker.Height))
-                    SaveSetting(AppName, "Settings", REG_KEY_MAIN_LEFT, CStr(m_FormTracker.Left))
-                    SaveSetting(AppName, "Settings", REG_KEY_MAIN_TOP, CStr(m_FormTracker.Top))
-                    SaveSetting(AppName, "Settings", REG_KEY_MAIN_STATE, CStr(CInt(m_FormTracker.WindowState)))
+                    SaveSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_WIDTH, CStr(m_FormTracker.Width))
+                    SaveSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_HEIGHT, CStr(m_FormTracker.Height))
+                    SaveSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_LEFT, CStr(m_FormTracker.Left))
+                    SaveSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_TOP, CStr(m_FormTracker.Top))
+                    SaveSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_STATE, CStr(CInt(m_FormTracker.WindowState)))
                     m_FormTracker.HaltTracker()
                 End If
             End If
@@ -664,17 +664,17 @@ Friend Class frmSyslog
             m_FormTracker = New clsFormTracker
 
             'Retrieve the form size from the registry and assign its values to the tracker object
-            m_FormTracker.Width = CInt(GetSetting(AppName, "Settings", REG_KEY_MAIN_WIDTH, CStr(Me.Width)))
-            m_FormTracker.Height = CInt(GetSetting(AppName, "Settings", REG_KEY_MAIN_HEIGHT, CStr(Me.Height)))
+            m_FormTracker.Width = CInt(GetSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_WIDTH, CStr(Me.Width)))
+            m_FormTracker.Height = CInt(GetSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_HEIGHT, CStr(Me.Height)))
             ' The default centers the form on the primary working area. For example, a 1920-pixel
             ' width and a 600-pixel form give (1920 - 600) / 2 = 660.
-            m_FormTracker.Left = CInt(GetSetting(AppName, "Settings", REG_KEY_MAIN_LEFT,
+            m_FormTracker.Left = CInt(GetSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_LEFT,
                                         CStr((Screen.PrimaryScreen.WorkingArea.Width - m_FormTracker.Width) / 2)))
-            m_FormTracker.Top = CInt(GetSetting(AppName, "Settings", REG_KEY_MAIN_TOP,
+            m_FormTracker.Top = CInt(GetSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_TOP,
                                         CStr((Screen.PrimaryScreen.WorkingArea.Height - m_FormTracker.Height) / 2)))
             ' The state is stored as its integer value. The default of 0 is
             ' FormWindowState.Normal.
-            m_FormTracker.WindowState = CType(CInt(GetSetting(AppName, "Settings", REG_KEY_MAIN_STATE, CStr(0))), FormWindowState)
+            m_FormTracker.WindowState = CType(CInt(GetSetting(AppName, REG_KEY_SETTINGS, REG_KEY_MAIN_STATE, CStr(0))), FormWindowState)
 
             'Reset the form to the last position and state
             If m_FormTracker.InitializeForm(Me) = False Then ConfigState = False
