@@ -77,7 +77,7 @@ Friend Module VoipShared
 
                     If CreatePaths Then
                         If Not IO.Directory.Exists(PATH_DATA) Then
-                            Dim foo = IO.Directory.CreateDirectory(PATH_DATA)
+                            IO.Directory.CreateDirectory(PATH_DATA)
                         End If
                     End If
 
