@@ -24,7 +24,7 @@ Friend Module modCommand
         Dim Extension As String
         Dim ErrMsg As String
         Dim LogMsg As String
-        Dim TEStatus As IAsyncResult
+        Dim ConvertResult As IAsyncResult
         Dim VerboseMode As VerboseModes
         Dim ProviderType As VoipDataAccess.DataCommon.DataProviders
         Dim DeviceInfo As DeviceInfo
@@ -203,23 +203,23 @@ Friend Module modCommand
                     'Make sure we pass the DBPassword so we can convert data from password protected databases
                     'We do NOT want to have the converter delete the input database ONLY when the conversion is completed
                     'Syncing of the default database template is skipped.
-                    Using TEO As New VoipDataAccess.DBConvert(DeviceInfo, False)
+                    Using Converter As New VoipDataAccess.DBConvert(DeviceInfo, False)
                         Try
                             If VerboseMode = VerboseModes.Full Then
-                                AddHandler TEO.ProgressMade, AddressOf DisplayFullProgress
+                                AddHandler Converter.ProgressMade, AddressOf DisplayFullProgress
                             ElseIf VerboseMode = VerboseModes.Simple Then
-                                AddHandler TEO.ProgressMade, AddressOf DisplaySimpleProgress
+                                AddHandler Converter.ProgressMade, AddressOf DisplaySimpleProgress
                             End If
 
                             'We have all the valid data, let's perform the synch operation
                             ProviderType = VoipDataAccess.DataSupport.MiscSupport.GetProviderToUse(SrcFile)
-                            TEStatus = TEO.BeginConvertDB(SrcFile, ProviderType, DstFile, VoipShared.DEFAULT_DB, VoipShared.DB_PASSWD, LoadItems, m_Token.Token, Nothing)
+                            ConvertResult = Converter.BeginConvertDB(SrcFile, ProviderType, DstFile, VoipShared.DEFAULT_DB, VoipShared.DB_PASSWD, LoadItems, m_Token.Token, Nothing)
 
                             'Wait for the operation to complete
-                            TEStatus.AsyncWaitHandle.WaitOne()
+                            ConvertResult.AsyncWaitHandle.WaitOne()
 
                             'Get the result of the conversion
-                            IsSuccess = TEO.EndConvertDB(LogMsg, TEStatus)
+                            IsSuccess = Converter.EndConvertDB(LogMsg, ConvertResult)
 
                             'Was it successful
                             If Not IsSuccess Then
@@ -235,9 +235,9 @@ Friend Module modCommand
                         Finally
                             'Make sure we disconnect from any existing events
                             If VerboseMode = VerboseModes.Full Then
-                                RemoveHandler TEO.ProgressMade, AddressOf DisplayFullProgress
+                                RemoveHandler Converter.ProgressMade, AddressOf DisplayFullProgress
                             ElseIf VerboseMode = VerboseModes.Simple Then
-                                RemoveHandler TEO.ProgressMade, AddressOf DisplaySimpleProgress
+                                RemoveHandler Converter.ProgressMade, AddressOf DisplaySimpleProgress
                             End If
 
                         End Try
@@ -326,7 +326,7 @@ Friend Module modCommand
     Private Sub DisplayUsageSummary()
 
         Try
-            Dim SlotOption As String
+            Dim FlagText As String
 
             Console.WriteLine("")
             Console.WriteLine("Usage Summary: -s SrcFile -d DstFile [-?] [-vs] [-vf] [-c#]")
@@ -346,35 +346,35 @@ Friend Module modCommand
                 Dim Flag As VoipDataAccess.DBConvert.DataFlags
                 For Each tmpi As Integer In RawValues
                     Flag = CType(tmpi, VoipDataAccess.DBConvert.DataFlags)
-                    SlotOption = ""
+                    FlagText = ""
                     Select Case Flag
                         Case VoipDataAccess.DBConvert.DataFlags.JobInfo
-                            SlotOption = "Job and Contact Information"
+                            FlagText = "Job and Contact Information"
 
                         Case VoipDataAccess.DBConvert.DataFlags.Subnets
-                            SlotOption = "Network Definitions"
+                            FlagText = "Network Definitions"
 
                         Case VoipDataAccess.DBConvert.DataFlags.NetOptions
-                            SlotOption = "Tool Network Settings"
+                            FlagText = "Tool Network Settings"
 
                         Case VoipDataAccess.DBConvert.DataFlags.IgnoreList
-                            SlotOption = "Ignore List"
+                            FlagText = "Ignore List"
 
                         Case VoipDataAccess.DBConvert.DataFlags.Devices
-                            SlotOption = "Device Data"
+                            FlagText = "Device Data"
 
                         Case VoipDataAccess.DBConvert.DataFlags.ScopeDefs
-                            SlotOption = "Global Scope Definitions and Groups"
+                            FlagText = "Global Scope Definitions and Groups"
 
                         Case VoipDataAccess.DBConvert.DataFlags.EncryptCache
-                            SlotOption = "Known Encryption Keys"
+                            FlagText = "Known Encryption Keys"
 
                         Case VoipDataAccess.DBConvert.DataFlags.CSRInfo
-                            SlotOption = "Certificate Signing Request Settings"
+                            FlagText = "Certificate Signing Request Settings"
 
                     End Select
-                    If SlotOption.Length > 0 Then
-                        Console.WriteLine("              c" & Flag & " = " & SlotOption)
+                    If FlagText.Length > 0 Then
+                        Console.WriteLine("              c" & Flag & " = " & FlagText)
                     End If
                 Next
             End If
