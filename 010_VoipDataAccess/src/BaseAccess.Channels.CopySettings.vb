@@ -490,8 +490,8 @@ Partial Public Class BaseAccess
 								For count As Integer = 1 To 4
 									Dim SetValue As Integer = 0
 									Dim Name As String = String.Empty
-									Dim copyItem As ItemsToCopy = CType(0, ItemsToCopy)
-									Dim featItem As FeatureTypes = CType(0, FeatureTypes)
+									Dim copyItem As ItemsToCopy = ItemsToCopy.None
+									Dim featItem As FeatureTypes = FeatureTypes.Unknown
 									Select Case count
 										Case 1
 											Name = "RingToneVolume"

@@ -464,9 +464,9 @@ Partial Public Class BaseAccess
                                                 dr("channel") = If(InputNum < CurChannels, InputNum, 0)
                                             End If
                                             If (Input_Type = InputTypes.NotUsed) Then
-                                                ' NotUsed inputs get function 255 instead of the
-                                                ' device default.
-                                                dr("function") = CType(255, InputFuncsStnd)
+                                                ' NotUsed inputs get function NotActive instead of
+                                                ' the device default.
+                                                dr("function") = InputFuncsStnd.NotActive
                                             Else
                                                 dr("function") = StndFuncDefault
                                             End If

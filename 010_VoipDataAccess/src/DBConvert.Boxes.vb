@@ -374,7 +374,7 @@ Partial Public Class DBConvert
                                         drProps("SIPActive") = True
                                         drProps("GMCastActive") = True
                                         drProps("PosixString") = ""
-                                        drProps("InputConfig") = CType(255, VoipDeviceInfo.DeviceEnums.InputConfigs)
+                                        drProps("InputConfig") = VoipDeviceInfo.DeviceEnums.InputConfigs.Unknown
                                         drProps("SIPTransport") = 0
                                         drProps("GfSupervision") = False
                                         drProps("GfSupLogMsg") = ""

@@ -198,10 +198,10 @@ Partial Public Class DBConvert : Implements IDisposable, IProgressEvent
                                             dNewRow!SIPAuto = ""
                                             dNewRow!SIPSec = ""
                                             dNewRow!Led = 0
-                                            ' Before version 53 ToolFlag is stored as 255 through
-                                            ' the InputConfigs enum type, and the other
-                                            ' input-config fields become empty or 0.
-                                            dNewRow!ToolFlag = CType(255, VoipDeviceInfo.DeviceEnums.InputConfigs)
+                                            ' Before version 53 ToolFlag is stored as the unknown
+                                            ' input configuration, and the other input-config
+                                            ' fields become empty or 0.
+                                            dNewRow!ToolFlag = VoipDeviceInfo.DeviceEnums.InputConfigs.Unknown
                                         End If
                                         If OldDBVersion >= VERS_SERIAL_FIELDS Then
                                             dNewRow!AccessLevel = dRow!AccessLevel

@@ -125,7 +125,7 @@ Partial Public Class DBConvert
 									If OldDBVersion >= 112 Then newRow("PosixString") = row("PosixString") Else _
 										newRow("PosixString") = ""
 									If OldDBVersion >= 136 Then newRow("InputConfig") = row("InputConfig") Else _
-										newRow("InputConfig") = CType(255, DeviceEnums.InputConfigs)
+										newRow("InputConfig") = DeviceEnums.InputConfigs.Unknown
 									If OldDBVersion >= 139 Then newRow("SIPTransport") = row("SIPTransport") Else _
 										newRow("SIPTransport") = 0
 									If OldDBVersion >= VERS_GROUND_SUPER_FIELDS Then

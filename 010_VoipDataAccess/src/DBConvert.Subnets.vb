@@ -598,10 +598,8 @@ Partial Public Class DBConvert
                                             drNew.Item("FXSRingTimeout") = drOld.Item("FXSRingTimeout")
                                         Else
                                             drNew.Item("FXOOutCIDWait") = False
-                                            ' The default destination is the enum member with
-                                            ' value 0.
-                                            drNew.Item("FXORPDest") = CType(0, DeviceEnums.RPDestTypes)
-                                            drNew.Item("FXSRPDest") = CType(0, DeviceEnums.RPDestTypes)
+                                            drNew.Item("FXORPDest") = DeviceEnums.RPDestTypes.SIP_Only
+                                            drNew.Item("FXSRPDest") = DeviceEnums.RPDestTypes.SIP_Only
                                             drNew.Item("FXOAutoDest") = ""
                                             drNew.Item("FXSRingTimeout") = 30
                                         End If
@@ -616,7 +614,7 @@ Partial Public Class DBConvert
                                         If (OldDBVersion >= 255) Then
                                             drNew.Item("DialToneType") = drOld.Item("DialToneType")
                                         Else
-                                            drNew.Item("DialToneType") = CType(0, DeviceEnums.UPIDialToneTypes)
+                                            drNew.Item("DialToneType") = DeviceEnums.UPIDialToneTypes.Standard
                                         End If
                                         If (OldDBVersion >= 255) Then
                                             drNew.Item("FXOOutRecVol") = drOld.Item("FXOOutRecVol")

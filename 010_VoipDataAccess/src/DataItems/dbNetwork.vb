@@ -553,12 +553,12 @@ Public Class dbNetwork
     ''' <summary>
     ''' Reverse lookup from a group address and port to the role they belong to. Roles are tried in
     ''' a fixed order and the first match wins. If SetupPort equals SecSetupPort, for example, the
-    ''' result is always Setup. With no match, or on an exception, the enum's zero value is
+    ''' result is always Setup. With no match, or on an exception, Unknown is
     ''' returned. A role whose group is empty and whose port is 0 matches a query for "" and 0.
     ''' </summary>
     Function GetNetPortType(ByVal Addr As String, ByVal Port As Integer) As NetPortTypes
         Try
-            Dim retval As NetPortTypes = CType(0, NetPortTypes)
+            Dim retval As NetPortTypes = NetPortTypes.Unknown
 
             If (Addr = _V1Mcast) And (Port = _V1CtlPort) Then
                 retval = NetPortTypes.V1CtlPort
@@ -584,7 +584,7 @@ Public Class dbNetwork
             System.Diagnostics.Trace.WriteLine(ex.ToString())
         End Try
 
-        Return CType(0, NetPortTypes)
+        Return NetPortTypes.Unknown
     End Function
     ''' <summary>
     ''' Maps a role to its port. Unlike GetAddress, each role has its own field. A role not listed,
