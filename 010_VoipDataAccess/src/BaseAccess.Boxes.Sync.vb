@@ -470,25 +470,25 @@ Partial Public Class BaseAccess
             Dim Found As Boolean = False
             Dim State As Integer
 
-            ' Checks states 4, 1, 7 and 3 in that order and stops at the first state that has
-            ' boxes. Only state 4 honours MustBeVerified; the others always count verified boxes
-            ' only.
+            ' Checks StateLoaded, StateVersOK, StateFirmOld and StateGotFiles in that order and
+            ' stops at the first state that has boxes. Only StateLoaded honours MustBeVerified; the
+            ' others always count verified boxes only.
             For Idx As Integer = 1 To 4
 
                 Dim Count As Integer
                 Dim Verified As Boolean = False
                 Select Case Idx
                     Case 1
-                        State = 4
+                        State = ScanStates.StateLoaded
                         Verified = MustBeVerified
                     Case 2
-                        State = 1
+                        State = ScanStates.StateVersOK
                         Verified = True
                     Case 3
-                        State = 7
+                        State = ScanStates.StateFirmOld
                         Verified = True
                     Case 4
-                        State = 3
+                        State = ScanStates.StateGotFiles
                         Verified = True
                 End Select
 

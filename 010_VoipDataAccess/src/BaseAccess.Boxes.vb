@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
                                     bAdd = False
 
                                     ' Assume old scan state
-                                    iScanState = 0
+                                    iScanState = ScanStates.StateUnknown
 
                                     ' Get record
                                     If (BoxRecs(iCount) IsNot Nothing) Then

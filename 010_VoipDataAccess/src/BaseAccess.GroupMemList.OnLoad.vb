@@ -505,7 +505,7 @@ Partial Public Class BaseAccess
                         '  ***  Now add the default group entries
                         BoxCond = New BoxConditions With {
                                 .UseScanState = True,
-                                .ScanState = 4
+                                .ScanState = ScanStates.StateLoaded
                             }
                         If Boxes_GetMacs(BoxList, BoxCond) Then
                             For Each ItemGm In ListRecs

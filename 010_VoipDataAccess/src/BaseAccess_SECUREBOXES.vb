@@ -102,9 +102,9 @@ Partial Public Class BaseAccess
                                     drSBoxes = DtSBox.Select(sSQL)
                                     If drSBoxes.Length = 0 Then
                                         ' A new SECUREBOXES row is created only for a device with
-                                        ' ScanState 4 whose DEVINFO entry's HasSecurity returns
-                                        ' True.
-                                        If ScanState = 4 _
+                                        ' ScanState StateLoaded whose DEVINFO entry's HasSecurity
+                                        ' returns True.
+                                        If ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded _
                                             AndAlso DEVINFO(DevType).HasSecurity(MyFeatureSet, SoftVers) Then
                                             'Add the device to the SECUREBOXES table
                                             drSBox = DtSBox.NewRow
@@ -127,11 +127,11 @@ Partial Public Class BaseAccess
                                         drSBox = drSBoxes(0)
 
                                         ' An existing row is deleted only when HasSecurity returns
-                                        ' False and either the device has ScanState 4 and was
-                                        ' verified, or it is a sample device. Otherwise the row is
+                                        ' False and either the device has ScanState StateLoaded and
+                                        ' was verified, or it is a sample device. Otherwise the row is
                                         ' kept and refreshed.
                                         If DEVINFO(DevType).HasSecurity(MyFeatureSet, SoftVers) = False Then
-                                            If (ScanState = 4 And WasVerified = True) OrElse
+                                            If (ScanState = VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded And WasVerified = True) OrElse
                                                 VoipDeviceInfo.DeviceInfo.IsSampleDevice(MacNum) Then
                                                 DeleteSBoxRec = True  '#### Mark to delete the devtype from the secureboxes table ####
                                             End If

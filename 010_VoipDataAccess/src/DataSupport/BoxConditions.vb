@@ -32,7 +32,7 @@ Namespace DataSupport
         ''' where the condition is true.
         ''' </summary>
         Public Property ResetRequired As Boolean = True
-        Public Property ScanState As Integer = 4
+        Public Property ScanState As Integer = DeviceEnums.ScanStates.StateLoaded
 
         ' if DevCondition is not zero, then a type of device is specified, else generic devices
         Public Property DevCondition As DeviceEnums.DevConditionTypes = Nothing
