@@ -50,15 +50,12 @@ Partial Public Class DeviceInfo
         AddClockColor = False
         AddClockFormat = False
 
-        ' The Select compares this underlying integer, so the bare numeric labels (1, 2, 33, 37,
-        ' 39, 40, 49 to 57) stay tied to the enum's numbering. Renumbering the enum silently moves
-        ' those cases onto other types.
         DevType = CInt(DevArray.GetValue(I))
         DevFeats = New DeviceFeatures
         DevFeats.DevType = DevType
 
         Select Case DevType
-          Case DeviceEnums.DeviceTypes.DevPage, DeviceEnums.DeviceTypes.DevPageIC, 37
+          Case DeviceEnums.DeviceTypes.DevPage, DeviceEnums.DeviceTypes.DevPageIC, DeviceEnums.DeviceTypes.DevPageAmped
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -98,7 +95,7 @@ Partial Public Class DeviceInfo
             DevFeats.StunServer.SetVersion(2, 13)
             DevFeats.UseDebugPorts.SetVersion(2, 21)
             DevFeats.VersionInfo.SetVersion(3, 0)
-            ' Only DevPage gets the NTP keys here. DevPageIC and type 37 share the settings above
+            ' Only DevPage gets the NTP keys here. DevPageIC and DevPageAmped share the settings above
             ' but not AddNtpOverride.
             If DevType = DeviceEnums.DeviceTypes.DevPage Then
               AddNtpOverride = True
@@ -126,14 +123,14 @@ Partial Public Class DeviceInfo
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Polycom_Main, 1)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_SuperRelayDelay)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_Volumes)
-            ElseIf DevType = 37 Then
+            ElseIf DevType = DeviceEnums.DeviceTypes.DevPageAmped Then
               DevFeats.ChannelAuxLimits = True
               DevFeats.Cistera.SetVersion(3, 20)
               DevFeats.LedCtrl.SetAllVersion()
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Polycom_Main, 1)
             End If
 
-          Case 1
+          Case DeviceEnums.DeviceTypes.DevStation
             TypeKnown = True
             AddNtpOverride = True
             DevFeats.AllowProgramFirmware = True
@@ -186,7 +183,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.CallStatus_EndPoint)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_RingTimeout)
 
-          Case 2
+          Case DeviceEnums.DeviceTypes.DevTrunk
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -236,7 +233,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SIP_AutoDTMF)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_DTMFTone)
 
-          Case DeviceEnums.DeviceTypes.DevOWSpkr, 33, DeviceEnums.DeviceTypes.DevOWSpkrPlusIC
+          Case DeviceEnums.DeviceTypes.DevOWSpkr, DeviceEnums.DeviceTypes.DevOWSpkrPlus, DeviceEnums.DeviceTypes.DevOWSpkrPlusIC
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -269,7 +266,7 @@ Partial Public Class DeviceInfo
               DevFeats.SIPAutoDest.SetVersion(2, 0)
               DevFeats.ChannelAuxInput.SetVersion(2, 17)
             Else
-              'device 33, 34
+              'DevOWSpkrPlus, DevOWSpkrPlusIC
               DevFeats.DefaultPrivacyTone = False
               DevFeats.FlashStyle = DeviceEnums.FlashStyles.Audio
               DevFeats.OneWayMode = DeviceEnums.OneWayModes.FixedOW
@@ -336,7 +333,7 @@ Partial Public Class DeviceInfo
             ' is what the GB_OverrideOrigPage check below tests, so this step must stay ahead of
             ' it.
             sList = GetStndInputFunctions(CType(DevType, DeviceEnums.DeviceTypes), DeviceEnums.InputTypes.Normal, DevFeats.KnownSet)
-            If sList.Contains(9) Then
+            If sList.Contains(DeviceEnums.InputFuncsStnd.PushToPage) Then
               DevFeats.InputPushToPage.SetVersion(2, 19)
             End If
 
@@ -797,7 +794,7 @@ Partial Public Class DeviceInfo
             ' As in the door-unit case, the list is built from KnownSet as it stands here; this
             ' case adds nothing to KnownSet.
             sList = GetStndInputFunctions(CType(DevType, DeviceEnums.DeviceTypes), DeviceEnums.InputTypes.Normal, DevFeats.KnownSet)
-            If sList.Contains(9) Then
+            If sList.Contains(DeviceEnums.InputFuncsStnd.PushToPage) Then
               DevFeats.InputPushToPage.SetAllVersion()
             End If
 
@@ -892,7 +889,8 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_IGMPKeepAlive)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SNMP_Main, 1)
 
-          Case 39, 40, 53, 56, 57
+          Case DeviceEnums.DeviceTypes.DevSignSpkr, DeviceEnums.DeviceTypes.DevSignSpkrIC, DeviceEnums.DeviceTypes.DevDualSignSpkr,
+               DeviceEnums.DeviceTypes.DevOWSignSpkr, DeviceEnums.DeviceTypes.DevOWDualSignSpkr
             TypeKnown = True
             AddNtpOverride = True
             AddClockColor = True
@@ -937,15 +935,15 @@ Partial Public Class DeviceInfo
             ' KnownSet is passed before any of this case's additions below, so those additions
             ' don't feed into the list.
             sList = GetStndInputFunctions(CType(DevType, DeviceEnums.DeviceTypes), DeviceEnums.InputTypes.Normal, DevFeats.KnownSet)
-            If sList.Contains(9) Then
+            If sList.Contains(DeviceEnums.InputFuncsStnd.PushToPage) Then
               DevFeats.InputPushToPage.SetAllVersion()
             End If
-            If DevType = 39 Or DevType = 53 Then
+            If DevType = DeviceEnums.DeviceTypes.DevSignSpkr Or DevType = DeviceEnums.DeviceTypes.DevDualSignSpkr Then
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_CallAnswerInput)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Inputs_DND)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Inputs_SiteManager)
             End If
-            If DevType = 40 Then
+            If DevType = DeviceEnums.DeviceTypes.DevSignSpkrIC Then
               DevFeats.IC_Main.SetAllVersion()
               DevFeats.WebStatus.SetVersion(3, 17)
             Else
@@ -953,9 +951,10 @@ Partial Public Class DeviceInfo
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Main, 1)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.SynApps_Input)
             End If
-            ' Types 56 and 57 get FixedOW and no volume offsets, CID or privacy tone. Types 39, 40
-            ' and 53 get Dual mode, volume offsets and the full input and supervision key set.
-            If DevType = 56 Or DevType = 57 Then
+            ' DevOWSignSpkr and DevOWDualSignSpkr get FixedOW and no volume offsets, CID or privacy
+            ' tone. DevSignSpkr, DevSignSpkrIC and DevDualSignSpkr get Dual mode, volume offsets and
+            ' the full input and supervision key set.
+            If DevType = DeviceEnums.DeviceTypes.DevOWSignSpkr Or DevType = DeviceEnums.DeviceTypes.DevOWDualSignSpkr Then
               DevFeats.DefaultPrivacyTone = False
               DevFeats.OneWayMode = DeviceEnums.OneWayModes.FixedOW
             Else
@@ -1213,7 +1212,7 @@ Partial Public Class DeviceInfo
             DevFeats.UseDebugPorts.SetAllVersion()
             DevFeats.VersionInfo.SetAllVersion()
 
-          Case 49
+          Case DeviceEnums.DeviceTypes.DevIPConsole
             TypeKnown = True
             AddVolOffsets = True
             DevFeats.AllowProgramFirmware = True
@@ -1290,7 +1289,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_ExtRecVol, "Handset", True)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_ExtXmtVol, "Handset", True)
 
-          Case 50
+          Case DeviceEnums.DeviceTypes.DevSipCtl
             TypeKnown = True
             AddNtpOverride = True
             DevFeats.AllowProgramFirmware = True
@@ -1355,7 +1354,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Secure_Dest)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.Secure_AcceptInsecure)
 
-          Case 51
+          Case DeviceEnums.DeviceTypes.DevRCA
             TypeKnown = True
             DevFeats.AllowFullSyslog = True
             DevFeats.AllowProgramFirmware = True
@@ -1381,7 +1380,7 @@ Partial Public Class DeviceInfo
             DevFeats.ResetMsgAllowed.SetAllVersion()
             DevFeats.UseDebugPorts.SetAllVersion()
 
-          Case 52
+          Case DeviceEnums.DeviceTypes.DevTLI
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.CanBeSupervised = True
@@ -1401,7 +1400,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.TLI_Count, 3)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.TLI_Colors, "Green,Yellow,Red")
 
-          Case 54
+          Case DeviceEnums.DeviceTypes.DevClockGW
             TypeKnown = True
             DevFeats.AllowFullSyslog = True
             DevFeats.AllowProgramFirmware = True
@@ -1429,7 +1428,7 @@ Partial Public Class DeviceInfo
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.RelaySched_Main)
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.RelaySched_Events, 100)
 
-          Case 55
+          Case DeviceEnums.DeviceTypes.DevIPHeadend
             TypeKnown = True
             DevFeats.AllowProgramFirmware = True
             DevFeats.AllowShutdown = True
@@ -1484,7 +1483,7 @@ Partial Public Class DeviceInfo
           ' it themselves.
           DevFeats.CommSettings = GetCommSettings(CType(DevType, DeviceEnums.DeviceTypes))
 
-          ' Types 49 and 54 add GB_NtpOverride themselves and leave AddNtpOverride False, so each
+          ' DevIPConsole and DevClockGW add GB_NtpOverride themselves and leave AddNtpOverride False, so each
           ' key is added once per type. A case should use one route or the other.
           If AddNtpOverride Then
             DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.GB_NtpMultiServers)
@@ -1547,8 +1546,9 @@ Partial Public Class DeviceInfo
             If DevFeats.SIPSettings.FeaturePossible And CInt(DevFeats.SIPLevel) <> 0 Then
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_SIPSupport)
             End If
-            ' FlashStyle Both is set only in the 39/40/53/56/57 case, and of those only 40 has
-            ' IC_Main. In this table, therefore, only type 40 gets these two keys.
+            ' FlashStyle Both is set only in the sign speaker case, and of those types only
+            ' DevSignSpkrIC has IC_Main. In this table, therefore, only DevSignSpkrIC gets these two
+            ' keys.
             If DevFeats.FlashStyle = DeviceEnums.FlashStyles.Both Then
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_SignFontColor)
               DevFeats.KnownSet.Add(DeviceEnums.FeatureTypes.IC_ColorPriority)
@@ -1571,8 +1571,8 @@ Partial Public Class DeviceInfo
           ' would therefore end in the Catch with a False result, and m_Info would keep only the
           ' types added before that point.
           m_Info.Add(DevType, DevFeats)
-          ' m_VolumeExclude collects only known types. Here, types 1, 2 and 50 and DevIOUnit set
-          ' ExcludeFromGlobalVolumes.
+          ' m_VolumeExclude collects only known types. Here, DevStation, DevTrunk, DevSipCtl and
+          ' DevIOUnit set ExcludeFromGlobalVolumes.
           If DevFeats.ExcludeFromGlobalVolumes Then
             m_VolumeExclude.Add(DevType)
           End If
