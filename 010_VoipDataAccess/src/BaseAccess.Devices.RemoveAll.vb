@@ -134,19 +134,20 @@ Partial Public Class BaseAccess
       ' delete.
       Dim SubClause As String = "(MacNum NOT LIKE 'FF-FF-FF%')"
 
-      ' Runs first and regardless of MissingOnly, so rows in state 10 or 6 are always removed.
-      SqlText = "DELETE FROM BOXES" & " WHERE (ScanState=" & CStr(10) & ") OR (ScanState=" & CStr(6) & ")"
+      ' Runs first and regardless of MissingOnly, so rows in StateIgnored or StateIPConflict are
+      ' always removed.
+      SqlText = "DELETE FROM BOXES" & " WHERE (ScanState=" & CInt(DeviceEnums.ScanStates.StateIgnored) & ") OR (ScanState=" & CInt(DeviceEnums.ScanStates.StateIPConflict) & ")"
       PerformCommand(SqlText)
-      SqlText = "UPDATE BOXES SET" & " UpdateRequired=" & FixBool(False) & ", ResetRequired=" & FixBool(False) & ", FirmSuggest=" & FixBool(False) & ", JustScanned=" & FixBool(False) & ", WasVerified=" & FixBool(False) & ", WasReplaced=" & FixBool(False) & ", WasRecovered=" & FixBool(False) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CStr(0) & " WHERE " & SubClause
-      ' With MissingOnly, rows in state 4 or 12 keep their flags and state.
-      If (MissingOnly) Then SqlText &= " AND (ScanState <> " & CStr(4) & ") AND (ScanState <> " & CStr(12) & ")"
+      SqlText = "UPDATE BOXES SET" & " UpdateRequired=" & FixBool(False) & ", ResetRequired=" & FixBool(False) & ", FirmSuggest=" & FixBool(False) & ", JustScanned=" & FixBool(False) & ", WasVerified=" & FixBool(False) & ", WasReplaced=" & FixBool(False) & ", WasRecovered=" & FixBool(False) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CInt(DeviceEnums.ScanStates.StateUnknown) & " WHERE " & SubClause
+      ' With MissingOnly, rows in StateLoaded or StateShowOnly keep their flags and state.
+      If (MissingOnly) Then SqlText &= " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateShowOnly) & ")"
       PerformCommand(SqlText)
 
       SqlText = "DELETE FROM BOXES WHERE (MacNum IN (SELECT MacNum FROM IGNORELIST))" & " AND " & SubClause
-      ' The update above has already set ScanState to 0 on every row it touched. With MissingOnly,
-      ' this filter therefore spares only rows still holding 4 or 12. Without MissingOnly, every
-      ' ignore-listed row outside the FF-FF-FF prefix is deleted.
-      If (MissingOnly) Then SqlText &= " AND (ScanState <> " & CStr(4) & ") AND (ScanState <> " & CStr(12) & ")"
+      ' The update above has already set ScanState to StateUnknown on every row it touched. With
+      ' MissingOnly, this filter therefore spares only rows still in StateLoaded or StateShowOnly.
+      ' Without MissingOnly, every ignore-listed row outside the FF-FF-FF prefix is deleted.
+      If (MissingOnly) Then SqlText &= " AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND (ScanState <> " & CInt(DeviceEnums.ScanStates.StateShowOnly) & ")"
       PerformCommand(SqlText)
     Catch ex As Exception
       HadError = True : Trace.WriteLine(ex.ToString)
@@ -189,16 +190,16 @@ Partial Public Class BaseAccess
               CleanedMac = FixString(OneMac)
 
               If (IsRealScan) Then
-                ' Only a row in state 10 is deleted here; any other row falls through to the reset
-                ' update below.
-                SqlText = "DELETE FROM BOXES" & " WHERE (MacNum='" & CleanedMac & "') AND (ScanState=" & CStr(10) & ")"
+                ' Only a row in StateIgnored is deleted here; any other row falls through to the
+                ' reset update below.
+                SqlText = "DELETE FROM BOXES" & " WHERE (MacNum='" & CleanedMac & "') AND (ScanState=" & CInt(DeviceEnums.ScanStates.StateIgnored) & ")"
                 CommandList.Add(SqlText)
-                SqlText = "UPDATE BOXES SET" & " UpdateRequired=" & FixBool(False) & ", ResetRequired=" & FixBool(False) & ", FirmSuggest=" & FixBool(False) & ", JustScanned=" & FixBool(False) & ", WasVerified=" & FixBool(False) & ", WasReplaced=" & FixBool(False) & ", WasRecovered=" & FixBool(False) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CStr(0) & " WHERE (MacNum='" & CleanedMac & "')"
+                SqlText = "UPDATE BOXES SET" & " UpdateRequired=" & FixBool(False) & ", ResetRequired=" & FixBool(False) & ", FirmSuggest=" & FixBool(False) & ", JustScanned=" & FixBool(False) & ", WasVerified=" & FixBool(False) & ", WasReplaced=" & FixBool(False) & ", WasRecovered=" & FixBool(False) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CInt(DeviceEnums.ScanStates.StateUnknown) & " WHERE (MacNum='" & CleanedMac & "')"
                 CommandList.Add(SqlText)
               Else
-                ' When not a real scan, the box is marked as just scanned with state 1, and its
+                ' When not a real scan, the box is marked as just scanned with StateVersOK, and its
                 ' other flags are left as they are.
-                SqlText = "UPDATE BOXES SET" & " JustScanned=" & FixBool(True) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CStr(1) & " WHERE (MacNum='" & CleanedMac & "')"
+                SqlText = "UPDATE BOXES SET" & " JustScanned=" & FixBool(True) & ", HasDefaultGroup=" & FixBool(False) & ", ScanState=" & CInt(DeviceEnums.ScanStates.StateVersOK) & " WHERE (MacNum='" & CleanedMac & "')"
                 CommandList.Add(SqlText)
               End If
 

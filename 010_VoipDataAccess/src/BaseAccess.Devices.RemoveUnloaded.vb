@@ -22,10 +22,10 @@ Partial Public Class BaseAccess
          ' in the Catch.
          Using comm As DbCommand = Me.GetDbCommand
             ' The template holds {0} three times, and each is replaced by the table name. It
-            ' deletes every row whose MacNum has no BOXES row with ScanState 4. That covers
+            ' deletes every row whose MacNum has no BOXES row with StateLoaded. That covers
             ' rows for devices absent from BOXES entirely, and rows with a NULL MacNum, because
             ' the equality test never matches NULL.
-            cmdTextRemoveOffLine = "DELETE FROM {0} WHERE (NOT EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum={0}.MacNum) AND (B.ScanState=" & CStr(4) & ")))"
+            cmdTextRemoveOffLine = "DELETE FROM {0} WHERE (NOT EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum={0}.MacNum) AND (B.ScanState=" & CInt(ScanStates.StateLoaded) & ")))"
             ' This is the same delete with one extra clause: rows with the fixed MacNum in the
             ' clause are kept even though no loaded device has it. Shared lists use this
             ' variant only while some device still needs them.
@@ -424,7 +424,7 @@ Partial Public Class BaseAccess
                ' devices are kept.
                If Not enableDevLinks Then
                   ' case with GroupMemList: remove all entries with no associated device
-                  cmdtext = "DELETE FROM GROUPMEMLIST WHERE (NOT EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=GROUPMEMLIST.ItemMac) AND (B.ScanState=" & CStr(4) & ")))"
+                  cmdtext = "DELETE FROM GROUPMEMLIST WHERE (NOT EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=GROUPMEMLIST.ItemMac) AND (B.ScanState=" & CInt(ScanStates.StateLoaded) & ")))"
                   comm.CommandText = cmdtext
                   PerformCommand(comm)
                End If

@@ -167,7 +167,7 @@ Partial Public Class BaseAccess
                             q = "SELECT MacNum, DevType, SoftwareMajor, " +
                                 "SoftwareMinor, SoftwareBuild, UpdateRequired, HasDefaultGroup FROM BOXES " +
                                 "WHERE " + BoolCond("UpdateRequired", False) + " " +
-                                "AND (ScanState=" + CStr(4) + ") " +
+                                "AND (ScanState=" + CInt(ScanStates.StateLoaded) + ") " +
                                 "AND " + ErrorInfo
                             Using BoxList As DataTable = FillDataTable("BOXES", q)
                                 For Each BoxRow In BoxList.Rows

@@ -480,11 +480,11 @@ Partial Public Class BaseAccess
       Else
         ' BOXES must be flagged before SIPEXTENSIONS is updated. The subquery finds devices
         ' through extensions that still hold the old value, so after the update it would match
-        ' nothing and no device would get UpdateRequired. Only ScanState 4 boxes that are not
+        ' nothing and no device would get UpdateRequired. Only StateLoaded boxes that are not
         ' already flagged are touched.
         Query = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE " & _
                 BoolCond("UpdateRequired", False) & " AND " & _
-                "(ScanState=" & CStr(4) & ") AND " & DevCond & " AND " & _
+                "(ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " & DevCond & " AND " & _
                 "(MacNum IN (SELECT DISTINCT MacNum FROM SIPEXTENSIONS WHERE " & _
                 BoolCond("preannounce", Not NewState)
 
@@ -504,7 +504,7 @@ Partial Public Class BaseAccess
         Query = "UPDATE SIPEXTENSIONS SET preannounce=" & FixBool(NewState) & " WHERE " & _
                 BoolCond("preannounce", Not NewState) & " AND " & _
                 "(MacNum IN (SELECT MacNum FROM BOXES WHERE " & _
-                "(ScanState=" & CStr(4) & ") AND " & DevCond & "))"
+                "(ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " & DevCond & "))"
 
         If NewState Then
           Query &= " AND " & BoolCond("NightRing", False)
@@ -519,11 +519,11 @@ Partial Public Class BaseAccess
       If DevCond.Length = 0 Then
         SIPExtensions_SetPreAnnounce = False
       Else
-        ' The SIPPreAnnBasic pass has no NightRing filter. Every extension on a matching ScanState 4
+        ' The SIPPreAnnBasic pass has no NightRing filter. Every extension on a matching StateLoaded
         ' box is switched, and those boxes are flagged first for the same reason as above.
         Query = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE " & _
                 BoolCond("UpdateRequired", False) & " AND " & _
-                "(ScanState=" & CStr(4) & ") AND " & DevCond & " AND " & _
+                "(ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " & DevCond & " AND " & _
                 "(MacNum IN (SELECT DISTINCT MacNum FROM SIPEXTENSIONS WHERE " & _
                 BoolCond("preannounce", Not NewState) & "))"
 
@@ -534,7 +534,7 @@ Partial Public Class BaseAccess
         Query = "UPDATE SIPEXTENSIONS SET preannounce=" & FixBool(NewState) & " WHERE " & _
                 BoolCond("preannounce", Not NewState) & " AND " & _
                 "(MacNum IN (SELECT MacNum FROM BOXES WHERE " & _
-                "(ScanState=" & CStr(4) & ") AND " & DevCond & "))"
+                "(ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " & DevCond & "))"
 
         If PerformCommand(Query) > 0 Then
           AnyChanged = True

@@ -237,7 +237,7 @@ Partial Public Class BaseAccess
 
                 'build SQL query string
                 strQuery = "SELECT COUNT(*) FROM BOXES AS B WHERE " &
-                           "(B.ScanState=" & CStr(4) & ") AND " &
+                           "(B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " &
                            DataSupport.BoolCond("B.WasVerified", True) & " AND " &
                            "(B.MacNum NOT LIKE 'FF-FF-FF%') AND " &
                            CommonCond & " AND " &

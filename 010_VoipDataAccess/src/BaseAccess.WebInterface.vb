@@ -337,7 +337,7 @@ Inherits AccessHost
             'get the boxes to be updated
             Dim CmdStr As String = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " " & _
                                    "WHERE " & BoolCond("UpdateRequired", False) & " " & _
-                                   "AND (ScanState=" & CStr(4) & ") " & _
+                                   "AND (ScanState=" & CInt(VoipDeviceInfo.DeviceEnums.ScanStates.StateLoaded) & ") " & _
                                    "AND (EXISTS " & _
                                    "(SELECT W.MacNum FROM WEBINTERFACE AS W WHERE (W.MacNum=BOXES.MacNum) AND " & BoolCond("W.WebEnabled", Not NewState) & "))"
             If (PerformCommand(CmdStr) > 0) Then
