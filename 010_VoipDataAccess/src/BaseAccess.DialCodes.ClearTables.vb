@@ -504,7 +504,7 @@ Partial Public Class BaseAccess
 
         ' Cleared rows also get DestGroup false with an empty DestCode, so the later
         ' DestGroup-false pass in DialCodes_ClearBadLengthIO skips them through its <> '' test.
-        cmd = "UPDATE {0} SET {1}='', DestRelay=0, DestGroup={2}, DestFormat=" & CStr(0) &
+        cmd = "UPDATE {0} SET {1}='', DestRelay=0, DestGroup={2}, DestFormat=" & CInt(DeviceEnums.CodeMapFormats.Unknown) &
             " WHERE " & BoolCond("DestGroup", True) & " AND ({1} <> '') AND ({1} NOT LIKE '" & lengthstr & "')"
 
         ' INPUTS848.DESTCODE
@@ -595,7 +595,7 @@ Partial Public Class BaseAccess
             "SELECT A.MacNum FROM {2} AS A" &
             " WHERE (A.MacNum=BOXES.MacNum) AND " & BoolCond("A.DestGroup", False) & " AND (A.{3} <> '') AND (A.{3} NOT LIKE '" & lengthstr & "')))"
 
-        cmd = "UPDATE {0} SET {1}='', DestRelay=0, DestFormat=" & CStr(0) &
+        cmd = "UPDATE {0} SET {1}='', DestRelay=0, DestFormat=" & CInt(DeviceEnums.CodeMapFormats.Unknown) &
             " WHERE " & BoolCond("DestGroup", False) & " AND ({1} <> '') AND ({1} NOT LIKE '" & lengthstr & "')"
 
         ' INPUTS848.DESTCODE
@@ -612,7 +612,7 @@ Partial Public Class BaseAccess
         ' 'OFF' is kept as the stored value for a disabled follow code, so a wrong-length code
         ' becomes 'OFF' rather than empty, and FollowRelay and FollowFormat are reset with it.
         ' Existing 'OFF' and empty values are left alone and flag no box.
-        cmd = "UPDATE {0} SET {1}='OFF', FollowRelay=0, FollowFormat=" & CStr(0) &
+        cmd = "UPDATE {0} SET {1}='OFF', FollowRelay=0, FollowFormat=" & CInt(DeviceEnums.CodeMapFormats.Unknown) &
             " WHERE ({1} <> 'OFF') AND ({1} <> '') AND ({1} NOT LIKE '" & lengthstr & "')"
 
         ' RELAYS848.FOLLOWCODE

@@ -57,11 +57,11 @@ Partial Public Class BaseAccess
         Try
             RetVal = False
 
-            ' Counts the groups that have more than 80 member rows. One group with 81 rows is
-            ' enough to return True, while a group with exactly 80 is not. A failed query also
-            ' returns False.
+            ' Counts the groups that have more than MAX_CTRL_GROUP_ITEMS (80) member rows. One group
+            ' with 81 rows is enough to return True, while a group with exactly 80 is not. A failed
+            ' query also returns False.
             Dim SQL As String = "SELECT COUNT(*) FROM (SELECT DialCode, COUNT(*) AS NumMems FROM RELAYGROUPMEMS GROUP BY DialCode) AS A" &
-            " WHERE (A.NumMems > " & CStr(80) & ")"
+            " WHERE (A.NumMems > " & CStr(VoipDeviceInfo.DeviceConstants.MAX_CTRL_GROUP_ITEMS) & ")"
 
             Dim NumRecs As Integer = ExecuteIntQuery(SQL)
             If NumRecs > 0 Then RetVal = True
@@ -386,7 +386,7 @@ Partial Public Class BaseAccess
 
     ''' <summary>
     ''' With RelayNum at 0 or more, reads that relay's threshold. With a negative RelayNum, takes
-    ''' the highest threshold over the device. Only relays with function 8 and a threshold above 0
+    ''' the highest threshold over the device. Only Supervise relays with a threshold above 0
     ''' count, so thresholds 3, 0 and 5 give 5. Returns 0 if the query fails.
     ''' </summary>
     Public Function Relays_GetFailThreshold(ByVal MacNum As String, ByVal RelayNum As Integer) As Integer
@@ -397,12 +397,12 @@ Partial Public Class BaseAccess
             Dim SQL As String
             If RelayNum >= 0 Then
                 SQL = "SELECT FailThreshold FROM RELAYS WHERE (MacNum='" & FixString(MacNum) & "')" &
-                    " AND ([function]=" & CStr(8) & ")" &
+                    " AND ([function]=" & CInt(VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.Supervise) & ")" &
                     " AND (FailThreshold > 0)" &
                     " AND (RelayNum=" & RelayNum.ToString & ")"
             Else
                 SQL = "SELECT MAX(FailThreshold) FROM RELAYS WHERE (MacNum='" & FixString(MacNum) & "')" &
-                    " AND ([function]=" & CStr(8) & ")" &
+                    " AND ([function]=" & CInt(VoipDeviceInfo.DeviceEnums.RelayFuncsStnd.Supervise) & ")" &
                     " AND (FailThreshold > 0)"
             End If
             RetVal = ExecuteIntQuery(SQL)
@@ -567,7 +567,7 @@ Partial Public Class BaseAccess
                 ' defaults. The priorities become 0 to 99, the same values Relays_ResetPriority
                 ' uses.
                 Dim SQL As String = "UPDATE RELAYS SET " & curControls &
-                    " ScheduleEnable=" & FixBool(False) & ", LowerPriority=" & CStr(0) & ", UpperPriority=" & CStr(99) &
+                    " ScheduleEnable=" & FixBool(False) & ", LowerPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MIN) & ", UpperPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MAX) &
                     " WHERE (MacNum='" & FixString(MacNum) & "') AND ([function]=" & OldFunc.ToString & ")"
                 Dim NumUpdated As Integer = PerformCommand(SQL)
                 If NumUpdated > 0 Then
@@ -616,7 +616,7 @@ Partial Public Class BaseAccess
             Dim curControls As String = "ClockType=0, PulseHour=0, PulseMins=0, PulseSecs=0, PulseDuration=0, FailThreshold=0, NotifyDelay=0, RelayTone='', DoorTime=0, [type]=0, [function]=" & RelayFuncDefault.ToString & ","
 
             Dim SQL As String = "UPDATE RELAYS SET " & curControls &
-                        " ScheduleEnable=" & FixBool(False) & ", LowerPriority=" & CStr(0) & ", UpperPriority=" & CStr(99) &
+                        " ScheduleEnable=" & FixBool(False) & ", LowerPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MIN) & ", UpperPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MAX) &
                         " WHERE (MacNum='" & FixString(MacNum) & "')"
             ' A Nothing or empty RelayFuncs resets every relay of the device. Otherwise only
             ' relays whose function is in the list are reset.
@@ -650,8 +650,8 @@ Partial Public Class BaseAccess
 
             ' The OR picks rows where either bound differs from the defaults 0 and 99. Rows
             ' already at both values are left alone, which keeps RecsChanged accurate.
-            Dim SQL As String = "UPDATE RELAYS SET LowerPriority=" & CStr(0) & ", UpperPriority=" & CStr(99) &
-                " WHERE (MacNum='" & FixString(MacNum) & "') AND ((LowerPriority <> " & CStr(0) & ") OR (UpperPriority <> " & CStr(99) & "))"
+            Dim SQL As String = "UPDATE RELAYS SET LowerPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MIN) & ", UpperPriority=" & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MAX) &
+                " WHERE (MacNum='" & FixString(MacNum) & "') AND ((LowerPriority <> " & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MIN) & ") OR (UpperPriority <> " & CStr(VoipDeviceInfo.DeviceConstants.PRIORITY_MAX) & "))"
             Dim NumUpdated As Integer = PerformCommand(SQL)
             If NumUpdated > 0 Then
                 RecsChanged = True

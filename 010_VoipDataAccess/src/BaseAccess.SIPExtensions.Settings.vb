@@ -398,10 +398,10 @@ Partial Public Class BaseAccess
     Try
       RecsChanged = False
 
-      ' The reset value for MaxCalls is 1. Rows already at 1 are excluded, so RecsChanged means a
-      ' real change.
-      Query = "UPDATE SIPEXTENSIONS SET MaxCalls=" & CStr(1) & " WHERE " & _
-              "(MacNum='" & FixString(MacNum) & "') AND (MaxCalls <> " & CStr(1) & ")"
+      ' The reset value for MaxCalls is its default, 1. Rows already at it are excluded, so
+      ' RecsChanged means a real change.
+      Query = "UPDATE SIPEXTENSIONS SET MaxCalls=" & CStr(DefaultConstants.DEF_SIP_MAX_CALLS) & " WHERE " & _
+              "(MacNum='" & FixString(MacNum) & "') AND (MaxCalls <> " & CStr(DefaultConstants.DEF_SIP_MAX_CALLS) & ")"
 
       If PerformCommand(Query) > 0 Then RecsChanged = True
 

@@ -385,7 +385,7 @@ Partial Public Class BaseAccess
 
 			' 5061 is the standard SIP-over-TLS port. Rows already on it are excluded, so
 			' RecsChanged is set only when a port actually changed.
-			SQL = "UPDATE SIPSERVERS SET " & "ServerPortTLS=" & CStr(5061) & " " & "WHERE (MacNum='" & FixString(MacNum) & "') AND (ServerPortTLS <> " & CStr(5061) & ")"
+			SQL = "UPDATE SIPSERVERS SET " & "ServerPortTLS=" & CStr(DefaultConstants.DEF_PROXY_PORT_TLS) & " " & "WHERE (MacNum='" & FixString(MacNum) & "') AND (ServerPortTLS <> " & CStr(DefaultConstants.DEF_PROXY_PORT_TLS) & ")"
 
 			If PerformCommand(SQL) > 0 Then
 				RecsChanged = True

@@ -104,7 +104,7 @@ Partial Public Class BaseAccess
         Try
             RecsChanged = False
             Dim UpdtStr As String = "UPDATE ADMINPROPS " & _
-                "SET CodecType=" & CStr(0) & _
+                "SET CodecType=" & CInt(VoipDeviceInfo.DeviceEnums.Codecs.G711) & _
                 " WHERE (MacNum='" & FixString(MacNum) & "')"
             ' With a Nothing or empty list no condition is added, so the device's CodecType is set
             ' to 0 unconditionally.

@@ -29,7 +29,7 @@ Public Class dbRelay848
     Public Property DefState As String = ""
     Public Property FollowCode As String = ""
     Public Property FollowRelay As Integer = 0
-    Public Property FollowFormat As VoipDeviceInfo.DeviceEnums.CodeMapFormats = 0
+    Public Property FollowFormat As VoipDeviceInfo.DeviceEnums.CodeMapFormats = VoipDeviceInfo.DeviceEnums.CodeMapFormats.Unknown
     Public Property MonitorInterval As Integer = 0
     Public Property BlinkRate As Integer = 0
     Public Property BlinkOn As String = ""
