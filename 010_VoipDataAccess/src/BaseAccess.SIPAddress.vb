@@ -215,7 +215,7 @@ Partial Public Class BaseAccess
                 'get all the trunk extensions for this device
                 Sql = "SELECT * FROM SIPEXTENSIONS " &
                             "WHERE (MacNum='" & FixString(MacNum) & "') AND " &
-                            "(Channel=" & 9999 & ") ORDER BY ExtensionID"
+                            "(Channel=" & VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL & ") ORDER BY ExtensionID"
 
                 'fill the data table
                 Using T As DataTable = FillDataTable("SIPEXTENSIONS", Sql, True)

@@ -489,7 +489,7 @@ Partial Public Class BaseAccess
                                             StrDescription = CStr(DR_SrcList("Description"))
 
                                             'determine the item type (i.e. whether audio or SIP)
-                                            If (IntChannel = 9999) And (IntExtensionNum >= 1) Then
+                                            If (IntChannel = DeviceConstants.SIP_TRUNK_CHANNEL) And (IntExtensionNum >= 1) Then
                                                 ' Only channel 9999 with an extension number of 1 or
                                                 ' more is TrunkExt. Every other combination, including
                                                 ' channel 9999 with extension 0 or less, is Identity.

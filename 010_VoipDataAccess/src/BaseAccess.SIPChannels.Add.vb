@@ -434,7 +434,7 @@ Partial Public Class BaseAccess
             'note that we cannot delete where 9999 record; that is always kept
             BaseCmd = "DELETE FROM {0} WHERE (MacNum='" & sMacNum & "') AND " &
                       "(Channel >= " & NumChannels & ") AND " &
-                      "(Channel <> " & 9999 & ")"
+                      "(Channel <> " & VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL & ")"
 
             ' Unlike SIPChannels_Clean, this pass also covers SIPCONTROL. The loop stops at the
             ' first exception, and the deletes already run are not undone here, so a False result

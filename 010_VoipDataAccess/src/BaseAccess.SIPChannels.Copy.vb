@@ -373,7 +373,7 @@ Partial Public Class BaseAccess
 									' Each RTP port is checked against the other channels of this
 									' MacNum, except for channel 9999. Any clash cancels both the
 									' audio and the video port, so the pair is never half copied.
-									If CopyRTPPort And (ItemNum <> 9999) Then
+									If CopyRTPPort And (ItemNum <> VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL) Then
 										If SIPChannels_RTPPortUsed(MacNum, ItemNum, SIPRec.RTPPort, HasVideo) Then
 											'Port being used - skip
 											CopyRTPPort = False
@@ -381,7 +381,7 @@ Partial Public Class BaseAccess
 											AnySkipped = True
 										End If
 									End If
-									If CopyRTPVideoPort And (ItemNum <> 9999) Then
+									If CopyRTPVideoPort And (ItemNum <> VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL) Then
 										If SIPChannels_RTPPortUsed(MacNum, ItemNum, SIPRec.RTPVideoPort, HasVideo) Then
 											'Port being used - skip
 											CopyRTPPort = False
@@ -468,7 +468,7 @@ Partial Public Class BaseAccess
 										' feature) takes the secondary destination even when the
 										' device lacks SIPSecAutoDest. The identical-destination
 										' rule below does not apply to the trunk.
-										If ItemNum = 9999 AndAlso DEVINFO(DevType).SIPTrunkMultiDest.HasFeature(FeatSet, VersObj) Then
+										If ItemNum = VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL AndAlso DEVINFO(DevType).SIPTrunkMultiDest.HasFeature(FeatSet, VersObj) Then
 											UseForTrunk = True
 										End If
 
@@ -522,7 +522,7 @@ Partial Public Class BaseAccess
 										' security to be off, or the device to lack the
 										' SecureSource feature. Otherwise the item is dropped
 										' without setting AnySkipped.
-										If ItemNum = 9999 AndAlso DEVINFO(DevType).SIPTrunkDialCode.HasFeature(FeatSet, VersObj) Then
+										If ItemNum = VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL AndAlso DEVINFO(DevType).SIPTrunkDialCode.HasFeature(FeatSet, VersObj) Then
 											If Not UseSecurity Then
 												ReqDialCode = True
 											ElseIf Not DEVINFO(DevType).SecureSource.HasFeature(FeatSet, VersObj) Then
@@ -537,7 +537,7 @@ Partial Public Class BaseAccess
 											' stored start key must still be valid. An invalid key
 											' is replaced with "#". If that write fails, Success
 											' becomes False, but the row below is still saved.
-											If Not SIPRec.ReqDialCode And (ItemNum = 9999) AndAlso DEVINFO(DevType).SIPControl.HasFeature(VersObj) Then
+											If Not SIPRec.ReqDialCode And (ItemNum = VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL) AndAlso DEVINFO(DevType).SIPControl.HasFeature(VersObj) Then
 												If Not dbSIPControl.ValidTrunkStartKey(SIPControl_GetStartKey(MacNum, ItemNum)) Then
 													If Not SIPControl_SetStartKey(MacNum, ItemNum, "#") Then
 														Success = False

@@ -22,7 +22,7 @@ Partial Public Class BaseAccess
                 curSQL = "SELECT COUNT(*) FROM SIPCHANNELS WHERE " _
                   & "(MacNum='" & MiscSupport.FixString(MacNum) & "') AND " _
                   & "(Channel <> " & CStr(Channel) & ") AND " _
-                  & "(Channel <> " & CStr(9999) & ") AND "
+                  & "(Channel <> " & DeviceConstants.SIP_TRUNK_CHANNEL & ") AND "
                 ' With CheckVideo, a clash with either the audio or the video port of another
                 ' channel counts.
                 If CheckVideo Then
@@ -119,9 +119,9 @@ Partial Public Class BaseAccess
                     ' SIPCHANNELS contributes every channel except 9999, and SIPEXTENSIONS
                     ' contributes only 9999 rows, so no channel appears twice in the union.
                     If I = 1 Then
-                        NewSQL = NewSQL & " AND (C.Channel <> " & CStr(9999) & ")"
+                        NewSQL = NewSQL & " AND (C.Channel <> " & DeviceConstants.SIP_TRUNK_CHANNEL & ")"
                     Else
-                        NewSQL = NewSQL & " AND (C.Channel=" & CStr(9999) & ")"
+                        NewSQL = NewSQL & " AND (C.Channel=" & DeviceConstants.SIP_TRUNK_CHANNEL & ")"
                     End If
                 End If
                 If I = 1 Then
@@ -196,7 +196,7 @@ Partial Public Class BaseAccess
                             'key should not be enabled
                             '  because the device has no sip keys available
                             KeyOK = False
-                        ElseIf ChanNum = 9999 Then
+                        ElseIf ChanNum = DeviceConstants.SIP_TRUNK_CHANNEL Then
                             'this is the base channel paging server record
                             'if box supports sip and this channel is not a sip key
                             If SIPAllowed = False Or Trunk = False Then
@@ -605,7 +605,7 @@ SIPChannelsLookupExit:
                                 ' channels take the source start key as it is. The dial-code
                                 ' setting is read only when the destination type and version have
                                 ' the feature.
-                                If DestChan = 9999 Then
+                                If DestChan = DeviceConstants.SIP_TRUNK_CHANNEL Then
                                     If DEVINFO(DestType).SIPTrunkDialCode.HasFeature(FeatSet, DestVers) Then
                                         'the current dest device does have multi trunk dial
                                         DestHasMultiTrunkDial = SIPChannels_GetReqDialCode(DestMac, DestChan)

@@ -22,7 +22,7 @@ Partial Public Class BaseAccess
 
       Query = "SELECT MAX(ExtensionNum) FROM SIPEXTENSIONS WHERE " & _
               "(MacNum='" & FixString(MacNum) & "') AND " & _
-              "(Channel=" & CStr(9999) & ")"
+              "(Channel=" & DeviceConstants.SIP_TRUNK_CHANNEL & ")"
 
       MaxNum = ExecuteIntQuery(Query)
       NextNum = MaxNum + 1
@@ -52,11 +52,11 @@ Partial Public Class BaseAccess
     Try
       NumRecs = 0
 
-      If Channel = 9999 Then
+      If Channel = DeviceConstants.SIP_TRUNK_CHANNEL Then
         Query = "SELECT COUNT(*) FROM SIPEXTENSIONS WHERE " & _
                 "(MacNum='" & FixString(MacNum) & "') AND " & _
                 BoolCond("StorePlay", True) & " AND " & _
-                "(Channel=" & CStr(9999) & ") AND (ExtensionNum <> " & CStr(ExtensionNum) & ")"
+                "(Channel=" & DeviceConstants.SIP_TRUNK_CHANNEL & ") AND (ExtensionNum <> " & CStr(ExtensionNum) & ")"
       Else
         ' Non-trunk extensions are compared across all non-9999 channels of the device. Only the
         ' exact (Channel, ExtensionNum) pair is excluded, so the same ExtensionNum on another
@@ -64,7 +64,7 @@ Partial Public Class BaseAccess
         Query = "SELECT COUNT(*) FROM SIPEXTENSIONS WHERE " & _
                 "(MacNum='" & FixString(MacNum) & "') AND " & _
                 BoolCond("StorePlay", True) & " AND " & _
-                "(Channel <> " & CStr(9999) & ") AND ((Channel <> " & CStr(Channel) & ") OR (ExtensionNum <> " & CStr(ExtensionNum) & "))"
+                "(Channel <> " & DeviceConstants.SIP_TRUNK_CHANNEL & ") AND ((Channel <> " & CStr(Channel) & ") OR (ExtensionNum <> " & CStr(ExtensionNum) & "))"
       End If
 
       NumRecs = ExecuteIntQuery(Query)

@@ -288,7 +288,7 @@ Partial Public Class BaseAccess
         Try
             'LAN trunk: max calls limited to # of extensions. Extra ext's could bump a trunk call. 
             '  so, if first extension has maxcalls >1, cannot add another trunk
-            If Channel <> 9999 Then
+            If Channel <> DeviceConstants.SIP_TRUNK_CHANNEL Then
                 ' Only extension 1 of each lower channel with MaxCalls above 1 is read. The rows
                 ' are ordered by channel so the spans can be walked upward.
                 Dim SqlCmd = "SELECT * FROM SIPEXTENSIONS WHERE (MacNum='" & FixString(MacNum) & "') AND (ExtensionNum=" & 1 & ")" &
@@ -363,7 +363,7 @@ Partial Public Class BaseAccess
             If DestOnTrunk Then
                 ' Trunk extensions are all stored under channel 9999. A standalone channel keeps
                 ' its settings in extension 1 of its own channel number.
-                WhereChnl = 9999
+                WhereChnl = DeviceConstants.SIP_TRUNK_CHANNEL
                 'does destination have sip level2?, use item num. otherwise use 1
                 If DestSIPLevel = DeviceEnums.SIPLevels.Advanced Then
                     WhereExt = DestItem.ItemNum

@@ -389,7 +389,7 @@ Partial Public Class BaseAccess
                 Cmd = Cmd & " <> "
             End If
             ' The result is "(Channel=9999)" for trunks or "(Channel <> 9999)" otherwise.
-            Cmd = Cmd & 9999 & ")"
+            Cmd = Cmd & VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL & ")"
             If (PerformCommand(Cmd) > 0) Then RecsChanged = True
 
             Return True

@@ -141,7 +141,7 @@ Namespace DataItems
                 WasChanged = False
                 ' AndAlso stops at the first False, so ValidTrunkStartKey is called only for the
                 ' record with Channel 9999 on a trunk that needs no dial code.
-                If Me.Channel = 9999 AndAlso TrunkReqDialCode = False AndAlso ValidTrunkStartKey(StartKey) = False Then
+                If Me.Channel = VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL AndAlso TrunkReqDialCode = False AndAlso ValidTrunkStartKey(StartKey) = False Then
                     ' No start key
                     If Me.StartKey <> "#" Then
                         ' Set start key to # char

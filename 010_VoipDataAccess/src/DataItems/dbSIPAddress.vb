@@ -11,7 +11,7 @@ Public Class dbSIPAddress
         Try
             ' True only for Channel exactly 9999 with ExtensionNum 1 or more; extension 0 or below
             ' never counts.
-            If Me.Channel = 9999 And Me.ExtensionNum >= 1 Then
+            If Me.Channel = VoipDeviceInfo.DeviceConstants.SIP_TRUNK_CHANNEL And Me.ExtensionNum >= 1 Then
                 Return True
             End If
             Return False
