@@ -612,7 +612,7 @@ Partial Public Class BaseAccess
             ' The box data is removed only after the scan state update touched at least one row.
             ' Success needs both steps. If the removal fails, the new ScanState stays in place and
             ' false is returned.
-            Cmd = "UPDATE BOXES SET ScanState=" & 5 & " WHERE MacNum='" &
+            Cmd = "UPDATE BOXES SET ScanState=" & CInt(DeviceEnums.ScanStates.StateRescan) & " WHERE MacNum='" &
                 FixString(MacNum) & "'"
             If PerformCommand(Cmd) > 0 Then
                 If Devices_RemoveBoxData(MacNum, False) Then

@@ -774,14 +774,14 @@ Partial Public Class BaseAccess
             'check for boxes with wrong settings
             Cmd = "SELECT COUNT(*) FROM BOXES AS B " &
                        "WHERE " &
-                       "(B.ScanState=" & 4 & ") AND " &
+                       "(B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " &
                        "(NOT " & Conds & ")"
             If (ExecuteIntQuery(Cmd) > 0) Then Return True
 
             ' check for missing boxes
             Cmd = "SELECT COUNT(*) FROM BOXES AS B " &
                        "WHERE " &
-                       "(B.ScanState=" & 4 & ") AND " &
+                       "(B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " &
                        Conds & " AND " &
                        "(NOT EXISTS " &
                        "(SELECT C.MacNum " &
@@ -838,7 +838,7 @@ Partial Public Class BaseAccess
             ' --- boxes ---
             Cmd = "SELECT COUNT(*) FROM BOXES WHERE " &
                   "(EncryptGroup <> '') AND " &
-                  "(ScanState <> " & 10 & ")"
+                  "(ScanState <> " & CInt(DeviceEnums.ScanStates.StateIgnored) & ")"
             If (ExecuteIntQuery(Cmd) > 0) Then Return True
             If (Boxes_ExistForDevCondition(DeviceEnums.DevConditionTypes.EncryptComms) = True) Then Return True
 

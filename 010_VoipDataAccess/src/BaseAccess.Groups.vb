@@ -472,7 +472,7 @@ Partial Public Class BaseAccess
                                 ' Only rows of boxes whose ScanState is 4 and that fail the
                                 ' scoped-group condition are touched. Example for case 9: UPDATE
                                 ' STROBE SET StrobeGroup='' WHERE (StrobeGroup='...') AND ...
-                                SQL = "WHERE ({1}='" & MiscSupport.FixString(GroupID) & "') AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum={0}.{2}) AND (B.ScanState=" & 4 & "))) AND (NOT EXISTS (SELECT C.MacNum FROM BOXES AS C WHERE (C.MacNum={0}.{2}) AND " & DevCond & "))"
+                                SQL = "WHERE ({1}='" & MiscSupport.FixString(GroupID) & "') AND (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum={0}.{2}) AND (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & "))) AND (NOT EXISTS (SELECT C.MacNum FROM BOXES AS C WHERE (C.MacNum={0}.{2}) AND " & DevCond & "))"
                                 If ClearField Then
                                     SQL = "UPDATE {0} SET {1}='' " & SQL
                                 Else

@@ -43,12 +43,12 @@ Partial Public Class BaseAccess
             TableChanged = False
             UpdateDefaults = False
 
-            ' Only channels on boxes with ScanState 4 that have a conferencing input are
+            ' Only channels on boxes in StateLoaded that have a conferencing input are
             ' synchronised. Channels with a blank dial code are still selected so their lockdowns
             ' can be removed below.
             BoxesQuery = "SELECT C.MacNum, C.Channel, C.dialcode FROM CHANNELS AS C " &
                          "WHERE (EXISTS (SELECT B.MacNum FROM BOXES AS B " &
-                         "WHERE (B.MacNum=C.MacNum) AND (B.ScanState=" & 4 & "))) " &
+                         "WHERE (B.MacNum=C.MacNum) AND (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & "))) " &
                          "AND (EXISTS (SELECT I.* FROM INPUTS AS I WHERE (I.MacNum=C.MacNum) AND (I.Channel=C.Channel) " &
                          "AND (I.[function]=" & InputFuncsStnd.Lockdown & "))) "
             If Not String.IsNullOrWhiteSpace(SingleMac) Then
@@ -301,11 +301,11 @@ Partial Public Class BaseAccess
             ListChanged = False
             NeedsUpdate = False
 
-            ' Selects lockdown records of boxes with ScanState 4 whose channel no longer has a
+            ' Selects lockdown records of boxes in StateLoaded whose channel no longer has a
             ' non-empty dial code or a conferencing input. A NULL dial code fails the <> '' test,
             ' so it counts as missing. Records of boxes in other scan states are left alone.
             LockQuery = "SELECT A.* FROM LOCKDOWN AS A " &
-                        "WHERE (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=A.ItemMac) AND (B.ScanState=" & 4 & "))) " &
+                        "WHERE (EXISTS (SELECT B.MacNum FROM BOXES AS B WHERE (B.MacNum=A.ItemMac) AND (B.ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & "))) " &
                         "AND ((NOT EXISTS (SELECT C.MacNum FROM CHANNELS AS C " &
                         "WHERE (C.MacNum=A.ItemMac) AND (C.Channel=A.ItemIndex) AND (C.DialCode <> ''))) " &
                         "OR (NOT EXISTS (SELECT I.MacNum FROM INPUTS AS I WHERE (I.MacNum=A.ItemMac) AND (I.Channel=A.ItemIndex) " &

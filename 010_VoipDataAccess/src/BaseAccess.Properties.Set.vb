@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
    End Function
 
    ''' <summary>
-   ''' Sets GMCastActive or SIPActive to NewState on every PROPERTIES row whose box has ScanState 4
+   ''' Sets GMCastActive or SIPActive to NewState on every PROPERTIES row whose box is in StateLoaded
    ''' and matches the condition for CondType. Boxes about to change are flagged UpdateRequired
    ''' first. Any other CondType, or an empty match condition, runs no SQL and returns False.
    ''' </summary>
@@ -390,7 +390,7 @@ Partial Public Class BaseAccess
                'Flag devices with changing software for update if not already
                sSql = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & _
                       " WHERE " & BoolCond("UpdateRequired", False) & _
-                      " AND (ScanState=" & 4 & ")" & _
+                      " AND (ScanState=" & CInt(ScanStates.StateLoaded) & ")" & _
                       " AND " & sMatchCond & _
                       " AND (MacNum IN (SELECT DISTINCT MacNum FROM PROPERTIES" & _
                       " WHERE " & BoolCond(sCondColumn, Not NewState) & "))"
@@ -402,7 +402,7 @@ Partial Public Class BaseAccess
                sSql = "UPDATE PROPERTIES SET " & sCondColumn & "=" & FixBool(NewState) & _
                   " WHERE " & BoolCond(sCondColumn, Not NewState) & _
                   " AND (MacNum IN (SELECT MacNum FROM BOXES WHERE" & _
-                  " (ScanState=" & 4 & ") AND " & sMatchCond & "))"
+                  " (ScanState=" & CInt(ScanStates.StateLoaded) & ") AND " & sMatchCond & "))"
 
                ' AnyChanged is True if either statement touched a row, so a box can already be
                ' flagged while its properties row still needs the change.
@@ -620,7 +620,7 @@ Partial Public Class BaseAccess
 #End Region
 
    ''' <summary>
-   ''' Fills PROPERTIES.InputConfig for every box with ScanState 4 that has a properties row and
+   ''' Fills PROPERTIES.InputConfig for every box in StateLoaded that has a properties row and
    ''' whose type and software version support input config. Returns False if any row's update fails
    ''' or anything throws.
    ''' </summary>
@@ -650,7 +650,7 @@ Partial Public Class BaseAccess
                 " P.InputConfig AS " & "PropsConfig, (SELECT I.ToolFlag FROM INPUTS AS I WHERE (I.MacNum=B.MacNum)" & _
                 " AND (I.BaseIndex=" & 0 & ") AND (I.InputNum=0)) AS ToolFlag" & _
                 " FROM BOXES AS B INNER JOIN PROPERTIES AS P ON B.MacNum=P.MacNum" & _
-                " WHERE (B.ScanState=" & 4 & ") ORDER BY B.MacNum"
+                " WHERE (B.ScanState=" & CInt(ScanStates.StateLoaded) & ") ORDER BY B.MacNum"
          DataTbl = FillDataTable("PROPERTIES", sSql)
          Try
             If DataTbl.Rows.Count > 0 Then

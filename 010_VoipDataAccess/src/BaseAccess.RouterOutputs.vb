@@ -115,7 +115,7 @@ Partial Public Class BaseAccess
             ' If the addresses are the same or if either of them is invalid then there is nothing more to do
             If NewAddr <> OldAddr AndAlso (IsDefinedAddress(NewAddr) And IsDefinedAddress(OldAddr)) Then
                 ' get any boxes that are using CMF scan mode and trigger a rescan and reroute
-                sCmd = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE (ScanState=" & 4 & ") AND " &
+                sCmd = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE (ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " &
                     "(EXISTS (SELECT A.MacNum FROM ROUTERINPUTS AS A WHERE (A.MacNum=BOXES.MacNum) AND (A.Addr='" & FixString(OldAddr) & "')))"
                 ' This must run before the ROUTERINPUTS update below. Its EXISTS test looks
                 ' for OldAddr, which that update replaces, so swapping the two statements
@@ -529,7 +529,7 @@ Partial Public Class BaseAccess
             ' If the addresses are the same or if either of them is invalid then there is nothing more to do
             If NewAddr <> OldAddr AndAlso (IsDefinedAddress(NewAddr) And IsDefinedAddress(OldAddr)) Then
                 ' get any boxes that are using CMF scan mode and trigger a rescan and reroute
-                sCmd = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE (ScanState=" & 4 & ") AND " &
+                sCmd = "UPDATE BOXES SET UpdateRequired=" & FixBool(True) & " WHERE (ScanState=" & CInt(DeviceEnums.ScanStates.StateLoaded) & ") AND " &
                     "(EXISTS (SELECT A.MacNum FROM ROUTEROUTPUTS AS A WHERE (A.MacNum=BOXES.MacNum) AND (A.Addr='" & FixString(OldAddr) & "') AND " &
                     "(NOT EXISTS (SELECT B.MacNum FROM ROUTEROUTPUTS AS B WHERE (B.Addr='" & FixString(NewAddr) & "') AND " &
                     "(B.MacNum=A.MacNum) AND (B.OutputList=A.OutputList) AND (B.Port=A.Port)))))"

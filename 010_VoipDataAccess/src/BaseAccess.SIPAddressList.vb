@@ -38,7 +38,7 @@ Partial Public Class BaseAccess
             StrSql = "SELECT A.* " &
                      "FROM SIPADDRESSLIST AS A " &
                      "LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
-                     "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & 10 & ")) "
+                     "WHERE ((B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanStates.StateIgnored) & ")) "
             ' Nothing or an empty string gives no ItemMac filter, so rows for every device are
             ' returned.
             If (Len(ItemMac) > 0) Then StrSql &= "AND (A.ItemMac='" & FixString(ItemMac) & "') "
@@ -211,7 +211,7 @@ Partial Public Class BaseAccess
                      "SELECT DISTINCT A.ItemMac " &
                      "FROM SIPADDRESSLIST AS A " &
                      "LEFT OUTER JOIN BOXES AS B ON A.ItemMac=B.MacNum " &
-                     "WHERE (B.MacNum IS Null) OR (B.ScanState=" & 10 & "))"
+                     "WHERE (B.MacNum IS Null) OR (B.ScanState=" & CInt(ScanStates.StateIgnored) & "))"
             ' Counts distinct ItemMac values matching the same conditions as
             ' SIPAddressList_GetMissingRecs, without the ItemMac filter. Any count above zero
             ' returns True.
@@ -382,7 +382,7 @@ Partial Public Class BaseAccess
                 'load the BOXES table
                 StrSql = "SELECT MacNum, UpdateRequired " &
                          "FROM BOXES " &
-                         "WHERE (ScanState=" & 4 & ") AND " & StrDevCond
+                         "WHERE (ScanState=" & CInt(ScanStates.StateLoaded) & ") AND " & StrDevCond
                 DS = New DataSet
                 Using DS
                     Using DA_Boxes As DbDataAdapter = GetDbDataAdapter(StrSql)
@@ -393,7 +393,7 @@ Partial Public Class BaseAccess
                         DA_Boxes.Fill(DS, StrDataAdaptersTbl_Boxes)
                         ' With no rows, the whole SIPADDRESSLIST table is emptied, common entries
                         ' included, and the method returns True with UpdateBoxes empty. The result
-                        ' also comes back empty when StrDevCond filters out every ScanState 4 box.
+                        ' also comes back empty when StrDevCond filters out every StateLoaded box.
                         If (DS.Tables(StrDataAdaptersTbl_Boxes).Rows.Count = 0) Then
                             'delete all remaining items in the address list
                             'NOTE: An empty BOXES rec set should be treated 
@@ -434,7 +434,7 @@ Partial Public Class BaseAccess
                                          "WHERE (EXISTS (SELECT B.MacNum " &
                                                         "FROM BOXES AS B " &
                                                         "WHERE (B.MacNum=S.MacNum) " &
-                                                        "AND (B.ScanState=" & 4 & ") " &
+                                                        "AND (B.ScanState=" & CInt(ScanStates.StateLoaded) & ") " &
                                                         "AND " & StrDevCond & ")) "
                                 ' With SingleMac set, both the source and current lists are
                                 ' limited to that device. The reconcile pass can then delete only
@@ -451,7 +451,7 @@ Partial Public Class BaseAccess
                                 'load the current address list records
                                 StrSql = "SELECT S.* " &
                                          "FROM SIPADDRESSLIST AS S INNER JOIN BOXES AS B ON S.ItemMac=B.MacNum " &
-                                         "WHERE (B.ScanState=" & 4 & ") "
+                                         "WHERE (B.ScanState=" & CInt(ScanStates.StateLoaded) & ") "
                                 If (Len(SingleMac) > 0) Then StrSql &= "AND (S.ItemMac='" & FixString(SingleMac) & "') "
                                 StrSql &= "ORDER BY S.ItemMac, S.MacNum"
 
