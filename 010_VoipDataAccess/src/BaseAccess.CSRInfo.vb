@@ -433,7 +433,7 @@ Partial Public Class BaseAccess
   End Function
 
   ''' <summary>
-  ''' When NonInfo is True, rows with MsgType 0 or 1 are not counted.
+  ''' When NonInfo is True, rows with MsgType None or Info are not counted.
   ''' </summary>
   Public Function DBLog_AnyEntries(NonInfo As Boolean) As Boolean
     Dim Value As Boolean
@@ -442,8 +442,8 @@ Partial Public Class BaseAccess
       Dim Cmd As String
       Cmd = "SELECT COUNT(*) FROM DBLOG"
       If (NonInfo) Then
-        Cmd &= " WHERE (MsgType <> " & 0 & ")" &
-               " AND (MsgType <> " & 1 & ")"
+        Cmd &= " WHERE (MsgType <> " & CInt(DataCommon.LogMsgTypes.None) & ")" &
+               " AND (MsgType <> " & CInt(DataCommon.LogMsgTypes.Info) & ")"
       End If
       If (ExecuteIntQuery(Cmd) > 0) Then
         Value = True
@@ -531,7 +531,7 @@ Partial Public Class BaseAccess
       ' value, or with no InfoID 1 row, nothing changes and the result is False.
       Cmd = "UPDATE DBINFO " &
             "SET CompactCount=(CompactCount + 1) " &
-            "WHERE (InfoID=" & 1 & ") " &
+            "WHERE (InfoID=" & VDA.dbDatabaseInfo.MAIN_ID & ") " &
             "AND (CompactCount < " & Integer.MaxValue & ")"
       ' The code treats a result above 0 as rows changed.
       If (PerformCommand(Cmd) > 0) Then
@@ -550,7 +550,7 @@ Partial Public Class BaseAccess
     Try
       Dim Cmd As String
       Cmd = "SELECT CompactCount FROM DBINFO " &
-            "WHERE InfoID=" & 1
+            "WHERE InfoID=" & VDA.dbDatabaseInfo.MAIN_ID
       Value = ExecuteIntQuery(Cmd)
     Catch ex As Exception
       Trace.WriteLine(ex.ToString)
@@ -566,7 +566,7 @@ Partial Public Class BaseAccess
       Dim Cmd As String
       Cmd = "UPDATE DBINFO " &
             "SET CompactCount=0 " &
-            "WHERE InfoID=" & 1
+            "WHERE InfoID=" & VDA.dbDatabaseInfo.MAIN_ID
       If (PerformCommand(Cmd) > 0) Then
         Value = True
       End If
@@ -586,7 +586,7 @@ Partial Public Class BaseAccess
     Try
       Dim Cmd As String
       Cmd = "SELECT ToolActive FROM DBINFO " &
-            "WHERE InfoID=" & 1
+            "WHERE InfoID=" & VDA.dbDatabaseInfo.MAIN_ID
       Value = ExecuteBoolQuery(Cmd)
     Catch ex As Exception
       Trace.WriteLine(ex.ToString)
@@ -602,7 +602,7 @@ Partial Public Class BaseAccess
       Dim Cmd As String
       Cmd = "UPDATE DBINFO " &
             "SET ToolActive=" & VDS.MiscSupport.FixBool(ToolActive) & " " &
-            "WHERE InfoID=" & 1
+            "WHERE InfoID=" & VDA.dbDatabaseInfo.MAIN_ID
       If (PerformCommand(Cmd) > 0) Then
         Value = True
       End If

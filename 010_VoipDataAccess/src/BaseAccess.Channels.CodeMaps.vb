@@ -66,13 +66,13 @@ Partial Public Class BaseAccess
       If Not DEVINFO(DevType).ChannelFwdNoAnswer.HasFeature(FeatSet, VersObj) Then
         ' numrings is reset together with fwdnoanswer. A row is updated if either field differs,
         ' so a leftover ring count alone is enough to change it.
-        Cmd = "UPDATE CHANNELS SET fwdnoanswer='', numrings=" & 4 & " WHERE (MacNum='" & MacMatch & "') AND ((fwdnoanswer <> '') OR (numrings <> " & 4 & "))"
+        Cmd = "UPDATE CHANNELS SET fwdnoanswer='', numrings=" & DefaultConstants.DEF_NUM_RINGS & " WHERE (MacNum='" & MacMatch & "') AND ((fwdnoanswer <> '') OR (numrings <> " & DefaultConstants.DEF_NUM_RINGS & "))"
         CmdList.Add(Cmd)
       End If
 
       'Fix the no answer forward timeout
       If Not DEVINFO(DevType).ChannelNoFwdTimeout.HasFeature(FeatSet, VersObj) Then
-        Cmd = "UPDATE CHANNELS SET NoFwdTimeout=" & 5 & " WHERE (MacNum='" & MacMatch & "') AND (NoFwdTimeout <> " & 5 & ")"
+        Cmd = "UPDATE CHANNELS SET NoFwdTimeout=" & DefaultConstants.DEF_NO_FWD_TIMEOUT & " WHERE (MacNum='" & MacMatch & "') AND (NoFwdTimeout <> " & DefaultConstants.DEF_NO_FWD_TIMEOUT & ")"
         CmdList.Add(Cmd)
       End If
 
@@ -84,13 +84,13 @@ Partial Public Class BaseAccess
 
       'Codec field
       If Not DEVINFO(DevType).HasChannelCodec Then
-        Cmd = "UPDATE CHANNELS SET codectype=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (codectype <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET codectype=" & CInt(DefaultConstants.DEF_CODEC_TYPE) & " WHERE (MacNum='" & MacMatch & "') AND (codectype <> " & CInt(DefaultConstants.DEF_CODEC_TYPE) & ")"
         CmdList.Add(Cmd)
       End If
 
       'DNDOvrd Field
       If Not DEVINFO(DevType).HasChannelDNDOverride Then
-        Cmd = "UPDATE CHANNELS SET dndoverride=" & 40 & " WHERE (MacNum='" & MacMatch & "') AND (dndoverride <> " & 40 & ")"
+        Cmd = "UPDATE CHANNELS SET dndoverride=" & DefaultConstants.DEF_DND_OVERRIDE & " WHERE (MacNum='" & MacMatch & "') AND (dndoverride <> " & DefaultConstants.DEF_DND_OVERRIDE & ")"
         CmdList.Add(Cmd)
       End If
 
@@ -177,19 +177,19 @@ Partial Public Class BaseAccess
       If Not DEVINFO(DevType).AllowCallStatusEndPoint(FeatSet, VersObj) Then
         ' Matches rows where either ExtStatusEnabled is set or a nonzero bank ID remains, and
         ' clears both in one statement.
-        Cmd = "UPDATE CHANNELS SET ExtStatusEnabled=" & FixBool(False) & ", ExtStatusBankID=" & 0 & _
+        Cmd = "UPDATE CHANNELS SET ExtStatusEnabled=" & FixBool(False) & ", ExtStatusBankID=" & DefaultConstants.DEF_EXT_STATUS_BANK & _
                                   " WHERE (MacNum='" & MacMatch & "') AND " & _
-                                  "(" & BoolCond("ExtStatusEnabled", True) & " OR (ExtStatusBankID <> " & 0 & "))"
+                                  "(" & BoolCond("ExtStatusEnabled", True) & " OR (ExtStatusBankID <> " & DefaultConstants.DEF_EXT_STATUS_BANK & "))"
         CmdList.Add(Cmd)
       End If
 
       'Audio Status Client fields
       If Not DEVINFO(DevType).AudioStatus.HasFeature(FeatSet, VersObj) Then
         Cmd = "UPDATE CHANNELS SET AudioStatusEnabled=" & FixBool(False) & _
-              ", AudioStatusAddress='', AudioStatusPort=" & 4099 & ", AudioStatusExtID='' WHERE " & _
+              ", AudioStatusAddress='', AudioStatusPort=" & DefaultConstants.DEF_AUDIO_STATUS_PORT & ", AudioStatusExtID='' WHERE " & _
               "(MacNum='" & MacMatch & "') AND " & _
               "(" & BoolCond("AudioStatusEnabled", True) & _
-              " OR (AudioStatusAddress <> '') OR (AudioStatusPort <> " & 4099 & ")" & _
+              " OR (AudioStatusAddress <> '') OR (AudioStatusPort <> " & DefaultConstants.DEF_AUDIO_STATUS_PORT & ")" & _
               " OR (AudioStatusExtID <> ''))"
         CmdList.Add(Cmd)
       End If
@@ -203,31 +203,31 @@ Partial Public Class BaseAccess
 
       'RingTones field
       If Not DEVINFO(DevType).RingTones.HasFeature(FeatSet, VersObj) Then
-        Cmd = "UPDATE CHANNELS SET RingToneValue=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (RingToneValue <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET RingToneValue=" & DefaultConstants.DEF_RING_TONE_VALUE & " WHERE (MacNum='" & MacMatch & "') AND (RingToneValue <> " & DefaultConstants.DEF_RING_TONE_VALUE & ")"
         CmdList.Add(Cmd)
       End If
 
       'RingToneVolume field
       If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_RingTone) Then
-        Cmd = "UPDATE CHANNELS SET RingToneVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (RingToneVolume <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET RingToneVolume=" & DefaultConstants.DEF_RING_TONE_VOL & " WHERE (MacNum='" & MacMatch & "') AND (RingToneVolume <> " & DefaultConstants.DEF_RING_TONE_VOL & ")"
         CmdList.Add(Cmd)
       End If
 
       'RingbackVolume field
       If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_Ringback) Then
-        Cmd = "UPDATE CHANNELS SET RingbackVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (RingbackVolume <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET RingbackVolume=" & DefaultConstants.DEF_RINGBACK_VOL & " WHERE (MacNum='" & MacMatch & "') AND (RingbackVolume <> " & DefaultConstants.DEF_RINGBACK_VOL & ")"
         CmdList.Add(Cmd)
       End If
 
       'PrivacyVolume field
       If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_Privacy) Then
-        Cmd = "UPDATE CHANNELS SET PrivacyVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (PrivacyVolume <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET PrivacyVolume=" & DefaultConstants.DEF_PRIVACY_VOL & " WHERE (MacNum='" & MacMatch & "') AND (PrivacyVolume <> " & DefaultConstants.DEF_PRIVACY_VOL & ")"
         CmdList.Add(Cmd)
       End If
 
       'PreAnnVolume field
       If Not FeatSet.Supports(DeviceEnums.FeatureTypes.VolOffset_PreAnn) Then
-        Cmd = "UPDATE CHANNELS SET PreAnnVolume=" & 0 & " WHERE (MacNum='" & MacMatch & "') AND (PreAnnVolume <> " & 0 & ")"
+        Cmd = "UPDATE CHANNELS SET PreAnnVolume=" & DefaultConstants.DEF_PREANN_VOL & " WHERE (MacNum='" & MacMatch & "') AND (PreAnnVolume <> " & DefaultConstants.DEF_PREANN_VOL & ")"
         CmdList.Add(Cmd)
       End If
 
@@ -433,7 +433,7 @@ Partial Public Class BaseAccess
 
         If Not Found And Not IsVirtual Then
 
-          Cmd = "SELECT COUNT(*) FROM INPUTS WHERE (DestCode='" & DialCode & "') AND (function=" & 8 & ")"
+          Cmd = "SELECT COUNT(*) FROM INPUTS WHERE (DestCode='" & DialCode & "') AND (function=" & CInt(DeviceEnums.InputFuncsStnd.ExtSupervision) & ")"
           If ExecuteIntQuery(Cmd) > 0 Then Found = True
 
         End If
@@ -471,7 +471,7 @@ Partial Public Class BaseAccess
         If Not Found And Not IsVirtual Then
 
           'Look in the DEVSUPERITEMS table
-          Cmd = "SELECT COUNT(*) FROM DEVSUPERITEMS WHERE (ItemText='" & DialCode & "') AND (ItemType=" & 1 & ")"
+          Cmd = "SELECT COUNT(*) FROM DEVSUPERITEMS WHERE (ItemText='" & DialCode & "') AND (ItemType=" & CInt(DeviceEnums.DevSuperModes.DialCode) & ")"
           If ExecuteIntQuery(Cmd) > 0 Then Found = True
 
         End If
@@ -712,7 +712,7 @@ Partial Public Class BaseAccess
     SQL.Append(" UNION ")
 
     'List 12: DEVSUPERITEMS table
-    Cmd = String.Format("SELECT MacNum, ItemText AS MappedCode FROM DEVSUPERITEMS WHERE (ItemType=" & 1 & ") AND (ItemText{0}){1}", ValueStr, Mac1Str)
+    Cmd = String.Format("SELECT MacNum, ItemText AS MappedCode FROM DEVSUPERITEMS WHERE (ItemType=" & CInt(DeviceEnums.DevSuperModes.DialCode) & ") AND (ItemText{0}){1}", ValueStr, Mac1Str)
     SQL.Append(Cmd)
 
     SQL.Append(" UNION ")
@@ -747,7 +747,7 @@ Partial Public Class BaseAccess
     Cmd = "SELECT BOXES.MacNum, RELAYGROUPMEMS.DestCode AS MappedCode "
     Cmd &= "FROM BOXES, RELAYGROUPMEMS "
     Cmd &= "WHERE (EXISTS (SELECT CondType FROM DEVCONDS WHERE " & _
-                     "(CondType=" & 18 & ") AND (DEVCONDS.DevType=BOXES.DevType))) "
+                     "(CondType=" & CInt(DeviceEnums.DevConditionTypes.ControlGroups) & ") AND (DEVCONDS.DevType=BOXES.DevType))) "
     SQL.Append(Cmd)
 
     'If we didn't specify a MAC, we want to now limit our submission to a specific SCANSTATE

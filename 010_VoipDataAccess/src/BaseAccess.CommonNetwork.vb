@@ -76,8 +76,8 @@ Partial Public Class BaseAccess
   Public Function Network_ResetDhcpFallback(ByVal MacNum As String, ByRef RecsChanged As Boolean) As Boolean
     Try
       RecsChanged = False
-      Dim Query As String = "UPDATE NETWORK SET DefaultIP='', DefaultNM='', DefaultGW='', DHCPTimeout=" & 180 & _
-        " WHERE (MacNum='" & FixString(MacNum) & "') AND ((DefaultIP <> '') OR (DefaultNM <> '') OR (DefaultGW <> '') OR (DHCPTimeout <> " & 180 & "))"
+      Dim Query As String = "UPDATE NETWORK SET DefaultIP='', DefaultNM='', DefaultGW='', DHCPTimeout=" & DefaultConstants.DEF_NET_DHCP_TIMEOUT & _
+        " WHERE (MacNum='" & FixString(MacNum) & "') AND ((DefaultIP <> '') OR (DefaultNM <> '') OR (DefaultGW <> '') OR (DHCPTimeout <> " & DefaultConstants.DEF_NET_DHCP_TIMEOUT & "))"
       If PerformCommand(Query) > 0 Then RecsChanged = True
       Return True
     Catch ex As Exception
@@ -152,7 +152,7 @@ Partial Public Class BaseAccess
   Private Function Network_SyncTOSBits() As Boolean
     Try
       Dim RetVal As Boolean = False
-      Dim Query As String = "SELECT COUNT(*) FROM NETWORK WHERE (TOSBits=" & 999 & ")"
+      Dim Query As String = "SELECT COUNT(*) FROM NETWORK WHERE (TOSBits=" & DeviceConstants.TOS_DUMMY & ")"
       If ExecuteIntQuery(Query) = 0 Then
         'nothing to do
         RetVal = True
@@ -161,11 +161,11 @@ Partial Public Class BaseAccess
         Dim FixValue As Integer = Network_GetActiveTOS()
         'if out of range or not a valid value, use the default value
         If (FixValue < 0) Or (FixValue > 255) Then
-          FixValue = 184
+          FixValue = DefaultConstants.DEF_TOS_BITS
         Else
-          If Not [Enum].IsDefined(GetType(DSCP_Bytes), FixValue) Then FixValue = 184
+          If Not [Enum].IsDefined(GetType(DSCP_Bytes), FixValue) Then FixValue = DefaultConstants.DEF_TOS_BITS
         End If
-        Query = "UPDATE NETWORK SET TOSBits=" & FixValue & " WHERE TOSBits=" & 999
+        Query = "UPDATE NETWORK SET TOSBits=" & FixValue & " WHERE TOSBits=" & DeviceConstants.TOS_DUMMY
         PerformCommand(Query)
         RetVal = True
       End If

@@ -17,7 +17,7 @@ Partial Public Class BaseAccess
         Dim CmdText As String
 
         Try
-            CmdText = "UPDATE HYBRIDPROPS SET AutoNumType=" & 0 & ", AllowCodeConflicts=" & FixBool(False) & " WHERE MacNum='" & FixString(MacNum) & "'"
+            CmdText = "UPDATE HYBRIDPROPS SET AutoNumType=" & CInt(DeviceEnums.AutoNumTypes.Disabled) & ", AllowCodeConflicts=" & FixBool(False) & " WHERE MacNum='" & FixString(MacNum) & "'"
             If PerformCommand(CmdText) > 0 Then RetVal = True
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -168,7 +168,7 @@ Partial Public Class BaseAccess
 
         Try
             RecsChanged = False
-            Dim CmdText As String = "UPDATE HYBRIDPROPS SET CodecType=" & 0 & " WHERE (MacNum='" & FixString(MacNum) & "')"
+            Dim CmdText As String = "UPDATE HYBRIDPROPS SET CodecType=" & CInt(DeviceEnums.Codecs.G711) & " WHERE (MacNum='" & FixString(MacNum) & "')"
             ' With a null or empty list the codec is reset to 0 with no CodecType condition.
             If ValidCodecs IsNot Nothing AndAlso ValidCodecs.Count > 0 Then
                 Dim CodecVals As List(Of Integer) = ValidCodecs.ConvertAll(Function(value) CInt(value))

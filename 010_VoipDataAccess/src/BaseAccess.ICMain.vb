@@ -507,7 +507,7 @@ Done:
         Try
             RecsChanged = False
             Dim Cmd As String = "UPDATE ICMAIN SET SlpOverride=" & FixBool(False) & ", DNSSrvSelected=" & FixBool(False) &
-                ", SlpSrvr='', TftpSrvr='', DNSPrimarySrvr='', RegIntervalSec=" & 300 & ", CapKeepAlive=" & 2
+                ", SlpSrvr='', TftpSrvr='', DNSPrimarySrvr='', RegIntervalSec=" & VoipDeviceInfo.DefaultConstants.DEF_IC_REG_INTERVAL & ", CapKeepAlive=" & VoipDeviceInfo.DefaultConstants.DEF_IC_KEEP_ALIVE
             ' With KeepTrapSettings, RegOverride is neither reset nor part of the change test.
             If Not (KeepTrapSettings) Then
                 Cmd = Cmd & ", RegOverride=" & FixBool(False)
@@ -517,7 +517,7 @@ Done:
             Cmd = Cmd & " WHERE (MacNum='" & FixString(MacNum) & "') AND " &
                 "(" & BoolCond("SlpOverride", True) & " OR " & BoolCond("DNSSrvSelected", True) & " OR (SlpSrvr <> '') " &
                 "OR (TftpSrvr <> '') OR (DNSPrimarySrvr <> '') " &
-                "OR (RegIntervalSec <> " & 300 & ") OR (CapKeepAlive <> " & 2 & ")"
+                "OR (RegIntervalSec <> " & VoipDeviceInfo.DefaultConstants.DEF_IC_REG_INTERVAL & ") OR (CapKeepAlive <> " & VoipDeviceInfo.DefaultConstants.DEF_IC_KEEP_ALIVE & ")"
             If Not (KeepTrapSettings) Then
                 Cmd = Cmd & " OR " & BoolCond("RegOverride", True)
             End If

@@ -595,10 +595,10 @@ Partial Public Class BaseAccess : Inherits AccessHost
             ' the two must be changed together or every row will match.
             Cmd = "UPDATE INPUTS SET " & _
                         "Led=0, " & _
-                        "ToolFlag=" & 255 & " " & _
+                        "ToolFlag=" & CInt(InputConfigs.Unknown) & " " & _
                   "WHERE " & _
                         "(MacNum='" & FixString(MacNum) & "') AND " & _
-                            "((Led <> 0) OR (ToolFlag <> " & 255 & "))"
+                            "((Led <> 0) OR (ToolFlag <> " & CInt(InputConfigs.Unknown) & "))"
             If Me.PerformCommand(Cmd) > 0 Then RecsChanged = True
 
             Return True
@@ -692,16 +692,16 @@ Partial Public Class BaseAccess : Inherits AccessHost
             ' Whichever runs last decides the stored value. AutoAnswer and VoiceAnnounce get the
             ' same defaults as in Inputs_ResetAutoAnsVoiceAnn.
             Cmd = "UPDATE INPUTS SET " & _
-                    "AccessLevel=" & 2 & ", " & _
-                    "AccessNight=" & 2 & ", " & _
+                    "AccessLevel=" & DefaultConstants.DEF_ACCESS_LEVEL & ", " & _
+                    "AccessNight=" & DefaultConstants.DEF_ACCESS_LEVEL & ", " & _
                     "Supervised=" & FixBool(False) & ", " & _
                     "AutoLink=" & FixBool(False) & ", " & _
                     "AutoAnswer=" & FixBool(True) & ", " & _
                     "VoiceAnnounce=" & FixBool(False) & " " & _
                   "WHERE " & _
                     "(MacNum='" & FixString(MacNum) & "') AND " & _
-                    "((AccessLevel <> " & 2 & ") OR " & _
-                    "(AccessNight <> " & 2 & ") OR " & _
+                    "((AccessLevel <> " & DefaultConstants.DEF_ACCESS_LEVEL & ") OR " & _
+                    "(AccessNight <> " & DefaultConstants.DEF_ACCESS_LEVEL & ") OR " & _
                     BoolCond("Supervised", True) & " OR " & _
                     BoolCond("AutoLink", True) & " OR " & _
                     BoolCond("AutoAnswer", False) & " OR " & _

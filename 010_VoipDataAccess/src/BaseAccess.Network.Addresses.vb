@@ -450,7 +450,7 @@ Partial Public Class BaseAccess
         Try
             'see if all entries in the Network table have the same TOS value
             'a 999 value is allowed to indicate that a TOS value has not yet been assigned
-            Sql = "SELECT DISTINCT TOSBits FROM NETWORK WHERE (TOSBits <> " & 999 & ")"
+            Sql = "SELECT DISTINCT TOSBits FROM NETWORK WHERE (TOSBits <> " & DeviceConstants.TOS_DUMMY & ")"
             Using Tbl As DataTable = FillDataTable("NETWORK", Sql)
                 If (Tbl.Rows.Count = 1) Then Answer = CInt(Tbl.Rows(0).Item("TOSBits"))
             End Using

@@ -86,8 +86,8 @@ Partial Public Class BaseAccess
 
          ' The pair 500 and 250 is written together whenever either value differs, for example 500
          ' and 300 becomes 500 and 250.
-         sSql = "UPDATE PROPERTIES SET PreDelay=" & 500 & ", PostDelay=" & 250 & _
-                  " WHERE (MacNum='" & FixString(MacNum) & "') AND ((PreDelay <> " & 500 & ") OR (PostDelay <> " & 250 & "))"
+         sSql = "UPDATE PROPERTIES SET PreDelay=" & VoipDeviceInfo.DefaultConstants.DEF_PAGE_DELAY_PRE & ", PostDelay=" & VoipDeviceInfo.DefaultConstants.DEF_PAGE_DELAY_POST & _
+                  " WHERE (MacNum='" & FixString(MacNum) & "') AND ((PreDelay <> " & VoipDeviceInfo.DefaultConstants.DEF_PAGE_DELAY_PRE & ") OR (PostDelay <> " & VoipDeviceInfo.DefaultConstants.DEF_PAGE_DELAY_POST & "))"
             If PerformCommand(sSql) > 0 Then RecsChanged = True
 
             Return True
@@ -105,8 +105,8 @@ Partial Public Class BaseAccess
       Try
          RecsChanged = False
 
-         sSql = "UPDATE PROPERTIES SET RelayCtl=" & 0 & _
-                " WHERE (RelayCtl <> " & 0 & _
+         sSql = "UPDATE PROPERTIES SET RelayCtl=" & VoipDeviceInfo.DefaultConstants.DEF_RELAY_CTL & _
+                " WHERE (RelayCtl <> " & VoipDeviceInfo.DefaultConstants.DEF_RELAY_CTL & _
                 ") AND (MacNum='" & FixString(MacNum) & "')"
 
          If PerformCommand(sSql) > 0 Then RecsChanged = True
@@ -169,8 +169,8 @@ Partial Public Class BaseAccess
       Try
          RecsChanged = False
 
-         sSql = "UPDATE PROPERTIES SET SpeakerType=" & 0 & _
-                " WHERE (SpeakerType <> " & 0 & ")" & _
+         sSql = "UPDATE PROPERTIES SET SpeakerType=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_SPEAKER_TYPE) & _
+                " WHERE (SpeakerType <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_SPEAKER_TYPE) & ")" & _
                 " AND (MacNum='" & FixString(MacNum) & "')"
 
          If PerformCommand(sSql) > 0 Then RecsChanged = True
@@ -219,12 +219,12 @@ Partial Public Class BaseAccess
 
          ' HoldTime 10, Threshold 1500 and XmtDelay 10 are written together whenever any one of
          ' them differs.
-         sSql = "UPDATE PROPERTIES SET HoldTime=" & 10 & _
-                        ", Threshold=" & 1500 & ", XmtDelay=" & 10 & _
+         sSql = "UPDATE PROPERTIES SET HoldTime=" & VoipDeviceInfo.DefaultConstants.DEF_TB_HOLDTIME & _
+                        ", Threshold=" & VoipDeviceInfo.DefaultConstants.DEF_TB_THRESHOLD & ", XmtDelay=" & VoipDeviceInfo.DefaultConstants.DEF_TB_XMTDELAY & _
                   " WHERE (MacNum='" & FixString(MacNum) & "')" & _
-                  " AND ((HoldTime <> " & 10 & ")" & _
-                   " OR (Threshold <> " & 1500 & ")" & _
-                   " OR (XmtDelay <> " & 10 & "))"
+                  " AND ((HoldTime <> " & VoipDeviceInfo.DefaultConstants.DEF_TB_HOLDTIME & ")" & _
+                   " OR (Threshold <> " & VoipDeviceInfo.DefaultConstants.DEF_TB_THRESHOLD & ")" & _
+                   " OR (XmtDelay <> " & VoipDeviceInfo.DefaultConstants.DEF_TB_XMTDELAY & "))"
 
          If PerformCommand(sSql) > 0 Then RecsChanged = True
 
@@ -244,14 +244,14 @@ Partial Public Class BaseAccess
       Try
          RecsChanged = False
 
-         sSql = "UPDATE PROPERTIES SET DoorTime=" & 5 & _
+         sSql = "UPDATE PROPERTIES SET DoorTime=" & VoipDeviceInfo.DefaultConstants.DEF_TB_DOORTIME & _
             " WHERE (MacNum='" & FixString(MacNum) & "')"
          ' With ExtendedOnly, only values above 5 are lowered, so a DoorTime of 3 stays 3.
          ' Otherwise any value other than 5 is reset.
          If ExtendedOnly Then
-            sSql &= " AND (DoorTime > " & 5 & ")"
+            sSql &= " AND (DoorTime > " & VoipDeviceInfo.DefaultConstants.DEF_TB_DOORTIME & ")"
          Else
-            sSql &= " AND (DoorTime <> " & 5 & ")"
+            sSql &= " AND (DoorTime <> " & VoipDeviceInfo.DefaultConstants.DEF_TB_DOORTIME & ")"
          End If
 
          If PerformCommand(sSql) > 0 Then RecsChanged = True
@@ -271,13 +271,13 @@ Partial Public Class BaseAccess
       Try
          RecsChanged = False
 
-         ' Devices with a relay whose function is 1 keep their DoorTime. Only devices without such
-         ' a relay are reset to 5.
-         sSql = "UPDATE PROPERTIES SET DoorTime=" & 5 & _
+         ' Devices with a FollowDTMF relay keep their DoorTime. Only devices without such a relay
+         ' are reset to the default of 5.
+         sSql = "UPDATE PROPERTIES SET DoorTime=" & VoipDeviceInfo.DefaultConstants.DEF_TB_DOORTIME & _
             " WHERE (MacNum='" & FixString(MacNum) & "')" & _
-            " AND (DoorTime <> " & 5 & ")" & _
+            " AND (DoorTime <> " & VoipDeviceInfo.DefaultConstants.DEF_TB_DOORTIME & ")" & _
             " AND (NOT EXISTS (SELECT R.MacNum FROM RELAYS AS R" & _
-            " WHERE (R.MacNum='" & FixString(MacNum) & "') AND (R.[function]=" & 1 & ")))"
+            " WHERE (R.MacNum='" & FixString(MacNum) & "') AND (R.[function]=" & CInt(RelayFuncsStnd.FollowDTMF) & ")))"
 
          If PerformCommand(sSql) > 0 Then RecsChanged = True
 
@@ -648,7 +648,7 @@ Partial Public Class BaseAccess
 
          sSql = "SELECT B.MacNum, B.DevType, B.Inputs, B.SoftwareMajor, B.SoftwareMinor, B.SoftwareBuild, B.InputConfig," & _
                 " P.InputConfig AS " & "PropsConfig, (SELECT I.ToolFlag FROM INPUTS AS I WHERE (I.MacNum=B.MacNum)" & _
-                " AND (I.BaseIndex=" & 0 & ") AND (I.InputNum=0)) AS ToolFlag" & _
+                " AND (I.BaseIndex=" & VoipDeviceInfo.DeviceConstants.BASE_INPUT_INDEX & ") AND (I.InputNum=0)) AS ToolFlag" & _
                 " FROM BOXES AS B INNER JOIN PROPERTIES AS P ON B.MacNum=P.MacNum" & _
                 " WHERE (B.ScanState=" & CInt(ScanStates.StateLoaded) & ") ORDER BY B.MacNum"
          DataTbl = FillDataTable("PROPERTIES", sSql)
@@ -672,7 +672,7 @@ Partial Public Class BaseAccess
                      ' A missing input-0 row reads as 255, which the check below rejects, so it
                      ' never becomes the new config.
                      If IsDBNull(DbRow("ToolFlag")) Then
-                        InputZeroToolFlag = 255
+                        InputZeroToolFlag = InputConfigs.Unknown
                      Else
                         InputZeroToolFlag = CInt(DbRow("ToolFlag"))
                      End If
@@ -684,9 +684,9 @@ Partial Public Class BaseAccess
                         ' (255) on a box with inputs takes input 0's tool flag. Example: BoxCfg
                         ' 254, PropCfg 255, Inputs 4, ToolFlag 3 gives NewCfg 3. With ToolFlag 254
                         ' it stays 255.
-                        If (BoxCfg = 254) Then
-                           If ((PropCfg = 255) And (TotalInputs > 0)) AndAlso _
-                              ((InputZeroToolFlag <> 255) And (InputZeroToolFlag <> 254)) Then
+                        If (BoxCfg = InputConfigs.UserDefined) Then
+                           If ((PropCfg = InputConfigs.Unknown) And (TotalInputs > 0)) AndAlso _
+                              ((InputZeroToolFlag <> InputConfigs.Unknown) And (InputZeroToolFlag <> InputConfigs.UserDefined)) Then
                               NewCfg = InputZeroToolFlag
                            End If
                         Else

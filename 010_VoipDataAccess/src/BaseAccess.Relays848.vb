@@ -201,7 +201,7 @@ Partial Public Class BaseAccess
                 ' Only door times from 1 to 99 are copied. Anything else leaves the relays as they
                 ' are without failing.
                 If DoorTime >= 1 And DoorTime <= 99 Then
-                    ' Only relays with function 1 that have no door time yet (0 or below) take the
+                    ' Only FollowDTMF relays that have no door time yet (0 or below) take the
                     ' value. Times already set on a relay are kept.
                     DBCmd = "UPDATE RELAYS " &
                         "SET " &
@@ -209,7 +209,7 @@ Partial Public Class BaseAccess
                         " WHERE " &
                             "(MacNum='" & FixString(MacNum) & "') AND " &
                             "(DoorTime <= 0) AND " &
-                            "([function]=" & 1 & ")"
+                            "([function]=" & CInt(RelayFuncsStnd.FollowDTMF) & ")"
                     ' The row count is ignored, so updating no rows still returns True.
                     PerformCommand(DBCmd)
                 End If
@@ -249,7 +249,7 @@ Partial Public Class BaseAccess
                         " WHERE " &
                             "(MacNum='" & FixString(MacNum) & "') AND " &
                             "(RelayTone='') AND " &
-                            "([function]=" & 1 & ")"
+                            "([function]=" & CInt(RelayFuncsStnd.FollowDTMF) & ")"
                     PerformCommand(DBCmd)
                 End If
             End If
@@ -530,11 +530,11 @@ Partial Public Class BaseAccess
             ' excluded, so RecsChanged reports real changes only.
             Dim DBCmd As String = "UPDATE RELAYS848 " &
                 "SET " &
-                    "BlinkRate=" & 0 & ", " &
+                    "BlinkRate=" & VoipDeviceInfo.DefaultConstants.DEF_RELAY_BLINK_RATE & ", " &
                     "BlinkOn='CLOSED'" &
                 " WHERE " &
                     "(MacNum='" & FixString(MacNum) & "') AND " &
-                    "((BlinkRate <> " & 0 & ") OR " &
+                    "((BlinkRate <> " & VoipDeviceInfo.DefaultConstants.DEF_RELAY_BLINK_RATE & ") OR " &
                     "(BlinkOn <> 'CLOSED'))"
             If PerformCommand(DBCmd) > 0 Then
                 RecsChanged = True
@@ -564,7 +564,7 @@ Partial Public Class BaseAccess
                     "SET " &
                         "FollowCode='OFF', " &
                         "FollowRelay=0, " &
-                        "FollowFormat=" & 0 &
+                        "FollowFormat=" & CInt(CodeMapFormats.Unknown) &
                     " WHERE " &
                         "(MacNum='" & FixString(MacNum) & "') AND " &
                         FormatCond
@@ -589,16 +589,16 @@ Partial Public Class BaseAccess
             ' DeactivateMode. Only rows that differ in at least one of them are updated.
             Dim DBCmd As String = "UPDATE RELAYS848 " &
                 "SET " &
-                    "VPHActiveTime=" & 5 & ", " &
-                    "BaseActiveTime=" & 0 & ", " &
-                    "CtlMode=" & 0 & ", " &
-                    "DeactivateMode=" & 0 &
+                    "VPHActiveTime=" & VoipDeviceInfo.DefaultConstants.DEF_VPH_ACTIVATION_TIME & ", " &
+                    "BaseActiveTime=" & VoipDeviceInfo.DefaultConstants.DEF_RELAY_ACTIVATION_TIME & ", " &
+                    "CtlMode=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_RELAY_CTL_MODE) & ", " &
+                    "DeactivateMode=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_RELAY_DEACTIVATE_MODE) &
                 " WHERE " &
                     "(MacNum='" & FixString(MacNum) & "') AND " &
-                    "((VPHActiveTime <> " & 5 & ") OR " &
-                    "(BaseActiveTime <> " & 0 & ") OR " &
-                    "(CtlMode <> " & 0 & ") OR " &
-                    "(DeactivateMode <> " & 0 & "))"
+                    "((VPHActiveTime <> " & VoipDeviceInfo.DefaultConstants.DEF_VPH_ACTIVATION_TIME & ") OR " &
+                    "(BaseActiveTime <> " & VoipDeviceInfo.DefaultConstants.DEF_RELAY_ACTIVATION_TIME & ") OR " &
+                    "(CtlMode <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_RELAY_CTL_MODE) & ") OR " &
+                    "(DeactivateMode <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_RELAY_DEACTIVATE_MODE) & "))"
             If PerformCommand(DBCmd) > 0 Then
                 RecsChanged = True
             End If

@@ -291,7 +291,7 @@ Partial Public Class BaseAccess
             If Channel <> DeviceConstants.SIP_TRUNK_CHANNEL Then
                 ' Only extension 1 of each lower channel with MaxCalls above 1 is read. The rows
                 ' are ordered by channel so the spans can be walked upward.
-                Dim SqlCmd = "SELECT * FROM SIPEXTENSIONS WHERE (MacNum='" & FixString(MacNum) & "') AND (ExtensionNum=" & 1 & ")" &
+                Dim SqlCmd = "SELECT * FROM SIPEXTENSIONS WHERE (MacNum='" & FixString(MacNum) & "') AND (ExtensionNum=" & DeviceConstants.FIRST_SIP_EXT & ")" &
                     " AND (Channel < " & Channel & ") AND (MaxCalls > 1) ORDER BY Channel"
                 Using Tbl As DataTable = FillDataTable("SIPEXTENSIONS", SqlCmd)
                     If Tbl.Rows.Count > 0 Then
@@ -647,7 +647,7 @@ Partial Public Class BaseAccess
             ' Extension 1 selects one row per channel. The trunk channel 9999 is included when it
             ' has an extension 1 row.
             SqlCmd = "SELECT Channel FROM SIPEXTENSIONS WHERE (MacNum='" & FixString(MacNum) & "')" &
-                " AND (ExtensionNum=" & 1 & ") ORDER BY Channel"
+                " AND (ExtensionNum=" & DeviceConstants.FIRST_SIP_EXT & ") ORDER BY Channel"
             Tbl = FillDataTable("SIPEXTENSIONS", SqlCmd)
             Using Tbl
                 If Tbl.Rows.Count > 0 Then

@@ -9,8 +9,8 @@ Inherits VoipDataAccess.AccessHost
 #Region "Private Methods"
 
 	''' <summary>
-	''' Pads or replaces stored passwords so each is NewLength characters. Only rows with UserType 1
-	''' are touched; rows already at NewLength are left as they are.
+	''' Pads or replaces stored passwords so each is NewLength characters. Only rows with UserType
+	''' PinPasswd are touched; rows already at NewLength are left as they are.
 	''' </summary>
 	Private Function SecureUsers_SetPasswdLength(ByVal NewLength As Integer) As Boolean
 		Try
@@ -20,7 +20,7 @@ Inherits VoipDataAccess.AccessHost
 			Dim HighRange As Integer
 			Dim Changed As Boolean = False
 
-			SQLQuery = "SELECT SecureID, Passwd FROM SECUREUSERS WHERE UserType=" & 1
+			SQLQuery = "SELECT SecureID, Passwd FROM SECUREUSERS WHERE UserType=" & CInt(DeviceEnums.UserTypes.PinPasswd)
 			Using MyTable As New DataTable("SECUREUSERS")
 				Using MyAdapter As DbDataAdapter = GetDbDataAdapter(SQLQuery)
 					MyAdapter.FillSchema(MyTable, SchemaType.Source)
@@ -257,10 +257,10 @@ Inherits VoipDataAccess.AccessHost
 				PerformCommand(MyCmd)
 
 				SQLQuery = "UPDATE SECURESYSTEM SET UseSecurity=" & FixBool(False) & ", " & _
-					"PinLength=" & 4 & ", " & _
-					"PasswdLength=" & 4 & ", " & _
+					"PinLength=" & DefaultConstants.DEF_SECURE_PIN_LEN & ", " & _
+					"PasswdLength=" & DefaultConstants.DEF_SECURE_PASSWD_LEN & ", " & _
 					"HideGlobal=" & FixBool(False) & ", " & _
-					"DefUserType=" & 0 & ", " & _
+					"DefUserType=" & CInt(DefaultConstants.DEF_SECURE_USER_TYPE) & ", " & _
 					"DefSourceUser=" & FixBool(False) & ", " & _
 					"DefSourceChannel=" & FixBool(False) & ", " & _
 					"DefDestChannel=" & FixBool(False) & ", " & _
@@ -317,11 +317,11 @@ Inherits VoipDataAccess.AccessHost
 					MyCmd.CommandText = SQLQuery
 					PerformCommand(MyCmd)
 
-					' Only type-2 IDs that belong to a port on this device get the default
+					' Only Port IDs that belong to a port on this device get the default
 					' SuperSource value.
 					SQLQuery = "UPDATE SECUREIDS SET " & _
 					 "SuperSource=" & FixBool(DevItem.DefSourceChannel) & _
-					 " WHERE (SecureType=" & 2 & ") " & _
+					 " WHERE (SecureType=" & CInt(DeviceEnums.SecureTypes.Port) & ") " & _
 					 "AND (EXISTS (SELECT B.MacNum FROM SECUREPORTS AS B WHERE (B.SecureID=SECUREIDS.SecureID) AND (B.MacNum='" & FixedMac & "')))"
 					MyCmd.CommandText = SQLQuery
 					PerformCommand(MyCmd)
@@ -459,8 +459,8 @@ Inherits VoipDataAccess.AccessHost
 				SQLQuery = "SELECT COUNT(*) FROM SECUREGROUPS WHERE " & BoolCond("SuperDest", False)
 				If (ExecuteIntQuery(SQLQuery) > 0) Then
 					' ... Check for non-superuser sources ...
-					SQLQuery = "SELECT COUNT(*) FROM SECUREIDS WHERE " & BoolCond("SuperSource", False) & " AND (SecureType=" & 1 & ")"
-					' If non-superuser type-1 sources exist, only SecureDest devices are
+					SQLQuery = "SELECT COUNT(*) FROM SECUREIDS WHERE " & BoolCond("SuperSource", False) & " AND (SecureType=" & CInt(DeviceEnums.SecureTypes.User) & ")"
+					' If non-superuser User sources exist, only SecureDest devices are
 					' stamped. Otherwise every device with a port for a non-super ID is stamped
 					' one by one.
 					If (ExecuteIntQuery(SQLQuery) > 0) Then

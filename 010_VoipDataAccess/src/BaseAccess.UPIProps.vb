@@ -557,7 +557,7 @@ Partial Public Class BaseAccess
 
             ' The DialToneType condition leaves a row already at 0 untouched, so RecsChanged
             ' reports only real changes.
-            Dim SqlCmd As String = "UPDATE UPIPROPS SET DialToneType=" & 0 & " WHERE (MacNum ='" & MiscSupport.FixString(MacNum) & "') AND (DialToneType <> " & 0 & ")"
+            Dim SqlCmd As String = "UPDATE UPIPROPS SET DialToneType=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_DIAL_TONE_TYPE) & " WHERE (MacNum ='" & MiscSupport.FixString(MacNum) & "') AND (DialToneType <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_DIAL_TONE_TYPE) & ")"
             If Me.PerformCommand(SqlCmd) > 0 Then
                 RecsChanged = True
             End If

@@ -18,16 +18,16 @@ Partial Public Class BaseAccess
             ' default appears twice: FXOOutCIDWait False, FXORPDest and FXSRPDest 0, FXOAutoDest
             ' empty, FXSRingTimeout 30 and FXOOutHookDelay 1500. The SET and WHERE parts must be
             ' changed together.
-            sSql = "UPDATE UPIPROPS SET FXOOutCIDWait=" & FixBool(False) & ", FXORPDest=" & 0 _
-             & ", FXSRPDest=" & 0 & ", FXOAutoDest='" & FixString("") & "', FXSRingTimeout=" & 30 _
-             & ", FXOOutHookDelay=" & 1500 _
+            sSql = "UPDATE UPIPROPS SET FXOOutCIDWait=" & FixBool(False) & ", FXORPDest=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_DEST_TYPE) _
+             & ", FXSRPDest=" & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_FXS_DEST_TYPE) & ", FXOAutoDest='" & FixString("") & "', FXSRingTimeout=" & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXS_RING_TIMEOUT _
+             & ", FXOOutHookDelay=" & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_OUT_HOOK_DELAY _
              & " WHERE (MacNum ='" & FixString(MacNum) _
              & "') AND (" & BoolCond("FXOOutCIDWait", True) _
-             & " OR (FXORPDest <> " & 0 _
-             & ") OR (FXSRPDest <> " & 0 _
+             & " OR (FXORPDest <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_DEST_TYPE) _
+             & ") OR (FXSRPDest <> " & CInt(VoipDeviceInfo.DefaultConstants.DEF_UPI_FXS_DEST_TYPE) _
              & ") OR (FXOAutoDest <> '" & FixString("") _
-             & "') OR (FXSRingTimeout <> " & 30 _
-             & ") OR (FXOOutHookDelay <> " & 1500 _
+             & "') OR (FXSRingTimeout <> " & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXS_RING_TIMEOUT _
+             & ") OR (FXOOutHookDelay <> " & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_OUT_HOOK_DELAY _
              & "))"
             ' For example, a row already at every default is not matched. The count is 0 and
             ' RecsChanged stays False, while the call still returns True.
@@ -52,10 +52,10 @@ Partial Public Class BaseAccess
             ' Both volumes go to 0, and rows already at 0 are left out. RecsChanged is therefore
             ' set only when a volume really changed. The 0 appears in both SET and WHERE and must
             ' be kept in step.
-            sSql = "UPDATE UPIPROPS SET FXOOutRecVol=" & 0 & ", FXOOutXmtVol=" & 0 _
+            sSql = "UPDATE UPIPROPS SET FXOOutRecVol=" & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_REC_VOL & ", FXOOutXmtVol=" & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_XMT_VOL _
              & " WHERE (MacNum ='" & FixString(MacNum) _
-             & "') AND ((FXOOutRecVol <> " & 0 _
-             & ") OR (FXOOutXmtVol <> " & 0 _
+             & "') AND ((FXOOutRecVol <> " & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_REC_VOL _
+             & ") OR (FXOOutXmtVol <> " & VoipDeviceInfo.DefaultConstants.DEF_UPI_FXO_XMT_VOL _
              & "))"
             If PerformCommand(sSql) > 0 Then RecsChanged = True
             RetVal = True

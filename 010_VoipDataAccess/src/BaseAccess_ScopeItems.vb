@@ -776,17 +776,17 @@ Partial Public Class BaseAccess
 
 			' A result of 0 starts numbering at 1.
 			If Value = 0 Then
-				Result = 1
+				Result = VoipDeviceInfo.DeviceConstants.FIRST_SCOPE_ID
 			ElseIf Value < Integer.MaxValue Then
 				Result = Value + 1
 			Else
 				'Find first unused record
 				Value = 0
-				SQL = "SELECT ScopeID FROM SCOPEITEMS WHERE (ScopeID=" & 1 & ")"
+				SQL = "SELECT ScopeID FROM SCOPEITEMS WHERE (ScopeID=" & VoipDeviceInfo.DeviceConstants.FIRST_SCOPE_ID & ")"
 				Value = ExecuteIntQuery(SQL)
 				' Once the top ID is Integer.MaxValue, ID 1 is reused when its lookup returns 0.
 				If Value = 0 Then
-					Result = 1
+					Result = VoipDeviceInfo.DeviceConstants.FIRST_SCOPE_ID
 				Else
 					Value = 0
 					' The first ID with no successor marks the lowest gap. Example: IDs 1, 2, 3, 7

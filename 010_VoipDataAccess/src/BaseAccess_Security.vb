@@ -202,11 +202,11 @@ Partial Public Class BaseAccess
 
             'Determine if 8 is available as a SecureID, this should be the most common scenario
 
-            Sql = "SELECT SecureID FROM SECUREIDS WHERE (SecureID=" & 8 & ")"
+            Sql = "SELECT SecureID FROM SECUREIDS WHERE (SecureID=" & VoipDeviceInfo.DeviceConstants.SECURE_SRC_FIRST_ID & ")"
             ' A query result of 0 is taken to mean ID 8 is not defined.
             If ExecuteIntQuery(Sql) = 0 Then
                 'ID 8 is not defined yet so use it
-                Retval = 8
+                Retval = VoipDeviceInfo.DeviceConstants.SECURE_SRC_FIRST_ID
             Else
                 'Determine which ID is available for use. This will be the ID following the
                 'lowest defined ID that has no successor, provided that ID is greater than 7.
@@ -225,7 +225,7 @@ Partial Public Class BaseAccess
                 ' ID.
                 NewID = ExecuteIntQuery(Sql)
                 ' A result below 8 leaves Retval at 0.
-                If NewID >= 8 Then
+                If NewID >= VoipDeviceInfo.DeviceConstants.SECURE_SRC_FIRST_ID Then
                     Retval = NewID + 1
                 End If
             End If
@@ -447,7 +447,7 @@ Partial Public Class BaseAccess
                         'Get the ID that will be used by this port
                         SecureID = SecureIDS_GetNext()
 
-                        If SecureID < 8 Then
+                        If SecureID < VoipDeviceInfo.DeviceConstants.SECURE_SRC_FIRST_ID Then
                             'Unable to get an ID to use for this port
                             Retval = False
                         Else
