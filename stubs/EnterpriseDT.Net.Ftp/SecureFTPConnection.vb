@@ -319,10 +319,10 @@ Namespace EnterpriseDT.Net.Ftp
                 If m_Owner.m_Abort Then
                     Throw New OperationCanceledException("File transfer aborted")
                 End If
-                Dim Count2 As Integer = m_Source.Read(buffer, offset, count)
-                BytesRead += Count2
+                Dim NumRead As Integer = m_Source.Read(buffer, offset, count)
+                BytesRead += NumRead
                 NotifyProgress(False)
-                Return Count2
+                Return NumRead
             End Function
 
             Public Overrides ReadOnly Property CanRead As Boolean
