@@ -624,7 +624,7 @@ Partial Public Class BaseAccess
                 For ix = 1 To NumInputChannels
                     ' Every slot starts at 255, so channels with no row keep that value. When
                     ' NumInputChannels is 0 or less, the result is an empty list and True.
-                    ConfigList.Add(255)
+                    ConfigList.Add(VoipDeviceInfo.DeviceEnums.InputConfigs.Unknown)
                 Next
                 '
                 Dim Query As String = "SELECT * FROM INPUTCHANNELS " & _
@@ -638,7 +638,7 @@ Partial Public Class BaseAccess
                         ' A stored 255 leaves the preset slot as it is. A row whose BaseIndex
                         ' falls outside 0 to NumInputChannels-1 is skipped instead of causing an
                         ' index error.
-                        If (Config <> 255) AndAlso (Index >= 0 And Index < NumInputChannels) Then
+                        If (Config <> VoipDeviceInfo.DeviceEnums.InputConfigs.Unknown) AndAlso (Index >= 0 And Index < NumInputChannels) Then
                             ConfigList.Item(Index) = Config
                         End If
                     Next
