@@ -443,7 +443,7 @@ Partial Public Class BaseAccess
         Try
             Dim Q1 As String
             Dim NewRec As dbManagedFile
-            Dim Recommend As DataRow
+            Dim RecRow As DataRow
 
             ' Recs is replaced before the query, so on failure the caller gets the rows read so
             ' far. A NULL in any mapped column makes CType throw and ends the read there.
@@ -452,14 +452,14 @@ Partial Public Class BaseAccess
             Q1 = "SELECT * FROM MANAGEDFILES WHERE (MacNum='" & FixString(MacNum) & "') AND (FileType=" & FileType & ") ORDER BY SlotNum"
 
             Using Rectable As DataTable = FillDataTable("MANAGEDFILES", Q1)
-                For Each Recommend In Rectable.Rows
+                For Each RecRow In Rectable.Rows
                     NewRec = New dbManagedFile
-                    NewRec.MacNum = CType(Recommend.Item("MacNum"), String)
-                    NewRec.FileType = CType(Recommend.Item("FileType"), Integer)
-                    NewRec.SlotNum = CType(Recommend.Item("SlotNum"), Integer)
-                    NewRec.FileName = CType(Recommend.Item("FileName"), String)
-                    NewRec.Description = CType(Recommend.Item("Description"), String)
-                    NewRec.FileSize = CType(Recommend.Item("FileSize"), Integer)
+                    NewRec.MacNum = CType(RecRow.Item("MacNum"), String)
+                    NewRec.FileType = CType(RecRow.Item("FileType"), Integer)
+                    NewRec.SlotNum = CType(RecRow.Item("SlotNum"), Integer)
+                    NewRec.FileName = CType(RecRow.Item("FileName"), String)
+                    NewRec.Description = CType(RecRow.Item("Description"), String)
+                    NewRec.FileSize = CType(RecRow.Item("FileSize"), Integer)
                     Recs.Add(NewRec)
                 Next
             End Using
@@ -529,7 +529,7 @@ Partial Public Class BaseAccess
     ''' </summary>
     Public Function ModelCategories_GetAll(ByRef CatRecs As List(Of dbModelCategory)) As Boolean
         Dim Q1 As String
-        Dim Recommend As DataRow
+        Dim RecRow As DataRow
         Dim NewRec As dbModelCategory
         Dim Result As Boolean
         Try
@@ -537,11 +537,11 @@ Partial Public Class BaseAccess
             Q1 = "SELECT * FROM MODELCATEGORIES ORDER BY SortOrder"
 
             Using Rectable As DataTable = FillDataTable("MODELCATEGORIES", Q1)
-                For Each Recommend In Rectable.Rows
+                For Each RecRow In Rectable.Rows
                     NewRec = New dbModelCategory
-                    NewRec.CategoryID = CType(Recommend.Item("CategoryID"), Integer)
-                    NewRec.Description = CType(Recommend.Item("Description"), String)
-                    NewRec.SortOrder = CType(Recommend.Item("SortOrder"), Integer)
+                    NewRec.CategoryID = CType(RecRow.Item("CategoryID"), Integer)
+                    NewRec.Description = CType(RecRow.Item("Description"), String)
+                    NewRec.SortOrder = CType(RecRow.Item("SortOrder"), Integer)
                     CatRecs.Add(NewRec)
                 Next
                 Result = True
@@ -564,19 +564,19 @@ Partial Public Class BaseAccess
         Try
             Dim Q1 As String
             Dim NewRec As dbModelFeature
-            Dim Recommend As DataRow
+            Dim RecRow As DataRow
 
             Recs = New List(Of dbModelFeature)
 
             Q1 = "SELECT * FROM MODELFEATURES WHERE (ModelID=" & ModelID & ") ORDER BY FeatType"
 
             Using Rectable As DataTable = FillDataTable("MODELFEATURES", Q1)
-                For Each Recommend In Rectable.Rows
+                For Each RecRow In Rectable.Rows
                     NewRec = New dbModelFeature
-                    NewRec.ModelID = CType(Recommend.Item("ModelID"), Integer)
-                    NewRec.FeatType = CType(Recommend.Item("FeatType"), Integer)
-                    NewRec.FeatData = CType(Recommend.Item("FeatData"), Integer)
-                    NewRec.FeatString = CType(Recommend.Item("FeatString"), String)
+                    NewRec.ModelID = CType(RecRow.Item("ModelID"), Integer)
+                    NewRec.FeatType = CType(RecRow.Item("FeatType"), Integer)
+                    NewRec.FeatData = CType(RecRow.Item("FeatData"), Integer)
+                    NewRec.FeatString = CType(RecRow.Item("FeatString"), String)
                     Recs.Add(NewRec)
                 Next
             End Using
@@ -592,7 +592,7 @@ Partial Public Class BaseAccess
     ''' </summary>
     Public Function ModelInfo_GetAll(ByRef ModelRecs As List(Of dbModelInfo)) As Boolean
         Dim Q1 As String
-        Dim Recommend As DataRow
+        Dim RecRow As DataRow
         Dim NewRec As dbModelInfo
         Dim Result As Boolean
         Try
@@ -602,21 +602,21 @@ Partial Public Class BaseAccess
             Q1 = "SELECT A.*, B.Description FROM MODELINFO AS A INNER JOIN DEVTYPES AS B ON A.DevType=B.DevType ORDER BY B.Description, A.Channels"
 
             Using Rectable As DataTable = FillDataTable("MODELINFO", Q1)
-                For Each Recommend In Rectable.Rows
+                For Each RecRow In Rectable.Rows
                     NewRec = New dbModelInfo
-                    NewRec.ModelID = CType(Recommend.Item("ModelID"), Integer)
-                    NewRec.Model = CType(Recommend.Item("Model"), String)
-                    NewRec.DevType = CType(Recommend.Item("DevType"), Integer)
-                    NewRec.Channels = CType(Recommend.Item("Channels"), Integer)
-                    NewRec.InputChannels = CType(Recommend.Item("InputChannels"), Integer)
-                    NewRec.Inputs = CType(Recommend.Item("Inputs"), Integer)
-                    NewRec.Relays = CType(Recommend.Item("Relays"), Integer)
-                    NewRec.VirtRelays = CType(Recommend.Item("VirtRelays"), Integer)
-                    NewRec.ModelDesc = CType(Recommend.Item("ModelDesc"), String)
-                    NewRec.CategoryID = CType(Recommend.Item("CategoryID"), Integer)
+                    NewRec.ModelID = CType(RecRow.Item("ModelID"), Integer)
+                    NewRec.Model = CType(RecRow.Item("Model"), String)
+                    NewRec.DevType = CType(RecRow.Item("DevType"), Integer)
+                    NewRec.Channels = CType(RecRow.Item("Channels"), Integer)
+                    NewRec.InputChannels = CType(RecRow.Item("InputChannels"), Integer)
+                    NewRec.Inputs = CType(RecRow.Item("Inputs"), Integer)
+                    NewRec.Relays = CType(RecRow.Item("Relays"), Integer)
+                    NewRec.VirtRelays = CType(RecRow.Item("VirtRelays"), Integer)
+                    NewRec.ModelDesc = CType(RecRow.Item("ModelDesc"), String)
+                    NewRec.CategoryID = CType(RecRow.Item("CategoryID"), Integer)
 
-                    NewRec.AuxInputs = CType(Recommend.Item("AuxInputs"), Integer)
-                    NewRec.SerialPorts = CType(Recommend.Item("SerialPorts"), Integer)
+                    NewRec.AuxInputs = CType(RecRow.Item("AuxInputs"), Integer)
+                    NewRec.SerialPorts = CType(RecRow.Item("SerialPorts"), Integer)
                     ModelRecs.Add(NewRec)
                 Next
                 Result = True
