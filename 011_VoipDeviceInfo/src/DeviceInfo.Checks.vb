@@ -195,14 +195,14 @@ Partial Public Class DeviceInfo
 			' Only zones 0 to 3 are mapped. Zone 0 maps to -5, so a result of 0 always means the
 			' zone was not recognised, never GMT.
 			Select Case VIPTimeZone
-				Case 0			 'GMT-5 EST
-					RetVal = -5
-				Case 1			 'GMT-6 CST
-					RetVal = -6
-				Case 2			 'GMT-7 MST
-					RetVal = -7
-				Case 3			 'GMT-8 PST
-					RetVal = -8
+				Case DeviceConstants.TZ_EASTERN_VAL			 'GMT-5 EST
+					RetVal = DeviceConstants.TZ_EASTERN_OFF
+				Case DeviceConstants.TZ_CENTRAL_VAL			 'GMT-6 CST
+					RetVal = DeviceConstants.TZ_CENTRAL_OFF
+				Case DeviceConstants.TZ_MOUNTAIN_VAL			 'GMT-7 MST
+					RetVal = DeviceConstants.TZ_MOUNTAIN_OFF
+				Case DeviceConstants.TZ_PACIFIC_VAL			 'GMT-8 PST
+					RetVal = DeviceConstants.TZ_PACIFIC_OFF
 				Case Else
 
 			End Select
