@@ -217,7 +217,7 @@ Friend Class frmSyslog
 
             Dim ans As Integer
             Dim MsgStr As String = String.Empty
-            Dim SubStr As String = String.Empty
+            Dim NewLogFile As String = String.Empty
             Dim BoxTitle As String = String.Empty
             Dim TempPath As String
             Dim ResetFlag As Boolean
@@ -235,7 +235,7 @@ Friend Class frmSyslog
                 SFD1.FilterIndex = 0
 
                 ' Repeats until a usable file is chosen or the dialog is cancelled.
-                Do While SubStr.Length = 0
+                Do While NewLogFile.Length = 0
                     SFD1.FileName = ""
                     If SFD1.ShowDialog <> DialogResult.OK Then
                         'Cancel selected
@@ -248,14 +248,14 @@ Friend Class frmSyslog
                             MsgBox(MsgStr, MsgBoxStyle.Exclamation, "Invalid File")
                         Else
                             'User has selected a file that can be used
-                            SubStr = SFD1.FileName
+                            NewLogFile = SFD1.FileName
                         End If
                     End If
                 Loop
 
                 'Confirm with user if selected file should be overwritten vs. new text appended onto the end
-                If SubStr.Length > 0 Then
-                    If File.Exists(SubStr) Then
+                If NewLogFile.Length > 0 Then
+                    If File.Exists(NewLogFile) Then
                         MsgStr = "The selected file already exists.  Do you want to append all new logging " _
                                     & "information onto the end of this file?" & vbCrLf & vbCrLf _
                                     & "Note:  Clicking 'No' will overwrite the selected file with new messages."
@@ -264,7 +264,7 @@ Friend Class frmSyslog
                         If ans = vbNo Then
                             ResetFlag = True
                         ElseIf ans = vbCancel Then
-                            SubStr = ""
+                            NewLogFile = ""
                         End If
                     End If
                 End If
@@ -274,34 +274,34 @@ Friend Class frmSyslog
 
             'Update the logging configuration and write to the User's Registry area
             SyncLock (m_FileLock)
-                If SubStr.Length > 0 Then
+                If NewLogFile.Length > 0 Then
                     'User has either selected a file to overwrite or to append data onto
                     If ResetFlag = True Then
                         ' On failure, logging is left off rather than appending to the old file.
-                        If Not RemoveFile(SubStr) Then
+                        If Not RemoveFile(NewLogFile) Then
                             'Reset failed -- leave logging off
-                            SubStr = ""
+                            NewLogFile = ""
                             MsgStr = "The selected file is locked and cannot be overwritten at this time."
                             BoxTitle = "File Error"
                         End If
                     End If
                 End If
-                If SubStr = "" Then
+                If NewLogFile = "" Then
                     'User's requested reset of logging
                     m_LogFile = ""
                     mnuLog.Checked = False
                     StatusFile.Text = ""
                 Else
                     'User's requested enable logging
-                    m_LogFile = SubStr
+                    m_LogFile = NewLogFile
                     mnuLog.Checked = True
-                    ShortFile = ExtractFileName(SubStr)
+                    ShortFile = ExtractFileName(NewLogFile)
                     If Len(ShortFile) = 0 Then
                         StatusFile.Text = "Logging To File"
                     Else
                         StatusFile.Text = "Logging To : " & ShortFile
                     End If
-                    SaveFilePathToReg(REG_KEY_LOGPATH, SubStr)
+                    SaveFilePathToReg(REG_KEY_LOGPATH, NewLogFile)
                 End If
             End SyncLock
 
