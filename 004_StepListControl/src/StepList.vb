@@ -238,7 +238,7 @@ Public Class StepList
           (Not m_OwnerForm Is Nothing)) Then
 
         'If necessary spawn the popup list
-        Dim DispCI As Boolean = False
+        Dim ShowItemsForm As Boolean = False
         ' The popup is created on the first click and reused afterwards. Only its position is
         ' recalculated each time it is shown.
         If (m_ItemsForm Is Nothing) Then
@@ -248,14 +248,14 @@ Public Class StepList
           m_ItemsForm.ItemStrings = m_ItemStrings
 
           'We need to display the item form
-          DispCI = True
+          ShowItemsForm = True
         ElseIf (Not m_ItemsForm.Visible) Then
           'We need to display the item form
-          DispCI = True
+          ShowItemsForm = True
         End If
 
         'Show the items form?
-        If (DispCI) Then
+        If (ShowItemsForm) Then
           'Calculate screen location of current control
           Dim pt As Point = Me.PointToScreen(New Point(TLP1.Left, TLP1.Top))
           m_ItemsForm.FormLeft = pt.X
