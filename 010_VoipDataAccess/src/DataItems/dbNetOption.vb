@@ -10,10 +10,10 @@ Public Class dbNetOption
     Public Const FTP_PASSIVE As Integer = 0
     Public Const FTP_ACTIVE As Integer = 1
     ''' <summary>
-    ''' Equals FTP_PASSIVE. FTPMode is not checked against FTP_PASSIVE or FTP_ACTIVE, so any integer
-    ''' set on it is kept as given.
+    ''' FTPMode is not checked against FTP_PASSIVE or FTP_ACTIVE, so any integer set on it is kept as
+    ''' given.
     ''' </summary>
-    Public Const DEF_FTP_MODE As Integer = 0
+    Public Const DEF_FTP_MODE As Integer = FTP_PASSIVE
     Public Const TOTAL_MAX_THREADS As Integer = 50
     Public Const DEF_MAX_THREADS As Integer = 20
 
@@ -21,10 +21,7 @@ Public Class dbNetOption
     Private _ControlAddress As String = ""
     Private _TTL As Byte = 0
     Private _MulticastScan As Boolean = False
-    ''' <summary>
-    ''' Starts at 0, which is FTP_PASSIVE and matches DEF_FTP_MODE.
-    ''' </summary>
-    Private _FTPMode As Integer = 0
+    Private _FTPMode As Integer = DEF_FTP_MODE
     Private _SecNetworkPort As Integer = 0
     Private _IncSecPort As Boolean = False
     Private _DebugMcast As String = ""
