@@ -362,7 +362,7 @@ Partial Public Class BaseAccess
                             ' keeps ConfigValid False. Its rows are then neither deleted, added
                             ' nor corrected.
                             If (InputConfig <> CInt(InputConfigs.InConfig)) Then    'remove data for invalid connections
-                                ConfigValid = [Enum].IsDefined(GetType(InputConfigs), CInt(InputConfig))
+                                ConfigValid = [Enum].IsDefined(GetType(InputConfigs), InputConfig)
                                 ' RLYX_Keypad is only valid when the device type lists it and this
                                 ' channel allows countdown.
                                 If (ConfigValid And InputConfig = InputConfigs.RLYX_Keypad) Then
