@@ -300,8 +300,7 @@ Partial Public Class BaseAccess
 
       Try
          ' If the call throws, the function falls through and returns False.
-         Dim Success As Boolean = Comments_AddEdit(MacNum, Comments, False)
-         Return Success
+         Return Comments_AddEdit(MacNum, Comments, False)
       Catch ex As Exception
          Trace.WriteLine(ex.ToString)
       End Try

@@ -149,8 +149,7 @@ Public Class dbGroupMember
 
     Public Shared Function GetDataIndex(ByVal Channel As Integer) As Integer
         ' Channel 30 falls in map 1 (30 \ 24).
-        Dim index As Integer = Channel \ BITS_PER_VALUE  'integer divide to get count of big packets
-        Return index
+        Return Channel \ BITS_PER_VALUE  'integer divide to get count of big packets
     End Function
 
     Public Shared Function GetDefaultMemberData(NumChannels As Integer) As String
@@ -254,8 +253,7 @@ Public Class dbGroupMember
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
             ' On failure, an all-"0" string of at least 4 entries is returned.
-            Dim sOut As String = GetDefaultMemberData(m_ItemChannels)
-            Return sOut
+            Return GetDefaultMemberData(m_ItemChannels)
         End Try
     End Function
 
