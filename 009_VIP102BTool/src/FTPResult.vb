@@ -9,7 +9,7 @@ Friend Class FTPResult
     Get
       ' An unsecured request overrides verification, so auto security is valid only when verified.
       If RequestUnsecure Then
-        'The user has asked us to connect regardless of security state
+        'A secure device could only be reached unsecurely and the user has yet to approve it
         Return False
       Else
         Return WasVerified
