@@ -421,9 +421,9 @@ Partial Friend Class frmVolume
 
 
                         ' A request runs only when nothing is active, or when it is an absolute
-                        ' volume change replacing an active absolute one. A Step, Commit or Cancel
-                        ' that arrives while something is active is not run, and it stays in the
-                        ' pending slot.
+                        ' volume change replacing an active absolute one. Any other request that
+                        ' arrives while something is active is not run, and it is dropped when the
+                        ' pending slot is cleared below.
                         If performcmd <> CmdTypes.None Then
                             If m_ActiveCommand = CmdTypes.None Then
                                 performop = True
