@@ -402,7 +402,7 @@ Partial Friend Class frmVolume
                 ' Index 0 is the closing signal and index 1 is a new pending request.
                 wStat = WaitHandle.WaitAny(waitsigs)
                 If Not m_Closing And wStat = 1 Then
-                    ' m_ActiveLock is always taken before m_PendingLock, both here and at 449.
+                    ' m_ActiveLock is always taken before m_PendingLock, both here and below.
                     ' ProcessRealTimeCommands only takes m_ActiveLock. Any new code that needs
                     ' both locks must use the same order, or the two threads can deadlock.
                     SyncLock m_ActiveLock
