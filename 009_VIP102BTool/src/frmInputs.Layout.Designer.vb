@@ -288,7 +288,7 @@ Partial Class frmInputs
         Me.txtSIPFwdRequest.MaxLength = 64
         Me.txtSIPFwdRequest.Name = "txtSIPFwdRequest"
         Me.txtSIPFwdRequest.Size = New System.Drawing.Size(376, 20)
-        Me.txtSIPFwdRequest.TabIndex = CONTROL_SPACE
+        Me.txtSIPFwdRequest.TabIndex = 10
         Me.txtSIPFwdRequest.Visible = False
         '
         'lblSIPFwdRequest
@@ -859,7 +859,7 @@ Partial Class frmInputs
         Me.chkBootDelay.Location = New System.Drawing.Point(8, 222)
         Me.chkBootDelay.Name = "chkBootDelay"
         Me.chkBootDelay.Size = New System.Drawing.Size(222, 18)
-        Me.chkBootDelay.TabIndex = CONTROL_SPACE
+        Me.chkBootDelay.TabIndex = 10
         Me.chkBootDelay.Text = "Delay Activation On Boot ( mm:ss ):"
         Me.chkBootDelay.Visible = False
         '
