@@ -232,7 +232,7 @@ Partial Class frmMaine
         Me.MenuStrip1.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.Flow
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
-        Me.MenuStrip1.Size = New System.Drawing.Size(770, DigitalClockImg)
+        Me.MenuStrip1.Size = New System.Drawing.Size(770, 23)
         Me.MenuStrip1.TabIndex = 0
         Me.MenuStrip1.Text = "MenuStrip1"
         '
@@ -240,25 +240,25 @@ Partial Class frmMaine
         '
         Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuNew, Me.mnuOpen, Me.mnuClose, Me.mnuFileBar1, Me.mnuSave, Me.mnuSaveAs, Me.mnuExport, Me.mnuFileBar2, Me.mnuJobInfo, Me.mnuFileBar3, Me.mnuNetworks, Me.mnuToolNetwork, Me.mnuFileBar4, Me.mnuOptions, Me.mnuFileBar5, Me.mnuClearFileCache, Me.mnuFileBar6, Me.mnuPrint, Me.mnuFileBar7, Me.mnuExit})
         Me.mnuFile.Name = "mnuFile"
-        Me.mnuFile.Size = New System.Drawing.Size(VideoImg, GenericImg)
+        Me.mnuFile.Size = New System.Drawing.Size(37, 19)
         Me.mnuFile.Text = "&File"
         '
         'mnuNew
         '
         Me.mnuNew.Name = "mnuNew"
-        Me.mnuNew.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuNew.Size = New System.Drawing.Size(198, 22)
         Me.mnuNew.Text = "&New"
         '
         'mnuOpen
         '
         Me.mnuOpen.Name = "mnuOpen"
-        Me.mnuOpen.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuOpen.Size = New System.Drawing.Size(198, 22)
         Me.mnuOpen.Text = "&Open..."
         '
         'mnuClose
         '
         Me.mnuClose.Name = "mnuClose"
-        Me.mnuClose.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuClose.Size = New System.Drawing.Size(198, 22)
         Me.mnuClose.Text = "&Close"
         '
         'mnuFileBar1
@@ -269,19 +269,19 @@ Partial Class frmMaine
         'mnuSave
         '
         Me.mnuSave.Name = "mnuSave"
-        Me.mnuSave.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuSave.Size = New System.Drawing.Size(198, 22)
         Me.mnuSave.Text = "&Save Snapshot"
         '
         'mnuSaveAs
         '
         Me.mnuSaveAs.Name = "mnuSaveAs"
-        Me.mnuSaveAs.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuSaveAs.Size = New System.Drawing.Size(198, 22)
         Me.mnuSaveAs.Text = "Save Snapshot &As..."
         '
         'mnuExport
         '
         Me.mnuExport.Name = "mnuExport"
-        Me.mnuExport.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuExport.Size = New System.Drawing.Size(198, 22)
         Me.mnuExport.Text = "&Export to CSV File..."
         '
         'mnuFileBar2
@@ -292,7 +292,7 @@ Partial Class frmMaine
         'mnuJobInfo
         '
         Me.mnuJobInfo.Name = "mnuJobInfo"
-        Me.mnuJobInfo.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuJobInfo.Size = New System.Drawing.Size(198, 22)
         Me.mnuJobInfo.Text = "&Job Information..."
         '
         'mnuFileBar3
@@ -303,13 +303,13 @@ Partial Class frmMaine
         'mnuNetworks
         '
         Me.mnuNetworks.Name = "mnuNetworks"
-        Me.mnuNetworks.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuNetworks.Size = New System.Drawing.Size(198, 22)
         Me.mnuNetworks.Text = "Network &Definitions..."
         '
         'mnuToolNetwork
         '
         Me.mnuToolNetwork.Name = "mnuToolNetwork"
-        Me.mnuToolNetwork.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuToolNetwork.Size = New System.Drawing.Size(198, 22)
         Me.mnuToolNetwork.Text = "Tool Net&work Settings..."
         '
         'mnuFileBar4
@@ -320,7 +320,7 @@ Partial Class frmMaine
         'mnuOptions
         '
         Me.mnuOptions.Name = "mnuOptions"
-        Me.mnuOptions.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuOptions.Size = New System.Drawing.Size(198, 22)
         Me.mnuOptions.Text = "Op&tions..."
         '
         'mnuFileBar5
@@ -331,7 +331,7 @@ Partial Class frmMaine
         'mnuClearFileCache
         '
         Me.mnuClearFileCache.Name = "mnuClearFileCache"
-        Me.mnuClearFileCache.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuClearFileCache.Size = New System.Drawing.Size(198, 22)
         Me.mnuClearFileCache.Text = "Clear &File Cache..."
         '
         'mnuFileBar6
@@ -342,7 +342,7 @@ Partial Class frmMaine
         'mnuPrint
         '
         Me.mnuPrint.Name = "mnuPrint"
-        Me.mnuPrint.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuPrint.Size = New System.Drawing.Size(198, 22)
         Me.mnuPrint.Text = "&Print Reports..."
         '
         'mnuFileBar7
@@ -353,38 +353,38 @@ Partial Class frmMaine
         'mnuExit
         '
         Me.mnuExit.Name = "mnuExit"
-        Me.mnuExit.Size = New System.Drawing.Size(198, CiscoImg)
+        Me.mnuExit.Size = New System.Drawing.Size(198, 22)
         Me.mnuExit.Text = "E&xit"
         '
         'mnuCommunications
         '
         Me.mnuCommunications.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuScanAll, Me.mnuScanSingle, Me.mnuScanMissing, Me.mnuScanSelected, Me.mnuCommBar1, Me.mnuUpdateAll, Me.mnuUpdateSingle, Me.mnuUpdateChanged, Me.mnuUpdateSelected, Me.mnuCommBar2, Me.mnuResetAll, Me.mnuResetSingle, Me.mnuResetUpdated, Me.mnuResetSelected, Me.mnuCommBar3, Me.mnuVerifyDevices, Me.mnuVerifySingle, Me.mnuCommBar4, Me.mnuRecovery, Me.mnuCommBar5, Me.mnuNetworkDiag, Me.mnuPagingDiagnostics, Me.mnuSamplePage, Me.mnuViewSyslog, Me.mnuCommBar6, Me.mnuFirmware, Me.mnuUploadFiles})
         Me.mnuCommunications.Name = "mnuCommunications"
-        Me.mnuCommunications.Size = New System.Drawing.Size(111, GenericImg)
+        Me.mnuCommunications.Size = New System.Drawing.Size(111, 19)
         Me.mnuCommunications.Text = "&Communications"
         '
         'mnuScanAll
         '
         Me.mnuScanAll.Name = "mnuScanAll"
-        Me.mnuScanAll.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuScanAll.Size = New System.Drawing.Size(212, 22)
         Me.mnuScanAll.Text = "&Scan All Devices"
         '
         'mnuScanSingle
         '
         Me.mnuScanSingle.Name = "mnuScanSingle"
-        Me.mnuScanSingle.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuScanSingle.Size = New System.Drawing.Size(212, 22)
         Me.mnuScanSingle.Text = "S&can Single Device"
         '
         'mnuScanMissing
         '
         Me.mnuScanMissing.Name = "mnuScanMissing"
-        Me.mnuScanMissing.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuScanMissing.Size = New System.Drawing.Size(212, 22)
         Me.mnuScanMissing.Text = "Scan &Missing Devices"
         '
         'mnuScanSelected
         '
         Me.mnuScanSelected.Name = "mnuScanSelected"
-        Me.mnuScanSelected.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuScanSelected.Size = New System.Drawing.Size(212, 22)
         Me.mnuScanSelected.Text = "Sca&n Selected Devices..."
         '
         'mnuCommBar1
@@ -395,25 +395,25 @@ Partial Class frmMaine
         'mnuUpdateAll
         '
         Me.mnuUpdateAll.Name = "mnuUpdateAll"
-        Me.mnuUpdateAll.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuUpdateAll.Size = New System.Drawing.Size(212, 22)
         Me.mnuUpdateAll.Text = "Upda&te All Devices"
         '
         'mnuUpdateSingle
         '
         Me.mnuUpdateSingle.Name = "mnuUpdateSingle"
-        Me.mnuUpdateSingle.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuUpdateSingle.Size = New System.Drawing.Size(212, 22)
         Me.mnuUpdateSingle.Text = "U&pdate Single Device"
         '
         'mnuUpdateChanged
         '
         Me.mnuUpdateChanged.Name = "mnuUpdateChanged"
-        Me.mnuUpdateChanged.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuUpdateChanged.Size = New System.Drawing.Size(212, 22)
         Me.mnuUpdateChanged.Text = "&Update Changed Devices"
         '
         'mnuUpdateSelected
         '
         Me.mnuUpdateSelected.Name = "mnuUpdateSelected"
-        Me.mnuUpdateSelected.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuUpdateSelected.Size = New System.Drawing.Size(212, 22)
         Me.mnuUpdateSelected.Text = "Update Se&lected Devices..."
         '
         'mnuCommBar2
@@ -424,25 +424,25 @@ Partial Class frmMaine
         'mnuResetAll
         '
         Me.mnuResetAll.Name = "mnuResetAll"
-        Me.mnuResetAll.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuResetAll.Size = New System.Drawing.Size(212, 22)
         Me.mnuResetAll.Text = "Reset &All Devices"
         '
         'mnuResetSingle
         '
         Me.mnuResetSingle.Name = "mnuResetSingle"
-        Me.mnuResetSingle.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuResetSingle.Size = New System.Drawing.Size(212, 22)
         Me.mnuResetSingle.Text = "Reset Single &Device"
         '
         'mnuResetUpdated
         '
         Me.mnuResetUpdated.Name = "mnuResetUpdated"
-        Me.mnuResetUpdated.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuResetUpdated.Size = New System.Drawing.Size(212, 22)
         Me.mnuResetUpdated.Text = "&Reset Updated Devices"
         '
         'mnuResetSelected
         '
         Me.mnuResetSelected.Name = "mnuResetSelected"
-        Me.mnuResetSelected.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuResetSelected.Size = New System.Drawing.Size(212, 22)
         Me.mnuResetSelected.Text = "Reset Selected Dev&ices..."
         '
         'mnuCommBar3
@@ -453,13 +453,13 @@ Partial Class frmMaine
         'mnuVerifyDevices
         '
         Me.mnuVerifyDevices.Name = "mnuVerifyDevices"
-        Me.mnuVerifyDevices.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuVerifyDevices.Size = New System.Drawing.Size(212, 22)
         Me.mnuVerifyDevices.Text = "&Verify Devices..."
         '
         'mnuVerifySingle
         '
         Me.mnuVerifySingle.Name = "mnuVerifySingle"
-        Me.mnuVerifySingle.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuVerifySingle.Size = New System.Drawing.Size(212, 22)
         Me.mnuVerifySingle.Text = "V&erify Single Device..."
         '
         'mnuCommBar4
@@ -470,7 +470,7 @@ Partial Class frmMaine
         'mnuRecovery
         '
         Me.mnuRecovery.Name = "mnuRecovery"
-        Me.mnuRecovery.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuRecovery.Size = New System.Drawing.Size(212, 22)
         Me.mnuRecovery.Text = "Recover Missing Devices..."
         '
         'mnuCommBar5
@@ -481,25 +481,25 @@ Partial Class frmMaine
         'mnuNetworkDiag
         '
         Me.mnuNetworkDiag.Name = "mnuNetworkDiag"
-        Me.mnuNetworkDiag.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuNetworkDiag.Size = New System.Drawing.Size(212, 22)
         Me.mnuNetworkDiag.Text = "Net&work Diagnostics..."
         '
         'mnuPagingDiagnostics
         '
         Me.mnuPagingDiagnostics.Name = "mnuPagingDiagnostics"
-        Me.mnuPagingDiagnostics.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuPagingDiagnostics.Size = New System.Drawing.Size(212, 22)
         Me.mnuPagingDiagnostics.Text = "Paging Diagn&ostics..."
         '
         'mnuSamplePage
         '
         Me.mnuSamplePage.Name = "mnuSamplePage"
-        Me.mnuSamplePage.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuSamplePage.Size = New System.Drawing.Size(212, 22)
         Me.mnuSamplePage.Text = "Send Sample Pa&ge..."
         '
         'mnuViewSyslog
         '
         Me.mnuViewSyslog.Name = "mnuViewSyslog"
-        Me.mnuViewSyslog.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuViewSyslog.Size = New System.Drawing.Size(212, 22)
         Me.mnuViewSyslog.Text = "View S&yslog Messages..."
         '
         'mnuCommBar6
@@ -510,26 +510,26 @@ Partial Class frmMaine
         'mnuFirmware
         '
         Me.mnuFirmware.Name = "mnuFirmware"
-        Me.mnuFirmware.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuFirmware.Size = New System.Drawing.Size(212, 22)
         Me.mnuFirmware.Text = "Program &Firmware..."
         '
         'mnuUploadFiles
         '
         Me.mnuUploadFiles.Name = "mnuUploadFiles"
-        Me.mnuUploadFiles.Size = New System.Drawing.Size(212, CiscoImg)
+        Me.mnuUploadFiles.Size = New System.Drawing.Size(212, 22)
         Me.mnuUploadFiles.Text = "Upload Device Files..."
         '
         'mnuDevice
         '
         Me.mnuDevice.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAddSampleDevices, Me.mnuDeviceBar1, Me.mnuRemoveAll, Me.mnuRemoveSelected, Me.mnuDeviceBar2, Me.mnuReplaceDevices, Me.mnuDeviceBar3, Me.mnuFindDevice, Me.mnuDeviceBar4, Me.mnuIgnoreList})
         Me.mnuDevice.Name = "mnuDevice"
-        Me.mnuDevice.Size = New System.Drawing.Size(54, GenericImg)
+        Me.mnuDevice.Size = New System.Drawing.Size(54, 19)
         Me.mnuDevice.Text = "&Device"
         '
         'mnuAddSampleDevices
         '
         Me.mnuAddSampleDevices.Name = "mnuAddSampleDevices"
-        Me.mnuAddSampleDevices.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuAddSampleDevices.Size = New System.Drawing.Size(216, 22)
         Me.mnuAddSampleDevices.Text = "&Add Sample Devices..."
         '
         'mnuDeviceBar1
@@ -540,13 +540,13 @@ Partial Class frmMaine
         'mnuRemoveAll
         '
         Me.mnuRemoveAll.Name = "mnuRemoveAll"
-        Me.mnuRemoveAll.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuRemoveAll.Size = New System.Drawing.Size(216, 22)
         Me.mnuRemoveAll.Text = "&Remove All Devices"
         '
         'mnuRemoveSelected
         '
         Me.mnuRemoveSelected.Name = "mnuRemoveSelected"
-        Me.mnuRemoveSelected.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuRemoveSelected.Size = New System.Drawing.Size(216, 22)
         Me.mnuRemoveSelected.Text = "Remove &Selected Devices..."
         '
         'mnuDeviceBar2
@@ -557,7 +557,7 @@ Partial Class frmMaine
         'mnuReplaceDevices
         '
         Me.mnuReplaceDevices.Name = "mnuReplaceDevices"
-        Me.mnuReplaceDevices.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuReplaceDevices.Size = New System.Drawing.Size(216, 22)
         Me.mnuReplaceDevices.Text = "Re&place Devices..."
         '
         'mnuDeviceBar3
@@ -568,7 +568,7 @@ Partial Class frmMaine
         'mnuFindDevice
         '
         Me.mnuFindDevice.Name = "mnuFindDevice"
-        Me.mnuFindDevice.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuFindDevice.Size = New System.Drawing.Size(216, 22)
         Me.mnuFindDevice.Text = "&Find Device in Tree..."
         '
         'mnuDeviceBar4
@@ -579,20 +579,20 @@ Partial Class frmMaine
         'mnuIgnoreList
         '
         Me.mnuIgnoreList.Name = "mnuIgnoreList"
-        Me.mnuIgnoreList.Size = New System.Drawing.Size(216, CiscoImg)
+        Me.mnuIgnoreList.Size = New System.Drawing.Size(216, 22)
         Me.mnuIgnoreList.Text = "Ignore &List..."
         '
         'mnuSecurityMain
         '
         Me.mnuSecurityMain.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuSecurePermissions, Me.mnuSecurityBar1, Me.mnuPasswdChange, Me.mnuPasswdSet, Me.mnuSecurityBar2, Me.mnuPasswdRemove, Me.mnuSecurityBar3, Me.mnuHidePasswd, Me.mnuSecurityBar4, Me.mnuSecureComm, Me.mnuSecureAdjust, Me.mnuSecurityBar5, Me.mnuCSR, Me.mnuSecurityBar6, Me.mnuEncryption})
         Me.mnuSecurityMain.Name = "mnuSecurityMain"
-        Me.mnuSecurityMain.Size = New System.Drawing.Size(61, GenericImg)
+        Me.mnuSecurityMain.Size = New System.Drawing.Size(61, 19)
         Me.mnuSecurityMain.Text = "Sec&urity"
         '
         'mnuSecurePermissions
         '
         Me.mnuSecurePermissions.Name = "mnuSecurePermissions"
-        Me.mnuSecurePermissions.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuSecurePermissions.Size = New System.Drawing.Size(260, 22)
         Me.mnuSecurePermissions.Text = "Security and &Permissions..."
         '
         'mnuSecurityBar1
@@ -603,13 +603,13 @@ Partial Class frmMaine
         'mnuPasswdChange
         '
         Me.mnuPasswdChange.Name = "mnuPasswdChange"
-        Me.mnuPasswdChange.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuPasswdChange.Size = New System.Drawing.Size(260, 22)
         Me.mnuPasswdChange.Text = "&Change Device Passwords..."
         '
         'mnuPasswdSet
         '
         Me.mnuPasswdSet.Name = "mnuPasswdSet"
-        Me.mnuPasswdSet.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuPasswdSet.Size = New System.Drawing.Size(260, 22)
         Me.mnuPasswdSet.Text = "&Set Main Tool Password..."
         '
         'mnuSecurityBar2
@@ -620,7 +620,7 @@ Partial Class frmMaine
         'mnuPasswdRemove
         '
         Me.mnuPasswdRemove.Name = "mnuPasswdRemove"
-        Me.mnuPasswdRemove.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuPasswdRemove.Size = New System.Drawing.Size(260, 22)
         Me.mnuPasswdRemove.Text = "&Remove All Tool Passwords..."
         '
         'mnuSecurityBar3
@@ -631,7 +631,7 @@ Partial Class frmMaine
         'mnuHidePasswd
         '
         Me.mnuHidePasswd.Name = "mnuHidePasswd"
-        Me.mnuHidePasswd.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuHidePasswd.Size = New System.Drawing.Size(260, 22)
         Me.mnuHidePasswd.Text = "&Hide Invalid Password Devices"
         '
         'mnuSecurityBar4
@@ -642,13 +642,13 @@ Partial Class frmMaine
         'mnuSecureComm
         '
         Me.mnuSecureComm.Name = "mnuSecureComm"
-        Me.mnuSecureComm.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuSecureComm.Size = New System.Drawing.Size(260, 22)
         Me.mnuSecureComm.Text = "&Manage Secure Communications..."
         '
         'mnuSecureAdjust
         '
         Me.mnuSecureAdjust.Name = "mnuSecureAdjust"
-        Me.mnuSecureAdjust.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuSecureAdjust.Size = New System.Drawing.Size(260, 22)
         Me.mnuSecureAdjust.Text = "&Adjust Communication Protocols..."
         '
         'mnuSecurityBar5
@@ -659,7 +659,7 @@ Partial Class frmMaine
         'mnuCSR
         '
         Me.mnuCSR.Name = "mnuCSR"
-        Me.mnuCSR.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuCSR.Size = New System.Drawing.Size(260, 22)
         Me.mnuCSR.Text = "Certificate Signing Request..."
         '
         'mnuSecurityBar6
@@ -670,44 +670,44 @@ Partial Class frmMaine
         'mnuEncryption
         '
         Me.mnuEncryption.Name = "mnuEncryption"
-        Me.mnuEncryption.Size = New System.Drawing.Size(260, CiscoImg)
+        Me.mnuEncryption.Size = New System.Drawing.Size(260, 22)
         Me.mnuEncryption.Text = "Manage &VoIP Protocol Encryption..."
         '
         'mnuProgramming
         '
         Me.mnuProgramming.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAssignIP, Me.mnuAssignNames, Me.mnuAssignDialCodes, Me.mnuAssignNetwork, Me.mnuAssignFallback, Me.mnuProgrammingBar1, Me.mnuClearDNS, Me.mnuProgrammingBar2, Me.mnuChannelMode, Me.mnuSetFeatures, Me.mnuProgrammingBar3, Me.mnuVolumeAdjustments})
         Me.mnuProgramming.Name = "mnuProgramming"
-        Me.mnuProgramming.Size = New System.Drawing.Size(93, GenericImg)
+        Me.mnuProgramming.Size = New System.Drawing.Size(93, 19)
         Me.mnuProgramming.Text = "&Programming"
         '
         'mnuAssignIP
         '
         Me.mnuAssignIP.Name = "mnuAssignIP"
-        Me.mnuAssignIP.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuAssignIP.Size = New System.Drawing.Size(244, 22)
         Me.mnuAssignIP.Text = "Assign IP &Addresses..."
         '
         'mnuAssignNames
         '
         Me.mnuAssignNames.Name = "mnuAssignNames"
-        Me.mnuAssignNames.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuAssignNames.Size = New System.Drawing.Size(244, 22)
         Me.mnuAssignNames.Text = "Assign Device &Names..."
         '
         'mnuAssignDialCodes
         '
         Me.mnuAssignDialCodes.Name = "mnuAssignDialCodes"
-        Me.mnuAssignDialCodes.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuAssignDialCodes.Size = New System.Drawing.Size(244, 22)
         Me.mnuAssignDialCodes.Text = "Assign &Dial Codes..."
         '
         'mnuAssignNetwork
         '
         Me.mnuAssignNetwork.Name = "mnuAssignNetwork"
-        Me.mnuAssignNetwork.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuAssignNetwork.Size = New System.Drawing.Size(244, 22)
         Me.mnuAssignNetwork.Text = "Assign Local Net&work Settings..."
         '
         'mnuAssignFallback
         '
         Me.mnuAssignFallback.Name = "mnuAssignFallback"
-        Me.mnuAssignFallback.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuAssignFallback.Size = New System.Drawing.Size(244, 22)
         Me.mnuAssignFallback.Text = "Assign DHCP Fall&back Settings..."
         '
         'mnuProgrammingBar1
@@ -718,7 +718,7 @@ Partial Class frmMaine
         'mnuClearDNS
         '
         Me.mnuClearDNS.Name = "mnuClearDNS"
-        Me.mnuClearDNS.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuClearDNS.Size = New System.Drawing.Size(244, 22)
         Me.mnuClearDNS.Text = "&Clear DNS Settings..."
         '
         'mnuProgrammingBar2
@@ -729,13 +729,13 @@ Partial Class frmMaine
         'mnuChannelMode
         '
         Me.mnuChannelMode.Name = "mnuChannelMode"
-        Me.mnuChannelMode.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuChannelMode.Size = New System.Drawing.Size(244, 22)
         Me.mnuChannelMode.Text = "Set Channel &Mode..."
         '
         'mnuSetFeatures
         '
         Me.mnuSetFeatures.Name = "mnuSetFeatures"
-        Me.mnuSetFeatures.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuSetFeatures.Size = New System.Drawing.Size(244, 22)
         Me.mnuSetFeatures.Text = "Set System &Features..."
         '
         'mnuProgrammingBar3
@@ -746,38 +746,38 @@ Partial Class frmMaine
         'mnuVolumeAdjustments
         '
         Me.mnuVolumeAdjustments.Name = "mnuVolumeAdjustments"
-        Me.mnuVolumeAdjustments.Size = New System.Drawing.Size(244, CiscoImg)
+        Me.mnuVolumeAdjustments.Size = New System.Drawing.Size(244, 22)
         Me.mnuVolumeAdjustments.Text = "&Volume Adjustments..."
         '
         'mnuSystem
         '
         Me.mnuSystem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDialCodeLength, Me.mnuNetworkSettings, Me.mnuScope, Me.mnuVolumeOffsets, Me.mnuSystemBar1, Me.mnuStaticCache, Me.mnuGroupCache, Me.mnuGroupMember, Me.mnuCIDRinging, Me.mnuCodeTranslation, Me.mnuControlGroups})
         Me.mnuSystem.Name = "mnuSystem"
-        Me.mnuSystem.Size = New System.Drawing.Size(57, GenericImg)
+        Me.mnuSystem.Size = New System.Drawing.Size(57, 19)
         Me.mnuSystem.Text = "&System"
         '
         'mnuDialCodeLength
         '
         Me.mnuDialCodeLength.Name = "mnuDialCodeLength"
-        Me.mnuDialCodeLength.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuDialCodeLength.Size = New System.Drawing.Size(221, 22)
         Me.mnuDialCodeLength.Text = "&Dial Code Length..."
         '
         'mnuNetworkSettings
         '
         Me.mnuNetworkSettings.Name = "mnuNetworkSettings"
-        Me.mnuNetworkSettings.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuNetworkSettings.Size = New System.Drawing.Size(221, 22)
         Me.mnuNetworkSettings.Text = "System &Network Settings..."
         '
         'mnuScope
         '
         Me.mnuScope.Name = "mnuScope"
-        Me.mnuScope.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuScope.Size = New System.Drawing.Size(221, 22)
         Me.mnuScope.Text = "Global &Scope Definitions..."
         '
         'mnuVolumeOffsets
         '
         Me.mnuVolumeOffsets.Name = "mnuVolumeOffsets"
-        Me.mnuVolumeOffsets.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuVolumeOffsets.Size = New System.Drawing.Size(221, 22)
         Me.mnuVolumeOffsets.Text = "&Volume Offsets..."
         '
         'mnuSystemBar1
@@ -788,50 +788,50 @@ Partial Class frmMaine
         'mnuStaticCache
         '
         Me.mnuStaticCache.Name = "mnuStaticCache"
-        Me.mnuStaticCache.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuStaticCache.Size = New System.Drawing.Size(221, 22)
         Me.mnuStaticCache.Text = "&Phone Book..."
         '
         'mnuGroupCache
         '
         Me.mnuGroupCache.Name = "mnuGroupCache"
-        Me.mnuGroupCache.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuGroupCache.Size = New System.Drawing.Size(221, 22)
         Me.mnuGroupCache.Text = "&Audio Groups..."
         '
         'mnuGroupMember
         '
         Me.mnuGroupMember.Name = "mnuGroupMember"
-        Me.mnuGroupMember.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuGroupMember.Size = New System.Drawing.Size(221, 22)
         Me.mnuGroupMember.Text = "Audio Group &Membership..."
         '
         'mnuCIDRinging
         '
         Me.mnuCIDRinging.Name = "mnuCIDRinging"
-        Me.mnuCIDRinging.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuCIDRinging.Size = New System.Drawing.Size(221, 22)
         Me.mnuCIDRinging.Text = "&CID Ringing..."
         '
         'mnuCodeTranslation
         '
         Me.mnuCodeTranslation.Name = "mnuCodeTranslation"
-        Me.mnuCodeTranslation.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuCodeTranslation.Size = New System.Drawing.Size(221, 22)
         Me.mnuCodeTranslation.Text = "Code &Translation..."
         '
         'mnuControlGroups
         '
         Me.mnuControlGroups.Name = "mnuControlGroups"
-        Me.mnuControlGroups.Size = New System.Drawing.Size(221, CiscoImg)
+        Me.mnuControlGroups.Size = New System.Drawing.Size(221, 22)
         Me.mnuControlGroups.Text = "C&ontrol Groups..."
         '
         'mnuConflicts
         '
         Me.mnuConflicts.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAllConflicts, Me.mnuConflictsBar1, Me.mnuDialCodeLengthConflicts, Me.mnuDialCodeConflicts, Me.mnuIPConflicts, Me.mnuSIPConflicts, Me.mnuConflictsBar2, Me.mnuFeatureDefs, Me.mnuConflictsBar3, Me.mnuDeviceCleanup})
         Me.mnuConflicts.Name = "mnuConflicts"
-        Me.mnuConflicts.Size = New System.Drawing.Size(66, GenericImg)
+        Me.mnuConflicts.Size = New System.Drawing.Size(66, 19)
         Me.mnuConflicts.Text = "Co&nflicts"
         '
         'mnuAllConflicts
         '
         Me.mnuAllConflicts.Name = "mnuAllConflicts"
-        Me.mnuAllConflicts.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuAllConflicts.Size = New System.Drawing.Size(203, 22)
         Me.mnuAllConflicts.Text = "View &All Conflicts..."
         '
         'mnuConflictsBar1
@@ -842,25 +842,25 @@ Partial Class frmMaine
         'mnuDialCodeLengthConflicts
         '
         Me.mnuDialCodeLengthConflicts.Name = "mnuDialCodeLengthConflicts"
-        Me.mnuDialCodeLengthConflicts.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuDialCodeLengthConflicts.Size = New System.Drawing.Size(203, 22)
         Me.mnuDialCodeLengthConflicts.Text = "Dial Code &Lengths..."
         '
         'mnuDialCodeConflicts
         '
         Me.mnuDialCodeConflicts.Name = "mnuDialCodeConflicts"
-        Me.mnuDialCodeConflicts.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuDialCodeConflicts.Size = New System.Drawing.Size(203, 22)
         Me.mnuDialCodeConflicts.Text = "&Dial Code Conflicts..."
         '
         'mnuIPConflicts
         '
         Me.mnuIPConflicts.Name = "mnuIPConflicts"
-        Me.mnuIPConflicts.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuIPConflicts.Size = New System.Drawing.Size(203, 22)
         Me.mnuIPConflicts.Text = "&IP Address Conflicts..."
         '
         'mnuSIPConflicts
         '
         Me.mnuSIPConflicts.Name = "mnuSIPConflicts"
-        Me.mnuSIPConflicts.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuSIPConflicts.Size = New System.Drawing.Size(203, 22)
         Me.mnuSIPConflicts.Text = "&SIP Address Conflicts..."
         '
         'mnuConflictsBar2
@@ -871,7 +871,7 @@ Partial Class frmMaine
         'mnuFeatureDefs
         '
         Me.mnuFeatureDefs.Name = "mnuFeatureDefs"
-        Me.mnuFeatureDefs.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuFeatureDefs.Size = New System.Drawing.Size(203, 22)
         Me.mnuFeatureDefs.Text = "Unrecognized Features..."
         '
         'mnuConflictsBar3
@@ -882,20 +882,20 @@ Partial Class frmMaine
         'mnuDeviceCleanup
         '
         Me.mnuDeviceCleanup.Name = "mnuDeviceCleanup"
-        Me.mnuDeviceCleanup.Size = New System.Drawing.Size(203, CiscoImg)
+        Me.mnuDeviceCleanup.Size = New System.Drawing.Size(203, 22)
         Me.mnuDeviceCleanup.Text = "Device &Cleanup..."
         '
         'mnuHelp
         '
         Me.mnuHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAbout})
         Me.mnuHelp.Name = "mnuHelp"
-        Me.mnuHelp.Size = New System.Drawing.Size(IPConsoleImg, GenericImg)
+        Me.mnuHelp.Size = New System.Drawing.Size(44, 19)
         Me.mnuHelp.Text = "&Help"
         '
         'mnuAbout
         '
         Me.mnuAbout.Name = "mnuAbout"
-        Me.mnuAbout.Size = New System.Drawing.Size(116, CiscoImg)
+        Me.mnuAbout.Size = New System.Drawing.Size(116, 22)
         Me.mnuAbout.Text = "&About..."
         '
         'BoxContextMenu
@@ -907,19 +907,19 @@ Partial Class frmMaine
         'mnuBoxContextScan
         '
         Me.mnuBoxContextScan.Name = "mnuBoxContextScan"
-        Me.mnuBoxContextScan.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextScan.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextScan.Text = "&Scan Device"
         '
         'mnuBoxContextReset
         '
         Me.mnuBoxContextReset.Name = "mnuBoxContextReset"
-        Me.mnuBoxContextReset.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextReset.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextReset.Text = "&Reset Device"
         '
         'mnuBoxContextUpdate
         '
         Me.mnuBoxContextUpdate.Name = "mnuBoxContextUpdate"
-        Me.mnuBoxContextUpdate.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextUpdate.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextUpdate.Text = "&Update Device"
         '
         'mnuBoxContextBar1
@@ -930,7 +930,7 @@ Partial Class frmMaine
         'mnuBoxContextVerify
         '
         Me.mnuBoxContextVerify.Name = "mnuBoxContextVerify"
-        Me.mnuBoxContextVerify.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextVerify.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextVerify.Text = "&Verify Device..."
         '
         'mnuBoxContextBar2
@@ -941,13 +941,13 @@ Partial Class frmMaine
         'mnuBoxContextRecovery
         '
         Me.mnuBoxContextRecovery.Name = "mnuBoxContextRecovery"
-        Me.mnuBoxContextRecovery.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextRecovery.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextRecovery.Text = "Re&cover Device..."
         '
         'mnuBoxContextReplace
         '
         Me.mnuBoxContextReplace.Name = "mnuBoxContextReplace"
-        Me.mnuBoxContextReplace.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextReplace.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextReplace.Text = "Replace Device..."
         '
         'mnuBoxContextBar3
@@ -958,7 +958,7 @@ Partial Class frmMaine
         'mnuBoxContextShutdown
         '
         Me.mnuBoxContextShutdown.Name = "mnuBoxContextShutdown"
-        Me.mnuBoxContextShutdown.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextShutdown.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextShutdown.Text = "Shut &Down Device..."
         '
         'mnuBoxContextBar4
@@ -969,13 +969,13 @@ Partial Class frmMaine
         'mnuBoxContextAssignIP
         '
         Me.mnuBoxContextAssignIP.Name = "mnuBoxContextAssignIP"
-        Me.mnuBoxContextAssignIP.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextAssignIP.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextAssignIP.Text = "&Assign IP Address..."
         '
         'mnuBoxContextFirmware
         '
         Me.mnuBoxContextFirmware.Name = "mnuBoxContextFirmware"
-        Me.mnuBoxContextFirmware.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextFirmware.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextFirmware.Text = "&Program Firmware..."
         '
         'mnuBoxContextBar5
@@ -986,13 +986,13 @@ Partial Class frmMaine
         'mnuBoxContextRemove
         '
         Me.mnuBoxContextRemove.Name = "mnuBoxContextRemove"
-        Me.mnuBoxContextRemove.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextRemove.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextRemove.Text = "Re&move Device"
         '
         'mnuBoxContextRemoveIgnore
         '
         Me.mnuBoxContextRemoveIgnore.Name = "mnuBoxContextRemoveIgnore"
-        Me.mnuBoxContextRemoveIgnore.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextRemoveIgnore.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextRemoveIgnore.Text = "R&emove And Ignore"
         '
         'mnuBoxContextBar6
@@ -1003,7 +1003,7 @@ Partial Class frmMaine
         'mnuBoxContextViewFiles
         '
         Me.mnuBoxContextViewFiles.Name = "mnuBoxContextViewFiles"
-        Me.mnuBoxContextViewFiles.Size = New System.Drawing.Size(181, CiscoImg)
+        Me.mnuBoxContextViewFiles.Size = New System.Drawing.Size(181, 22)
         Me.mnuBoxContextViewFiles.Text = "View Cached &Files..."
         '
         'DefaultContextMenu
@@ -1015,19 +1015,19 @@ Partial Class frmMaine
         'mnuExpandNode
         '
         Me.mnuExpandNode.Name = "mnuExpandNode"
-        Me.mnuExpandNode.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuExpandNode.Size = New System.Drawing.Size(176, 22)
         Me.mnuExpandNode.Text = "E&xpand Node"
         '
         'mnuCollapseNode
         '
         Me.mnuCollapseNode.Name = "mnuCollapseNode"
-        Me.mnuCollapseNode.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuCollapseNode.Size = New System.Drawing.Size(176, 22)
         Me.mnuCollapseNode.Text = "C&ollapse Node"
         '
         'mnuCollapseChildren
         '
         Me.mnuCollapseChildren.Name = "mnuCollapseChildren"
-        Me.mnuCollapseChildren.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuCollapseChildren.Size = New System.Drawing.Size(176, 22)
         Me.mnuCollapseChildren.Text = "Collapse Chil&dren"
         '
         'mnuDefaultContextBar1
@@ -1038,13 +1038,13 @@ Partial Class frmMaine
         'mnuExpandTree
         '
         Me.mnuExpandTree.Name = "mnuExpandTree"
-        Me.mnuExpandTree.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuExpandTree.Size = New System.Drawing.Size(176, 22)
         Me.mnuExpandTree.Text = "&Expand Entire Tree"
         '
         'mnuCollapseTree
         '
         Me.mnuCollapseTree.Name = "mnuCollapseTree"
-        Me.mnuCollapseTree.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuCollapseTree.Size = New System.Drawing.Size(176, 22)
         Me.mnuCollapseTree.Text = "&Collapse Entire Tree"
         '
         'mnuDefaultContextBar2
@@ -1055,7 +1055,7 @@ Partial Class frmMaine
         'mnuViewSubnets
         '
         Me.mnuViewSubnets.Name = "mnuViewSubnets"
-        Me.mnuViewSubnets.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuViewSubnets.Size = New System.Drawing.Size(176, 22)
         Me.mnuViewSubnets.Text = "View &Subnets"
         '
         'mnuDefaultContextBar3
@@ -1066,7 +1066,7 @@ Partial Class frmMaine
         'mnuRebuildTree
         '
         Me.mnuRebuildTree.Name = "mnuRebuildTree"
-        Me.mnuRebuildTree.Size = New System.Drawing.Size(176, CiscoImg)
+        Me.mnuRebuildTree.Size = New System.Drawing.Size(176, 22)
         Me.mnuRebuildTree.Text = "&Rebuild Device Tree"
         '
         'JobInfoImages
@@ -1078,11 +1078,11 @@ Partial Class frmMaine
         '
         'ToolStrip1
         '
-        Me.ToolStrip1.ImageScalingSize = New System.Drawing.Size(MasterClockImg, MasterClockImg)
+        Me.ToolStrip1.ImageScalingSize = New System.Drawing.Size(32, 32)
         Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsButtonNetworks, Me.tsButtonJobInfo, Me.tsSeparator1, Me.tsButtonSave, Me.tsSeparator2, Me.tsButtonScan, Me.tsButtonUpdate, Me.tsButtonReset, Me.tsButtonAssignIP, Me.tsSeparator3, Me.tsButtonStaticCache, Me.tsButtonGroupCache, Me.tsButtonGroupMember, Me.tsButtonControlGroups, Me.tsSeparator4, Me.tsButtonSecurity, Me.tsSeparator5, Me.tsButtonConflicts, Me.tsButtonCleanup})
-        Me.ToolStrip1.Location = New System.Drawing.Point(0, DigitalClockImg)
+        Me.ToolStrip1.Location = New System.Drawing.Point(0, 23)
         Me.ToolStrip1.Name = "ToolStrip1"
-        Me.ToolStrip1.Size = New System.Drawing.Size(770, SerialImg)
+        Me.ToolStrip1.Size = New System.Drawing.Size(770, 39)
         Me.ToolStrip1.TabIndex = 9
         '
         'tsButtonNetworks
@@ -1090,7 +1090,7 @@ Partial Class frmMaine
         Me.tsButtonNetworks.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonNetworks.Image = CType(resources.GetObject("tsButtonNetworks.Image"), System.Drawing.Image)
         Me.tsButtonNetworks.Name = "tsButtonNetworks"
-        Me.tsButtonNetworks.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonNetworks.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonNetworks.ToolTipText = "Networks"
         '
         'tsButtonJobInfo
@@ -1098,42 +1098,42 @@ Partial Class frmMaine
         Me.tsButtonJobInfo.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonJobInfo.Image = CType(resources.GetObject("tsButtonJobInfo.Image"), System.Drawing.Image)
         Me.tsButtonJobInfo.Name = "tsButtonJobInfo"
-        Me.tsButtonJobInfo.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonJobInfo.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonJobInfo.ToolTipText = "Job Information"
         '
         'tsSeparator1
         '
         Me.tsSeparator1.Name = "tsSeparator1"
-        Me.tsSeparator1.Size = New System.Drawing.Size(6, SerialImg)
+        Me.tsSeparator1.Size = New System.Drawing.Size(6, 39)
         '
         'tsButtonSave
         '
         Me.tsButtonSave.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonSave.Image = CType(resources.GetObject("tsButtonSave.Image"), System.Drawing.Image)
         Me.tsButtonSave.Name = "tsButtonSave"
-        Me.tsButtonSave.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonSave.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonSave.ToolTipText = "Save Snapshot"
         '
         'tsSeparator2
         '
         Me.tsSeparator2.Name = "tsSeparator2"
-        Me.tsSeparator2.Size = New System.Drawing.Size(6, SerialImg)
+        Me.tsSeparator2.Size = New System.Drawing.Size(6, 39)
         '
         'tsButtonScan
         '
         Me.tsButtonScan.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.tsButtonScan.DropDownButtonWidth = SoftPageImg
+        Me.tsButtonScan.DropDownButtonWidth = 18
         Me.tsButtonScan.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuTSScanAll, Me.mnuTSScanMissing})
         Me.tsButtonScan.Image = CType(resources.GetObject("tsButtonScan.Image"), System.Drawing.Image)
         Me.tsButtonScan.Name = "tsButtonScan"
-        Me.tsButtonScan.Size = New System.Drawing.Size(55, SignSpkrImg)
+        Me.tsButtonScan.Size = New System.Drawing.Size(55, 36)
         Me.tsButtonScan.ToolTipText = "Scan"
         '
         'mnuTSScanAll
         '
         Me.mnuTSScanAll.Image = CType(resources.GetObject("mnuTSScanAll.Image"), System.Drawing.Image)
         Me.mnuTSScanAll.Name = "mnuTSScanAll"
-        Me.mnuTSScanAll.Size = New System.Drawing.Size(186, CiscoImg)
+        Me.mnuTSScanAll.Size = New System.Drawing.Size(186, 22)
         Me.mnuTSScanAll.Text = "Scan All Devices"
         Me.mnuTSScanAll.ToolTipText = "Scan All Devices"
         '
@@ -1141,7 +1141,7 @@ Partial Class frmMaine
         '
         Me.mnuTSScanMissing.Image = CType(resources.GetObject("mnuTSScanMissing.Image"), System.Drawing.Image)
         Me.mnuTSScanMissing.Name = "mnuTSScanMissing"
-        Me.mnuTSScanMissing.Size = New System.Drawing.Size(186, CiscoImg)
+        Me.mnuTSScanMissing.Size = New System.Drawing.Size(186, 22)
         Me.mnuTSScanMissing.Text = "Scan Missing Devices"
         Me.mnuTSScanMissing.ToolTipText = "Scan Missing Devices"
         '
@@ -1150,7 +1150,7 @@ Partial Class frmMaine
         Me.tsButtonUpdate.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonUpdate.Image = CType(resources.GetObject("tsButtonUpdate.Image"), System.Drawing.Image)
         Me.tsButtonUpdate.Name = "tsButtonUpdate"
-        Me.tsButtonUpdate.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonUpdate.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonUpdate.ToolTipText = "Update Changed Devices"
         '
         'tsButtonReset
@@ -1158,7 +1158,7 @@ Partial Class frmMaine
         Me.tsButtonReset.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonReset.Image = CType(resources.GetObject("tsButtonReset.Image"), System.Drawing.Image)
         Me.tsButtonReset.Name = "tsButtonReset"
-        Me.tsButtonReset.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonReset.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonReset.ToolTipText = "Reset Updated Devices"
         '
         'tsButtonAssignIP
@@ -1166,20 +1166,20 @@ Partial Class frmMaine
         Me.tsButtonAssignIP.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonAssignIP.Image = CType(resources.GetObject("tsButtonAssignIP.Image"), System.Drawing.Image)
         Me.tsButtonAssignIP.Name = "tsButtonAssignIP"
-        Me.tsButtonAssignIP.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonAssignIP.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonAssignIP.ToolTipText = "Assign IP Addresses"
         '
         'tsSeparator3
         '
         Me.tsSeparator3.Name = "tsSeparator3"
-        Me.tsSeparator3.Size = New System.Drawing.Size(6, SerialImg)
+        Me.tsSeparator3.Size = New System.Drawing.Size(6, 39)
         '
         'tsButtonStaticCache
         '
         Me.tsButtonStaticCache.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonStaticCache.Image = CType(resources.GetObject("tsButtonStaticCache.Image"), System.Drawing.Image)
         Me.tsButtonStaticCache.Name = "tsButtonStaticCache"
-        Me.tsButtonStaticCache.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonStaticCache.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonStaticCache.ToolTipText = "Phone Book"
         '
         'tsButtonGroupCache
@@ -1187,7 +1187,7 @@ Partial Class frmMaine
         Me.tsButtonGroupCache.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonGroupCache.Image = CType(resources.GetObject("tsButtonGroupCache.Image"), System.Drawing.Image)
         Me.tsButtonGroupCache.Name = "tsButtonGroupCache"
-        Me.tsButtonGroupCache.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonGroupCache.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonGroupCache.ToolTipText = "Audio Groups"
         '
         'tsButtonGroupMember
@@ -1195,7 +1195,7 @@ Partial Class frmMaine
         Me.tsButtonGroupMember.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonGroupMember.Image = CType(resources.GetObject("tsButtonGroupMember.Image"), System.Drawing.Image)
         Me.tsButtonGroupMember.Name = "tsButtonGroupMember"
-        Me.tsButtonGroupMember.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonGroupMember.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonGroupMember.ToolTipText = "Audio Group Membership"
         '
         'tsButtonControlGroups
@@ -1203,33 +1203,33 @@ Partial Class frmMaine
         Me.tsButtonControlGroups.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonControlGroups.Image = CType(resources.GetObject("tsButtonControlGroups.Image"), System.Drawing.Image)
         Me.tsButtonControlGroups.Name = "tsButtonControlGroups"
-        Me.tsButtonControlGroups.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonControlGroups.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonControlGroups.ToolTipText = "Control Groups"
         '
         'tsSeparator4
         '
         Me.tsSeparator4.Name = "tsSeparator4"
-        Me.tsSeparator4.Size = New System.Drawing.Size(6, SerialImg)
+        Me.tsSeparator4.Size = New System.Drawing.Size(6, 39)
         '
         'tsButtonSecurity
         '
         Me.tsButtonSecurity.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonSecurity.Image = CType(resources.GetObject("tsButtonSecurity.Image"), System.Drawing.Image)
         Me.tsButtonSecurity.Name = "tsButtonSecurity"
-        Me.tsButtonSecurity.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonSecurity.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonSecurity.ToolTipText = "Security and Permissions"
         '
         'tsSeparator5
         '
         Me.tsSeparator5.Name = "tsSeparator5"
-        Me.tsSeparator5.Size = New System.Drawing.Size(6, SerialImg)
+        Me.tsSeparator5.Size = New System.Drawing.Size(6, 39)
         '
         'tsButtonConflicts
         '
         Me.tsButtonConflicts.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonConflicts.Image = CType(resources.GetObject("tsButtonConflicts.Image"), System.Drawing.Image)
         Me.tsButtonConflicts.Name = "tsButtonConflicts"
-        Me.tsButtonConflicts.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonConflicts.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonConflicts.ToolTipText = "View All Conflicts"
         '
         'tsButtonCleanup
@@ -1237,7 +1237,7 @@ Partial Class frmMaine
         Me.tsButtonCleanup.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsButtonCleanup.Image = CType(resources.GetObject("tsButtonCleanup.Image"), System.Drawing.Image)
         Me.tsButtonCleanup.Name = "tsButtonCleanup"
-        Me.tsButtonCleanup.Size = New System.Drawing.Size(SignSpkrImg, SignSpkrImg)
+        Me.tsButtonCleanup.Size = New System.Drawing.Size(36, 36)
         Me.tsButtonCleanup.ToolTipText = "Device Cleanup"
         '
         'JobStatusStrip
@@ -1247,9 +1247,9 @@ Partial Class frmMaine
         Me.JobStatusStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.cmdJobClear, Me.lblJobInfo, Me.lblJobUpload})
         Me.JobStatusStrip.Location = New System.Drawing.Point(0, 62)
         Me.JobStatusStrip.Name = "JobStatusStrip"
-        Me.JobStatusStrip.Size = New System.Drawing.Size(770, VEMImg)
+        Me.JobStatusStrip.Size = New System.Drawing.Size(770, 28)
         Me.JobStatusStrip.SizingGrip = False
-        Me.JobStatusStrip.TabIndex = BoxOrangeImg
+        Me.JobStatusStrip.TabIndex = 10
         '
         'cmdJobClear
         '
@@ -1259,7 +1259,7 @@ Partial Class frmMaine
         Me.cmdJobClear.Name = "cmdJobClear"
         Me.cmdJobClear.Padding = New System.Windows.Forms.Padding(2, 0, 2, 0)
         Me.cmdJobClear.ShowDropDownArrow = False
-        Me.cmdJobClear.Size = New System.Drawing.Size(AnalogClockImg, TBGatewayImg)
+        Me.cmdJobClear.Size = New System.Drawing.Size(24, 26)
         Me.cmdJobClear.ToolTipText = "Clear Job Information"
         '
         'lblJobInfo
@@ -1270,7 +1270,7 @@ Partial Class frmMaine
         Me.lblJobInfo.LinkColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.lblJobInfo.Name = "lblJobInfo"
         Me.lblJobInfo.Padding = New System.Windows.Forms.Padding(5)
-        Me.lblJobInfo.Size = New System.Drawing.Size(93, DigitalClockImg)
+        Me.lblJobInfo.Size = New System.Drawing.Size(93, 23)
         Me.lblJobInfo.Text = "Job Information"
         '
         'lblJobUpload
@@ -1280,7 +1280,7 @@ Partial Class frmMaine
         Me.lblJobUpload.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.lblJobUpload.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
         Me.lblJobUpload.Name = "lblJobUpload"
-        Me.lblJobUpload.Size = New System.Drawing.Size(638, DigitalClockImg)
+        Me.lblJobUpload.Size = New System.Drawing.Size(638, 23)
         Me.lblJobUpload.Spring = True
         Me.lblJobUpload.Text = " Last Upload : None"
         Me.lblJobUpload.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -1291,8 +1291,8 @@ Partial Class frmMaine
         Me.MainStatusStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StatusLabelSecure, Me.StatusLabelProtocols, Me.StatusLabelMain, Me.StatusLabelNetwork})
         Me.MainStatusStrip.Location = New System.Drawing.Point(0, 521)
         Me.MainStatusStrip.Name = "MainStatusStrip"
-        Me.MainStatusStrip.Size = New System.Drawing.Size(770, VEMImg)
-        Me.MainStatusStrip.TabIndex = OWSpkrImg
+        Me.MainStatusStrip.Size = New System.Drawing.Size(770, 28)
+        Me.MainStatusStrip.TabIndex = 11
         '
         'StatusLabelSecure
         '
@@ -1301,7 +1301,7 @@ Partial Class frmMaine
         Me.StatusLabelSecure.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
         Me.StatusLabelSecure.Name = "StatusLabelSecure"
         Me.StatusLabelSecure.Padding = New System.Windows.Forms.Padding(4, 0, 4, 0)
-        Me.StatusLabelSecure.Size = New System.Drawing.Size(AnalogClockImg, DigitalClockImg)
+        Me.StatusLabelSecure.Size = New System.Drawing.Size(24, 23)
         '
         'StatusLabelProtocols
         '
@@ -1310,14 +1310,14 @@ Partial Class frmMaine
         Me.StatusLabelProtocols.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
         Me.StatusLabelProtocols.Name = "StatusLabelProtocols"
         Me.StatusLabelProtocols.Padding = New System.Windows.Forms.Padding(4, 0, 4, 0)
-        Me.StatusLabelProtocols.Size = New System.Drawing.Size(AnalogClockImg, DigitalClockImg)
+        Me.StatusLabelProtocols.Size = New System.Drawing.Size(24, 23)
         '
         'StatusLabelMain
         '
         Me.StatusLabelMain.Margin = New System.Windows.Forms.Padding(2, 3, 0, 2)
         Me.StatusLabelMain.Name = "StatusLabelMain"
         Me.StatusLabelMain.Padding = New System.Windows.Forms.Padding(4)
-        Me.StatusLabelMain.Size = New System.Drawing.Size(651, DigitalClockImg)
+        Me.StatusLabelMain.Size = New System.Drawing.Size(651, 23)
         Me.StatusLabelMain.Spring = True
         Me.StatusLabelMain.Text = "Ready"
         Me.StatusLabelMain.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -1328,7 +1328,7 @@ Partial Class frmMaine
         Me.StatusLabelNetwork.Margin = New System.Windows.Forms.Padding(2, 3, 0, 2)
         Me.StatusLabelNetwork.Name = "StatusLabelNetwork"
         Me.StatusLabelNetwork.Padding = New System.Windows.Forms.Padding(0, 4, 0, 4)
-        Me.StatusLabelNetwork.Size = New System.Drawing.Size(52, DigitalClockImg)
+        Me.StatusLabelNetwork.Size = New System.Drawing.Size(52, 23)
         Me.StatusLabelNetwork.Text = "Network"
         '
         'SCMain
@@ -1350,7 +1350,7 @@ Partial Class frmMaine
         Me.SCMain.Panel2.Padding = New System.Windows.Forms.Padding(0, 2, 2, 2)
         Me.SCMain.Size = New System.Drawing.Size(770, 431)
         Me.SCMain.SplitterDistance = DEF_SPLIT_DISTANCE
-        Me.SCMain.TabIndex = TBSpkrImg
+        Me.SCMain.TabIndex = 12
         Me.SCMain.Visible = False
         '
         'SCItems
@@ -1368,7 +1368,7 @@ Partial Class frmMaine
         '
         'SCItems.Panel2
         '
-        Me.SCItems.Panel2MinSize = VCSAdminImg
+        Me.SCItems.Panel2MinSize = 35
         Me.SCItems.Size = New System.Drawing.Size(248, 427)
         Me.SCItems.SplitterDistance = 390
         Me.SCItems.SplitterWidth = 2
@@ -1398,7 +1398,7 @@ Partial Class frmMaine
         '
         Me.treeHW.Dock = System.Windows.Forms.DockStyle.Fill
         Me.treeHW.HideSelection = False
-        Me.treeHW.Indent = TBGatewayImg
+        Me.treeHW.Indent = 26
         Me.treeHW.Location = New System.Drawing.Point(0, 0)
         Me.treeHW.Name = "treeHW"
         Me.treeHW.Size = New System.Drawing.Size(248, 202)
@@ -1421,7 +1421,7 @@ Partial Class frmMaine
         '
         Me.SCLegend.Panel2.Controls.Add(Me.lvLegend)
         Me.SCLegend.Size = New System.Drawing.Size(248, 186)
-        Me.SCLegend.SplitterDistance = VCSSysImg
+        Me.SCLegend.SplitterDistance = 25
         Me.SCLegend.SplitterWidth = 2
         Me.SCLegend.TabIndex = 0
         '
@@ -1434,7 +1434,7 @@ Partial Class frmMaine
         Me.cmdLegend.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
         Me.cmdLegend.Location = New System.Drawing.Point(0, 0)
         Me.cmdLegend.Name = "cmdLegend"
-        Me.cmdLegend.Size = New System.Drawing.Size(248, VCSSysImg)
+        Me.cmdLegend.Size = New System.Drawing.Size(248, 25)
         Me.cmdLegend.TabIndex = 0
         Me.cmdLegend.Text = "Legend"
         '
@@ -1489,13 +1489,13 @@ Partial Class frmMaine
         '
         Me.mnuSecureAdjustContext.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.mnuSecureAdjustContext.Name = "mnuSecureAdjustContext"
-        Me.mnuSecureAdjustContext.Size = New System.Drawing.Size(263, CiscoImg)
+        Me.mnuSecureAdjustContext.Size = New System.Drawing.Size(263, 22)
         Me.mnuSecureAdjustContext.Text = "Adjust Communication Protocols..."
         '
         'mnuProtocolSettings
         '
         Me.mnuProtocolSettings.Name = "mnuProtocolSettings"
-        Me.mnuProtocolSettings.Size = New System.Drawing.Size(263, CiscoImg)
+        Me.mnuProtocolSettings.Size = New System.Drawing.Size(263, 22)
         Me.mnuProtocolSettings.Text = "Communication Protocol Settings..."
         '
         'frmMaine

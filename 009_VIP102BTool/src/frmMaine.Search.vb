@@ -293,7 +293,7 @@ Partial Friend Class frmMaine
         Me.ehSearch.Dock = System.Windows.Forms.DockStyle.Top
         Me.ehSearch.Location = New System.Drawing.Point(0, 0)
         Me.ehSearch.Name = "ehSearch"
-        Me.ehSearch.Size = New System.Drawing.Size(248, VCSAdminImg)
+        Me.ehSearch.Size = New System.Drawing.Size(248, 35)
         Me.ehSearch.TabIndex = 0
         CType(Me.ehSearch, System.Windows.Forms.Integration.ElementHost).Child = Me.MainSearchControl
         Me.SCItems.Panel2.Controls.Add(Me.ehSearch)

@@ -39,10 +39,10 @@ Partial Friend Class frmMaine
             'when the item is checked (for those items with image_align=middleleft).
             mnuHidePasswd.ImageScaling = ToolStripItemImageScaling.None
 
-            ' Large images use MasterClockImg (32) as a 32 x 32 pixel size. Each menu item gets a
+            ' Large images are 32 x 32 pixels. Each menu item gets a
             ' matching Large or Small resource so no scaling is needed.
             If m_Scaler.UseLargeImages Then
-                Me.MenuStrip1.ImageScalingSize = New Size(MasterClockImg, MasterClockImg)       'only seems to affect the top-level items on the menu strip, which we don't have 
+                Me.MenuStrip1.ImageScalingSize = New Size(32, 32)       'only seems to affect the top-level items on the menu strip, which we don't have 
                 mnuSecureComm.Image = My.Resources.LockClosedLarge
                 mnuSecureAdjust.Image = My.Resources.ShieldGreenLarge
                 mnuCSR.Image = My.Resources.CertificateLarge
