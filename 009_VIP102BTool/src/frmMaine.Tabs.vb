@@ -552,7 +552,7 @@ Partial Friend Class frmMaine
                             ' Over-long strings are rejected before any rewrite. FixMacForTool is
                             ' tried only when the text is not all MAC characters, and its result
                             ' is checked again.
-                            If SearchString.Length > AppServerImg Then
+                            If SearchString.Length > MAC_LENGTH Then
                                 MacOK = False
                             Else
                                 If Not AllMacChars(SearchString) Then
@@ -568,9 +568,9 @@ Partial Friend Class frmMaine
 
                         Case SearchCategories.IPAddr
 
-                            ' IP searches run only for strings no longer than ServerImg that pass
+                            ' IP searches run only for strings no longer than 15 characters that pass
                             ' AllIPDigits.
-                            If SearchString.Length <= ServerImg Then
+                            If SearchString.Length <= 15 Then
                                 If AllIPDigits(SearchString) Then
                                     retBox = dbAccess.Boxes_SearchByCategory(SearchString, Category, SearchRecs)
                                 End If
@@ -584,7 +584,7 @@ Partial Friend Class frmMaine
                             TranslateIndex = True
                             IndexDescPrefix = "Channel "
                             'Channels only - use for digits in Dial-Code
-                            If SearchString.Length <= OWSpkrImg And AllDigits(SearchString) Then
+                            If SearchString.Length <= 11 And AllDigits(SearchString) Then
                                 retBox = dbAccess.Channels_SearchByCategory(SearchString, Category, SearchRecs)
                             End If
 
