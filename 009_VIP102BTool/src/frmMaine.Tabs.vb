@@ -610,11 +610,11 @@ Partial Friend Class frmMaine
                         For Each sr In SearchRecs
                             IncludeIt = True
 
-                            ' Records with ScanState BoxOrangeImg are always dropped. ScanState 8
+                            ' Records with ScanState StateIgnored are always dropped. StateBadPasswd
                             ' is dropped only while PASS_TRACK.HideBadPasswd is set.
-                            If sr.ScanState = BoxOrangeImg Then
+                            If sr.ScanState = ScanStates.StateIgnored Then
                                 IncludeIt = False
-                            ElseIf sr.ScanState = 8 Then
+                            ElseIf sr.ScanState = ScanStates.StateBadPasswd Then
                                 If PASS_TRACK.HideBadPasswd Then IncludeIt = False
                             End If
 
