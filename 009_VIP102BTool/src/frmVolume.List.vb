@@ -382,7 +382,7 @@ Partial Friend Class frmVolume
 			If bRetVal AndAlso udVolumeList.Count > 0 Then
 
 				'get the features that have the allow all volume flag
-				udFeaturesList = DeviceInfo.GetFeatureTypesForGroup(ColAllowPage)
+				udFeaturesList = DeviceInfo.GetFeatureTypesForGroup(FeatureGroups.VolumeControls)
 				'get the list of all macs in the table
 				udCheckMacs = New HashSet(Of String)
 				If m_SingleDevice Then

@@ -464,7 +464,7 @@ Partial Friend Class frmVolume
                     If (AllowVolumeType) Then
                         'Don't allow on page-only channels listed in the feature set
                         If ((FeatSet IsNot Nothing) AndAlso (DEVINFO(DevType).PageOnlyChans.HasFeature(FeatSet, VersObj))) Then
-                            If (FeatSet.GetFeatStringValues(ColAllowExtXmt).Contains(Channel)) Then
+                            If (FeatSet.GetFeatStringValues(FeatureTypes.GB_PageOnlyChans).Contains(Channel)) Then
                                 AllowVolumeType = False
                             End If
                         End If
