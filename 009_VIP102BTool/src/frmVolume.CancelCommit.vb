@@ -315,9 +315,7 @@ Partial Friend Class frmVolume
 
             If Not newbRet AndAlso ItemHasVolume(lvItem, VolumeTypes.PageVol) Then
                 newVol = CInt(Val(lvItem.SubItems.Item(Me.chPageVol.Index).Text))
-                ' Column 16 is read as the page original. It lies between ColOutputOrig (15) and
-                ' ColExtRecOrig (17) and has no named constant.
-                origVol = CInt(Val(lvItem.SubItems.Item(16).Text))
+                origVol = CInt(Val(lvItem.SubItems.Item(ColPageOrig).Text))
                 If newVol <> origVol Then
                     newbRet = True
                 End If
