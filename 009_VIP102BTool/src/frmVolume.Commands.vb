@@ -666,16 +666,16 @@ Partial Friend Class frmVolume
                                                 For Each chnnum In voldata.Keys
                                                     finalparams = voldata(chnnum)
                                                     myUDPComm.SetVolumeRealTime(trystr, trydev, tryip, trykey, retmsgid, chnnum, finalparams, treypage, treyrec)
-                                                    ' This pauses ColOutputOrig milliseconds (15)
+                                                    ' This pauses 15 milliseconds
                                                     ' between packets to the same device.
-                                                    Threading.Thread.Sleep(ColOutputOrig)
+                                                    Threading.Thread.Sleep(15)
                                                 Next
                                             End If
                                         Case CmdTypes.Commit, CmdTypes.Cancel
                                             If Not vollist Is Nothing Then
                                                 For Each chnnum In vollist
                                                     myUDPComm.SetVolumeFinalize(trystr, trydev, tryip, trykey, retmsgid, chnnum, finalizeval)
-                                                    Threading.Thread.Sleep(ColOutputOrig)
+                                                    Threading.Thread.Sleep(15)
                                                 Next
                                             End If
 
