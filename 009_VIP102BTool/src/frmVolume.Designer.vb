@@ -95,7 +95,7 @@ Partial Class frmVolume
         Me.lv1.CheckBoxes = true
         Me.lv1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.chCheck, Me.chStatus, Me.chDevice, Me.chChannel, Me.chDialCode, Me.chDesc, Me.chInputVol, Me.chOutputVol, Me.chPageVol, Me.chExtRecVol, Me.chExtXmtVol})
         Me.lv1.HideSelection = false
-        Me.lv1.Location = New System.Drawing.Point(ColType, 266)
+        Me.lv1.Location = New System.Drawing.Point(12, 266)
         Me.lv1.Name = "lv1"
         Me.lv1.Size = New System.Drawing.Size(805, 200)
         Me.lv1.TabIndex = 0
@@ -161,7 +161,7 @@ Partial Class frmVolume
         Me.cmdExtXmtSet.Image = My.Resources.Resources.VertRefreshSmall
         Me.cmdExtXmtSet.Location = New System.Drawing.Point(443, 3)
         Me.cmdExtXmtSet.Name = "cmdExtXmtSet"
-        Me.cmdExtXmtSet.Size = New System.Drawing.Size(29, ColAllowPage)
+        Me.cmdExtXmtSet.Size = New System.Drawing.Size(29, 23)
         Me.cmdExtXmtSet.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdExtXmtSet, "Apply Volume")
         'tbExtXmt
@@ -172,13 +172,13 @@ Partial Class frmVolume
         Me.tbExtXmt.Maximum = 28
         Me.tbExtXmt.Minimum = -48
         Me.tbExtXmt.Name = "tbExtXmt"
-        Me.tbExtXmt.Size = New System.Drawing.Size(265, ColGlobalPageVol)
+        Me.tbExtXmt.Size = New System.Drawing.Size(265, 26)
         Me.tbExtXmt.TabIndex = 0
         Me.tbExtXmt.TickStyle = System.Windows.Forms.TickStyle.None
         'lblExtXmt
-        Me.lblExtXmt.Location = New System.Drawing.Point(ColOutputOrig, 4)
+        Me.lblExtXmt.Location = New System.Drawing.Point(15, 4)
         Me.lblExtXmt.Name = "lblExtXmt"
-        Me.lblExtXmt.Size = New System.Drawing.Size(106, ColModified)
+        Me.lblExtXmt.Size = New System.Drawing.Size(106, 19)
         Me.lblExtXmt.TabIndex = 2
         Me.lblExtXmt.Text = "External Output:"
         Me.lblExtXmt.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -188,7 +188,7 @@ Partial Class frmVolume
         Me.lblExtXmtValue.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.lblExtXmtValue.Location = New System.Drawing.Point(398, 4)
         Me.lblExtXmtValue.Name = "lblExtXmtValue"
-        Me.lblExtXmtValue.Size = New System.Drawing.Size(39, ColFinalized)
+        Me.lblExtXmtValue.Size = New System.Drawing.Size(39, 20)
         Me.lblExtXmtValue.TabIndex = 3
         Me.lblExtXmtValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         'PanelExtRec
@@ -207,7 +207,7 @@ Partial Class frmVolume
         Me.cmdExtRecSet.Image = My.Resources.Resources.VertRefreshSmall
         Me.cmdExtRecSet.Location = New System.Drawing.Point(443, 3)
         Me.cmdExtRecSet.Name = "cmdExtRecSet"
-        Me.cmdExtRecSet.Size = New System.Drawing.Size(29, ColAllowPage)
+        Me.cmdExtRecSet.Size = New System.Drawing.Size(29, 23)
         Me.cmdExtRecSet.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdExtRecSet, "Apply Volume")
         'tbExtRec
@@ -218,13 +218,13 @@ Partial Class frmVolume
         Me.tbExtRec.Maximum = 28
         Me.tbExtRec.Minimum = -48
         Me.tbExtRec.Name = "tbExtRec"
-        Me.tbExtRec.Size = New System.Drawing.Size(265, ColGlobalPageVol)
+        Me.tbExtRec.Size = New System.Drawing.Size(265, 26)
         Me.tbExtRec.TabIndex = 0
         Me.tbExtRec.TickStyle = System.Windows.Forms.TickStyle.None
         'lblExtRec
-        Me.lblExtRec.Location = New System.Drawing.Point(ColOutputOrig, 4)
+        Me.lblExtRec.Location = New System.Drawing.Point(15, 4)
         Me.lblExtRec.Name = "lblExtRec"
-        Me.lblExtRec.Size = New System.Drawing.Size(106, ColModified)
+        Me.lblExtRec.Size = New System.Drawing.Size(106, 19)
         Me.lblExtRec.TabIndex = 2
         Me.lblExtRec.Text = "External Input:"
         Me.lblExtRec.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -234,7 +234,7 @@ Partial Class frmVolume
         Me.lblExtRecValue.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.lblExtRecValue.Location = New System.Drawing.Point(398, 4)
         Me.lblExtRecValue.Name = "lblExtRecValue"
-        Me.lblExtRecValue.Size = New System.Drawing.Size(39, ColFinalized)
+        Me.lblExtRecValue.Size = New System.Drawing.Size(39, 20)
         Me.lblExtRecValue.TabIndex = 3
         Me.lblExtRecValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         'PanelInput
@@ -253,7 +253,7 @@ Partial Class frmVolume
         Me.cmdInputSet.Image = My.Resources.Resources.VertRefreshSmall
         Me.cmdInputSet.Location = New System.Drawing.Point(443, 3)
         Me.cmdInputSet.Name = "cmdInputSet"
-        Me.cmdInputSet.Size = New System.Drawing.Size(29, ColAllowPage)
+        Me.cmdInputSet.Size = New System.Drawing.Size(29, 23)
         Me.cmdInputSet.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdInputSet, "Apply Volume")
         'tbInput
@@ -264,13 +264,13 @@ Partial Class frmVolume
         Me.tbInput.Maximum = 28
         Me.tbInput.Minimum = -48
         Me.tbInput.Name = "tbInput"
-        Me.tbInput.Size = New System.Drawing.Size(265, ColGlobalPageVol)
+        Me.tbInput.Size = New System.Drawing.Size(265, 26)
         Me.tbInput.TabIndex = 0
         Me.tbInput.TickStyle = System.Windows.Forms.TickStyle.None
         'lblInput
-        Me.lblInput.Location = New System.Drawing.Point(ColOutputOrig, 4)
+        Me.lblInput.Location = New System.Drawing.Point(15, 4)
         Me.lblInput.Name = "lblInput"
-        Me.lblInput.Size = New System.Drawing.Size(106, ColModified)
+        Me.lblInput.Size = New System.Drawing.Size(106, 19)
         Me.lblInput.TabIndex = 2
         Me.lblInput.Text = "Audio Input:"
         Me.lblInput.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -280,7 +280,7 @@ Partial Class frmVolume
         Me.lblInputValue.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.lblInputValue.Location = New System.Drawing.Point(398, 4)
         Me.lblInputValue.Name = "lblInputValue"
-        Me.lblInputValue.Size = New System.Drawing.Size(39, ColFinalized)
+        Me.lblInputValue.Size = New System.Drawing.Size(39, 20)
         Me.lblInputValue.TabIndex = 3
         Me.lblInputValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         'PanelOutput
@@ -302,13 +302,13 @@ Partial Class frmVolume
         Me.tbOutput.Maximum = 28
         Me.tbOutput.Minimum = -48
         Me.tbOutput.Name = "tbOutput"
-        Me.tbOutput.Size = New System.Drawing.Size(265, ColGlobalPageVol)
+        Me.tbOutput.Size = New System.Drawing.Size(265, 26)
         Me.tbOutput.TabIndex = 0
         Me.tbOutput.TickStyle = System.Windows.Forms.TickStyle.None
         'lblOutput
-        Me.lblOutput.Location = New System.Drawing.Point(ColOutputOrig, 4)
+        Me.lblOutput.Location = New System.Drawing.Point(15, 4)
         Me.lblOutput.Name = "lblOutput"
-        Me.lblOutput.Size = New System.Drawing.Size(106, ColModified)
+        Me.lblOutput.Size = New System.Drawing.Size(106, 19)
         Me.lblOutput.TabIndex = 2
         Me.lblOutput.Text = "Audio Output:"
         Me.lblOutput.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -318,7 +318,7 @@ Partial Class frmVolume
         Me.lblOutputValue.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.lblOutputValue.Location = New System.Drawing.Point(398, 4)
         Me.lblOutputValue.Name = "lblOutputValue"
-        Me.lblOutputValue.Size = New System.Drawing.Size(39, ColFinalized)
+        Me.lblOutputValue.Size = New System.Drawing.Size(39, 20)
         Me.lblOutputValue.TabIndex = 3
         Me.lblOutputValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         'cmdOutputSet
@@ -326,7 +326,7 @@ Partial Class frmVolume
         Me.cmdOutputSet.Image = My.Resources.Resources.VertRefreshSmall
         Me.cmdOutputSet.Location = New System.Drawing.Point(443, 3)
         Me.cmdOutputSet.Name = "cmdOutputSet"
-        Me.cmdOutputSet.Size = New System.Drawing.Size(29, ColAllowPage)
+        Me.cmdOutputSet.Size = New System.Drawing.Size(29, 23)
         Me.cmdOutputSet.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdOutputSet, "Apply Volume")
         'PanelPage
@@ -348,7 +348,7 @@ Partial Class frmVolume
         Me.tbPage.Maximum = 28
         Me.tbPage.Minimum = -48
         Me.tbPage.Name = "tbPage"
-        Me.tbPage.Size = New System.Drawing.Size(265, ColGlobalPageVol)
+        Me.tbPage.Size = New System.Drawing.Size(265, 26)
         Me.tbPage.TabIndex = 0
         Me.tbPage.TickStyle = System.Windows.Forms.TickStyle.None
         'cmdPageSet
@@ -356,13 +356,13 @@ Partial Class frmVolume
         Me.cmdPageSet.Image = My.Resources.Resources.VertRefreshSmall
         Me.cmdPageSet.Location = New System.Drawing.Point(443, 3)
         Me.cmdPageSet.Name = "cmdPageSet"
-        Me.cmdPageSet.Size = New System.Drawing.Size(29, ColAllowPage)
+        Me.cmdPageSet.Size = New System.Drawing.Size(29, 23)
         Me.cmdPageSet.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.cmdPageSet, "Apply Volume")
         'lblPage
-        Me.lblPage.Location = New System.Drawing.Point(ColOutputOrig, 4)
+        Me.lblPage.Location = New System.Drawing.Point(15, 4)
         Me.lblPage.Name = "lblPage"
-        Me.lblPage.Size = New System.Drawing.Size(106, ColModified)
+        Me.lblPage.Size = New System.Drawing.Size(106, 19)
         Me.lblPage.TabIndex = 2
         Me.lblPage.Text = "Page Output:"
         Me.lblPage.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -372,25 +372,25 @@ Partial Class frmVolume
         Me.lblPageValue.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.lblPageValue.Location = New System.Drawing.Point(398, 4)
         Me.lblPageValue.Name = "lblPageValue"
-        Me.lblPageValue.Size = New System.Drawing.Size(39, ColFinalized)
+        Me.lblPageValue.Size = New System.Drawing.Size(39, 20)
         Me.lblPageValue.TabIndex = 3
         Me.lblPageValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         'cmdClose
         Me.cmdClose.Location = New System.Drawing.Point(745, 495)
         Me.cmdClose.Name = "cmdClose"
-        Me.cmdClose.Size = New System.Drawing.Size(72, ColAllowPage)
+        Me.cmdClose.Size = New System.Drawing.Size(72, 23)
         Me.cmdClose.TabIndex = 10
         Me.cmdClose.Text = "Cl&ose"
         'cmdNone
         Me.cmdNone.Location = New System.Drawing.Point(90, 495)
         Me.cmdNone.Name = "cmdNone"
-        Me.cmdNone.Size = New System.Drawing.Size(72, ColAllowPage)
+        Me.cmdNone.Size = New System.Drawing.Size(72, 23)
         Me.cmdNone.TabIndex = 6
         Me.cmdNone.Text = "&None"
         'cmdAll
-        Me.cmdAll.Location = New System.Drawing.Point(ColType, 495)
+        Me.cmdAll.Location = New System.Drawing.Point(12, 495)
         Me.cmdAll.Name = "cmdAll"
-        Me.cmdAll.Size = New System.Drawing.Size(72, ColAllowPage)
+        Me.cmdAll.Size = New System.Drawing.Size(72, 23)
         Me.cmdAll.TabIndex = 5
         Me.cmdAll.Text = "&All"
         'gbMode
@@ -403,17 +403,17 @@ Partial Class frmVolume
         Me.gbMode.TabStop = false
         Me.gbMode.Text = "Adjustment Modes"
         'rbMultiple
-        Me.rbMultiple.Location = New System.Drawing.Point(277, ColExtRecOrig)
+        Me.rbMultiple.Location = New System.Drawing.Point(277, 17)
         Me.rbMultiple.Name = "rbMultiple"
-        Me.rbMultiple.Size = New System.Drawing.Size(108, ColAllowInput)
+        Me.rbMultiple.Size = New System.Drawing.Size(108, 21)
         Me.rbMultiple.TabIndex = 1
         Me.rbMultiple.TabStop = true
         Me.rbMultiple.Text = "Multiple Channels"
         Me.rbMultiple.UseVisualStyleBackColor = true
         'rbSingle
-        Me.rbSingle.Location = New System.Drawing.Point(140, ColExtRecOrig)
+        Me.rbSingle.Location = New System.Drawing.Point(140, 17)
         Me.rbSingle.Name = "rbSingle"
-        Me.rbSingle.Size = New System.Drawing.Size(96, ColAllowInput)
+        Me.rbSingle.Size = New System.Drawing.Size(96, 21)
         Me.rbSingle.TabIndex = 0
         Me.rbSingle.TabStop = true
         Me.rbSingle.Text = "Single Channel"
@@ -423,7 +423,7 @@ Partial Class frmVolume
         Me.gbIncremental.Controls.Add(Me.cboIncrement)
         Me.gbIncremental.Controls.Add(Me.cmdVolumeDown)
         Me.gbIncremental.Controls.Add(Me.cmdVolumeUp)
-        Me.gbIncremental.Location = New System.Drawing.Point(ColType, 119)
+        Me.gbIncremental.Location = New System.Drawing.Point(12, 119)
         Me.gbIncremental.Name = "gbIncremental"
         Me.gbIncremental.Size = New System.Drawing.Size(305, 141)
         Me.gbIncremental.TabIndex = 3
@@ -432,7 +432,7 @@ Partial Class frmVolume
         'lvVolType
         Me.lvVolType.CheckBoxes = true
         Me.lvVolType.HideSelection = false
-        Me.lvVolType.Location = New System.Drawing.Point(ColOutputOrig, ColAllowPage)
+        Me.lvVolType.Location = New System.Drawing.Point(15, 23)
         Me.lvVolType.Name = "lvVolType"
         Me.lvVolType.Size = New System.Drawing.Size(165, 106)
         Me.lvVolType.TabIndex = 0
@@ -443,7 +443,7 @@ Partial Class frmVolume
         Me.cboIncrement.FormattingEnabled = true
         Me.cboIncrement.Location = New System.Drawing.Point(208, 45)
         Me.cboIncrement.Name = "cboIncrement"
-        Me.cboIncrement.Size = New System.Drawing.Size(70, ColAllowInput)
+        Me.cboIncrement.Size = New System.Drawing.Size(70, 21)
         Me.cboIncrement.TabIndex = 1
         'cmdVolumeDown
         Me.cmdVolumeDown.Image = My.Resources.Resources.MinusSmall
@@ -460,19 +460,19 @@ Partial Class frmVolume
         'cmdSample
         Me.cmdSample.Location = New System.Drawing.Point(215, 495)
         Me.cmdSample.Name = "cmdSample"
-        Me.cmdSample.Size = New System.Drawing.Size(120, ColAllowPage)
+        Me.cmdSample.Size = New System.Drawing.Size(120, 23)
         Me.cmdSample.TabIndex = 7
         Me.cmdSample.Text = "&Sample Page..."
         'cmdCommit
         Me.cmdCommit.Location = New System.Drawing.Point(402, 495)
         Me.cmdCommit.Name = "cmdCommit"
-        Me.cmdCommit.Size = New System.Drawing.Size(123, ColAllowPage)
+        Me.cmdCommit.Size = New System.Drawing.Size(123, 23)
         Me.cmdCommit.TabIndex = 8
         Me.cmdCommit.Text = "Co&mmit Changes"
         'cmdCancel
         Me.cmdCancel.Location = New System.Drawing.Point(531, 495)
         Me.cmdCancel.Name = "cmdCancel"
-        Me.cmdCancel.Size = New System.Drawing.Size(132, ColAllowPage)
+        Me.cmdCancel.Size = New System.Drawing.Size(132, 23)
         Me.cmdCancel.TabIndex = 9
         Me.cmdCancel.Text = "&Cancel Changes"
         'TimerCommand
@@ -481,13 +481,13 @@ Partial Class frmVolume
         Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StatusLabelMsg})
         Me.StatusStrip1.Location = New System.Drawing.Point(0, 524)
         Me.StatusStrip1.Name = "StatusStrip1"
-        Me.StatusStrip1.Size = New System.Drawing.Size(829, ColAllowOutput)
+        Me.StatusStrip1.Size = New System.Drawing.Size(829, 22)
         Me.StatusStrip1.SizingGrip = false
-        Me.StatusStrip1.TabIndex = ColMac
+        Me.StatusStrip1.TabIndex = 11
         'StatusLabelMsg
         Me.StatusLabelMsg.Font = New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.StatusLabelMsg.Name = "StatusLabelMsg"
-        Me.StatusLabelMsg.Size = New System.Drawing.Size(814, ColExtRecOrig)
+        Me.StatusLabelMsg.Size = New System.Drawing.Size(814, 17)
         Me.StatusLabelMsg.Spring = true
         Me.StatusLabelMsg.Text = "Status"
         Me.StatusLabelMsg.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -495,14 +495,14 @@ Partial Class frmVolume
         Me.pbRealTime.Location = New System.Drawing.Point(34, 472)
         Me.pbRealTime.Name = "pbRealTime"
         Me.pbRealTime.Size = New System.Drawing.Size(16, 16)
-        Me.pbRealTime.TabIndex = ColMac
+        Me.pbRealTime.TabIndex = 11
         Me.pbRealTime.TabStop = false
         'lblRealTime
         Me.lblRealTime.AutoSize = true
         Me.lblRealTime.Location = New System.Drawing.Point(58, 474)
         Me.lblRealTime.Name = "lblRealTime"
-        Me.lblRealTime.Size = New System.Drawing.Size(160, ColIPAddr)
-        Me.lblRealTime.TabIndex = ColType
+        Me.lblRealTime.Size = New System.Drawing.Size(160, 13)
+        Me.lblRealTime.TabIndex = 12
         Me.lblRealTime.Text = "Performs adjustments in real-time"
         'gbLegend
         Me.gbLegend.Controls.Add(Me.lblFinalComplete)
@@ -511,7 +511,7 @@ Partial Class frmVolume
         Me.gbLegend.Controls.Add(Me.lblWorking)
         Me.gbLegend.Controls.Add(Me.lblUnchanged)
         Me.gbLegend.Controls.Add(Me.lblFinalPending)
-        Me.gbLegend.Location = New System.Drawing.Point(ColType, 8)
+        Me.gbLegend.Location = New System.Drawing.Point(12, 8)
         Me.gbLegend.Name = "gbLegend"
         Me.gbLegend.Size = New System.Drawing.Size(305, 105)
         Me.gbLegend.TabIndex = 1
@@ -522,43 +522,43 @@ Partial Class frmVolume
         Me.lblFinalComplete.Location = New System.Drawing.Point(152, 75)
         Me.lblFinalComplete.Name = "lblFinalComplete"
         Me.lblFinalComplete.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblFinalComplete.Size = New System.Drawing.Size(110, ColExtRecOrig)
+        Me.lblFinalComplete.Size = New System.Drawing.Size(110, 17)
         Me.lblFinalComplete.TabIndex = 5
         Me.lblFinalComplete.Text = "Finalization Complete"
         Me.lblFinalComplete.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         'lblAdjActive
         Me.lblAdjActive.AutoSize = true
-        Me.lblAdjActive.Location = New System.Drawing.Point(152, ColAllowExtXmt)
+        Me.lblAdjActive.Location = New System.Drawing.Point(152, 25)
         Me.lblAdjActive.Name = "lblAdjActive"
         Me.lblAdjActive.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblAdjActive.Size = New System.Drawing.Size(101, ColExtRecOrig)
+        Me.lblAdjActive.Size = New System.Drawing.Size(101, 17)
         Me.lblAdjActive.TabIndex = 3
         Me.lblAdjActive.Text = "Adjustments Active"
         Me.lblAdjActive.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         'lblAdjPending
         Me.lblAdjPending.AutoSize = true
-        Me.lblAdjPending.Location = New System.Drawing.Point(ColOutputOrig, 75)
+        Me.lblAdjPending.Location = New System.Drawing.Point(15, 75)
         Me.lblAdjPending.Name = "lblAdjPending"
         Me.lblAdjPending.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblAdjPending.Size = New System.Drawing.Size(110, ColExtRecOrig)
+        Me.lblAdjPending.Size = New System.Drawing.Size(110, 17)
         Me.lblAdjPending.TabIndex = 2
         Me.lblAdjPending.Text = "Adjustments Pending"
         Me.lblAdjPending.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         'lblWorking
         Me.lblWorking.AutoSize = true
-        Me.lblWorking.Location = New System.Drawing.Point(ColOutputOrig, 50)
+        Me.lblWorking.Location = New System.Drawing.Point(15, 50)
         Me.lblWorking.Name = "lblWorking"
         Me.lblWorking.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblWorking.Size = New System.Drawing.Size(51, ColExtRecOrig)
+        Me.lblWorking.Size = New System.Drawing.Size(51, 17)
         Me.lblWorking.TabIndex = 1
         Me.lblWorking.Text = "Working"
         Me.lblWorking.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         'lblUnchanged
         Me.lblUnchanged.AutoSize = true
-        Me.lblUnchanged.Location = New System.Drawing.Point(ColOutputOrig, ColAllowExtXmt)
+        Me.lblUnchanged.Location = New System.Drawing.Point(15, 25)
         Me.lblUnchanged.Name = "lblUnchanged"
         Me.lblUnchanged.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblUnchanged.Size = New System.Drawing.Size(67, ColExtRecOrig)
+        Me.lblUnchanged.Size = New System.Drawing.Size(67, 17)
         Me.lblUnchanged.TabIndex = 0
         Me.lblUnchanged.Text = "Unchanged"
         Me.lblUnchanged.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -567,16 +567,16 @@ Partial Class frmVolume
         Me.lblFinalPending.Location = New System.Drawing.Point(152, 50)
         Me.lblFinalPending.Name = "lblFinalPending"
         Me.lblFinalPending.Padding = New System.Windows.Forms.Padding(2)
-        Me.lblFinalPending.Size = New System.Drawing.Size(105, ColExtRecOrig)
+        Me.lblFinalPending.Size = New System.Drawing.Size(105, 17)
         Me.lblFinalPending.TabIndex = 4
         Me.lblFinalPending.Text = "Finalization Pending"
         Me.lblFinalPending.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         'lblStatusDesc
-        Me.lblStatusDesc.Location = New System.Drawing.Point(ColType, 119)
+        Me.lblStatusDesc.Location = New System.Drawing.Point(12, 119)
         Me.lblStatusDesc.Name = "lblStatusDesc"
-        Me.lblStatusDesc.Padding = New System.Windows.Forms.Padding(ColFinalized, 10, ColFinalized, 10)
+        Me.lblStatusDesc.Padding = New System.Windows.Forms.Padding(20, 10, 20, 10)
         Me.lblStatusDesc.Size = New System.Drawing.Size(305, 141)
-        Me.lblStatusDesc.TabIndex = ColIPAddr
+        Me.lblStatusDesc.TabIndex = 13
         Me.lblStatusDesc.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.lblStatusDesc.Visible = false
         'frmVolume
