@@ -656,7 +656,7 @@ Partial Class frmChannels
         Me.cboNumRings.Location = New System.Drawing.Point(303, 218)
         Me.cboNumRings.Name = "cboNumRings"
         Me.cboNumRings.Size = New System.Drawing.Size(79, 21)
-        Me.cboNumRings.TabIndex = MAIN_NORM_TOP
+        Me.cboNumRings.TabIndex = 14
         Me.cboNumRings.Visible = False
         '
         'txtFwdNoAnswer
@@ -916,7 +916,7 @@ Partial Class frmChannels
         Me.chkDisableSpeaker.Location = New System.Drawing.Point(420, 109)
         Me.chkDisableSpeaker.Name = "chkDisableSpeaker"
         Me.chkDisableSpeaker.Size = New System.Drawing.Size(160, 20)
-        Me.chkDisableSpeaker.TabIndex = MAIN_NORM_TOP
+        Me.chkDisableSpeaker.TabIndex = 14
         Me.chkDisableSpeaker.Text = "Disable Internal Speaker:"
         Me.chkDisableSpeaker.Visible = False
         '
@@ -1226,7 +1226,7 @@ Partial Class frmChannels
         Me.lblRelayDeactivate.Location = New System.Drawing.Point(12, 106)
         Me.lblRelayDeactivate.Name = "lblRelayDeactivate"
         Me.lblRelayDeactivate.Size = New System.Drawing.Size(136, 16)
-        Me.lblRelayDeactivate.TabIndex = MAIN_NORM_TOP
+        Me.lblRelayDeactivate.TabIndex = 14
         Me.lblRelayDeactivate.Text = "Relay Deactivate Key:"
         Me.lblRelayDeactivate.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '

@@ -207,7 +207,7 @@ Partial Class frmInputs
         Me.lblChannel.Location = New System.Drawing.Point(8, 40)
         Me.lblChannel.Name = "lblChannel"
         Me.lblChannel.Size = New System.Drawing.Size(152, 16)
-        Me.lblChannel.TabIndex = MAIN_NORM_TOP
+        Me.lblChannel.TabIndex = 14
         Me.lblChannel.Text = "Channel Mapping:"
         Me.lblChannel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.lblChannel.Visible = False
@@ -1054,7 +1054,7 @@ Partial Class frmInputs
         Me.cboSIPActiveTime.Location = New System.Drawing.Point(171, 281)
         Me.cboSIPActiveTime.Name = "cboSIPActiveTime"
         Me.cboSIPActiveTime.Size = New System.Drawing.Size(371, 21)
-        Me.cboSIPActiveTime.TabIndex = MAIN_NORM_TOP
+        Me.cboSIPActiveTime.TabIndex = 14
         Me.cboSIPActiveTime.Visible = False
         '
         'lblSIPActiveTime

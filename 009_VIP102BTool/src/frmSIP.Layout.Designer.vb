@@ -336,7 +336,7 @@ Partial Class frmSIP
         Me.cboRingTimeout.Location = New System.Drawing.Point(459, 305)
         Me.cboRingTimeout.Name = "cboRingTimeout"
         Me.cboRingTimeout.Size = New System.Drawing.Size(154, 21)
-        Me.cboRingTimeout.TabIndex = MAIN_NORM_TOP
+        Me.cboRingTimeout.TabIndex = 14
         Me.cboRingTimeout.Visible = False
         '
         'lblRingTimeout
@@ -1047,7 +1047,7 @@ Partial Class frmSIP
         Me.lblRelayDeactivate.Location = New System.Drawing.Point(10, 105)
         Me.lblRelayDeactivate.Name = "lblRelayDeactivate"
         Me.lblRelayDeactivate.Size = New System.Drawing.Size(136, 16)
-        Me.lblRelayDeactivate.TabIndex = MAIN_NORM_TOP
+        Me.lblRelayDeactivate.TabIndex = 14
         Me.lblRelayDeactivate.Text = "Relay Deactivate Key:"
         Me.lblRelayDeactivate.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
@@ -1124,7 +1124,7 @@ Partial Class frmSIP
         Me.lblNightRingTone.Location = New System.Drawing.Point(10, 31)
         Me.lblNightRingTone.Name = "lblNightRingTone"
         Me.lblNightRingTone.Size = New System.Drawing.Size(136, 16)
-        Me.lblNightRingTone.TabIndex = MAIN_NORM_TOP
+        Me.lblNightRingTone.TabIndex = 14
         Me.lblNightRingTone.Text = "Night Ring Tone:"
         Me.lblNightRingTone.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.lblNightRingTone.Visible = False
