@@ -109,7 +109,7 @@ Partial Friend Class frmSIP
                                                     {FeatureGroups.SIPStandard,
                                                      FeatureGroups.SIPEnhanced,
                                                      FeatureGroups.Security,
-                                                     CType(MAIN_NORM_TOP, FeatureGroups),
+                                                     FeatureGroups.ValGateway,
                                                      FeatureGroups.InformaCast})
             ' A failure here marks the result invalid but setup continues. m_FeatSet may then be
             ' Nothing, which the InformaCast check below tests for.
