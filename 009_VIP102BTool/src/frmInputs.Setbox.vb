@@ -307,9 +307,8 @@ Partial Friend Class frmInputs
 				LocalTop = cboFunction.Top + cboFunction.Height + CtrlSpace
 
 				' Each pass places one item, and the case number sets its order from top to
-				' bottom. Passes past 14 do nothing. If MAIN_NORM_TOP is below 14, the later items
-				' keep their old Top.
-				For PassNum As Integer = 1 To MAIN_NORM_TOP
+				' bottom, one pass for each of the 14 items.
+				For PassNum As Integer = 1 To 14
 
 					ShowItemBox = False
 					ShowIt = False
