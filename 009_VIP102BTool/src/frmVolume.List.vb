@@ -585,7 +585,7 @@ Partial Friend Class frmVolume
 									If Not udCmd.SetNumChannels(dbVolume.NumChannels) Then bRetVal = False
 									If Not udCmd.SetAllowedTypes(iChannel, hsAllowedTypes) Then bRetVal = False
 
-									If fsFeatures IsNot Nothing AndAlso fsFeatures.Supports(HOVER_TIME) Then
+									If fsFeatures IsNot Nothing AndAlso fsFeatures.Supports(FeatureTypes.GB_VolumeControls) Then
 										udCmd.HasExtVols = True
 									End If
 
