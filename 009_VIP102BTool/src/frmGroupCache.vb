@@ -202,7 +202,7 @@ Friend Class frmGroupCache
 
             'Setup for MaxLength settings
             txtDialCode.MaxLength = If(m_AnyUsesCodes, CURRENT_CODE_LENGTH, 11)
-            txtName.MaxLength = IMG_COL_WIDTH
+            txtName.MaxLength = AUDIO_GROUP_NAME_LEN
             txtMulticastAddr.MaxLength = 15
             ' Five characters, the digit count of 65535.
             txtMulticastPort.MaxLength = Len(CStr(65535))
