@@ -344,9 +344,9 @@ Partial Friend Class frmChannels
         Try
             FillRingTone = True
 
-            Const kZero As Integer = 0
+            Const STANDARD_TONE As Integer = 0
 
-            Dim tongue As Integer
+            Dim Tone As Integer
 
             Dim sDesc As String
             Dim lst As List(Of Integer) = Nothing
@@ -355,7 +355,7 @@ Partial Friend Class frmChannels
             cboRingTone.Items.Clear()
 
             'First the default - always a 0.
-            cboRingTone.Items.Add(New clsItemForList(kZero, "Standard Tone"))
+            cboRingTone.Items.Add(New clsItemForList(STANDARD_TONE, "Standard Tone"))
             cboRingTone.SelectedIndex = 0
 
             'Now the others.
@@ -371,10 +371,10 @@ Partial Friend Class frmChannels
             ' Zero is skipped because "Standard Tone" already holds value 0, so it never appears
             ' twice. For example, tones {3, 0, 1} give Standard Tone, Tone 1, Tone 3.
             If lst IsNot Nothing AndAlso lst.Count > 0 Then
-                For Each tongue In lst
-                    If tongue <> kZero Then
-                        sDesc = String.Format("Tone {0}", tongue)
-                        cboRingTone.Items.Add(New clsItemForList(tongue, sDesc))
+                For Each Tone In lst
+                    If Tone <> STANDARD_TONE Then
+                        sDesc = String.Format("Tone {0}", Tone)
+                        cboRingTone.Items.Add(New clsItemForList(Tone, sDesc))
                     End If
                 Next
             End If
