@@ -1502,7 +1502,7 @@ Friend Class frmAssignNetwork
 
 							If Not ValidPort(portStr) Then
 
-								errString = ("The " & v1 & " Port must be a valid number between " & CStr(1024) & " and " & CStr(65535) & ".")
+								errString = ("The " & v1 & " Port must be a valid number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & ".")
 								Control = DirectCast(txtProperty, Control)
 
 							Else

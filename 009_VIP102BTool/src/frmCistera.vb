@@ -1,5 +1,6 @@
 Option Explicit On
 Option Strict On
+Imports VoipDeviceInfo
 
 Friend Class frmCistera
     Inherits System.Windows.Forms.Form
@@ -360,7 +361,7 @@ Friend Class frmCistera
         Try
             Me.txtAddr.MaxLength = 15
             ' Five characters, the digits in 65535.
-            Me.txtPort.MaxLength = CStr(65535).Length
+            Me.txtPort.MaxLength = CStr(PORT_MAX).Length
 
             Me.lblPort.Visible = False
             Me.txtPort.Visible = False

@@ -5,6 +5,7 @@ Imports Nortavio.Common.CommonFuncs
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
+Imports VoipDeviceInfo
 
 Friend Class frmCustomAddress
 
@@ -102,7 +103,7 @@ Friend Class frmCustomAddress
             If AllValid Then
                 If Not ValidPort(PortText) Then
                     AllValid = False
-                    MsgBox("The Network Port must be a valid number between " & 1024 & " and " & 65535 & ".", MsgBoxStyle.Exclamation, "Invalid Port")
+                    MsgBox("The Network Port must be a valid number between " & PORT_MIN & " and " & PORT_MAX & ".", MsgBoxStyle.Exclamation, "Invalid Port")
                     txtPort.Focus()
                 Else
                     ' Val("08000") gives 8000, and writing it back shows the box as "8000".

@@ -205,7 +205,7 @@ Friend Class frmGroupCache
             txtName.MaxLength = AUDIO_GROUP_NAME_LEN
             txtMulticastAddr.MaxLength = 15
             ' Five characters, the digit count of 65535.
-            txtMulticastPort.MaxLength = Len(CStr(65535))
+            txtMulticastPort.MaxLength = Len(CStr(PORT_MAX))
 
             'Populate the priority combo box with values 0-99
             Me.cboPriority.Items.Clear()
@@ -2826,7 +2826,7 @@ Friend Class frmGroupCache
                     If (ErrMsg = "") And (Not MsgShown) Then
                         PortStr = Trim(txtMulticastPort.Text)
                         If Not ValidPort(PortStr) Then
-                            ErrMsg = "An Alternate Port between " & CStr(1024) & " and " & CStr(65535) & " must be provided for the Alternate Multicast Address that was entered."
+                            ErrMsg = "An Alternate Port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " must be provided for the Alternate Multicast Address that was entered."
                             ConfctCtl = txtMulticastPort
                         Else
                             MulticastPort = CInt(Val(PortStr))

@@ -1,3 +1,5 @@
+Imports VoipDeviceInfo
+
 Friend Class frmIGMP
 	
 	'UPGRADE_NOTE: DefInstance was removed from the following class: frmIGMP
@@ -113,7 +115,7 @@ Friend Class frmIGMP
             InitControls = True
 
             ' Five characters, the length of "65535", the largest port.
-            txtKAPort.MaxLength = CStr(65535).Length
+            txtKAPort.MaxLength = CStr(PORT_MAX).Length
 
             dpKAInterval.MinValue = 1
             dpKAInterval.MaxValue = 3600
@@ -207,7 +209,7 @@ Friend Class frmIGMP
                     SaveData = False
                     MsgShown = True
                     MsgBox(String.Format("A Port between {0} and {1} is required.", _
-                           1, 65535), _
+                           1, PORT_MAX), _
                         MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, _
                         "Invalid Keep Alive Port")
                 End If

@@ -1,6 +1,7 @@
 Option Explicit On
 Option Strict On
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 ''' <summary>
 ''' Settings page for one device, chosen by MacNum. Device features read in LoadData decide which
 ''' discovery choices appear, and SaveData writes the main record and server list in one
@@ -687,7 +688,7 @@ Friend Class frmInformaCast
             txtKeepAlive.MaxLength = CStr(3600).Length
             txtRtpTimeout.MaxLength = CStr(60).Length
             ' CStr(65535) gives 5 digits; ports above 65535 are left to ValidPort.
-            colPort.MaxInputLength = CStr(65535).Length
+            colPort.MaxInputLength = CStr(PORT_MAX).Length
             colPrefix.MaxInputLength = 255
             ' Leaves room for the fixed "_informacast._tcp." label shown in front of the typed
             ' record, so the full name stays within the 255-character DNS name limit: 255 - 18 =

@@ -2,6 +2,7 @@ Imports System.Text.RegularExpressions
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataItemsLSS
 Imports Nortavio.VoipShell
+Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Settings form for one device. LoadData reads the device named by MacNum, so MacNum is set before
@@ -683,7 +684,7 @@ Friend Class frmLssGeneral
                     dbProperty.PanelPort = Val(TempVal)
                     txtPanelPort.Text = dbProperty.PanelPort
                   ElseIf (Len(ErrorText) = 0) Then
-                    ErrorText = "A valid port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+                    ErrorText = "A valid port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " is required."
                   End If
                 End If
 
@@ -870,7 +871,7 @@ Friend Class frmLssGeneral
       txtPanelIP.MaxLength = 15
       txtPrimACU.MaxLength = 15
       ' Five characters, the length of "65535".
-      txtPanelPort.MaxLength = Len(CStr(65535))
+      txtPanelPort.MaxLength = Len(CStr(PORT_MAX))
       txtPanelSerial.MaxLength = 30
 
       nudCtrlTimeout.Minimum = 1

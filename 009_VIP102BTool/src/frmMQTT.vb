@@ -230,7 +230,7 @@ Friend Class frmMQTT
             ' The server length is the smaller of the device's address limit and 99.
             txtServer.MaxLength = Math.Min(MaxAddrLen, 99)
             ' The port is limited to 5 characters, the digit count of 65535.
-            txtPort.MaxLength = CStr(65535).Length
+            txtPort.MaxLength = CStr(PORT_MAX).Length
             txtTopic.MaxLength = 99
             txtAreaID.MaxLength = 29
 

@@ -2690,7 +2690,7 @@ Friend Class frmNetworkBox
                         End If
 
                         If chkSendMulticast.Checked And Not AddrOK Then
-                            ErrMsg = "The Syslog Multicast Port must be a valid number between " & CStr(1024) & " and " & CStr(UInt16.MaxValue) & "."
+                            ErrMsg = "The Syslog Multicast Port must be a valid number between " & CStr(PORT_MIN) & " and " & CStr(UInt16.MaxValue) & "."
                             ValueErrBox = txtMulticastPort
                         End If
                     End If

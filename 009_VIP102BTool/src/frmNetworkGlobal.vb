@@ -3,6 +3,7 @@ Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
 Imports VoipDeviceInfo.DeviceEnums
+Imports VoipDeviceInfo
 
 Partial Friend Class frmNetworkGlobal
 
@@ -755,7 +756,7 @@ Partial Friend Class frmNetworkGlobal
                     If ErrMsg = "" Then
                         CheckVal = Trim(ErrText.Text)
                         If Not ValidPort(CheckVal) Then
-                            ErrMsg = "The " & ErrTxt & " Port must be a valid number between " & 1024 & " and " & 65535 & "."
+                            ErrMsg = "The " & ErrTxt & " Port must be a valid number between " & PORT_MIN & " and " & PORT_MAX & "."
                             ErrField = ErrText
                         Else
                             RqstNum = Val(CheckVal)

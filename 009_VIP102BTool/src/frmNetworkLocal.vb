@@ -466,7 +466,7 @@ Friend Class frmNetworkLocal
                     If sMsg = "" Then
                         sVal = Trim(txtCtl.Text)
                         If Not ValidPort(sVal) Then
-                            sMsg = "The " & sDesc & " Port must be a valid number between " & 1024 & " and " & 65535 & "."
+                            sMsg = "The " & sDesc & " Port must be a valid number between " & PORT_MIN & " and " & PORT_MAX & "."
                             cCtrl = txtCtl
                         Else
                             iVal = Val(sVal)

@@ -5,6 +5,7 @@ Imports VIP102BTool.VoipComm
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
 Imports Nortavio.Common
+Imports VoipDeviceInfo
 ''' <summary>
 ''' The form lists paging start and stop messages and keeps a map from SSRC to the start row so
 ''' packet counts can be updated live. All list and map changes happen on the UI thread under
@@ -1210,8 +1211,8 @@ Friend Class frmPagingDiag
             Me.lv1.FullRowSelect = True
             txtAudioAddr.MaxLength = 15
             txtControlAddr.MaxLength = 15
-            txtAudioPort.MaxLength = Len(CStr(65535))
-            txtControlPort.MaxLength = Len(CStr(65535))
+            txtAudioPort.MaxLength = Len(CStr(PORT_MAX))
+            txtControlPort.MaxLength = Len(CStr(PORT_MAX))
             'Setup the combobox with scope information.
             If (Not SetupForScope()) Then
                 'An error occurred.
@@ -1423,8 +1424,8 @@ Friend Class frmPagingDiag
                 tmpStr = Trim(txtAudioPort.Text)
                 If (Not ValidPort(tmpStr)) Then
                     ErrorMsg = "The Audio Port must be a valid number between " & _
-                        CStr(1024) & " and " & _
-                        CStr(65535) & "."
+                        CStr(PORT_MIN) & " and " & _
+                        CStr(PORT_MAX) & "."
                     SelControl = txtAudioPort
                 Else
                     ' Val plus CStr normalizes the text, for example "08000" becomes "8000", so
@@ -1450,8 +1451,8 @@ Friend Class frmPagingDiag
                 tmpStr = Trim(txtControlPort.Text)
                 If (Not ValidPort(tmpStr)) Then
                     ErrorMsg = "The Control Port must be a valid number between " & _
-                        CStr(1024) & " and " & _
-                        CStr(65535) & "."
+                        CStr(PORT_MIN) & " and " & _
+                        CStr(PORT_MAX) & "."
                     SelControl = txtControlPort
                 Else
                     tmpVal = CInt(Val(tmpStr))

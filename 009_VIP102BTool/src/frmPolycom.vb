@@ -1317,7 +1317,7 @@ Friend Class frmPolycom
 		Try
 			'** Set max lengths
 			txtAddr.MaxLength = 15
-            txtPort.MaxLength = CStr(65535).Length
+            txtPort.MaxLength = CStr(PORT_MAX).Length
 
             Dim sTip As String = "Some of the associated Audio Groups used for Polycom contain " & vbNewLine & _
                                  "additional settings, such as an Alternate Multicast Address or " & vbNewLine & _
@@ -1419,7 +1419,7 @@ Friend Class frmPolycom
 			If (ErrMsg = "") Then
 				sVal = Trim(txtPort.Text)
                 If Not modUtility.ValidPort(sVal, True) Then
-                    ErrMsg = "The Multicast Port must be a valid number between " & 1 & " and " & 65535 & "."
+                    ErrMsg = "The Multicast Port must be a valid number between " & 1 & " and " & PORT_MAX & "."
                     ctl = txtPort
                 Else
                     iVal = CInt(sVal)

@@ -102,7 +102,7 @@ Friend Class frmRouterDest
             m_OrigCmdTop = cmdOK.Top
 
             'Set the maximum length for port input
-            txtPort.MaxLength = Len(CStr(65535))
+            txtPort.MaxLength = Len(CStr(PORT_MAX))
 
             'Set the icon for this form
             Me.Icon = My.Resources.BoxGray
@@ -587,7 +587,7 @@ Friend Class frmRouterDest
                 'Port (optional)
                 PortStr = Trim(txtPort.Text)
                 If Not ValidPort(PortStr, True) Then
-                    ErrMsg = "A valid port between " & CStr(1) & " and " & CStr(65535) & " is required."
+                    ErrMsg = "A valid port between " & CStr(1) & " and " & CStr(PORT_MAX) & " is required."
                 Else
                     ' The normalized port is written back, e.g. "080" becomes 80.
                     ThePort = CInt(PortStr)

@@ -3,6 +3,7 @@ Imports VoipDeviceInfo.DeviceSupport
 Imports VoipDeviceInfo.DeviceInfo
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 
 Friend Class frmRouterEdit
     Inherits System.Windows.Forms.Form
@@ -104,7 +105,7 @@ Friend Class frmRouterEdit
             txtTTL.Text = 64
             '
             '// Max lengths of inputs
-            txtSrcPort.MaxLength = Len(CStr(65535))
+            txtSrcPort.MaxLength = Len(CStr(PORT_MAX))
             '
             CreateListSorters()
             '

@@ -1,4 +1,5 @@
 Imports Nortavio.Common.VCDataTypes
+Imports VoipDeviceInfo
 
 Friend Class frmRouterManual
 
@@ -75,7 +76,7 @@ Friend Class frmRouterManual
 				TmpString = Trim(Me.txtPort.Text)
 				If Not ValidPort(TmpString, True) Then
 					ErrBox = False
-					MsgBox("The multicast port must be a valid number between " & 1 & " and " & 65535 & ".", MsgBoxStyle.Exclamation, "Invalid Port")
+					MsgBox("The multicast port must be a valid number between " & 1 & " and " & PORT_MAX & ".", MsgBoxStyle.Exclamation, "Invalid Port")
 					Me.txtPort.Focus()
 				Else
 					TmpNum = CInt(TmpString)
@@ -96,7 +97,7 @@ Friend Class frmRouterManual
 				TmpString = Trim(Me.txtRouterPort.Text)
 				If Not ValidPort(TmpString, True) Then
 					ErrBox = False
-					MsgBox("The router port must be a valid number between " & 1 & " and " & 65535 & ".", MsgBoxStyle.Exclamation, "Invalid Port")
+					MsgBox("The router port must be a valid number between " & 1 & " and " & PORT_MAX & ".", MsgBoxStyle.Exclamation, "Invalid Port")
 					Me.txtRouterPort.Focus()
 				Else
 					TmpNum = CInt(TmpString)

@@ -597,7 +597,7 @@ Friend Class frmRouterWizard
                             ElseIf Not AllDigits(CheckVal) Then
                                 CheckVal = CStr(RtrDefault)
                             Else
-                                If Val(CheckVal) < 1 Or Val(CheckVal) > 65535 Then
+                                If Val(CheckVal) < 1 Or Val(CheckVal) > PORT_MAX Then
                                     CheckVal = CStr(RtrDefault)
                                 Else
                                     TempVal = CInt(Val(CheckVal))

@@ -1,3 +1,5 @@
+Imports VoipDeviceInfo
+
 Partial Friend Class frmSIP
     Inherits System.Windows.Forms.Form
 
@@ -618,11 +620,11 @@ Partial Friend Class frmSIP
                             newVal = CStr(defPort)
                         ElseIf Not AllDigits(newVal) Then
                             newVal = CStr(defPort)
-                        ElseIf Val(newVal) > 65535 Then
+                        ElseIf Val(newVal) > PORT_MAX Then
                             newVal = CStr(defPort)
                         Else
                             tmpPort = CInt(Val(newVal))
-                            If tmpPort < 1024 Or tmpPort > 65535 Then
+                            If tmpPort < PORT_MIN Or tmpPort > PORT_MAX Then
                                 newVal = CStr(defPort)
                             Else
                                 newVal = CStr(tmpPort)

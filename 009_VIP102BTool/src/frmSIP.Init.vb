@@ -394,19 +394,19 @@ Partial Friend Class frmSIP
             txtOutboundProxy.MaxLength = 64
             'Server Info...
             '   Specific to first-time SIP tab selection...
-            txtSIPPort.MaxLength = Len(CStr(65535))
-            txtRTPAltPort.MaxLength = Len(CStr(65535))
-            txtRTPAudioPort.MaxLength = Len(CStr(65535))
-            txtRTPVideoPort.MaxLength = Len(CStr(65535))
-            txtOutboundPort.MaxLength = Len(CStr(65535))
+            txtSIPPort.MaxLength = Len(CStr(PORT_MAX))
+            txtRTPAltPort.MaxLength = Len(CStr(PORT_MAX))
+            txtRTPAudioPort.MaxLength = Len(CStr(PORT_MAX))
+            txtRTPVideoPort.MaxLength = Len(CStr(PORT_MAX))
+            txtOutboundPort.MaxLength = Len(CStr(PORT_MAX))
             txtPassCode.MaxLength = 8
-            colPort.MaxInputLength = Len(CStr(65535))
+            colPort.MaxInputLength = Len(CStr(PORT_MAX))
             colServer.MaxInputLength = 64
 
 
             ' The tooltip states 1024 to 65535, but MaxInputLength only caps the cell at five
             ' characters.
-            colPort.ToolTipText = "Port must be a number between " & CStr(1024) & " and " & CStr(65535)
+            colPort.ToolTipText = "Port must be a number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX)
             ' Keep-alive takes 20 to 14200 seconds and the options timer 10 to 300. MaxLength is 5
             ' and 3 characters, the digit counts of the upper limits.
             txtKeepAlive.MaxLength = Len(CStr(14200))

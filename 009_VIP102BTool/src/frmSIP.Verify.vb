@@ -1,3 +1,5 @@
+Imports VoipDeviceInfo
+
 Partial Friend Class frmSIP
 	Inherits System.Windows.Forms.Form
 
@@ -49,7 +51,7 @@ Partial Friend Class frmSIP
 
 				' The range ends at 65534 because that is the highest even port. The even test
 				' below enforces this.
-				MinPort = 1024
+				MinPort = PORT_MIN
 				MaxPort = 65534
 
 				txtRTP = txtRTPAltPort
@@ -253,7 +255,7 @@ Partial Friend Class frmSIP
 						If (Not (ValidNetAddress(ProxyAddress, VoipDeviceInfo.DeviceEnums.AddrStyles.Unlimited, True, AddrType))) Then
 							ErrMsg = "The Primary SIP Server must be a valid IP Address or Host Name or left blank."
 						ElseIf (Not (ValidPort(CStr(PrimarySrv.ServerPort)))) Then
-							ErrMsg = "The Primary SIP Server Port must be a valid number between " & CStr(1024) & " and " & CStr(65535) & "."
+							ErrMsg = "The Primary SIP Server Port must be a valid number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
 						End If
 					End If
 				End If
@@ -292,7 +294,7 @@ Partial Friend Class frmSIP
 											ElseIf (Not (ValidPort(CStr(tBackup.ServerPort)))) Then
 												ErrMsg = "The port entered for SIP Server Backup " &
 								 CStr(Row.Index) & " must be a valid number " &
-								 "between " & CStr(1024) & " and " & CStr(65535) & "."
+								 "between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
 												Exit For
 											End If
 										End If
@@ -348,8 +350,8 @@ Partial Friend Class frmSIP
 					' Outbound Proxy is blank.
 					If (Not (ValidPort(S))) Then
 						ErrMsg = "The Outbound Port must be a valid number between " &
-					 CStr(1024) & " and " &
-					 CStr(65535) & "."
+					 CStr(PORT_MIN) & " and " &
+					 CStr(PORT_MAX) & "."
 						FocusObj = txtOutboundPort
 					Else
 						txtOutboundPort.Text =
@@ -365,7 +367,7 @@ Partial Friend Class frmSIP
 				S = Trim(txtSIPPort.Text)
 				If (Not (ValidPort(S))) Then
 					ErrMsg = "The SIP Port must be a valid number between " &
-			CStr(1024) & " and " & CStr(65535) & "."
+			CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
 					FocusObj = txtSIPPort
 				Else
 					txtSIPPort.Text =
@@ -378,7 +380,7 @@ Partial Friend Class frmSIP
 			''
 			If ((Len(ErrMsg) = 0) And (Not (MsgShown))) Then
 
-				MinPort = 1024
+				MinPort = PORT_MIN
 				MaxPort = 65534
 
 				For Index = 1 To 2

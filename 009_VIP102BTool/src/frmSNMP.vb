@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports VoipShell
+Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Edits the SNMP settings of the one device named by MacNum. MacNum must be set before the form is
@@ -209,7 +210,7 @@ Friend Class frmSNMP
 
             ' Equals the five digits of "65535". Values up to 99999 fit in the box, so VerifyData
             ' checks the range.
-            txtPort.MaxLength = CStr(65535).Length
+            txtPort.MaxLength = CStr(PORT_MAX).Length
 
             'read from the database item only.
             If Not dbAccess.SNMP_GetItem(m_MacNum, m_Rec) Then
@@ -390,7 +391,7 @@ Friend Class frmSNMP
                 Str = Trim(txtPort.Text)
                 If ValidPort(Str, True) = False Then
                     ' The message gives the range 1 to 65535.
-                    Msg = "The SNMP Port must be a valid number between " & CStr(1) & " and " & CStr(65535) & "."
+                    Msg = "The SNMP Port must be a valid number between " & CStr(1) & " and " & CStr(PORT_MAX) & "."
                     ErrCtrl = txtPort
                 Else
                     Port = CInt(Str)

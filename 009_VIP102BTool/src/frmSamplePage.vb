@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Threading
 Imports VoipShell
+Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Sample-page dialog. Set the public properties before the dialog is shown. AddAutoChannel,
@@ -1618,8 +1619,8 @@ Friend Class frmSamplePage
             txtAudioAddr.MaxLength = 15
             txtControlAddr.MaxLength = 15
             ' 5 digits, the length of 65535.
-            txtAudioPort.MaxLength = Len(CStr(65535))
-            txtControlPort.MaxLength = Len(CStr(65535))
+            txtAudioPort.MaxLength = Len(CStr(PORT_MAX))
+            txtControlPort.MaxLength = Len(CStr(PORT_MAX))
             txtTextMsg.MaxLength = 250
             txtTextMsg.Text = GetStringFromReg("SampleTextMsg", DEFAULT_TEXT_MSG)
             If (Len(txtTextMsg.Text) = 0) Then txtTextMsg.Text = DEFAULT_TEXT_MSG
@@ -1914,7 +1915,7 @@ Friend Class frmSamplePage
                     If (sErrMsg = "") Then
                         sTemp = Trim(oTextBox.Text)
                         If (Not ValidPort(sTemp)) Then
-                            sErrMsg = "The " & sMsgName & " Port must be a valid number between " & 1024 & " and " & 65535 & "."
+                            sErrMsg = "The " & sMsgName & " Port must be a valid number between " & PORT_MIN & " and " & PORT_MAX & "."
                             oCtrl = oTextBox
                         Else
                             iVal = CInt(Val(sTemp))

@@ -1,6 +1,7 @@
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
+Imports VoipDeviceInfo
 Friend Class frmSerialProps
     Private Const NO_PORT As Integer = -1
     Private m_MacNum As String
@@ -801,7 +802,7 @@ Friend Class frmSerialProps
                     ' checked.
                     TcpCtrlCtrl.Text = NewCtrlPort
                 Else
-                    NewText = "The TCP Control Port must be a number between " & CStr(1024) & " and " & CStr(65535) & "."
+                    NewText = "The TCP Control Port must be a number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
                     FocusCtrl = TcpCtrlCtrl
                 End If
             End If
@@ -812,7 +813,7 @@ Friend Class frmSerialProps
                     DataCtrlPort = CType(NewText, Int32)
                     txtTcpDataPort.Text = DataCtrlPort
                 Else
-                    NewText = "The TCP Data Port must be a number between " & CStr(1024) & " and " & CStr(65535) & "."
+                    NewText = "The TCP Data Port must be a number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
                     FocusCtrl = txtTcpDataPort
                 End If
             End If

@@ -233,7 +233,7 @@ Friend Class frmStatusReport
             ' This gives 3 characters for 999 and 5 for 65535. The length alone still lets "99999"
             ' through, so the range is checked on save.
             txtExtStatusBankID.MaxLength = CStr(999).Length
-            txtAudioStatusPort.MaxLength = CStr(65535).Length
+            txtAudioStatusPort.MaxLength = CStr(PORT_MAX).Length
             txtAudioStatusExtID.MaxLength = 50
             MaxLength = DeviceInfo.GetMaxAddrLength(m_AddrStyle)
             txtAudioStatusAddress.MaxLength = Math.Min(MaxLength, 100)
@@ -545,7 +545,7 @@ Friend Class frmStatusReport
                         If ValidPort(Address, True) Then
                             txtAudioStatusPort.Text = CStr(CInt(Address))
                         ElseIf IsEnabled Then
-                            ErrMsg = String.Format("The Port for Audio Status Messages must be a valid number between {0} and {1}.", 1, 65535)
+                            ErrMsg = String.Format("The Port for Audio Status Messages must be a valid number between {0} and {1}.", 1, PORT_MAX)
                             Box = txtAudioStatusPort
                         Else
                             DoClear = True

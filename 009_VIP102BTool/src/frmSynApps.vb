@@ -1,5 +1,6 @@
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 
 Friend Class frmSynApps
 
@@ -886,7 +887,7 @@ Friend Class frmSynApps
                     txtPort.Text = CInt(6789)
                 ElseIf Not ValidPort(PortString) Then
                     MsgString = "The Control Port must be a valid number between " & _
-                                CStr(1024) & " and " & CStr(65535) & "."
+                                CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."
                     BadControl = txtPort
                 Else
                     PortNum = CInt(PortString)

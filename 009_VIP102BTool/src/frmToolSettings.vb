@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 
 Friend Class frmToolSettings
 
@@ -185,10 +186,10 @@ Friend Class frmToolSettings
 
 			txtTTL.MaxLength = 3
 			' Len(CStr(65535)) is 5, the most digits a port can have.
-			txtSetupPort.MaxLength = Len(CStr(65535))
-			txtSecSetupPort.MaxLength = Len(CStr(65535))
-			txtDebugPort.MaxLength = Len(CStr(65535))
-			txtRouterPort.MaxLength = Len(CStr(65535))
+			txtSetupPort.MaxLength = Len(CStr(PORT_MAX))
+			txtSecSetupPort.MaxLength = Len(CStr(PORT_MAX))
+			txtDebugPort.MaxLength = Len(CStr(PORT_MAX))
+			txtRouterPort.MaxLength = Len(CStr(PORT_MAX))
 
 			' CStr(300).Length is 3, the most digits the largest timeout can have.
 			txtFTPTimeout.MaxLength = CStr(300).Length
@@ -367,7 +368,7 @@ Error_Handler:
 
 			If Len(sMsg) = 0 Then
 				If ValidPort(CStr(iSetupPort)) = False Then
-					sMsg = "A Primary Setup Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+					sMsg = "A Primary Setup Port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " is required."
 					sMsgHdr = "Invalid Port"
 					ctl = txtSetupPort
 				ElseIf Not aIPPorts.Contains(iSetupPort) Then
@@ -377,7 +378,7 @@ Error_Handler:
 
 			If Len(sMsg) = 0 Then
 				If ValidPort(CStr(iSecSetupPort)) = False Then
-					sMsg = "A Secondary Setup Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+					sMsg = "A Secondary Setup Port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " is required."
 					sMsgHdr = "Invalid Port"
 					ctl = txtSecSetupPort
 				ElseIf Not aIPPorts.Contains(iSecSetupPort) Then
@@ -387,7 +388,7 @@ Error_Handler:
 
 			If Len(sMsg) = 0 Then
 				If ValidPort(CStr(iRouterPort)) = False Then
-					sMsg = "A Router Setup Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+					sMsg = "A Router Setup Port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " is required."
 					sMsgHdr = "Invalid Port"
 					ctl = txtRouterPort
 				ElseIf Not aIPPorts.Contains(iRouterPort) Then
@@ -397,7 +398,7 @@ Error_Handler:
 
 			If Len(sMsg) = 0 Then
 				If ValidPort(CStr(iDebugPort)) = False Then
-					sMsg = "A Primary Debug Port between " & CStr(1024) & " and " & CStr(65535) & " is required."
+					sMsg = "A Primary Debug Port between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & " is required."
 					sMsgHdr = "Invalid Port"
 					ctl = txtDebugPort
 				ElseIf Not aIPPorts.Contains(iDebugPort) Then

@@ -1594,11 +1594,11 @@ Module modUtility
                 ' through the handler.
                 tmpPort = CInt(PortNum)
                 If FullRange Then
-                    If (tmpPort >= 1) AndAlso (tmpPort <= 65535) Then
+                    If (tmpPort >= 1) AndAlso (tmpPort <= PORT_MAX) Then
                         tmpResult = True
                     End If
                 Else
-                    If (tmpPort >= 1024) AndAlso (tmpPort <= 65535) Then
+                    If (tmpPort >= PORT_MIN) AndAlso (tmpPort <= PORT_MAX) Then
                         tmpResult = True
                     End If
                 End If

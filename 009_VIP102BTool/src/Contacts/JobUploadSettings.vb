@@ -1,4 +1,5 @@
 Imports EnterpriseDT.Net.Ftp
+Imports VoipDeviceInfo
 
 Namespace Contacts
 Class JobUploadSettings
@@ -50,7 +51,7 @@ Class JobUploadSettings
         End Get
         Set(ByVal Value As Integer)
             ' Out-of-range values are ignored, not clamped, so the port keeps its previous value.
-            If Value >= 1 And Value <= 65535 Then
+            If Value >= 1 And Value <= PORT_MAX Then
                 m_ServerPort = Value
             End If
         End Set
