@@ -92,7 +92,7 @@ Friend Class clsBoxFTP : Inherits BaseLogWriter : Implements IDisposable
     ''' <summary>
     ''' Replaced in Initialize by the net options' port, and used only for the TCP file protocol.
     ''' </summary>
-    Private m_SecNetworkPort As Integer = 4120             'Alt TCP based FTP batch
+    Private m_SecNetworkPort As Integer = DEF_NET_SEC_SETUPPORT             'Alt TCP based FTP batch
     Private m_SecureParams As SecureParams = Nothing       'Secure Connection Settings and Specs
     Private m_UseActiveMode As Boolean = False             'Open data connections in active mode if True
     Private m_PasswdList As List(Of clsPasswdItem)         'List of valid passwords

@@ -2349,7 +2349,7 @@ Class clsCleanDevice
             SysLogDData.MacNum = MacNum
             SysLogDData.SysLogD = False
             SysLogDData.SysLogDIP = String.Empty
-            SysLogDData.SysLogDPort = 514
+            SysLogDData.SysLogDPort = DEF_SYSLOG_PORT
             SysLogDData.SyslogDTransport = DeviceEnums.SyslogTransport.UDP
 
             ' A type without syslog has the whole syslog record reset. A type with syslog but

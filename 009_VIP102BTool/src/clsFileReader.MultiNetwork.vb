@@ -98,9 +98,9 @@ Partial Friend Class clsFileReader
                             NetRec.SysLogDPort = CInt(Val(ItemVal))
                             ' Zero or a negative port falls back to 514, the standard syslog port.
                             ' Example: "0" gives 514.
-                            If NetRec.SysLogDPort <= 0 Then NetRec.SysLogDPort = 514
+                            If NetRec.SysLogDPort <= 0 Then NetRec.SysLogDPort = DEF_SYSLOG_PORT
                         Else
-                            NetRec.SysLogDPort = 514
+                            NetRec.SysLogDPort = DEF_SYSLOG_PORT
                         End If
                         '--
                         ItemVal = GetItemValue(Results, "syslogdtransport", CheckIt)
@@ -115,7 +115,7 @@ Partial Friend Class clsFileReader
                         ItemVal = GetItemValue(Results, "v1ctlport")
                         If Len(ItemVal) = 0 Then
                             ReadVals.NeedsUpdate = True
-                            NetRec.V1CtlPort = 4096
+                            NetRec.V1CtlPort = DEF_NET_V1CTLPORT
                         Else
                             ' Val reads only the leading number. Example: "4096x" gives 4096, and
                             ' a non-numeric value gives 0 with no update flag.
@@ -140,7 +140,7 @@ Partial Friend Class clsFileReader
                             ReadVals.NeedsUpdate = True
                             ItemVal = GetItemValue(Results, "v2ctlport")
                             If Len(ItemVal) = 0 Then
-                                NetRec.SetupPort = 4097
+                                NetRec.SetupPort = DEF_NET_SETUPPORT
                             Else
                                 NetRec.SetupPort = CInt(Val(ItemVal))
                             End If
@@ -178,7 +178,7 @@ Partial Friend Class clsFileReader
                         ItemVal = GetItemValue(Results, "v2audioport")
                         If Len(ItemVal) = 0 Then
                             ReadVals.NeedsUpdate = True
-                            NetRec.V2AudioPort = 4098
+                            NetRec.V2AudioPort = DEF_NET_V2AUDIOPORT
                         Else
                             NetRec.V2AudioPort = CInt(Val(ItemVal))
                         End If
@@ -197,12 +197,12 @@ Partial Friend Class clsFileReader
                     If (Index = NumFiles) Then
                         If SetupPortFound = False Then
                             ReadVals.NeedsUpdate = True
-                            NetRec.V2CtlPort = 4099
+                            NetRec.V2CtlPort = DEF_NET_V2CTLPORT
                         Else
                             ItemVal = GetItemValue(Results, "v2ctlport")
                             If Len(ItemVal) = 0 Then
                                 ReadVals.NeedsUpdate = True
-                                NetRec.V2CtlPort = 4099
+                                NetRec.V2CtlPort = DEF_NET_V2CTLPORT
                             Else
                                 NetRec.V2CtlPort = CInt(Val(ItemVal))
                             End If

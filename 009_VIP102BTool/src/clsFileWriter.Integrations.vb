@@ -316,7 +316,7 @@ Partial Friend Class clsFileWriter
       If dbAccess.Cistera_GetItem(MacNum, row) Then
 
         ' A port of zero or less is written as 6000.
-        If row.CistPort <= 0 Then row.CistPort = 6000
+        If row.CistPort <= 0 Then row.CistPort = DEF_CISTERA_PORT
 
         'bug 2409 TIP
         If row.CistEnabled AndAlso String.IsNullOrWhiteSpace(row.CistServer) Then

@@ -286,7 +286,7 @@ Partial Friend Class clsFileWriter
                 ' below is written as 514.
                 If DEVINFO(DevType).SyslogTcp.HasFeature(FeatSet, VersObj) Then
                     bDoAuto = True
-                ElseIf netrec.SysLogDPort > 0 And netrec.SysLogDPort <> 514 Then
+                ElseIf netrec.SysLogDPort > 0 And netrec.SysLogDPort <> DEF_SYSLOG_PORT Then
                     bDoAuto = True
                 ElseIf netrec.SyslogDTransport <> 0 Then
                     bDoAuto = True

@@ -291,9 +291,9 @@ Friend Class frmAssignNetwork
 			If m_AreAssigning Then Exit Sub
 
 			'Set the default values
-			txtV2AudioPort.Text = CStr(4098)
+			txtV2AudioPort.Text = CStr(DEF_NET_V2AUDIOPORT)
 			txtV2AudioMcast.Text = "239.1.1.3"
-			txtV2CtlPort.Text = CStr(4099)
+			txtV2CtlPort.Text = CStr(DEF_NET_V2CTLPORT)
 			txtV2CtlMcast.Text = "239.1.1.4"
 			SelectComboByValue(cboTOSBits, 184)
 

@@ -270,7 +270,7 @@ Friend Class frmCistera
 				Addr = Trim(Me.txtAddr.Text)
 				Volume = Me.tbVolume.Value
 
-				Port = 6000
+				Port = DEF_CISTERA_PORT
 
 				' The address, volume and update flag are written in one transaction, so a failure
 				' at any step leaves none of them changed.

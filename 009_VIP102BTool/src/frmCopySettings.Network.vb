@@ -262,7 +262,7 @@ Partial Friend Class frmCopySettings
                             If Not SourceNet.SysLogD Then
                                 SyslogProtoCopy = True
                                 SourceNet.SysLogDIP = ""
-                                SourceNet.SysLogDPort = 514
+                                SourceNet.SysLogDPort = DEF_SYSLOG_PORT
                                 SourceNet.SyslogDTransport = SyslogTransport.UDP
                             Else
                                 SourceSyslogMcast = ValidMulticast(SourceNet.SysLogDIP)

@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Runtime.Remoting.Messaging
 Imports VoipDataAccess.DataItems
 Imports VoipDeviceInfo.DeviceEnums
+Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Edits one device's email alert settings and saves them in a transaction. It can also ask the
@@ -583,7 +584,7 @@ Friend Class frmEmail
 
                 If String.IsNullOrWhiteSpace(StrTemp) Then
                     ' A blank port becomes 25 rather than an error.
-                    txtEmailPort.Text = CStr(25)
+                    txtEmailPort.Text = CStr(DEF_EMAIL_PORT)
 
                 ElseIf ValidPort(StrTemp, True) Then
                     Port = CInt(StrTemp)

@@ -418,7 +418,7 @@ Friend Class frmMQTT
                 If String.IsNullOrWhiteSpace(strTemp) Then
                     ' An empty port is filled with 1883 instead of being rejected, even when MQTT
                     ' is enabled.
-                    txtPort.Text = CStr(1883)
+                    txtPort.Text = CStr(DEF_MQTT_PORT)
 
                 ElseIf Not ValidPort(strTemp, True) Then
                     ErrMsg = "The Server Port must be a valid number between 1 and 65535."

@@ -1124,7 +1124,7 @@ Friend Class frmNetworkBox
             txtSIPExternIP.Text = ""
             txtStunServer.Text = ""
             txtSysLogDIP.Text = ""
-            txtSysLogDPort.Text = CStr(514)
+            txtSysLogDPort.Text = CStr(DEF_SYSLOG_PORT)
             txtUnicastIP.Text = ""
             txtMulticastIP.Text = ""
             txtMulticastPort.Text = ""
@@ -1735,7 +1735,7 @@ Friend Class frmNetworkBox
                             'Set the standard syslog values and reset the advanced values
                             NetData.SysLogD = False
                             NetData.SysLogDIP = ""
-                            NetData.SysLogDPort = 514
+                            NetData.SysLogDPort = DEF_SYSLOG_PORT
                             NetData.SyslogDTransport = 0
 
                             If DEVINFO(m_DevType).HasSyslog Then
@@ -2631,7 +2631,7 @@ Friend Class frmNetworkBox
                             CheckStr = Trim(txtSysLogDPort.Text)
 
                             If String.IsNullOrWhiteSpace(CheckStr) Then
-                                txtSysLogDPort.Text = CStr(514)
+                                txtSysLogDPort.Text = CStr(DEF_SYSLOG_PORT)
                             ElseIf ValidPort(CheckStr, True) Then
                                 ' CStr(Val()) normalizes the digits, so "0514" becomes "514".
                                 txtSysLogDPort.Text = CStr(Val(CheckStr))

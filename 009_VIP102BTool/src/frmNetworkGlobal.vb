@@ -86,16 +86,16 @@ Partial Friend Class frmNetworkGlobal
 
             ' The defaults only fill the boxes and count as an edit. Nothing is saved until OK
             ' passes validation.
-            Me.txtV1CtlPort.Text = 4096
+            Me.txtV1CtlPort.Text = DEF_NET_V1CTLPORT
             Me.txtV1Mcast.Text = "239.1.1.1"
 
-            Me.txtSetupPort.Text = 4097
-            Me.txtSecSetupPort.Text = 4120
-            Me.txtRouterPort.Text = 4197
+            Me.txtSetupPort.Text = DEF_NET_SETUPPORT
+            Me.txtSecSetupPort.Text = DEF_NET_SEC_SETUPPORT
+            Me.txtRouterPort.Text = DEF_NET_ROUTER_PORT
             Me.txtSetupMcast.Text = "239.1.1.2"
 
-            Me.txtDebugPort.Text = 4121
-            Me.txtDebugSecPort.Text = 4122
+            Me.txtDebugPort.Text = DEF_NET_DEBUG_PORT
+            Me.txtDebugSecPort.Text = DEF_NET_DEBUG_SEC_PORT
             Me.txtDebugMcast.Text = "239.1.1.5"
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

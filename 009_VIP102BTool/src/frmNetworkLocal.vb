@@ -58,9 +58,9 @@ Friend Class frmNetworkLocal
 	
     Private Sub cmdDefaults_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdDefaults.Click
         Try
-            txtV2AudioPort.Text = CStr(4098)
+            txtV2AudioPort.Text = CStr(DEF_NET_V2AUDIOPORT)
             txtV2AudioMcast.Text = "239.1.1.3"
-            txtV2CtlPort.Text = CStr(4099)
+            txtV2CtlPort.Text = CStr(DEF_NET_V2CTLPORT)
             txtV2CtlMcast.Text = "239.1.1.4"
 
             SelectComboByValue(cboTOSBits, 184)

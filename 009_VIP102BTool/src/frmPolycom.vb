@@ -136,7 +136,7 @@ Friend Class frmPolycom
 
             ' Setting the text raises FieldChanged, so the defaults take effect only after Apply.
             txtAddr.Text = "224.0.1.116"
-            txtPort.Text = CStr(5001)
+            txtPort.Text = CStr(DEF_POLYCOM_PORT)
 
         Catch excep As Exception
             System.Diagnostics.Trace.WriteLine(excep.ToString)

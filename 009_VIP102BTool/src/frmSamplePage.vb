@@ -86,7 +86,7 @@ Friend Class frmSamplePage
     ''' <summary>
     ''' Default used until SetupForm reads the network options.
     ''' </summary>
-    Private m_TTL As Integer = 32
+    Private m_TTL As Integer = DEF_NET_TTL
     ''' <summary>
     ''' Set by FillGroupList while it refills the group combo, so the SelectedIndexChanged events
     ''' from clearing and adding items do not run SetupForSelectedGroup.
@@ -1601,7 +1601,7 @@ Friend Class frmSamplePage
             If (dbAccess.NetOptions_GetOptions(oNetOption) = True) Then
                 m_TTL = oNetOption.TTL
             Else
-                m_TTL = 32 'Use default
+                m_TTL = DEF_NET_TTL 'Use default
             End If
             '
             dpInterval.ShowHours = False

@@ -559,7 +559,7 @@ Friend Class frmStatusReport
 
                     If DoClear Then
                         txtAudioStatusAddress.Text = ""
-                        txtAudioStatusPort.Text = CStr(4099)
+                        txtAudioStatusPort.Text = CStr(DEF_AUDIO_STATUS_PORT)
                         txtAudioStatusExtID.Text = ""
                     End If
                 End If

@@ -77,13 +77,13 @@ Friend Class frmToolSettings
 			' defaults.
 			m_IgnoreThreads = True
 
-			txtTTL.Text = CStr(32)
+			txtTTL.Text = CStr(DEF_NET_TTL)
 			txtSetupMcast.Text = "239.1.1.2"
-			txtSetupPort.Text = CStr(4097)
-			txtSecSetupPort.Text = CStr(4120)
-			txtRouterPort.Text = CStr(4197)
+			txtSetupPort.Text = CStr(DEF_NET_SETUPPORT)
+			txtSecSetupPort.Text = CStr(DEF_NET_SEC_SETUPPORT)
+			txtRouterPort.Text = CStr(DEF_NET_ROUTER_PORT)
 			txtDebugMcast.Text = "239.1.1.5"
-			txtDebugPort.Text = CStr(4121)
+			txtDebugPort.Text = CStr(DEF_NET_DEBUG_PORT)
 			txtFTPTimeout.Text = CStr(10)
 			txtSCPTimeout.Text = CStr(60)
 			txtSFTPTimeout.Text = CStr(30)

@@ -6,6 +6,7 @@
 '05/10/13	Major database overhaul, added data layer
 '********************************************************************************************
 Option Strict On
+Imports VoipDeviceInfo
 ''' <summary>
 ''' Factory defaults, one InitDefaults overload per record type, plus checks for whether
 ''' telephone-line, volume and Wi-Fi settings are still at their defaults. Every overload traps its
@@ -129,7 +130,7 @@ Module modDefaultVIP
 
             dbItem.AudioStatusEnabled = False
             dbItem.AudioStatusAddress = ""
-            dbItem.AudioStatusPort = 4099
+            dbItem.AudioStatusPort = DEF_AUDIO_STATUS_PORT
             dbItem.AudioStatusExtID = ""
 
             dbItem.DisableCallQueue = False
@@ -181,7 +182,7 @@ Module modDefaultVIP
             dbItem.MacNum = ""
             dbItem.CistEnabled = False
             dbItem.CistServer = ""
-            dbItem.CistPort = 6000
+            dbItem.CistPort = DEF_CISTERA_PORT
             dbItem.CistVolume = 50
 
         Catch ex As Exception
@@ -454,7 +455,7 @@ Module modDefaultVIP
             dbItem.UseSSL = False
             dbItem.EmailServer = ""
             ' 25 is the standard SMTP port, which goes with UseSSL False.
-            dbItem.EmailPort = 25
+            dbItem.EmailPort = DEF_EMAIL_PORT
             dbItem.Dest1 = ""
             dbItem.Dest2 = ""
 
@@ -1115,7 +1116,7 @@ Module modDefaultVIP
             dbItem.MQTTEnabled = False
             dbItem.MQTTServer = ""
             ' 1883 is the standard unencrypted MQTT port.
-            dbItem.MQTTPort = 1883
+            dbItem.MQTTPort = DEF_MQTT_PORT
 
             dbItem.UserName = ""
             dbItem.Passwd = ""
@@ -1151,19 +1152,19 @@ Module modDefaultVIP
 
             '************************************************************************************
 
-            dbItem.NetworkPort = 4097
+            dbItem.NetworkPort = DEF_NET_SETUPPORT
             dbItem.ControlAddress = "239.1.1.2"
-            dbItem.TTL = 32
+            dbItem.TTL = DEF_NET_TTL
             dbItem.MulticastScan = True
             dbItem.MaxThreads = 20
             dbItem.FTPMode = 0
 
-            dbItem.SecNetworkPort = 4120
+            dbItem.SecNetworkPort = DEF_NET_SEC_SETUPPORT
             dbItem.IncSecPort = False
 
             dbItem.DebugMcast = "239.1.1.5"     'Non-Permanent IP
-            dbItem.DebugPort = 4121
-            dbItem.RouterPort = 4197
+            dbItem.DebugPort = DEF_NET_DEBUG_PORT
+            dbItem.RouterPort = DEF_NET_ROUTER_PORT
             dbItem.IncRouterPort = False
 
             dbItem.FTPConnectSeconds = 0
@@ -1233,7 +1234,7 @@ Module modDefaultVIP
             dbItem.PolyEnabled = False
 
             dbItem.PolyMCast = "224.0.1.116" '<- this is the default for the Polycom phones
-            dbItem.PolyPort = 5001           '<- this is the default for the Polycom phones
+            dbItem.PolyPort = DEF_POLYCOM_PORT           '<- this is the default for the Polycom phones
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -1825,7 +1826,7 @@ Module modDefaultVIP
             dbItem.MacNum = ""
             dbItem.SnmpEnabled = True
             ' 161 is the standard SNMP agent port.
-            dbItem.SnmpPort = 161
+            dbItem.SnmpPort = DEF_SNMP_PORT
             dbItem.SnmpCommunity = "Nortavio"
             dbItem.SysLocation = ""
             dbItem.SysContact = ""
@@ -1859,7 +1860,7 @@ Module modDefaultVIP
             dbItem.MacNum = ""
             dbItem.SynAppsEnabled = False
             dbItem.StaticServers = False
-            dbItem.SynAppsPort = 6789
+            dbItem.SynAppsPort = DEF_SYNAPPS_PORT
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
