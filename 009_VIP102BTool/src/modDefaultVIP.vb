@@ -46,7 +46,7 @@ Module modDefaultVIP
             '************************************************************************************
 
             dbItem.MacNum = ""
-            dbItem.RingbackTimeout = 30     'seconds
+            dbItem.RingbackTimeout = DEF_RINGBACK_TIMEOUT     'seconds
             dbItem.CodecType = 0
 
         Catch ex As Exception
@@ -89,7 +89,7 @@ Module modDefaultVIP
             dbItem.CodecType = 0
             dbItem.FwdBusy = ""
             dbItem.FwdNoAnswer = ""
-            dbItem.NumRings = 4
+            dbItem.NumRings = DEF_NUM_RINGS
             dbItem.VOX = False
             dbItem.RecVol = 0
             dbItem.XmtVol = 0
@@ -98,7 +98,7 @@ Module modDefaultVIP
             dbItem.ExtXmtVol = 0
             dbItem.PrivacyTone = True
             dbItem.PreAnnounce = True
-            dbItem.DNDOverride = 40
+            dbItem.DNDOverride = DEF_DND_OVERRIDE
             dbItem.RingbackTone = True
             dbItem.IncompleteMsg = False
             dbItem.AuxInput = False
@@ -116,7 +116,7 @@ Module modDefaultVIP
             dbItem.SupExtDialCode = ""
             dbItem.SupTestTime = ""
             dbItem.AnalogFailover = False
-            dbItem.NoFwdTimeout = 5
+            dbItem.NoFwdTimeout = DEF_NO_FWD_TIMEOUT
             dbItem.RingToneValue = 0
             dbItem.DTMFTone = False
             dbItem.ExtStatusEnabled = False
@@ -216,24 +216,24 @@ Module modDefaultVIP
             dbItem.NTPDaemon = True         'True=NTP, False=SNTP
             dbItem.DaytimeDaemon = True
             dbItem.PresenceEnable = True    'True=Enable
-            dbItem.PresenceInterval = 1     'Minutes
+            dbItem.PresenceInterval = DEF_PRESENCE_INTERVAL     'Minutes
             dbItem.BCDEnable = True         'True=Enable
-            dbItem.BCDInterval = 1
+            dbItem.BCDInterval = DEF_BCD_INTERVAL
             dbItem.RS485Enable = True       'True=Enable
-            dbItem.RS485Interval = 1
+            dbItem.RS485Interval = DEF_RS485_INTERVAL
             dbItem.NTPCorrect = True        'True=Enable
-            dbItem.NTPHour = 2
-            dbItem.NTPMinutes = 45
+            dbItem.NTPHour = DEF_NTP_HOUR
+            dbItem.NTPMinutes = DEF_NTP_MINUTES
             dbItem.LCDTimeFormat = 0
-            dbItem.RestoreLCD = 60
-            dbItem.NTPSynchInt = 1
+            dbItem.RestoreLCD = DEF_RESTORE_LCD_SECS
+            dbItem.NTPSynchInt = DEF_NTP_SYNCH_INTERVAL
             ' DST dates are dotted strings and DST times are four-digit strings. New values have
             ' to keep the same form.
             dbItem.DSTStartDate = "3.2.0"
             dbItem.DSTStartTime = "0200"
             dbItem.DSTEndDate = "11.1.0"
             dbItem.DSTEndTime = "0200"
-            dbItem.DSTTimeOffset = 60
+            dbItem.DSTTimeOffset = DEF_DST_TIME_OFFSET
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -264,8 +264,8 @@ Module modDefaultVIP
 
             dbItem.MacNum = ""
             dbItem.ServerMode = False
-            dbItem.NTPRate = 3600   'Seconds
-            dbItem.NTPErrorRate = 30
+            dbItem.NTPRate = DEF_NTP_RATE   'Seconds
+            dbItem.NTPErrorRate = DEF_NTP_ERROR_RATE
 
             dbItem.MCastCtlAddr = "0.0.0.0"
             dbItem.MCastCtlPort = 0
@@ -314,9 +314,9 @@ Module modDefaultVIP
             dbItem.DownVerbosity = 0
             dbItem.DownBuzzZero = False
 
-            dbItem.DownPriority = 35
+            dbItem.DownPriority = DEF_COUNTDOWN_PRIORITY
 
-            dbItem.CountUpMax = 359999
+            dbItem.CountUpMax = DEF_COUNTUP_MAX
             dbItem.CountUpRoll = False
 
         Catch ex As Exception
@@ -354,17 +354,17 @@ Module modDefaultVIP
             ' Weekdays run from day at 06:00 to night at 17:00.
             If dbItem.IsWeekend = True Then
 
-                dbItem.DayHour = 0
-                dbItem.DayMins = 1
-                dbItem.NightHour = 0
-                dbItem.NightMins = 2
+                dbItem.DayHour = DEF_WKND_DAY_HOUR
+                dbItem.DayMins = DEF_WKND_DAY_MINS
+                dbItem.NightHour = DEF_WKND_NIGHT_HOUR
+                dbItem.NightMins = DEF_WKND_NIGHT_MINS
 
             Else
 
-                dbItem.DayHour = 6
-                dbItem.DayMins = 0
-                dbItem.NightHour = 17
-                dbItem.NightMins = 0
+                dbItem.DayHour = DEF_WEEK_DAY_HOUR
+                dbItem.DayMins = DEF_WEEK_DAY_MINS
+                dbItem.NightHour = DEF_WEEK_NIGHT_HOUR
+                dbItem.NightMins = DEF_WEEK_NIGHT_MINS
 
             End If
 
@@ -634,7 +634,7 @@ Module modDefaultVIP
             dbItem.RegIntervalSec = 300
             dbItem.CapKeepAlive = 2
             dbItem.ConfigSIP = False
-            dbItem.RtpTimeout = 5
+            dbItem.RtpTimeout = DEF_IC_RTP_TIMEOUT
             dbItem.ICFont = 1
             dbItem.ICColor = 1
             dbItem.UsePriorityColor = False
@@ -668,7 +668,7 @@ Module modDefaultVIP
             '************************************************************************************
 
             dbItem.MacNum = ""
-            dbItem.PageSource = 1
+            dbItem.PageSource = DEF_HW_PAGE_SOURCE
             dbItem.PageDest = 0
             dbItem.AbsoluteTimeout = 0
             dbItem.SilenceTimeout = 0
@@ -761,24 +761,24 @@ Module modDefaultVIP
             dbItem.OWPreAnnounce = False
 
             dbItem.SwitchFailNotify = True
-            dbItem.RingbackTimeout = 30             'Seconds
-            dbItem.QueueTimeout = 30                'Seconds
+            dbItem.RingbackTimeout = DEF_RINGBACK_TIMEOUT             'Seconds
+            dbItem.QueueTimeout = DEF_QUEUE_TIMEOUT                'Seconds
 
             dbItem.DigitalCorrect = True            'True=Enable
-            dbItem.DigitalInterval = 1              'Minutes
+            dbItem.DigitalInterval = DEF_DIGITAL_INTERVAL              'Minutes
             ' NTP correction starts off for hybrid records but on for the clock gateway. Both use
             ' 2 for NTPHour and 45 for NTPMinutes.
             dbItem.NTPCorrect = False               'True=Enable
-            dbItem.NTPHour = 2
-            dbItem.NTPMinutes = 45
+            dbItem.NTPHour = DEF_NTP_HOUR
+            dbItem.NTPMinutes = DEF_NTP_MINUTES
 
             dbItem.AutoNumType = 0                  'PAGES
             dbItem.FirstAutoCode = "101"
             dbItem.AllowCodeConflicts = False
 
             dbItem.MicVOX = False
-            dbItem.DirectCtrlSense = 625
-            dbItem.SilencePeriod = 325              'mS = 325 is 1/3 second
+            dbItem.DirectCtrlSense = DEF_DIRECT_CTRL_SENSE
+            dbItem.SilencePeriod = DEF_SILENCE_PERIOD              'mS = 325 is 1/3 second
 
             dbItem.EmergLevel = 40                  'Emergency Source Priority
             dbItem.EmergRelayLevel = 40
@@ -837,7 +837,7 @@ Module modDefaultVIP
 
             dbItem.EmergXferPage = False
             dbItem.EmergXferGroup = ""
-            dbItem.EmergXferTimeout = 600
+            dbItem.EmergXferTimeout = DEF_EMERG_XFER_TIMEOUT
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -868,8 +868,8 @@ Module modDefaultVIP
 
             dbItem.MacNum = ""
             dbItem.KAEnabled = False    'True=On
-            dbItem.KAInterval = 10      'Seconds
-            dbItem.KAPort = 4127
+            dbItem.KAInterval = DEF_IGMP_KA_INTERVAL      'Seconds
+            dbItem.KAPort = DEF_IGMP_KA_PORT
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -1043,7 +1043,7 @@ Module modDefaultVIP
             dbItem.ResendInterval = 30
             dbItem.ResendCheck = 0
 
-            dbItem.BootDelay = 60
+            dbItem.BootDelay = DEF_SW_BOOT_DELAY
 
             dbItem.ValidityDelay = 0
 
@@ -1279,10 +1279,10 @@ Module modDefaultVIP
 
             dbItem.PreDelay = 500       'Milliseconds
             dbItem.PostDelay = 250      'Milliseconds
-            dbItem.DoorTime = 5         'Seconds
-            dbItem.HoldTime = 10        'Seconds
-            dbItem.Threshold = 1500     'MilliSeconds from a T6/T11 Contact
-            dbItem.XmtDelay = 10        'Milliseconds
+            dbItem.DoorTime = DEF_TB_DOORTIME         'Seconds
+            dbItem.HoldTime = DEF_TB_HOLDTIME        'Seconds
+            dbItem.Threshold = DEF_TB_THRESHOLD     'MilliSeconds from a T6/T11 Contact
+            dbItem.XmtDelay = DEF_TB_XMTDELAY        'Milliseconds
 
             dbItem.SIPTrunk = False
             dbItem.Fmt24Hour = False
@@ -1351,14 +1351,14 @@ Module modDefaultVIP
             dbItem.UseMainGateway = False
 
             dbItem.RcaCtlMcast = "239.59.1.10"
-            dbItem.RcaCtlPort = 10010
+            dbItem.RcaCtlPort = DEF_RCA_CTL_PORT
 
-            dbItem.RcaScanPort = 10051
+            dbItem.RcaScanPort = DEF_RCA_SCAN_PORT
             dbItem.OWMcast = "239.59.1.2"
-            dbItem.OWPort = 10011
-            dbItem.HFPort = 10012
+            dbItem.OWPort = DEF_RCA_OW_PORT
+            dbItem.HFPort = DEF_RCA_HF_PORT
 
-            dbItem.PreAnnLen = 8
+            dbItem.PreAnnLen = DEF_RCA_PRE_ANN_LEN
 
             dbItem.HFGainToSpkr = 6
             dbItem.HFGainFromSpkr = 2
@@ -1511,10 +1511,10 @@ Module modDefaultVIP
 
             dbItem.MacNum = ""
             dbItem.PortNum = PortNum
-            dbItem.BaudRate = 9600
-            dbItem.StopBits = 1         'OneStopBit
+            dbItem.BaudRate = DEF_SERIAL_BAUD_RATE
+            dbItem.StopBits = DEF_SERIAL_STOP_BITS         'OneStopBit
             dbItem.Parity = 0           'No Parity
-            dbItem.DataBits = 8
+            dbItem.DataBits = DEF_SERIAL_DATA_BITS
             dbItem.FlowControl = 0      'No Flow Control
             dbItem.TcpCtrlPort = 4001   '+ BlockIndex (Incremented by .net Code)
             ' Each serial port gets its own data port: PortNum 0 gives 4002 and PortNum 2 gives
@@ -1560,11 +1560,11 @@ Module modDefaultVIP
             ' below passes straight into both fields.
             dbItem.MinBrightness = Math.Min(3, MaxBrightAllowed)
             dbItem.MaxBrightness = Math.Min(12, MaxBrightAllowed)
-            dbItem.LowRaw = 4                   'VIP-200/-Rackmount
-            dbItem.HighRaw = 48
+            dbItem.LowRaw = DEF_SIGN_LOW_RAW                   'VIP-200/-Rackmount
+            dbItem.HighRaw = DEF_SIGN_HIGH_RAW
             dbItem.IgnoreLight = False
             dbItem.EcoMode = False              'Eco Mode Disabled
-            dbItem.EcoMinutes = 5               'Display Shuts off after 5 minutes of Inactivity
+            dbItem.EcoMinutes = DEF_SIGN_ECO_MINUTES               'Display Shuts off after 5 minutes of Inactivity
             dbItem.TextColor = 1
             dbItem.TimedBrightness = False      'Timed Brightness Disabled
             dbItem.Language = 1                 'English
@@ -1620,17 +1620,17 @@ Module modDefaultVIP
             dbItem.RegisterProxy = False
             ' 5060 and 5061 are the standard SIP ports for plain and TLS transport. Proxy, local
             ' and outbound settings all start on them.
-            dbItem.ProxyPort = 5060
-            dbItem.ProxyPortTLS = 5061
-            dbItem.SIPPort = 5060
-            dbItem.SIPPortTLS = 5061
+            dbItem.ProxyPort = DEF_PROXY_PORT
+            dbItem.ProxyPortTLS = DEF_PROXY_PORT_TLS
+            dbItem.SIPPort = DEF_SIP_PORT
+            dbItem.SIPPortTLS = DEF_SIP_PORT_TLS
             dbItem.RTPPort = VoipDeviceInfo.DeviceInfo.GetRTPAudioPort(ChannelNum)
 
             dbItem.VOXSilence = False
 
             dbItem.OutboundProxy = ""
-            dbItem.OutboundPort = 5060
-            dbItem.OutboundPortTLS = 5061
+            dbItem.OutboundPort = DEF_OUTBOUND_PORT
+            dbItem.OutboundPortTLS = DEF_OUTBOUND_PORT_TLS
 
             dbItem.Description = ""
             dbItem.IdleTimeout = 0  'Disabled
@@ -1644,9 +1644,9 @@ Module modDefaultVIP
             dbItem.RTPVideoPort = VoipDeviceInfo.DeviceInfo.GetRTPVideoPort(ChannelNum)
             ' 96 is the first dynamic RTP payload type, and it is the same value used for
             ' DvrRtpPload in the video defaults.
-            dbItem.RTPVideoPayload = 96
+            dbItem.RTPVideoPayload = DEF_RTP_VIDEO_PAYLOAD
             dbItem.OptionsTimer = 0
-            dbItem.KeepAliveTimer = 3600
+            dbItem.KeepAliveTimer = DEF_SIP_KEEP_ALIVE_TIMER
             dbItem.BusyMessage = ""
             dbItem.VIPChannels = 0
 
@@ -1776,8 +1776,8 @@ Module modDefaultVIP
 
             dbItem.AskGroup = False
 
-            dbItem.MaxCalls = 1
-            dbItem.CallPriority = 35
+            dbItem.MaxCalls = DEF_SIP_MAX_CALLS
+            dbItem.CallPriority = DEF_SIP_CALL_PRIORITY
 
             '************************************************************************************
 
@@ -1948,7 +1948,7 @@ Module modDefaultVIP
             dbItem.PassCode = "9972"
 
             dbItem.ReverseFXSLeads = False
-            dbItem.PageVolume = -10
+            dbItem.PageVolume = DEF_UPI_PAGE_VOLUME
 
             dbItem.CustomPageSound = False
 
@@ -1956,12 +1956,12 @@ Module modDefaultVIP
             dbItem.ForwardRepeat = 0
 
             dbItem.PrePageAlertTone = True
-            dbItem.InterPageDelay = 1
+            dbItem.InterPageDelay = DEF_UPI_INTER_PAGE_DELAY
 
             '************************************************************************************
 
             dbItem.DTMFSignaling = False
-            dbItem.DTMFDigits = 3
+            dbItem.DTMFDigits = DEF_UPI_DTMF_DIGITS
             dbItem.DelayAfterDTMF = 2
 
             dbItem.PotsPriority = 35
@@ -1975,8 +1975,8 @@ Module modDefaultVIP
 
             dbItem.FXOAutoDest = ""
 
-            dbItem.FXSRingTimeout = 30
-            dbItem.FXOOutHookDelay = 1500
+            dbItem.FXSRingTimeout = DEF_UPI_FXS_RING_TIMEOUT
+            dbItem.FXOOutHookDelay = DEF_UPI_FXO_OUT_HOOK_DELAY
 
             dbItem.DialToneType = 0
 
@@ -2014,7 +2014,7 @@ Module modDefaultVIP
             '************************************************************************************
 
             dbItem.MacNum = ""
-            dbItem.PhoneSystem = 1    'Vonage
+            dbItem.PhoneSystem = DEF_VIDEO_PHONE_SYSTEM    'Vonage
             dbItem.DvrStream = 0
             dbItem.DvrPort = 0
             dbItem.DvrDest = ""
@@ -2057,7 +2057,7 @@ Module modDefaultVIP
             dbItem.VlanLLDP = False
             dbItem.VlanAppType = 1      'Phone Gateway
 
-            dbItem.LLDPTimeout = 60
+            dbItem.LLDPTimeout = DEF_VLAN_LLDP_TIMEOUT
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -2154,11 +2154,11 @@ Module modDefaultVIP
 
             dbItem.MacNum = ""
 
-            dbItem.VolOffLow = 0            'LOW
-            dbItem.VolOffMed = 0            'MED
-            dbItem.VolOffHigh = 0           'HIGH
-            dbItem.VolOffEmerg = 6          'EMERG
-            dbItem.VolOffAbs = 6            'ABS
+            dbItem.VolOffLow = DEF_VOL_OFF_LOW            'LOW
+            dbItem.VolOffMed = DEF_VOL_OFF_MED            'MED
+            dbItem.VolOffHigh = DEF_VOL_OFF_HIGH           'HIGH
+            dbItem.VolOffEmerg = DEF_VOL_OFF_EMERG          'EMERG
+            dbItem.VolOffAbs = DEF_VOL_OFF_ABS            'ABS
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
