@@ -716,8 +716,8 @@ Partial Friend Class frmChannels
             txtStealthPassword.Text = "lockdown"
 
             ' Both timers default to "0".
-            cboIdleTimeout.Text = CStr(0)
-            cboCallTimer.Text = CStr(0)
+            cboIdleTimeout.Text = CStr(DEF_IDLE_TIMEOUT_NORM)
+            cboCallTimer.Text = CStr(DEF_CALL_TIMER_NORM)
 
             ' VIP Phone stuff..
             ClearHuntRows()

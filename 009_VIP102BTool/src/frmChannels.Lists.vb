@@ -1,3 +1,5 @@
+Imports VoipDeviceInfo
+
 Partial Friend Class frmChannels
     Inherits System.Windows.Forms.Form
 
@@ -81,7 +83,7 @@ Partial Friend Class frmChannels
 
             cboCallTimer.BeginUpdate()
             cboCallTimer.Items.Clear()
-            cboCallTimer.MaxLength = Len(CStr(600))
+            cboCallTimer.MaxLength = Len(CStr(CALL_TIMER_MAX))
 
             'We do one item every 15 seconds.
             Dim val As Integer
@@ -263,7 +265,7 @@ Partial Friend Class frmChannels
 
             cboIdleTimeout.BeginUpdate()
             cboIdleTimeout.Items.Clear()
-            cboIdleTimeout.MaxLength = Len(CStr(60))
+            cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
             'Multiples of 5.
             For val As Integer = 0 To 60 Step 5

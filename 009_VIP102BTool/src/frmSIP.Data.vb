@@ -96,10 +96,10 @@ Partial Friend Class frmSIP
             chkPreAnnAdv.Checked = True
             chkPreAnnBasic.Checked = True
 
-            cboIdleTimeout.Text = CStr(0)
-            cboCallTimer.Text = CStr(0)
+            cboIdleTimeout.Text = CStr(DEF_IDLE_TIMEOUT_NORM)
+            cboCallTimer.Text = CStr(DEF_CALL_TIMER_NORM)
 
-            cboRTPVideoPayload.Text = CStr(96)
+            cboRTPVideoPayload.Text = CStr(DEF_RTP_VIDEO_PAYLOAD)
             modUtility.SelectComboByValue(cboCallPriority, 35)
 
             SelectEncryptMediaValue(False)

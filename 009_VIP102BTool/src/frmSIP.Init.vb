@@ -108,13 +108,13 @@ Partial Friend Class frmSIP
         Try
             cboRTPVideoPayload.BeginUpdate()
             cboRTPVideoPayload.Items.Clear()
-            cboRTPVideoPayload.MaxLength = Len(CStr(127))
+            cboRTPVideoPayload.MaxLength = Len(CStr(RTP_VIDEO_PAYLOAD_MAX))
             ' 96 to 127 is the dynamic RTP payload type range, so MaxLength is three characters,
             ' the length of "127".
             For inth As Integer = 96 To 127
                 cboRTPVideoPayload.Items.Add(inth)
             Next
-            cboRTPVideoPayload.Text = CStr(96)
+            cboRTPVideoPayload.Text = CStr(DEF_RTP_VIDEO_PAYLOAD)
             Return True
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -409,12 +409,12 @@ Partial Friend Class frmSIP
             colPort.ToolTipText = "Port must be a number between " & CStr(PORT_MIN) & " and " & CStr(PORT_MAX)
             ' Keep-alive takes 20 to 14200 seconds and the options timer 10 to 300. MaxLength is 5
             ' and 3 characters, the digit counts of the upper limits.
-            txtKeepAlive.MaxLength = Len(CStr(14200))
-            MaxToolTip = CStr(20) & " to " & CStr(14200) & " seconds"
+            txtKeepAlive.MaxLength = Len(CStr(SIP_KEEP_ALIVE_TIMER_MAX))
+            MaxToolTip = CStr(SIP_KEEP_ALIVE_TIMER_MIN) & " to " & CStr(SIP_KEEP_ALIVE_TIMER_MAX) & " seconds"
             ToolTip1.SetToolTip(txtKeepAlive, MaxToolTip)
             ToolTip1.SetToolTip(lblKeepAlive, MaxToolTip)
-            txtOptionsTimer.MaxLength = Len(CStr(300))
-            MaxToolTip = CStr(10) & " to " & CStr(300) & " seconds"
+            txtOptionsTimer.MaxLength = Len(CStr(SIP_OPTIONS_TIMER_MAX))
+            MaxToolTip = CStr(SIP_OPTIONS_TIMER_MIN) & " to " & CStr(SIP_OPTIONS_TIMER_MAX) & " seconds"
             ToolTip1.SetToolTip(txtOptionsTimer, MaxToolTip)
             ToolTip1.SetToolTip(lblOptionsTimer, MaxToolTip)
 

@@ -1,5 +1,6 @@
 Imports Nortavio.VoIP
 Imports Nortavio.VoIP.WinTool.clsItemForStrList
+Imports VoipDeviceInfo
 
 Partial Friend Class frmSIP
     Inherits System.Windows.Forms.Form
@@ -677,7 +678,7 @@ Partial Friend Class frmSIP
             cboCallTimer.Items.Clear()
             ' A MaxLength of 3 characters fits 600. The list holds 41 entries: 0, 15, 30, and so
             ' on up to 600.
-            cboCallTimer.MaxLength = Len(CStr(600))
+            cboCallTimer.MaxLength = Len(CStr(CALL_TIMER_MAX))
 
             'Time in seconds = Range From 0 To 600 Increment 15
             For i = 0 To 600 Step 15
@@ -703,7 +704,7 @@ Partial Friend Class frmSIP
 
             cboIdleTimeout.BeginUpdate()
             cboIdleTimeout.Items.Clear()
-            cboIdleTimeout.MaxLength = Len(CStr(60))
+            cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
             'Time in seconds = Range From 0 To 60 Increment 5
             For i = 0 To 60 Step 5
@@ -851,7 +852,7 @@ Partial Friend Class frmSIP
             ' therefore sits at index value - 4; for example, 30 is at index 26.
             cboRingTimeout.Items.Add("None")
             ' A MaxLength of 3 characters matches the widest value, 120.
-            cboRingTimeout.MaxLength = CStr(120).Length
+            cboRingTimeout.MaxLength = CStr(SIP_RING_TIMEOUT_MAX).Length
 
             'Time in seconds = Range From 5 To 120 Increment 1
             For i = 5 To 120

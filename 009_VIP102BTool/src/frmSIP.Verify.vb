@@ -453,9 +453,9 @@ Partial Friend Class frmSIP
 					' any other value goes through AdjustRTPVideoPayload.
 					S = Trim(cboRTPVideoPayload.Text)
 					If (S.Length = 0) Then
-						S = CStr(96)
+						S = CStr(DEF_RTP_VIDEO_PAYLOAD)
 					ElseIf (Not (AllDigits(S))) Then
-						S = CStr(96)
+						S = CStr(DEF_RTP_VIDEO_PAYLOAD)
 					Else
 						' AllDigits does not bound the length, so a digit string too large for
 						' Integer makes CInt throw. The Catch below then returns False with no
@@ -477,9 +477,9 @@ Partial Friend Class frmSIP
 					If (S.Length = 0) Then
 						' A blank or non-numeric Keep-Alive becomes 3600, and the Options Timer
 						' below becomes 0. Neither raises an error.
-						S = CStr(3600)
+						S = CStr(DEF_SIP_KEEP_ALIVE_TIMER)
 					ElseIf (Not (AllDigits(S))) Then
-						S = CStr(3600)
+						S = CStr(DEF_SIP_KEEP_ALIVE_TIMER)
 					Else
 						S = CStr(AdjustKeepAliveTimer(CInt(S)))
 					End If
@@ -496,9 +496,9 @@ Partial Friend Class frmSIP
 				If ((Len(ErrMsg) = 0) And (Not (MsgShown))) Then
 					S = Trim(txtOptionsTimer.Text)
 					If (S.Length = 0) Then
-						S = CStr(0)
+						S = CStr(DEF_SIP_OPTIONS_TIMER)
 					ElseIf (Not (AllDigits(S))) Then
-						S = CStr(0)
+						S = CStr(DEF_SIP_OPTIONS_TIMER)
 					Else
 						S = CStr(AdjustOptionsTimer(CInt(S)))
 					End If
@@ -681,8 +681,8 @@ Partial Friend Class frmSIP
 			If (Len(ErrMsg) = 0) And (Not MsgShown) Then
 				If (((m_HasAdvanced) And
 			  (Not (m_UseSIPTrunk))) AndAlso
-			  (lvGroups.CheckedItems.Count > 256)) Then
-					ErrMsg = "A max of " & CStr(256) &
+			  (lvGroups.CheckedItems.Count > MAX_SIP_STATION_GROUPS)) Then
+					ErrMsg = "A max of " & CStr(MAX_SIP_STATION_GROUPS) &
 					  " Audio Groups can be selected for this SIP Identity."
 					FocusObj = lvGroups
 				End If

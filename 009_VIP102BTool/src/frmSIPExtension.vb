@@ -1,4 +1,5 @@
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Dialog for adding one SIP extension, adding a numbered range, or editing one extension. MacNum,
@@ -193,7 +194,7 @@ Friend Class frmSIPExtension
 
             ' MaxReached can be set only by a range add, which stops at 100 extensions.
             If MaxReached Then
-                ResultsStr = "The max of " & CStr(100) & " extensions on this device has been reached."
+                ResultsStr = "The max of " & CStr(MAX_SIP_EXTENSIONS) & " extensions on this device has been reached."
             End If
 
             If MaxReached And AnySkipped = False Then
@@ -394,7 +395,7 @@ Friend Class frmSIPExtension
             cboCallTimer.Items.Clear()
 
             ' MaxLength is 3, the length of "600".
-            cboCallTimer.MaxLength = Len(CStr(600))
+            cboCallTimer.MaxLength = Len(CStr(CALL_TIMER_MAX))
 
             ' This gives 41 choices, 0, 15, 30 and so on up to 600. Other values can still be
             ' typed and are clamped on save.
@@ -403,7 +404,7 @@ Friend Class frmSIPExtension
             Next
 
             ' This placeholder is replaced by the device default or the stored value in LoadData.
-            cboCallTimer.Text = CStr(0)
+            cboCallTimer.Text = CStr(DEF_CALL_TIMER_NORM)
 
             Return True
 
@@ -424,13 +425,13 @@ Friend Class frmSIPExtension
 
             ' MaxLength is 2, the length of "60". The loop gives 13 choices, 0 to 60 in steps of
             ' 5.
-            cboIdleTimeout.MaxLength = Len(CStr(60))
+            cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
             For Index As Integer = 0 To 60 Step 5
                 cboIdleTimeout.Items.Add(Index)
             Next
 
-            cboIdleTimeout.Text = CStr(0)
+            cboIdleTimeout.Text = CStr(DEF_IDLE_TIMEOUT_NORM)
 
             Return True
 
@@ -532,8 +533,8 @@ Friend Class frmSIPExtension
             chkNightRing.Checked = False
             chkAskGroup.Checked = False
             chkPreAnnounce.Checked = True
-            cboIdleTimeout.Text = CStr(0)
-            cboCallTimer.Text = CStr(0)
+            cboIdleTimeout.Text = CStr(DEF_IDLE_TIMEOUT_NORM)
+            cboCallTimer.Text = CStr(DEF_CALL_TIMER_NORM)
             m_MaxStorePlay = 0
             m_CurrExtensionID = ""
             m_CurrDescription = ""
@@ -1484,8 +1485,8 @@ SaveDataExit:
                 If m_EditMode <> EditModes.EditExt Then
                     ' The limit is checked only when adding. A range that starts below 100 is
                     ' capped later inside SaveData.
-                    If dbAccess.SIPExtensions_GetNumExtensions(m_MacNum, 9999) >= 100 Then
-                        Reason = "The max of " & CStr(100) & " extensions on this device has already been reached."
+                    If dbAccess.SIPExtensions_GetNumExtensions(m_MacNum, 9999) >= MAX_SIP_EXTENSIONS Then
+                        Reason = "The max of " & CStr(MAX_SIP_EXTENSIONS) & " extensions on this device has already been reached."
                     End If
                 End If
             End If
