@@ -684,9 +684,9 @@ Friend Class frmInformaCast
             txtSlpSrvr.MaxLength = 255
             ' CStr(3600) gives 4 digits, which still allows up to 9999, so the range is checked in
             ' VerifyData.
-            txtRegInt.MaxLength = CStr(3600).Length
-            txtKeepAlive.MaxLength = CStr(3600).Length
-            txtRtpTimeout.MaxLength = CStr(60).Length
+            txtRegInt.MaxLength = CStr(IC_REG_INTERVAL_MAX).Length
+            txtKeepAlive.MaxLength = CStr(IC_KEEP_ALIVE_MAX).Length
+            txtRtpTimeout.MaxLength = CStr(IC_RTP_TIMEOUT_MAX).Length
             ' CStr(65535) gives 5 digits; ports above 65535 are left to ValidPort.
             colPort.MaxInputLength = CStr(PORT_MAX).Length
             colPrefix.MaxInputLength = 255
@@ -1313,7 +1313,7 @@ Friend Class frmInformaCast
                     DataOK = False
                     FieldValue = Trim(txtRtpTimeout.Text)
                     If String.IsNullOrWhiteSpace(FieldValue) Then
-                        txtRtpTimeout.Text = CStr(5)
+                        txtRtpTimeout.Text = CStr(DEF_IC_RTP_TIMEOUT)
                     Else
                         If AllDigits(FieldValue) Then
                             intValue = CInt(FieldValue)
@@ -1330,7 +1330,7 @@ Friend Class frmInformaCast
                                 FocusCtrl = txtRtpTimeout
 
                             Else
-                                txtRtpTimeout.Text = CStr(5)
+                                txtRtpTimeout.Text = CStr(DEF_IC_RTP_TIMEOUT)
 
                             End If
                         End If
@@ -1433,7 +1433,7 @@ Friend Class frmInformaCast
                     DataOK = False
                     FieldValue = Trim(txtRegInt.Text)
                     If String.IsNullOrWhiteSpace(FieldValue) Then
-                        txtRegInt.Text = CStr(300)
+                        txtRegInt.Text = CStr(DEF_IC_REG_INTERVAL)
                     Else
                         If AllDigits(FieldValue) Then
                             intValue = CInt(FieldValue)
@@ -1448,7 +1448,7 @@ Friend Class frmInformaCast
                                           0, 3600)
                                 FocusCtrl = txtRegInt
                             Else
-                                txtRegInt.Text = CStr(300)
+                                txtRegInt.Text = CStr(DEF_IC_REG_INTERVAL)
                             End If
                         End If
                     End If
@@ -1458,7 +1458,7 @@ Friend Class frmInformaCast
                     DataOK = False
                     FieldValue = Trim(txtKeepAlive.Text)
                     If String.IsNullOrWhiteSpace(FieldValue) Then
-                        txtKeepAlive.Text = CStr(2)
+                        txtKeepAlive.Text = CStr(DEF_IC_KEEP_ALIVE)
                     Else
                         If AllDigits(FieldValue) Then
                             intValue = CInt(FieldValue)
@@ -1474,7 +1474,7 @@ Friend Class frmInformaCast
                                          0, 3600)
                                 FocusCtrl = txtKeepAlive
                             Else
-                                txtKeepAlive.Text = CStr(2)
+                                txtKeepAlive.Text = CStr(DEF_IC_KEEP_ALIVE)
                             End If
                         End If
                     End If

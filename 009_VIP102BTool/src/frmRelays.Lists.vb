@@ -662,7 +662,7 @@ txtMonSecs.TextChanged
             txtMonSecs.MaxLength = 2
             txtBlinkSecs.MaxLength = 2
             ' Sized from the digit count of 300, so at most 3 characters.
-            txtNotifyDelay.MaxLength = CStr(300).Length
+            txtNotifyDelay.MaxLength = CStr(RELAY_NOTIFY_DELAY_MAX).Length
             dpPulseDuration.MinValue = 0
             dpPulseDuration.MaxValue = 86400
 

@@ -1896,7 +1896,7 @@ Friend Class frmRouterWizard
     Private Function SetupDefaultOptions() As Boolean
         Try
             txtTTL.MaxLength = 3
-            txtTTL.Text = CStr(64)
+            txtTTL.Text = CStr(DEF_ROUTER_INPUT_TTL)
 
             chkClearRoutes.Checked = DEFAULT_CLEAR_ROUTES
             chkCurrentOnly.Checked = DEFAULT_CURRENT_ONLY
@@ -2040,7 +2040,7 @@ Friend Class frmRouterWizard
             SetupForOptionChecks()
 
             If Len(Trim(txtTTL.Text)) = 0 Then
-                txtTTL.Text = CStr(64)
+                txtTTL.Text = CStr(DEF_ROUTER_INPUT_TTL)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)

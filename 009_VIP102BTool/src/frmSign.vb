@@ -159,11 +159,11 @@ Friend Class frmSign
             ' Defaults are capped by the device maximum. With a maximum of 2, fixed, max and min
             ' all become 2.
             txtFixedBright.Text = CStr(Math.Min(CInt(12), m_MaxBrightAllowed))
-            txtMaxBright.Text = CStr(Math.Min(CInt(12), m_MaxBrightAllowed))
-            txtMinBright.Text = CStr(Math.Min(CInt(3), m_MaxBrightAllowed))
-            txtHighRaw.Text = CStr(48)
-            txtLowRaw.Text = CStr(4)
-            txtEcoMinutes.Text = CStr(5)
+            txtMaxBright.Text = CStr(Math.Min(DEF_SIGN_MAX_BRIGHTNESS, m_MaxBrightAllowed))
+            txtMinBright.Text = CStr(Math.Min(DEF_SIGN_MIN_BRIGHTNESS, m_MaxBrightAllowed))
+            txtHighRaw.Text = CStr(DEF_SIGN_HIGH_RAW)
+            txtLowRaw.Text = CStr(DEF_SIGN_LOW_RAW)
+            txtEcoMinutes.Text = CStr(DEF_SIGN_ECO_MINUTES)
             chkEcoMode.Checked = False
             ' With clicks no longer ignored, these assignments fire the change handlers. Defaults
             ' therefore marks the form as changed, but nothing is saved until Apply.
@@ -336,11 +336,11 @@ Friend Class frmSign
 
             ' These lengths and labels must match the ranges in VerifyData: 0–30 minutes gives 2
             ' characters, and 1–3000 raw gives 4 characters.
-            Dim StrMaxEcoMinutes = CStr(30)
+            Dim StrMaxEcoMinutes = CStr(SIGN_ECO_MINUTES_MAX)
             txtEcoMinutes.MaxLength = StrMaxEcoMinutes.Length
-            Dim StrHighRaw = CStr(3000)
+            Dim StrHighRaw = CStr(SIGN_RAW_MAX)
             txtHighRaw.MaxLength = StrHighRaw.Length
-            Dim StrLowRaw = CStr(3000)
+            Dim StrLowRaw = CStr(SIGN_RAW_MAX)
             txtLowRaw.MaxLength = StrLowRaw.Length
 
             lblEcoMinutes.Text = String.Format("Minutes: ({0} - {1})", 0, 30)
@@ -637,10 +637,10 @@ Friend Class frmSign
             DefaultSettings.TimedBrightness = False
             DefaultSettings.EcoMode = False
             DefaultSettings.EcoMinutes = 5
-            DefaultSettings.MaxBrightness = Math.Min(CInt(12), m_MaxBrightAllowed)
-            DefaultSettings.MinBrightness = Math.Min(CInt(3), m_MaxBrightAllowed)
-            DefaultSettings.HighRaw = CInt(48)
-            DefaultSettings.LowRaw = CInt(4)
+            DefaultSettings.MaxBrightness = Math.Min(DEF_SIGN_MAX_BRIGHTNESS, m_MaxBrightAllowed)
+            DefaultSettings.MinBrightness = Math.Min(DEF_SIGN_MIN_BRIGHTNESS, m_MaxBrightAllowed)
+            DefaultSettings.HighRaw = DEF_SIGN_HIGH_RAW
+            DefaultSettings.LowRaw = DEF_SIGN_LOW_RAW
 
             If m_HasTimedBright And rbTimed.Checked Then
                 DefaultSettings.TimedBrightness = True
@@ -1117,7 +1117,7 @@ Friend Class frmSign
                                 Focusctrl = txtEcoMinutes
                             Else
                                 'For Eco disabled case make invalid timer a non-issue
-                                txtEcoMinutes.Text = CStr(5)
+                                txtEcoMinutes.Text = CStr(DEF_SIGN_ECO_MINUTES)
                             End If
                         End If
                     End If

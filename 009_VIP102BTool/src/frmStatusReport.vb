@@ -232,7 +232,7 @@ Friend Class frmStatusReport
 
             ' This gives 3 characters for 999 and 5 for 65535. The length alone still lets "99999"
             ' through, so the range is checked on save.
-            txtExtStatusBankID.MaxLength = CStr(999).Length
+            txtExtStatusBankID.MaxLength = CStr(EXT_STATUS_BANK_MAX).Length
             txtAudioStatusPort.MaxLength = CStr(PORT_MAX).Length
             txtAudioStatusExtID.MaxLength = 50
             MaxLength = DeviceInfo.GetMaxAddrLength(m_AddrStyle)
@@ -502,7 +502,7 @@ Friend Class frmStatusReport
                         ErrMsg = "The Caller ID Status Bank ID must be between " & 0 & " and " & 999 & "."
                         Box = txtExtStatusBankID
                     Else
-                        txtExtStatusBankID.Text = CStr(0)
+                        txtExtStatusBankID.Text = CStr(DEF_EXT_STATUS_BANK)
                     End If
                 End If
             End If

@@ -4,6 +4,7 @@ Option Explicit On
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipSearch
+Imports VoipDeviceInfo
 
 Friend Class frmTalkback
 	Inherits System.Windows.Forms.Form
@@ -96,7 +97,7 @@ Friend Class frmTalkback
             ' The fields are set from code while FieldChanged is suppressed, so the changed state
             ' is set explicitly afterwards.
             m_IgnoreClicks = True
-            txtThreshold.Text = CStr(1500)
+            txtThreshold.Text = CStr(DEF_TB_THRESHOLD)
             SelectComboValue(cboHoldTime, 10)
             SelectComboValue(cboXmtDelay, 10)
             SelectComboValue(cboDoorTime, 5)
@@ -242,7 +243,7 @@ Friend Class frmTalkback
 
             ' Defaults go in first, so the fields still hold them if the stored properties cannot
             ' be read or no device is set.
-            txtThreshold.Text = CStr(1500)
+            txtThreshold.Text = CStr(DEF_TB_THRESHOLD)
 
             SelectComboValue(cboHoldTime, 10)
             SelectComboValue(cboXmtDelay, 10)
@@ -398,10 +399,10 @@ Friend Class frmTalkback
 
     Private Function SetupControls() As Boolean
         Try
-            lblThreshold.Text = "Threshold : (" & CStr(1) & " - " & CStr(32767) & ")"
+            lblThreshold.Text = "Threshold : (" & CStr(TB_THRESHOLD_MIN) & " - " & CStr(TB_THRESHOLD_MAX) & ")"
             ' Five characters, the length of "32767". Larger five-digit values such as 99999 are
             ' still turned away by VerifyData.
-            txtThreshold.MaxLength = Len(CStr(32767))
+            txtThreshold.MaxLength = Len(CStr(TB_THRESHOLD_MAX))
             Return True
         Catch ex As Exception
             Trace.WriteLine(ex.ToString())
@@ -489,7 +490,7 @@ Friend Class frmTalkback
                     ' The text is written back in normal form, for example "0042" becomes "42".
                     txtThreshold.Text = CStr(Threshold)
                 Else
-                    ErrMsg = "The Threshold must be a number between " & CStr(1) & " and " & CStr(32767) & "."
+                    ErrMsg = "The Threshold must be a number between " & CStr(TB_THRESHOLD_MIN) & " and " & CStr(TB_THRESHOLD_MAX) & "."
                     ErrBox = txtThreshold
                 End If
             End If

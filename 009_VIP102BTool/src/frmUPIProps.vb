@@ -548,7 +548,7 @@ Friend Class frmUPIProps
             ' 10000 gives 5. A value such as 9999 still fits, so VerifyData must check the range.
             txtAbsoluteTimeout.MaxLength = CStr(3600).Length
             txtSilenceTimeout.MaxLength = CStr(600).Length
-            txtFXOOutHookDelay.MaxLength = CStr(10000).Length
+            txtFXOOutHookDelay.MaxLength = CStr(UPI_HOOK_DELAY_MAX).Length
             txtPassCode.MaxLength = 10
             txtPageSecCode.MaxLength = 10
             txtFXOAutoDest.MaxLength = 64
@@ -599,8 +599,8 @@ Friend Class frmUPIProps
             ' Items hold the volume as CStr text. LoadValues matches CStr(Rec.PageVolume) against
             ' it, so a stored volume other than these two leaves no selection and LoadValues
             ' returns False.
-            cboPageVolume.Items.Add(New clsItemForStrList(CStr(-10.0), "Low"))
-            cboPageVolume.Items.Add(New clsItemForStrList(CStr(2.218), "High"))
+            cboPageVolume.Items.Add(New clsItemForStrList(CStr(UPI_PAGE_VOLUME_LOW), "Low"))
+            cboPageVolume.Items.Add(New clsItemForStrList(CStr(UPI_PAGE_VOLUME_HIGH), "High"))
             cboPageVolume.SelectedIndex = 0
         Catch ex As Exception
             InitializeControls = False
@@ -1545,7 +1545,7 @@ Friend Class frmUPIProps
                     ' An empty onhook duration becomes 1500. Other values must be 250 to 10000 ms.
                     If txtData.Length = 0 Then
                         AllOk = True
-                        txtFXOOutHookDelay.Text = CStr(1500)
+                        txtFXOOutHookDelay.Text = CStr(DEF_UPI_FXO_OUT_HOOK_DELAY)
                     Else
                         If AllDigits(txtData) Then
                             Dim CurrValue As Integer = CInt(txtData)
@@ -1554,7 +1554,7 @@ Friend Class frmUPIProps
                         End If
                     End If
                     If AllOk = False Then
-                        ErrMsg = "The Onhook Duration must be between " + CStr(250) + " and " + CStr(10000) + "."
+                        ErrMsg = "The Onhook Duration must be between " + CStr(UPI_HOOK_DELAY_MIN) + " and " + CStr(UPI_HOOK_DELAY_MAX) + "."
                         TheControl = txtFXOOutHookDelay
                     End If
                 End If
