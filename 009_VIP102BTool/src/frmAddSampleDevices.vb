@@ -1494,7 +1494,7 @@ Partial Friend Class frmAddSampleDevices
             cboSubnet.Items.Clear()
 
             '--- Get The Box List ---
-            SortType = CType(Val(GetStringFromReg("SubnetSort", CStr(1))), _
+            SortType = CType(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, CStr(REG_DEF_SUBNET_SORT))), _
                              SubnetSortTypes)
             If (dbAccess.Subnets_GetAll(Subnets, True, SortType) = False) Then
                 Okay = False

@@ -1943,7 +1943,7 @@ Friend Class frmAssignIP
 
          cboSubnet.BeginUpdate()
          cboSubnet.Items.Clear()
-         SortType = CType(Val(modRegSettings.GetStringFromReg("SubnetSort", CStr(1))), VoipDeviceInfo.DeviceEnums.SubnetSortTypes)
+         SortType = CType(Val(modRegSettings.GetStringFromReg(REG_KEY_SUBNET_SORT, CStr(REG_DEF_SUBNET_SORT))), VoipDeviceInfo.DeviceEnums.SubnetSortTypes)
          If Not dbAccess.Subnets_GetAll(SubnetList, True, SortType) Then
             RetVal = False
          Else

@@ -129,7 +129,7 @@ Friend Class frmOptions
             chkClearIgnore.Checked = True
             chkClearFilters.Checked = True
 
-            txtUpdateSecs.Text = CStr(30)
+            txtUpdateSecs.Text = CStr(REG_DEF_DATA_UPDATE_SECS)
 
             If cboNumEntries.Items.Count > 0 Then
                 For ComboIndex = 0 To cboNumEntries.Items.Count - 1
@@ -327,7 +327,7 @@ Friend Class frmOptions
             If SavedValue Then ErrExist = False
 
             'update timeout
-            txtUpdateSecs.Text = GetStringFromReg("DataUpdateSecs", CStr(30), SavedValue)
+            txtUpdateSecs.Text = GetStringFromReg(REG_KEY_DATA_UPDATE_SECS, CStr(REG_DEF_DATA_UPDATE_SECS), SavedValue)
             If SavedValue Then ErrExist = False
 
             'MRU list size
@@ -550,7 +550,7 @@ Friend Class frmOptions
                 TempValue = Trim(txtUpdateSecs.Text)
                 If Not IsDigitString(TempValue) Then
                     'assumes the default value instead
-                    txtUpdateSecs.Text = CStr(30)
+                    txtUpdateSecs.Text = CStr(REG_DEF_DATA_UPDATE_SECS)
 
                 Else
                     'test seconds range

@@ -1099,7 +1099,7 @@ Friend Class frmSamplePage
             cboMode.Items.Add(New clsItemForList(0, "Single"))
             cboMode.Items.Add(New clsItemForList(1, "Repeat"))
             cboMode.Items.Add(New clsItemForList(2, "Continuous"))
-            iVal = CInt(Val(GetStringFromReg("SamplePageMode", CStr(0))))
+            iVal = CInt(Val(GetStringFromReg(REG_KEY_SAMPLE_PAGE_MODE, CStr(REG_DEF_SAMPLE_PAGE_MODE))))
             If (SelectComboByValue(cboMode, iVal) = False) Then
                 cboMode.SelectedIndex = 0
             End If

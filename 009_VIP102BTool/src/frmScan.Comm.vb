@@ -34,7 +34,7 @@ Partial Friend Class frmScan
     Friend Shared Function GetUpdateSecs() As Integer
         Dim UpdateSecs As Integer = 30
         Try
-            Dim RegValue As String = GetStringFromReg(REG_KEY_DATA_UPDATE_SECS, CStr(30))
+            Dim RegValue As String = GetStringFromReg(REG_KEY_DATA_UPDATE_SECS, CStr(REG_DEF_DATA_UPDATE_SECS))
             If IsNumeric(RegValue) AndAlso CInt(RegValue) > 0 Then UpdateSecs = CInt(RegValue)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
