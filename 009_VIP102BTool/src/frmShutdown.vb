@@ -233,10 +233,10 @@ Friend Class frmShutdown
                 ShellSettings.PasswdList = PASS_TRACK.GetPasswdsAsStrings(CommWithPasswd)
 
                 'Our shell writes to a log as well
-                Dim shtplr As New CommandShell()
-                shtplr.SetLogFile(LogFilePath, False)
-                ShtResult = shtplr.ShutdownDevice(ShellSettings)
-                shtplr.Dispose()
+                Dim ShtShell As New CommandShell()
+                ShtShell.SetLogFile(LogFilePath, False)
+                ShtResult = ShtShell.ShutdownDevice(ShellSettings)
+                ShtShell.Dispose()
                 m_SecureTracker.SetItemResult(m_MacNum, ShtResult)
                 If (ShtResult.Success = True) Then
                     PerformShutdown = True

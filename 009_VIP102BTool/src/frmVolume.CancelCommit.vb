@@ -383,15 +383,15 @@ Partial Friend Class frmVolume
                             Else
                                 AnyActive = True
                                 bModified = True
-                                Dim volvommand As clsVolCommand = m_VolCommands.Item(mac)
-                                volvommand.MessageID = ResetID
-                                volvommand.InitVolumeParams()
-                                volvommand.FinalizeFlag = CommEnums.VolFinalizeFlags.InitFromFile
-                                volvommand.NumAttempts = 0
+                                Dim volCommand As clsVolCommand = m_VolCommands.Item(mac)
+                                volCommand.MessageID = ResetID
+                                volCommand.InitVolumeParams()
+                                volCommand.FinalizeFlag = CommEnums.VolFinalizeFlags.InitFromFile
+                                volCommand.NumAttempts = 0
                                 ' The command object is shared per MAC, so each modified channel
                                 ' of one device adds its flag to the same command.
-                                volvommand.SetChannelFlag(iChan, True)
-                                m_VolCommands.Item(mac) = volvommand
+                                volCommand.SetChannelFlag(iChan, True)
+                                m_VolCommands.Item(mac) = volCommand
 
                                 ' A device is held once here, however many of its channels are
                                 ' queued.

@@ -526,7 +526,7 @@ Partial Friend Class frmVolume
         Dim voldata As Dictionary(Of Integer, VolumeParams)
         Dim cmd As clsVolCommand
         Dim chnnum As Integer
-        Dim treypage, treyrec As Boolean
+        Dim trypage, tryrec As Boolean
         Dim finalparams As VolumeParams
         Dim workingcmd As CmdTypes
         Dim trydev As Integer
@@ -609,8 +609,8 @@ Partial Friend Class frmVolume
                                         trydev = cmd.DevType
                                         tryip = cmd.IPAddr
 
-                                        treypage = cmd.HasPageVol
-                                        treyrec = cmd.HasExtVols
+                                        trypage = cmd.HasPageVol
+                                        tryrec = cmd.HasExtVols
 
                                         retmsgid = cmd.MessageID
                                         finalizeval = cmd.FinalizeFlag
@@ -665,7 +665,7 @@ Partial Friend Class frmVolume
                                             If Not voldata Is Nothing Then
                                                 For Each chnnum In voldata.Keys
                                                     finalparams = voldata(chnnum)
-                                                    myUDPComm.SetVolumeRealTime(trystr, trydev, tryip, trykey, retmsgid, chnnum, finalparams, treypage, treyrec)
+                                                    myUDPComm.SetVolumeRealTime(trystr, trydev, tryip, trykey, retmsgid, chnnum, finalparams, trypage, tryrec)
                                                     ' This pauses 15 milliseconds
                                                     ' between packets to the same device.
                                                     Threading.Thread.Sleep(15)

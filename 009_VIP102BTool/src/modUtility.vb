@@ -1722,8 +1722,8 @@ Module modUtility
 
         Try
             Dim i As Integer, j As Integer, k As Integer
-            Dim stromd As String
-            Dim intomd As Integer
+            Dim octetStr As String
+            Dim octetVal As Integer
             Dim tmpStr As String
             Dim DotPos As Integer
             Dim tmpResult As Boolean
@@ -1732,15 +1732,15 @@ Module modUtility
             tmpResult = True
             tmpStr = SubnetMask
             For i = 0 To 3
-                stromd = ""
-                intomd = 0
+                octetStr = ""
+                octetVal = 0
                 DotPos = 0
                 If i = 3 Then
-                    stromd = tmpStr
+                    octetStr = tmpStr
                 Else
                     DotPos = InStr(1, tmpStr, ".")
                     If DotPos > 1 Then
-                        stromd = Mid(tmpStr, 1, DotPos - 1)
+                        octetStr = Mid(tmpStr, 1, DotPos - 1)
                         tmpStr = Mid(tmpStr, DotPos + 1)
                     Else
                         ' A missing or empty group, as in "255.255.0" or "255..0.0", stops the
@@ -1749,23 +1749,23 @@ Module modUtility
                     End If
                 End If
                 If tmpResult Then
-                    If (Len(stromd) < 1) Or (Len(stromd) > 3) Then
+                    If (Len(octetStr) < 1) Or (Len(octetStr) > 3) Then
                         tmpResult = False
-                    ElseIf Not (AllDigits(stromd)) Then
+                    ElseIf Not (AllDigits(octetStr)) Then
                         tmpResult = False
                     Else
                         ' Each octet must be 0, 128, 192, 224, 240, 248, 252, 254 or 255, which
                         ' are the values whose bits form a left-aligned run. The first octet may
                         ' not be 0, and the fourth may not be 254 or 255.
-                        intomd = CInt(stromd)
-                        octet(i) = intomd
-                        If (i = 0) And (intomd = 0) Then
+                        octetVal = CInt(octetStr)
+                        octet(i) = octetVal
+                        If (i = 0) And (octetVal = 0) Then
                             tmpResult = False
-                        ElseIf (i = 3) And ((intomd = 254) Or (intomd = 255)) Then
+                        ElseIf (i = 3) And ((octetVal = 254) Or (octetVal = 255)) Then
                             tmpResult = False
-                        ElseIf (intomd <> 0) And (intomd <> 128) And (intomd <> 192) And (intomd <> 224) And _
-                               (intomd <> 240) And (intomd <> 248) And (intomd <> 252) And (intomd <> 254) And _
-                               (intomd <> 255) Then
+                        ElseIf (octetVal <> 0) And (octetVal <> 128) And (octetVal <> 192) And (octetVal <> 224) And _
+                               (octetVal <> 240) And (octetVal <> 248) And (octetVal <> 252) And (octetVal <> 254) And _
+                               (octetVal <> 255) Then
                             tmpResult = False
                         End If
                     End If
