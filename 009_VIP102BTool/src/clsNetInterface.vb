@@ -113,7 +113,7 @@ Friend Class clsNetInterface
 		Dim MatchItem As clsNetInterface = Nothing
 
 		Try
-			Dim MatchID As String = GetStringFromReg("NetworkInterfaceID", "")
+			Dim MatchID As String = GetStringFromReg(REG_KEY_NETWORK_INTERFACE, "")
 
 			For Each NInterface As System.Net.NetworkInformation.NetworkInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
 				' Skip the loopback interface

@@ -288,7 +288,7 @@ Friend Class frmAdjustTime
             If Not m_IgnoreClicks Then
                 m_Show24 = chk24Hour.Checked
                 SetTimeFormats()
-                SaveBoolToReg("TimeAdjust24Hour", m_Show24)
+                SaveBoolToReg(REG_KEY_TIME_ADJUST_24, m_Show24)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString())
@@ -438,7 +438,7 @@ Friend Class frmAdjustTime
     Private Function InitializeTimeFormats() As Boolean
         Dim Success As Boolean
         Try
-            m_Show24 = GetBoolFromReg("TimeAdjust24Hour", False)
+            m_Show24 = GetBoolFromReg(REG_KEY_TIME_ADJUST_24, False)
             chk24Hour.Checked = m_Show24
             SetTimeFormats()
             Success = True

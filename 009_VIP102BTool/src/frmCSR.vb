@@ -418,7 +418,7 @@ CleanUp:
 							FilePath = FilePath & "\"
 						End If
 						SetLocationPath(FilePath)
-						SaveStringToReg("CSRPath", FilePath)
+						SaveStringToReg(REG_KEY_CSR_PATH, FilePath)
 						' The file set is rebuilt only when the folder actually changed, ignoring
 						' case.
 						If StrComp(OrigPath, FilePath, CompareMethod.Text) <> 0 Then
@@ -755,7 +755,7 @@ CleanUp:
 	Private Sub chkAutoSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAutoSave.Click
 		Try
 			If Not m_IgnoreClicks Then
-				SaveBoolToReg("AutoSaveCSR", chkAutoSave.Checked)
+				SaveBoolToReg(REG_KEY_AUTO_SAVE_CSR, chkAutoSave.Checked)
 			End If
 
 		Catch ex As Exception
@@ -1822,7 +1822,7 @@ CleanUp:
 			txtDescription.MaxLength = 128
 
 			'Set the auto save setting
-			chkAutoSave.Checked = GetBoolFromReg("AutoSaveCSR", True)
+			chkAutoSave.Checked = GetBoolFromReg(REG_KEY_AUTO_SAVE_CSR, True)
 
 			'Prepare the tooltip
 			ToolTip1.InitialDelay = 250
@@ -1848,7 +1848,7 @@ CleanUp:
 			SavedPath = m_DefaultPath
 
 			'Determine if the path has been customized
-			FilePath = GetStringFromReg("CSRPath", String.Empty)
+			FilePath = GetStringFromReg(REG_KEY_CSR_PATH, String.Empty)
 			If Not String.IsNullOrWhiteSpace(FilePath) Then
 				If System.IO.Directory.Exists(FilePath) Then
 					SavedPath = FilePath

@@ -30,7 +30,7 @@ Friend Class frmFeatureDefs
             DetailSorter = New clsListViewSorter
 
             'load any saved settings
-            Me.chkConflicts.Checked = GetBoolFromReg("FeatureConflicts", False)
+            Me.chkConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False)
             Call FillDeviceList()
         Catch exp As Exception
             Trace.WriteLine(exp.ToString())
@@ -40,7 +40,7 @@ Friend Class frmFeatureDefs
     Private Sub frmFeatureDefs_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Try
             'store settings
-            Call SaveBoolToReg("FeatureConflicts", Me.chkConflicts.Checked)
+            Call SaveBoolToReg(REG_KEY_FEATURE_CONFLICTS, Me.chkConflicts.Checked)
             Call modVIPTool.CheckForFeatureConflicts()
         Catch exp As Exception
             Trace.WriteLine(exp.ToString())

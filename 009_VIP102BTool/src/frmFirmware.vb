@@ -437,12 +437,12 @@ Friend Class frmFirmware
             OFD1.Filter = "All Files (*.*)|*.*"
             OFD1.ShowHelp = False
             OFD1.CheckFileExists = True
-            OFD1.InitialDirectory = GetFilePathFromReg("FirmwarePath", VoipShared.PATH_DOCS)
+            OFD1.InitialDirectory = GetFilePathFromReg(REG_KEY_FIRM_PATH, VoipShared.PATH_DOCS)
             If OFD1.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                '*** Save the path minus the file name in the registry ***
                sFileName = OFD1.FileName
                txtFile.Text = sFileName
-               SaveFilePathToReg("FirmwarePath", sFileName)
+               SaveFilePathToReg(REG_KEY_FIRM_PATH, sFileName)
             End If
          End If
       Catch ex As Exception
@@ -804,7 +804,7 @@ Friend Class frmFirmware
                                   "over SSH to help prevent or detect dropped connections."
          ToolTip1.SetToolTip(chkKeepAlive, sToolTip)
          '*** Setup the Keep Alives check ***
-         chkKeepAlive.Checked = GetBoolFromReg("FirmwareKeepAlive", True)
+         chkKeepAlive.Checked = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, True)
       Catch ex As Exception
          Trace.WriteLine(ex.ToString)
       Finally
@@ -1577,12 +1577,12 @@ Friend Class frmFirmware
             If (m_ProgMode = ModeDevice) Then
                ' The per-device reset dialog is used only in device mode. IP mode always uses the
                ' timed reset display.
-               m_WaitByItem = GetBoolFromReg("WaitForReset", True)
+               m_WaitByItem = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True)
             Else
                m_WaitByItem = False
             End If
             bFlagVal = chkKeepAlive.Checked
-            bData = GetBoolFromReg("FirmwareKeepAlive", True)
+            bData = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, True)
             '*** Process each program item for processing ***
             For Each lvItem In lvProgram.Items
                ' Rows whose Tag is True were programmed earlier and are skipped.
@@ -1669,7 +1669,7 @@ Friend Class frmFirmware
                      AttemptAutoBackup(True)
                      '*** Save the Keep Alives state if changed ***
                      If bFlagVal <> bData Then
-                        SaveBoolToReg("FirmwareKeepAlive", bFlagVal)
+                        SaveBoolToReg(REG_KEY_FIRM_KEEP_ALIVE, bFlagVal)
                      End If
                      '*** Perform the operation in a background thread ***
                      m_Deleg = New ProgramFirmwareDelegate(AddressOf ProgramFirmware)

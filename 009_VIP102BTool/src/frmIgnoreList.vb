@@ -31,7 +31,7 @@ Friend Class frmIgnoreList
             ListSorter.ColumnForSort = 1
 
             'Get Ignore List clear setting
-            chkClearIgnore.Checked = modRegSettings.GetBoolFromReg("AutoClearIgnoreList", True)
+            chkClearIgnore.Checked = modRegSettings.GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True)
 
             'Fill view with current Ignore List
             If Not FillIgnoreList() Then
@@ -57,7 +57,7 @@ Friend Class frmIgnoreList
     Private Sub frmIgnoreList_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
         Try
             'Save clear at open setting to registry. Will not be cleared as we are closing.
-            modRegSettings.SaveBoolToReg("AutoClearIgnoreList", chkClearIgnore.Checked)
+            modRegSettings.SaveBoolToReg(REG_KEY_CLEAR_IGNORE, chkClearIgnore.Checked)
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try

@@ -447,7 +447,7 @@ Partial Friend Class frmMaine
             SplashManager.CloseSplash(True)
 
             ' Check if we need to display the startup form
-            If GetBoolFromReg("StartScreen", True) Then
+            If GetBoolFromReg(REG_KEY_STARTSCREEN, True) Then
                 Dim StartupForm As frmStartup = New frmStartup
 
                 StartupForm.ShowDialog()
@@ -734,7 +734,7 @@ Partial Friend Class frmMaine
 
                                         If CanResetAgain Then
                                             ' Check for conflicts before performing the update
-                                            If (Not DoCancel) AndAlso GetBoolFromReg("UpdateConflicts", True) Then
+                                            If (Not DoCancel) AndAlso GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, True) Then
                                                 Cursor = Cursors.WaitCursor
                                                 CheckForAllConflicts(Me, True, False, HasConflicts)
                                                 Cursor = Cursors.Default

@@ -271,7 +271,7 @@ Partial Friend Class frmMaine
             ' Null settings are ignored and nothing is written.
             If Not (e Is Nothing) Then
                 ' Save the number of results.
-                SaveStringToReg("SearchNumResults", CStr(e.NumResults))
+                SaveStringToReg(REG_KEY_SEARCH_NUM_RESULTS, CStr(e.NumResults))
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -316,7 +316,7 @@ Partial Friend Class frmMaine
                 ' The value is stored as a string and defaults to "4" when absent. A non-numeric
                 ' or overflowing value throws here and is swallowed, so NumResults keeps whatever
                 ' it already had.
-                MainSearchControl.NumResults = CInt(GetStringFromReg("SearchNumResults", CStr(4)))
+                MainSearchControl.NumResults = CInt(GetStringFromReg(REG_KEY_SEARCH_NUM_RESULTS, CStr(4)))
             Catch ex As Exception
             End Try
 

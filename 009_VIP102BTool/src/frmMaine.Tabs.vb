@@ -206,26 +206,26 @@ Partial Friend Class frmMaine
 
             ' Defaults are 60% by 80% of the working area, centred. For example, 1920x1040 gives
             ' 1152x832 at left 384, top 104. 1366*0.6 gives "819.6", which CInt rounds to 820.
-            m_FormTracker.Width = CInt(GetStringFromReg("MainWidthNET", CStr(Screen.PrimaryScreen.WorkingArea.Width * 0.6)))
+            m_FormTracker.Width = CInt(GetStringFromReg(REG_KEY_MAIN_WIDTH, CStr(Screen.PrimaryScreen.WorkingArea.Width * 0.6)))
             ' The size is clamped to MinimumSize before Left and Top defaults are computed, so
             ' centring uses the final size.
             m_FormTracker.Width = Math.Max(m_FormTracker.Width, Me.MinimumSize.Width)
 
-            m_FormTracker.Height = CInt(GetStringFromReg("MainHeightNET", CStr(Screen.PrimaryScreen.WorkingArea.Height * 0.8)))
+            m_FormTracker.Height = CInt(GetStringFromReg(REG_KEY_MAIN_HEIGHT, CStr(Screen.PrimaryScreen.WorkingArea.Height * 0.8)))
             m_FormTracker.Height = Math.Max(m_FormTracker.Height, Me.MinimumSize.Height)
 
-            m_FormTracker.Left = CInt(GetStringFromReg("MainLeftNET", CStr((CInt(Screen.PrimaryScreen.WorkingArea.Width - m_FormTracker.Width) \ 2))))
-            m_FormTracker.Top = CInt(GetStringFromReg("MainTopNET", CStr((CInt(Screen.PrimaryScreen.WorkingArea.Height - m_FormTracker.Height) \ 2))))
+            m_FormTracker.Left = CInt(GetStringFromReg(REG_KEY_MAIN_LEFT, CStr((CInt(Screen.PrimaryScreen.WorkingArea.Width - m_FormTracker.Width) \ 2))))
+            m_FormTracker.Top = CInt(GetStringFromReg(REG_KEY_MAIN_TOP, CStr((CInt(Screen.PrimaryScreen.WorkingArea.Height - m_FormTracker.Height) \ 2))))
 
-            m_FormTracker.WindowState = CType(CInt(GetStringFromReg("MainWinStateNET", CStr(CInt(Windows.Forms.FormWindowState.Maximized)))), Windows.Forms.FormWindowState)
+            m_FormTracker.WindowState = CType(CInt(GetStringFromReg(REG_KEY_MAIN_STATE, CStr(CInt(Windows.Forms.FormWindowState.Maximized)))), Windows.Forms.FormWindowState)
 
             ' A False result from InitializeForm is recorded, but the splitter setup still runs.
             If m_FormTracker.InitializeForm(Me) = False Then SizeFromRegistry = False
 
-            scale = GetStringFromReg("MainScaleDimWidth", String.Empty)
+            scale = GetStringFromReg(REG_KEY_MAIN_SCALE_WIDTH, String.Empty)
             If Not String.IsNullOrWhiteSpace(scale) Then dw = CSng(scale)
 
-            scale = GetStringFromReg("MainScaleDimHeight", String.Empty)
+            scale = GetStringFromReg(REG_KEY_MAIN_SCALE_HEIGHT, String.Empty)
             If Not String.IsNullOrWhiteSpace(scale) Then dh = CSng(scale)
 
             tempVal = m_Scaler.ScaleWidthByCurrent(DEF_SPLIT_DISTANCE)
@@ -234,7 +234,7 @@ Partial Friend Class frmMaine
             ' equal the current ones. Otherwise, or when either key is missing (dw or dh stays 0),
             ' the scaled default is used.
             If dw = CurrentAutoScaleDimensions.Width And dh = CurrentAutoScaleDimensions.Height Then
-                scale = GetStringFromReg("MainSplitDist", String.Empty)
+                scale = GetStringFromReg(REG_KEY_MAIN_SPLIT_DIST, String.Empty)
                 If Not String.IsNullOrWhiteSpace(scale) Then
                     CurrentWidth = CInt(scale)
                     ' Values of 0 or less, or not narrower than the form, are ignored.
@@ -249,7 +249,7 @@ Partial Friend Class frmMaine
             ' The current scale dimensions and the chosen distance are written back together, so
             ' the next start compares against the pair that was actually applied.
             SaveCurrentAutoScaleDimensions()
-            SaveStringToReg("MainSplitDist", CStr(tempVal))
+            SaveStringToReg(REG_KEY_MAIN_SPLIT_DIST, CStr(tempVal))
 
         Catch ex As Exception
             SizeFromRegistry = False

@@ -792,11 +792,11 @@ Partial Friend Class frmNetworkDiag
 
             If m_FormTracker IsNot Nothing Then
                 If m_FormTracker.Initialized = True Then
-                    SaveStringToReg("NetDiagWidth", CStr(m_FormTracker.Width))
-                    SaveStringToReg("NetDiagHeight", CStr(m_FormTracker.Height))
-                    SaveStringToReg("NetDiagLeft", CStr(m_FormTracker.Left))
-                    SaveStringToReg("NetDiagTop", CStr(m_FormTracker.Top))
-                    SaveStringToReg("NetDiagWinState", CStr(CInt(m_FormTracker.WindowState)))
+                    SaveStringToReg(REG_KEY_NETDIAG_WIDTH, CStr(m_FormTracker.Width))
+                    SaveStringToReg(REG_KEY_NETDIAG_HEIGHT, CStr(m_FormTracker.Height))
+                    SaveStringToReg(REG_KEY_NETDIAG_LEFT, CStr(m_FormTracker.Left))
+                    SaveStringToReg(REG_KEY_NETDIAG_TOP, CStr(m_FormTracker.Top))
+                    SaveStringToReg(REG_KEY_NETDIAG_STATE, CStr(CInt(m_FormTracker.WindowState)))
                     m_FormTracker.HaltTracker()
                 End If
             End If
@@ -1583,13 +1583,13 @@ Partial Friend Class frmNetworkDiag
 
             If DiagType = VoipComm.CommEnums.NetDiagTypes.MonitorCustom Then
                 Dim aForm As New frmCustomAddress
-                aForm.MulticastAddress = GetStringFromReg("NetDiagCustAddr", "")
-                aForm.NetworkPort = CInt(Val(GetStringFromReg("NetDiagCustPort", "0")))
+                aForm.MulticastAddress = GetStringFromReg(REG_KEY_NETDIAG_ADDR, "")
+                aForm.NetworkPort = CInt(Val(GetStringFromReg(REG_KEY_NETDIAG_PORT, "0")))
                 If aForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                     strCustom = aForm.MulticastAddress
                     lngPort = aForm.NetworkPort
-                    SaveStringToReg("NetDiagCustAddr", strCustom)
-                    SaveStringToReg("NetDiagCustPort", CStr(lngPort))
+                    SaveStringToReg(REG_KEY_NETDIAG_ADDR, strCustom)
+                    SaveStringToReg(REG_KEY_NETDIAG_PORT, CStr(lngPort))
                 Else
                     CanStart = False
                 End If
@@ -1815,11 +1815,11 @@ Partial Friend Class frmNetworkDiag
             IsSuccess = True
 
             m_FormTracker = New clsFormTracker
-            m_FormTracker.Width = CInt(GetStringFromReg("NetDiagWidth", CStr(Me.Width)))
-            m_FormTracker.Height = CInt(GetStringFromReg("NetDiagHeight", CStr(Me.Height)))
-            m_FormTracker.Left = CInt(GetStringFromReg("NetDiagLeft", CStr(DefaultLeft)))
-            m_FormTracker.Top = CInt(GetStringFromReg("NetDiagTop", CStr(DefaultTop)))
-            m_FormTracker.WindowState = CInt(GetStringFromReg("NetDiagWinState", CStr(FormWindowState.Normal)))
+            m_FormTracker.Width = CInt(GetStringFromReg(REG_KEY_NETDIAG_WIDTH, CStr(Me.Width)))
+            m_FormTracker.Height = CInt(GetStringFromReg(REG_KEY_NETDIAG_HEIGHT, CStr(Me.Height)))
+            m_FormTracker.Left = CInt(GetStringFromReg(REG_KEY_NETDIAG_LEFT, CStr(DefaultLeft)))
+            m_FormTracker.Top = CInt(GetStringFromReg(REG_KEY_NETDIAG_TOP, CStr(DefaultTop)))
+            m_FormTracker.WindowState = CInt(GetStringFromReg(REG_KEY_NETDIAG_STATE, CStr(FormWindowState.Normal)))
 
             'Set the tracker and form parameters
             If (m_FormTracker.InitializeForm(Me) = False) Then
@@ -1993,7 +1993,7 @@ Partial Friend Class frmNetworkDiag
     Public Shared Sub InitBoxFilter()
         Try
             If BoxFilter Is Nothing Then
-                BoxFilter = New clsBoxFilter(Not GetBoolFromReg("AutoClearFilters", True),
+                BoxFilter = New clsBoxFilter(Not GetBoolFromReg(REG_KEY_CLEAR_FILTERS, True),
                                              "FilterDiagAddr",
                                              "FilterDiagName",
                                              "FilterDiagType",

@@ -94,7 +94,7 @@ Partial Friend Class frmNetworkInterface
             End If
 
             'save to registry so it can be loaded the next time the program is launched
-            Call modRegSettings.SaveStringToReg("NetworkInterfaceID", strServerID)
+            Call modRegSettings.SaveStringToReg(REG_KEY_NETWORK_INTERFACE, strServerID)
             ' Set only after the ID is saved; this closes the dialog as OK.
             Me.DialogResult = Windows.Forms.DialogResult.OK
 

@@ -70,7 +70,7 @@ Friend Class frmNetworks
             If m_IgnoreClicks = False AndAlso cboSort.SelectedItem IsNot Nothing Then
                 Dim NewSort As SubnetSortTypes = CType(DirectCast(cboSort.SelectedItem, clsItemForList).ItemVal, SubnetSortTypes)
                 ' The saved value is read again by SetupList and SortGrid.
-                SaveStringToReg("SubnetSort", NewSort)
+                SaveStringToReg(REG_KEY_SUBNET_SORT, NewSort)
                 'changed to default sort
                 If NewSort = SubnetSortTypes.Description Then
                     dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)
@@ -486,7 +486,7 @@ Friend Class frmNetworks
 			cboSort.SelectedIndex = 0
 			' Val gives 0 for a missing or non-numeric stored value. If no list item matches, the
 			' selection falls back to Network Address.
-			SortSel = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress)))
+			SortSel = CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, SubnetSortTypes.NetAddress)))
 			If SelectComboByValue(cboSort, SortSel) = False Then Call SelectComboByValue(cboSort, SubnetSortTypes.NetAddress)
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
@@ -655,7 +655,7 @@ Friend Class frmNetworks
 			dg1.Rows.Clear()
             colActive.HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
             colActive.MinimumWidth = m_Scaler.ScaleWidthByCurrent(60)
-            SortType = CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress)))
+            SortType = CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, SubnetSortTypes.NetAddress)))
 			If dbAccess.Subnets_GetAll(SubnetList, False, SortType) = False Then
 				Success = False
 				HasActive = False
@@ -699,7 +699,7 @@ Friend Class frmNetworks
 		Try
 			If dg1.SortedColumn Is Nothing Then
 				'initialize sort
-				If CInt(Val(GetStringFromReg("SubnetSort", SubnetSortTypes.NetAddress))) = SubnetSortTypes.Description Then
+				If CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, SubnetSortTypes.NetAddress))) = SubnetSortTypes.Description Then
 					dg1.Sort(colDesc, System.ComponentModel.ListSortDirection.Ascending)
 				Else
 					dg1.Sort(colSubnet, System.ComponentModel.ListSortDirection.Ascending)

@@ -247,83 +247,83 @@ Friend Class frmOptions
             ErrExist = True
 
             'prompts for adding new devices
-            chkScanPrompt.Checked = GetBoolFromReg("ScanPrompt", True, SavedValue)
+            chkScanPrompt.Checked = GetBoolFromReg(REG_KEY_SCAN_PROMPT, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'waits for beacons after resetting devices
-            chkWaitForReset.Checked = GetBoolFromReg("WaitForReset", True, SavedValue)
+            chkWaitForReset.Checked = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows conflicts after scanning
-            chkScanConflicts.Checked = GetBoolFromReg("ScanConflicts", True, SavedValue)
+            chkScanConflicts.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFLICTS, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows conflicts after reading devices
-            chkUpdateConflicts.Checked = GetBoolFromReg("UpdateConflicts", True, SavedValue)
+            chkUpdateConflicts.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows feature conflicts
-            chkFeatureConflicts.Checked = GetBoolFromReg("FeatureConflicts", False, SavedValue)
+            chkFeatureConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for scanning a network
-            chkScanConfirm.Checked = GetBoolFromReg("ScanConfirm", True, SavedValue)
+            chkScanConfirm.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFIRM, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for updates
-            chkUpdateConfirm.Checked = GetBoolFromReg("UpdateConfirm", True, SavedValue)
+            chkUpdateConfirm.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFIRM, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for resets
-            chkResetConfirm.Checked = GetBoolFromReg("ResetConfirm", True, SavedValue)
+            chkResetConfirm.Checked = GetBoolFromReg(REG_KEY_RESET_CONFIRM, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows the startup screen
-            chkViewStartup.Checked = GetBoolFromReg("StartScreen", True, SavedValue)
+            chkViewStartup.Checked = GetBoolFromReg(REG_KEY_STARTSCREEN, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'sorts the devices by subnets
-            chkViewSubnets.Checked = GetBoolFromReg("ViewSubnets", True, SavedValue)
+            chkViewSubnets.Checked = GetBoolFromReg(REG_KEY_VIEW_SUBNETS, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'offers to remember passwords from new scans
-            chkPasswdFlag.Checked = GetBoolFromReg("AskRememberPasswd", True, SavedValue)
+            chkPasswdFlag.Checked = GetBoolFromReg(REG_KEY_PASSWD_REM_FLAG, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'sets flag for sending data updates in tar files
-            chkTarUpdates.Checked = GetBoolFromReg("TarDataUpdates", True, SavedValue)
+            chkTarUpdates.Checked = GetBoolFromReg(REG_KEY_TAR_DATA_UPDATES, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'use legacy secure communication library
-            chkLegacyComm.Checked = GetBoolFromReg("LegacyComm", False, SavedValue)
+            chkLegacyComm.Checked = GetBoolFromReg(REG_KEY_LEGACY_COMM, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'use full shell session instead of exec channel
-            chkUseFullShell.Checked = GetBoolFromReg("UseFullShell", False, SavedValue)
+            chkUseFullShell.Checked = GetBoolFromReg(REG_KEY_FULL_SHELL, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the network definitions
-            chkClearNetworks.Checked = GetBoolFromReg("AutoClearNetworks", False, SavedValue)
+            chkClearNetworks.Checked = GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the tool network settings
-            chkClearToolSettings.Checked = GetBoolFromReg("AutoClearToolSettings", False, SavedValue)
+            chkClearToolSettings.Checked = GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the job information fields
-            chkClearJobInfo.Checked = GetBoolFromReg("AutoClearJobInfo", False, SavedValue)
+            chkClearJobInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'clears the Certificate Signing Request information
-            chkClearCSR.Checked = GetBoolFromReg("AutoClearCSR", False, SavedValue)
+            chkClearCSR.Checked = GetBoolFromReg(REG_KEY_CLEAR_CSR, False, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the ignore list
-            chkClearIgnore.Checked = GetBoolFromReg("AutoClearIgnoreList", True, SavedValue)
+            chkClearIgnore.Checked = GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the scan filters
-            chkClearFilters.Checked = GetBoolFromReg("AutoClearFilters", True, SavedValue)
+            chkClearFilters.Checked = GetBoolFromReg(REG_KEY_CLEAR_FILTERS, True, SavedValue)
             If SavedValue Then ErrExist = False
 
             'update timeout
@@ -331,7 +331,7 @@ Friend Class frmOptions
             If SavedValue Then ErrExist = False
 
             'MRU list size
-            TempValue = GetStringFromReg("MRUEntries", CStr(4), SavedValue)
+            TempValue = GetStringFromReg(REG_KEY_MRU_ENTRIES, CStr(4), SavedValue)
             If SavedValue Then ErrExist = False
 
             'find numeric entry
@@ -378,74 +378,74 @@ Friend Class frmOptions
                 Me.Cursor = Cursors.WaitCursor
 
                 'prompt before adding new devices
-                Call SaveBoolToReg("ScanPrompt", chkScanPrompt.Checked)
+                Call SaveBoolToReg(REG_KEY_SCAN_PROMPT, chkScanPrompt.Checked)
 
                 'wait for beacons after resets
-                Call SaveBoolToReg("WaitForReset", chkWaitForReset.Checked)
+                Call SaveBoolToReg(REG_KEY_WAIT_FOR_RESET, chkWaitForReset.Checked)
 
                 'show conflicts after scanning
-                Call SaveBoolToReg("ScanConflicts", chkScanConflicts.Checked)
+                Call SaveBoolToReg(REG_KEY_SCAN_CONFLICTS, chkScanConflicts.Checked)
 
                 'show conflicts after updates
-                Call SaveBoolToReg("UpdateConflicts", chkUpdateConflicts.Checked)
+                Call SaveBoolToReg(REG_KEY_UPDATE_CONFLICTS, chkUpdateConflicts.Checked)
 
                 'prompt to begin scanning
-                Call SaveBoolToReg("ScanConfirm", chkScanConfirm.Checked)
+                Call SaveBoolToReg(REG_KEY_SCAN_CONFIRM, chkScanConfirm.Checked)
 
                 'prompt to begin updates
-                Call SaveBoolToReg("UpdateConfirm", chkUpdateConfirm.Checked)
+                Call SaveBoolToReg(REG_KEY_UPDATE_CONFIRM, chkUpdateConfirm.Checked)
 
                 'prompt to begin resets
-                Call SaveBoolToReg("ResetConfirm", chkResetConfirm.Checked)
+                Call SaveBoolToReg(REG_KEY_RESET_CONFIRM, chkResetConfirm.Checked)
 
                 'view startup screen or not
-                Call SaveBoolToReg("StartScreen", chkViewStartup.Checked)
+                Call SaveBoolToReg(REG_KEY_STARTSCREEN, chkViewStartup.Checked)
 
                 'sorts the devices by networks if defined
-                Call SaveBoolToReg("ViewSubnets", chkViewSubnets.Checked)
+                Call SaveBoolToReg(REG_KEY_VIEW_SUBNETS, chkViewSubnets.Checked)
 
                 'offers to remember passwords from new scans
-                Call SaveBoolToReg("AskRememberPasswd", chkPasswdFlag.Checked)
+                Call SaveBoolToReg(REG_KEY_PASSWD_REM_FLAG, chkPasswdFlag.Checked)
 
                 'sends data updates in tar files
-                Call SaveBoolToReg("TarDataUpdates", chkTarUpdates.Checked)
+                Call SaveBoolToReg(REG_KEY_TAR_DATA_UPDATES, chkTarUpdates.Checked)
 
                 'use legacy secure communication library
-                Call SaveBoolToReg("LegacyComm", chkLegacyComm.Checked)
+                Call SaveBoolToReg(REG_KEY_LEGACY_COMM, chkLegacyComm.Checked)
 
                 'if not using legacy comm then save the full shell value
                 If Not chkLegacyComm.Checked Then
                     ' When legacy comms is checked, UseFullShell is not written, so the value
                     ' already in the registry is kept for later.
-                    Call SaveBoolToReg("UseFullShell", chkUseFullShell.Checked)
+                    Call SaveBoolToReg(REG_KEY_FULL_SHELL, chkUseFullShell.Checked)
                 End If
 
                 'checks for feature conflicts
-                If SaveBoolToReg("FeatureConflicts", chkFeatureConflicts.Checked) Then
+                If SaveBoolToReg(REG_KEY_FEATURE_CONFLICTS, chkFeatureConflicts.Checked) Then
                     Call CheckForFeatureConflicts()
                 End If
 
                 'Clears the network definitions
-                Call SaveBoolToReg("AutoClearNetworks", chkClearNetworks.Checked)
+                Call SaveBoolToReg(REG_KEY_CLEAR_NETWORKS, chkClearNetworks.Checked)
 
                 'Clears the tool network settings
-                Call SaveBoolToReg("AutoClearToolSettings", chkClearToolSettings.Checked)
+                Call SaveBoolToReg(REG_KEY_CLEAR_TOOL_SETTINGS, chkClearToolSettings.Checked)
 
                 'Clears the job information fields
-                Call SaveBoolToReg("AutoClearJobInfo", chkClearJobInfo.Checked)
+                Call SaveBoolToReg(REG_KEY_CLEAR_JOB_INFO, chkClearJobInfo.Checked)
 
                 'Clears the Certificate Signing Request information
-                Call SaveBoolToReg("AutoClearCSR", chkClearCSR.Checked)
+                Call SaveBoolToReg(REG_KEY_CLEAR_CSR, chkClearCSR.Checked)
 
                 'Clears the ignore list
-                Call SaveBoolToReg("AutoClearIgnoreList", chkClearIgnore.Checked)
+                Call SaveBoolToReg(REG_KEY_CLEAR_IGNORE, chkClearIgnore.Checked)
 
                 'Clears the scan and network filters
                 TempValue = chkClearFilters.Checked
                 ' CheckForFeatureConflicts and the filter updates run only when the save call
                 ' returns True. KeepValues is the inverse of the clear flag: clearing on close
                 ' means not keeping values.
-                If SaveBoolToReg("AutoClearFilters", TempValue) Then
+                If SaveBoolToReg(REG_KEY_CLEAR_FILTERS, TempValue) Then
                     'notifies the filters in any open forms
                     If Not (frmNetworkDiag.BoxFilter Is Nothing) Then
                         frmNetworkDiag.BoxFilter.KeepValues = Not TempValue
@@ -456,13 +456,13 @@ Friend Class frmOptions
                 UpdateSecs = CInt(txtUpdateSecs.Text)
                 ' Only a positive value is stored; otherwise the previous registry value remains.
                 If UpdateSecs > 0 Then
-                    Call SaveStringToReg("DataUpdateSecs", CStr(UpdateSecs))
+                    Call SaveStringToReg(REG_KEY_DATA_UPDATE_SECS, CStr(UpdateSecs))
                 End If
 
                 'number of MRU entries
                 If cboNumEntries.SelectedIndex >= 0 Then
                     NumEntries = CInt(cboNumEntries.Items(cboNumEntries.SelectedIndex))
-                    Call SaveStringToReg("MRUEntries", CStr(NumEntries))
+                    Call SaveStringToReg(REG_KEY_MRU_ENTRIES, CStr(NumEntries))
 
                     If Not (MRU_LIST Is Nothing) Then
                         MRU_LIST.NumEntries = NumEntries

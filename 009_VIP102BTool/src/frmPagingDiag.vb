@@ -209,7 +209,7 @@ Friend Class frmPagingDiag
             'Cache the state and realize it.
             m_IgnoreDups = chkIgnore.Checked
             'Save the state to the registry.
-            Call SaveBoolToReg("PageDiagIgnoreDups", m_IgnoreDups)
+            Call SaveBoolToReg(REG_KEY_PAGE_IGNORE_DUPS, m_IgnoreDups)
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString)
         End Try
@@ -238,10 +238,10 @@ Friend Class frmPagingDiag
             'Get the current file path. If the required folder
             '             exists then use it 
             If (Len(CurDir) = 0) Then
-                CurDir = GetFilePathFromReg("PageLogPath", PATH_DOCS)
+                CurDir = GetFilePathFromReg(REG_KEY_PAGE_LOG_PATH, PATH_DOCS)
             Else
                 If (Not System.IO.Directory.Exists(CurDir)) Then
-                    CurDir = GetFilePathFromReg("PageLogPath", PATH_DOCS)
+                    CurDir = GetFilePathFromReg(REG_KEY_PAGE_LOG_PATH, PATH_DOCS)
                 End If
             End If
             SFD1.ShowHelp = False
@@ -282,7 +282,7 @@ Friend Class frmPagingDiag
             'Display the log file if needed.
             If (SelFile.Length > 0) Then
                 txtLogFile.Text = SelFile
-                Call SaveFilePathToReg("PageLogPath", SelFile)
+                Call SaveFilePathToReg(REG_KEY_PAGE_LOG_PATH, SelFile)
             End If
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.ToString)
@@ -1226,7 +1226,7 @@ Friend Class frmPagingDiag
                 cmdSample.Visible = False
             End If
             'Setup the check ignore box.
-            If (GetBoolFromReg("PageDiagIgnoreDups", False)) Then
+            If (GetBoolFromReg(REG_KEY_PAGE_IGNORE_DUPS, False)) Then
                 ' Setting Checked raises chkIgnore_CheckedChanged, which writes the same value
                 ' back to the registry.
                 chkIgnore.Checked = True

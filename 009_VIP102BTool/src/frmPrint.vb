@@ -24,7 +24,7 @@ Friend Class frmPrint
             ' them, so the order is harmless.
             m_AllowGroups = dbAccess.Groups_GetNumAudio > 0
             chkAudioGroups.Enabled = m_AllowGroups
-            txtDesc.Text = GetStringFromReg("PrintHeader", "")
+            txtDesc.Text = GetStringFromReg(REG_KEY_PRINT_HEAD, "")
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
         End Try
@@ -166,7 +166,7 @@ Friend Class frmPrint
                 Dim header As String = Trim(txtDesc.Text)
                 m_PrintDoc.PageHeaderDesc = header
                 ' The trimmed text is stored and reloaded as the default on the next load.
-                SaveStringToReg("PrintHeader", header)
+                SaveStringToReg(REG_KEY_PRINT_HEAD, header)
             End If
 
             Return Result

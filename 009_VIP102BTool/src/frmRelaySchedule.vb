@@ -77,7 +77,7 @@ Friend Class frmRelaySchedule
             If Not m_IgnoreClicks Then
                 m_Show24 = chk24Hour.Checked
                 ' Saved to the registry; InitializeTimeFormats reads it back on the next load.
-                SaveBoolToReg("RelaySchedule24Hour", m_Show24)
+                SaveBoolToReg(REG_KEY_RELAY_SCHEDULE_24, m_Show24)
 
                 SetTimeFormats()
                 ' A refill is needed because the start time text is built in SetRowValues from
@@ -1014,7 +1014,7 @@ Friend Class frmRelaySchedule
     Private Function InitializeTimeFormats() As Boolean
 
         Try
-            m_Show24 = GetBoolFromReg("RelaySchedule24Hour", False)
+            m_Show24 = GetBoolFromReg(REG_KEY_RELAY_SCHEDULE_24, False)
             chk24Hour.Checked = m_Show24
             SetTimeFormats()
             InitializeTimeFormats = True

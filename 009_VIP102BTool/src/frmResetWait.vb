@@ -192,7 +192,7 @@ Friend Class frmResetWait
                           "but can be turned back on from the File / Options menu.  Do you want to continue?", vbYesNo Or vbQuestion, _
                           "Disable Waiting") = vbYes Then
                     ' Only the stored setting changes. This wait still ends without completion.
-                    Call modRegSettings.SaveBoolToReg("WaitForReset", False)
+                    Call modRegSettings.SaveBoolToReg(REG_KEY_WAIT_FOR_RESET, False)
                     Me.Close()
                 End If
             End If

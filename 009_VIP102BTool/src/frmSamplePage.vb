@@ -479,24 +479,24 @@ Friend Class frmSamplePage
                 ' Choices are saved only once the page has started. AUTO is not saved because
                 ' FillGroupList preselects AUTO whenever it is allowed.
                 If ((Len(sGroupID) > 0) And (sGroupID <> AUTO_GROUP_ID)) Then
-                    SaveStringToReg("SampleAudioGroup", sGroupID)
+                    SaveStringToReg(REG_KEY_SAMPLE_GROUP, sGroupID)
                 End If
                 If (Len(oSettings.AudioFileName) > 0) Then
-                    SaveBoolToReg("SampleSendAudio", True)
+                    SaveBoolToReg(REG_KEY_SAMPLE_SEND_AUDIO, True)
                 Else
-                    SaveBoolToReg("SampleSendAudio", False)
+                    SaveBoolToReg(REG_KEY_SAMPLE_SEND_AUDIO, False)
                 End If
                 If (Len(sTextMsg) > 0) Then
-                    SaveBoolToReg("SampleSendText", True)
-                    SaveStringToReg("SampleTextMsg", sTextMsg)
+                    SaveBoolToReg(REG_KEY_SAMPLE_SEND_TEXT, True)
+                    SaveStringToReg(REG_KEY_SAMPLE_TEXT_MSG, sTextMsg)
                 Else
-                    SaveBoolToReg("SampleSendText", False)
+                    SaveBoolToReg(REG_KEY_SAMPLE_SEND_TEXT, False)
                 End If
                 ' Saved as the enum's integer value, which FillModeList reads back and matches
                 ' against its item values.
-                SaveStringToReg("SamplePageMode", CStr(CInt(oSettings.PageMode)))
+                SaveStringToReg(REG_KEY_SAMPLE_PAGE_MODE, CStr(CInt(oSettings.PageMode)))
                 If (oSettings.PageMode = VoipComm.CommEnums.VoipPageModes.PageRepeat) Then
-                    SaveStringToReg("SampleRepeatInterval", CStr(oSettings.RepeatInterval))
+                    SaveStringToReg(REG_KEY_SAMPLE_REPEAT_INTERVAL, CStr(oSettings.RepeatInterval))
                 End If
                 ' Shared, so the next dialog opened in this process preselects this key.
                 If (bSaveEncryptKey = True) Then m_LastEncryptKey = oSettings.EncryptKey
@@ -1007,7 +1007,7 @@ Friend Class frmSamplePage
             txtAudioFile.Text = ""
             ' Uses the saved file if it still exists, else the default file if it exists, else
             ' leaves the box blank.
-            sFileName = GetStringFromReg("SampleAudioFile", m_DefaultFile)
+            sFileName = GetStringFromReg(REG_KEY_SAMPLE_FILE, m_DefaultFile)
             If (Len(sFileName) > 0) Then
                 If (File.Exists(sFileName)) Then txtAudioFile.Text = sFileName
             End If
@@ -1053,7 +1053,7 @@ Friend Class frmSamplePage
             If (m_AllowAutoGroup = True) Then
                 sDefGroupID = AUTO_GROUP_ID
             Else
-                sDefGroupID = GetStringFromReg("SampleAudioGroup", "")
+                sDefGroupID = GetStringFromReg(REG_KEY_SAMPLE_GROUP, "")
             End If
             '
             cboGroup.BeginUpdate()
@@ -1285,7 +1285,7 @@ Friend Class frmSamplePage
                 Trace.WriteLine(ex.ToString())
             End Try
             If ((FileCode = VoipComm.clsUDPAudio.FileCodes.FileLoaded) AndAlso (Len(sAudioFileName) > 0)) Then
-                SaveStringToReg("SampleAudioFile", sAudioFileName)
+                SaveStringToReg(REG_KEY_SAMPLE_FILE, sAudioFileName)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString())
@@ -1610,7 +1610,7 @@ Friend Class frmSamplePage
             Dim iRepeatInterval As Integer
             Try
                 ' A missing, non-numeric or non-positive value becomes 5.
-                iRepeatInterval = CInt(Val(GetStringFromReg("SampleRepeatInterval", CStr(5))))
+                iRepeatInterval = CInt(Val(GetStringFromReg(REG_KEY_SAMPLE_REPEAT_INTERVAL, CStr(5))))
             Catch
             End Try
             If (iRepeatInterval <= 0) Then iRepeatInterval = 5
@@ -1622,10 +1622,10 @@ Friend Class frmSamplePage
             txtAudioPort.MaxLength = Len(CStr(PORT_MAX))
             txtControlPort.MaxLength = Len(CStr(PORT_MAX))
             txtTextMsg.MaxLength = 250
-            txtTextMsg.Text = GetStringFromReg("SampleTextMsg", DEFAULT_TEXT_MSG)
+            txtTextMsg.Text = GetStringFromReg(REG_KEY_SAMPLE_TEXT_MSG, DEFAULT_TEXT_MSG)
             If (Len(txtTextMsg.Text) = 0) Then txtTextMsg.Text = DEFAULT_TEXT_MSG
-            chkAudioFile.Checked = GetBoolFromReg("SampleSendAudio", True)
-            chkTextMsg.Checked = GetBoolFromReg("SampleSendText", False)
+            chkAudioFile.Checked = GetBoolFromReg(REG_KEY_SAMPLE_SEND_AUDIO, True)
+            chkTextMsg.Checked = GetBoolFromReg(REG_KEY_SAMPLE_SEND_TEXT, False)
             '
             If (GetAudioGroups() = False) Then bSuccess = False
             If (FillFileBox() = False) Then bSuccess = False

@@ -357,7 +357,7 @@ Friend Class frmScanUnicast
             dg1.Rows.Clear()
 
             'Fill data in Array
-            SortOrder = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.None)))
+            SortOrder = Val(GetStringFromReg(REG_KEY_SUBNET_SORT, CStr(SubnetSortTypes.None)))
             'We only need general info at this time
             If dbAccess.Subnets_GetAll(SubnetList, False, SortOrder) = False Then
                 IsOK = NOT_OK
@@ -823,7 +823,7 @@ Friend Class frmScanUnicast
             ' An existing sort column and direction are kept when the grid is reloaded.
             If dg1.SortedColumn Is Nothing Then
                 'Get default from Reg
-                Dim stype As SubnetSortTypes = Val(GetStringFromReg("SubnetSort", CStr(SubnetSortTypes.None)))
+                Dim stype As SubnetSortTypes = Val(GetStringFromReg(REG_KEY_SUBNET_SORT, CStr(SubnetSortTypes.None)))
                 ' Only Description sorts by description. Every other registry value,
                 ' including one that Val can't parse, sorts by subnet.
                 If stype = SubnetSortTypes.Description Then

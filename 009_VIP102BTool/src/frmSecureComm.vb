@@ -361,10 +361,10 @@ Friend Class frmSecureComm
         Try
             chkSecure.Checked = USE_SECURE_COMM
             chkLegacyComm.Visible = True
-            chkLegacyComm.Checked = modRegSettings.GetBoolFromReg("LegacyComm", False)
+            chkLegacyComm.Checked = modRegSettings.GetBoolFromReg(REG_KEY_LEGACY_COMM, False)
 
-            m_CurrAutoState = modRegSettings.GetBoolFromReg("AutoSecureComm", True)
-            m_CurrAskState = modRegSettings.GetBoolFromReg("AskToUnsecureComm", True)
+            m_CurrAutoState = modRegSettings.GetBoolFromReg(REG_KEY_AUTO_SECURE, True)
+            m_CurrAskState = modRegSettings.GetBoolFromReg(REG_KEY_ASK_TO_UNSECURE, True)
 
             chkAutoSecure.Checked = m_CurrAutoState
 
@@ -607,16 +607,16 @@ Friend Class frmSecureComm
                     ' Only a failure to store RequireSecureComm aborts the save and rolls back.
                     ' The other registry writes ignore their results. Registry values are written
                     ' before the commit, and a rollback does not undo them.
-                    If modRegSettings.SaveBoolToReg("RequireSecureComm", MainSecured) = False Then
+                    If modRegSettings.SaveBoolToReg(REG_KEY_SECURE_COMM, MainSecured) = False Then
                         RetBool = False
                     Else
-                        Call modRegSettings.SaveBoolToReg("AutoSecureComm", AutoSecured)
-                        Call modRegSettings.SaveBoolToReg("AskToUnsecureComm", AskBefore)
-                        Call modRegSettings.SaveBoolToReg("LegacyComm", chkLegacyComm.Checked)
+                        Call modRegSettings.SaveBoolToReg(REG_KEY_AUTO_SECURE, AutoSecured)
+                        Call modRegSettings.SaveBoolToReg(REG_KEY_ASK_TO_UNSECURE, AskBefore)
+                        Call modRegSettings.SaveBoolToReg(REG_KEY_LEGACY_COMM, chkLegacyComm.Checked)
 
                         If MainSecured = False Then
                             'to try and kickstart the primary channel into eventually being used
-                            Call modRegSettings.SaveBoolToReg("RecoveryUnsecure", True)
+                            Call modRegSettings.SaveBoolToReg(REG_KEY_RECOVERY_UNSECURE, True)
                         End If
                     End If
                 End If

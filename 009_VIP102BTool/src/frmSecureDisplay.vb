@@ -76,21 +76,21 @@ Friend Class frmSecureDisplay
         Try
             InitializeFormSettings = True
 
-            chkDisplayMain.Checked = GetBoolFromReg("CommProtoStatus", True, bDefault)
+            chkDisplayMain.Checked = GetBoolFromReg(REG_KEY_COMM_STATUS, True, bDefault)
             ' Any key that comes back with bDefault set makes the result False, so the Load
             ' handler warns, but the remaining keys are still loaded.
             If bDefault Then InitializeFormSettings = False
 
-            chkSummary.Checked = GetBoolFromReg("CommProtoSummary", True, bDefault)
+            chkSummary.Checked = GetBoolFromReg(REG_KEY_COMM_SUMMARY, True, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkRequired.Checked = GetBoolFromReg("CommProtoRequired", False, bDefault)
+            chkRequired.Checked = GetBoolFromReg(REG_KEY_COMM_REQUIRED, False, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkUnchangeable.Checked = GetBoolFromReg("CommProtoIgnoreUnchange", False, bDefault)
+            chkUnchangeable.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_UNCHANGE, False, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkIndeterminate.Checked = GetBoolFromReg("CommProtoIgnoreIndeter", False, bDefault)
+            chkIndeterminate.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_INDETER, False, bDefault)
             If bDefault Then InitializeFormSettings = False
 
         Catch ex As Exception
@@ -118,23 +118,23 @@ Friend Class frmSecureDisplay
 
                 ' Every key is attempted even after an earlier one fails, and the result is False
                 ' if any write fails.
-                If Not SaveBoolToReg("CommProtoStatus", chkDisplayMain.Checked) Then
+                If Not SaveBoolToReg(REG_KEY_COMM_STATUS, chkDisplayMain.Checked) Then
                     SaveFormSettings = False
                 End If
 
-                If Not SaveBoolToReg("CommProtoSummary", chkSummary.Checked) Then
+                If Not SaveBoolToReg(REG_KEY_COMM_SUMMARY, chkSummary.Checked) Then
                     SaveFormSettings = False
                 End If
 
-                If Not SaveBoolToReg("CommProtoRequired", chkRequired.Checked) Then
+                If Not SaveBoolToReg(REG_KEY_COMM_REQUIRED, chkRequired.Checked) Then
                     SaveFormSettings = False
                 End If
 
-                If Not SaveBoolToReg("CommProtoIgnoreUnchange", chkUnchangeable.Checked) Then
+                If Not SaveBoolToReg(REG_KEY_COMM_IGNORE_UNCHANGE, chkUnchangeable.Checked) Then
                     SaveFormSettings = False
                 End If
 
-                If Not SaveBoolToReg("CommProtoIgnoreIndeter", chkIndeterminate.Checked) Then
+                If Not SaveBoolToReg(REG_KEY_COMM_IGNORE_INDETER, chkIndeterminate.Checked) Then
                     SaveFormSettings = False
                 End If
             End If

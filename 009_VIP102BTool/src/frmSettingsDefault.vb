@@ -63,13 +63,13 @@ Friend Class frmSettingsDefault
             chkNetwork.Checked = True
             chkNetwork.Enabled = False
 
-            chkBoxName.Checked = GetBoolFromReg("DefaultSaveBoxName", True, fError)
+            chkBoxName.Checked = GetBoolFromReg(REG_KEY_DEF_SAVE_BOXNAME, True, fError)
             If fError Then fNoProblems = False
 
-            chkHostName.Checked = GetBoolFromReg("DefaultSaveHostName", True, fError)
+            chkHostName.Checked = GetBoolFromReg(REG_KEY_DEF_SAVE_HOSTNAME, True, fError)
             If fError Then fNoProblems = False
 
-            chkSetup.Checked = GetBoolFromReg("DefaultSaveSetup", True, fError)
+            chkSetup.Checked = GetBoolFromReg(REG_KEY_DEF_SAVE_SETUP, True, fError)
             If fError Then fNoProblems = False
 
             Return fNoProblems
@@ -88,9 +88,9 @@ Friend Class frmSettingsDefault
         Try
             Me.Cursor = Cursors.WaitCursor
 
-            SaveBoolToReg("DefaultSaveBoxName", chkBoxName.Checked)
-            SaveBoolToReg("DefaultSaveHostName", chkHostName.Checked)
-            SaveBoolToReg("DefaultSaveSetup", chkSetup.Checked)
+            SaveBoolToReg(REG_KEY_DEF_SAVE_BOXNAME, chkBoxName.Checked)
+            SaveBoolToReg(REG_KEY_DEF_SAVE_HOSTNAME, chkHostName.Checked)
+            SaveBoolToReg(REG_KEY_DEF_SAVE_SETUP, chkSetup.Checked)
 
             Return True
         Catch ex As Exception

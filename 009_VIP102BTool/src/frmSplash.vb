@@ -276,8 +276,8 @@ Friend Class frmSplash
 
             ' If no position is stored, the primary working area's corner is used. A value CInt
             ' cannot convert throws, and the catch below keeps the default placement.
-            ControlBoxLeft = CInt(GetStringFromReg("MainLeftNET", CStr(Screen.PrimaryScreen.WorkingArea.Left)))
-            ControlBoxTop = CInt(GetStringFromReg("MainTopNET", CStr(Screen.PrimaryScreen.WorkingArea.Top)))
+            ControlBoxLeft = CInt(GetStringFromReg(REG_KEY_MAIN_LEFT, CStr(Screen.PrimaryScreen.WorkingArea.Left)))
+            ControlBoxTop = CInt(GetStringFromReg(REG_KEY_MAIN_TOP, CStr(Screen.PrimaryScreen.WorkingArea.Top)))
 
             ' FromPoint returns the display nearest the point, so a position from a screen that
             ' has since been removed still picks a display.

@@ -98,7 +98,7 @@ Friend Class frmStartup
         Try
 
             'remember not to show this dialog again
-            If chkHide.Checked Then SaveBoolToReg("StartScreen", False)
+            If chkHide.Checked Then SaveBoolToReg(REG_KEY_STARTSCREEN, False)
 
         Catch ex As Exception
             Trace.WriteLine(ex.ToString)
@@ -156,7 +156,7 @@ Friend Class frmStartup
 
                         'for the combo options, you don't need a current connection
                         ' make sure you are not back in the same network
-                        TestName = GetStringFromReg("NetworkInterfaceID", "")
+                        TestName = GetStringFromReg(REG_KEY_NETWORK_INTERFACE, "")
                         ' For opening a snapshot or adding sample devices, an inactive interface
                         ' is accepted without asking if its ID matches the one already saved in
                         ' the registry. The comparison is binary, so case counts.
@@ -176,7 +176,7 @@ Friend Class frmStartup
                         ' SavedAdapter becomes true only when the registry write succeeds. The
                         ' interface stays saved even if the subnet save below fails and the user
                         ' then declines.
-                        If SaveStringToReg("NetworkInterfaceID", TestID) Then SavedAdapter = True
+                        If SaveStringToReg(REG_KEY_NETWORK_INTERFACE, TestID) Then SavedAdapter = True
                     End If
 
                 End If
@@ -294,7 +294,7 @@ Friend Class frmStartup
             lv1.HeaderStyle = ColumnHeaderStyle.None
 
             'add any subnets that we know of
-            tmpVal = CInt(Val(GetStringFromReg("SubnetSort", 1)))
+            tmpVal = CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, 1)))
             SortType = CType(tmpVal, SubnetSortTypes)
             If dbAccess.Subnets_GetAll(RetList, False, SortType) Then
 

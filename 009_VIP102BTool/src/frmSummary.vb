@@ -1432,9 +1432,9 @@ Friend Class frmSummary
 
 				' Determine if the buttons should show.
 
-				Dim blnShowBtns As Boolean = GetBoolFromReg("CommProtoStatus", True)
-				If blnShowBtns AndAlso (Not GetBoolFromReg("CommProtoSummary", True)) Then blnShowBtns = False
-				If blnShowBtns AndAlso (Not USE_SECURE_COMM) AndAlso GetBoolFromReg("CommProtoRequired", False) Then blnShowBtns = False
+				Dim blnShowBtns As Boolean = GetBoolFromReg(REG_KEY_COMM_STATUS, True)
+				If blnShowBtns AndAlso (Not GetBoolFromReg(REG_KEY_COMM_SUMMARY, True)) Then blnShowBtns = False
+				If blnShowBtns AndAlso (Not USE_SECURE_COMM) AndAlso GetBoolFromReg(REG_KEY_COMM_REQUIRED, False) Then blnShowBtns = False
 
 				If blnShowBtns Then
 

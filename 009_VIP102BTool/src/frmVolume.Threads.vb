@@ -51,7 +51,7 @@ Partial Friend Class frmVolume
                 Else
                     ' Val gives 0 for a missing or non-numeric registry value; any value other
                     ' than SelMultiple ends up as single mode.
-                    SelectMode = CInt(Val(GetStringFromReg("VolSelectMode", CStr(SelectModes.SelSingle))))
+                    SelectMode = CInt(Val(GetStringFromReg(REG_KEY_VOL_SELECT_MODE, CStr(SelectModes.SelSingle))))
                 End If
                 If SelectMode = SelectModes.SelMultiple Then
                     rbSingle.Checked = False
@@ -68,7 +68,7 @@ Partial Friend Class frmVolume
             End If
             ' The mode is saved only on a user change, never on first load or in single-only mode.
             If (Not FirstInit) And (Not m_SingleOnly) Then
-                SaveStringToReg("VolSelectMode", CStr(m_SelMode))
+                SaveStringToReg(REG_KEY_VOL_SELECT_MODE, CStr(m_SelMode))
             End If
             ' All and None are offered only in multiple mode with more than one device listed.
             If (Not m_SingleOnly) And (m_SelMode = SelectModes.SelMultiple) And (lv1.Items.Count > 1) Then

@@ -424,7 +424,7 @@ Friend Class frmContactList
 
                         If SaveBook IsNot Nothing Then
                             SFD1.ShowHelp = False
-                            SFD1.InitialDirectory = modRegSettings.GetFilePathFromReg("AddressBookPath", VoipShared.PATH_DOCS)
+                            SFD1.InitialDirectory = modRegSettings.GetFilePathFromReg(REG_KEY_ADDRESS_BOOK_PATH, VoipShared.PATH_DOCS)
 
                             ' Loops until the write succeeds, or the user cancels or declines a
                             ' retry. ErrorDisplayed doubles as "stop, already reported or
@@ -460,7 +460,7 @@ Friend Class frmContactList
 
                                         If Result Then
                                             ' The folder is stored only after a successful write.
-                                            modRegSettings.SaveFilePathToReg("AddressBookPath", FileName)
+                                            modRegSettings.SaveFilePathToReg(REG_KEY_ADDRESS_BOOK_PATH, FileName)
                                         Else
                                             Me.Cursor = Cursors.Default
                                             MsgStr = "Save was unsuccessful.  Try again to a different file?"
@@ -1083,7 +1083,7 @@ Friend Class frmContactList
             Dim AddressBook As BaseAddressBook = Nothing
             SelectedFile = ""
 
-            OFD1.InitialDirectory = modRegSettings.GetFilePathFromReg("AddressBookPath", VoipShared.PATH_DOCS)
+            OFD1.InitialDirectory = modRegSettings.GetFilePathFromReg(REG_KEY_ADDRESS_BOOK_PATH, VoipShared.PATH_DOCS)
             OFD1.Filter = FILE_DIALOG_FILTER
             OFD1.ShowHelp = False   ' Must be false else initialdirectory doesn't work
             OFD1.CheckFileExists = True
@@ -1105,7 +1105,7 @@ Friend Class frmContactList
                     ResultStr = OFD1.FileName
                     ' The folder is remembered as soon as a file is picked, even if reading it
                     ' then fails.
-                    modRegSettings.SaveFilePathToReg("AddressBookPath", ResultStr)
+                    modRegSettings.SaveFilePathToReg(REG_KEY_ADDRESS_BOOK_PATH, ResultStr)
                 End If
 
             Loop

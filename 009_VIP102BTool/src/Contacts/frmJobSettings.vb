@@ -58,13 +58,13 @@ Friend Class frmJobSettings
 
             ' The flag is checked after every read, so one failed key marks the whole load as
             ' failed while the other keys still load.
-            Me.chkStatusBar.Checked = GetBoolFromReg("ViewJobStatusBar", True, encounteredErrors)
+            Me.chkStatusBar.Checked = GetBoolFromReg(REG_KEY_JOB_STATUS_BAR, True, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
-            Me.chkAddContacts.Checked = GetBoolFromReg("AutoAddContacts", True, encounteredErrors)
+            Me.chkAddContacts.Checked = GetBoolFromReg(REG_KEY_AUTO_ADD_CONTACTS, True, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
-            Me.chkClearInfo.Checked = GetBoolFromReg("AutoClearJobInfo", False, encounteredErrors)
+            Me.chkClearInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
             Return returnSuccess
@@ -79,13 +79,13 @@ Friend Class frmJobSettings
             Dim returnSuccess As Boolean = True
             Me.Cursor = Cursors.WaitCursor
             ' Every key is written even if an earlier one failed.
-            If Not SaveBoolToReg("ViewJobStatusBar", Me.chkStatusBar.Checked) Then
+            If Not SaveBoolToReg(REG_KEY_JOB_STATUS_BAR, Me.chkStatusBar.Checked) Then
                 returnSuccess = False
             End If
-            If Not SaveBoolToReg("AutoAddContacts", Me.chkAddContacts.Checked) Then
+            If Not SaveBoolToReg(REG_KEY_AUTO_ADD_CONTACTS, Me.chkAddContacts.Checked) Then
                 returnSuccess = False
             End If
-            If Not SaveBoolToReg("AutoClearJobInfo", Me.chkClearInfo.Checked) Then
+            If Not SaveBoolToReg(REG_KEY_CLEAR_JOB_INFO, Me.chkClearInfo.Checked) Then
                 returnSuccess = False
             End If
             Return returnSuccess
