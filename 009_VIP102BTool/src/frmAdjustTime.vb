@@ -438,7 +438,7 @@ Friend Class frmAdjustTime
     Private Function InitializeTimeFormats() As Boolean
         Dim Success As Boolean
         Try
-            m_Show24 = GetBoolFromReg(REG_KEY_TIME_ADJUST_24, False)
+            m_Show24 = GetBoolFromReg(REG_KEY_TIME_ADJUST_24, REG_DEF_TIME_ADJUST_24)
             chk24Hour.Checked = m_Show24
             SetTimeFormats()
             Success = True

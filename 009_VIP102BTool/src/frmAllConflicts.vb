@@ -242,7 +242,7 @@ Friend Class frmAllConflicts
                             frmNew = Nothing
                             ' After the feature editor closes, the list is rescanned only when
                             ' "FeatureConflicts" reads False, with False as the default.
-                            Dim TempBool As Boolean = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False)
+                            Dim TempBool As Boolean = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS)
                             If TempBool = False Then
                                 HadChange = True
                             End If
@@ -261,7 +261,7 @@ Friend Class frmAllConflicts
                     If HadChange Then
                         '===== Rescan the database to see if the changes fixed all the errors of this specific type
                         Me.Cursor = Cursors.WaitCursor
-                        Dim LookForFeatures As Boolean = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False)
+                        Dim LookForFeatures As Boolean = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS)
                         dbAccess.Devices_GetAllConflicts(CURRENT_CODE_LENGTH, False, LookForFeatures, NewList)
 
                         '===== Rebuild this list
@@ -449,7 +449,7 @@ Friend Class frmAllConflicts
         'Purpose : Initialize the checkbox state
         Try
             '===== Set the state
-            m_OrigScanValue = GetBoolFromReg(REG_KEY_SCAN_CONFLICTS, True)
+            m_OrigScanValue = GetBoolFromReg(REG_KEY_SCAN_CONFLICTS, REG_DEF_SCAN_CONFLICTS)
             chkScanConflicts.Checked = m_OrigScanValue
 
             '===== Set the visible status

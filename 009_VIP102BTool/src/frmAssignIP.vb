@@ -1687,7 +1687,7 @@ Friend Class frmAssignIP
             ' The "WaitForReset" registry setting, default True, chooses between a modal dialog
             ' that waits on the reset devices and a background counter that only delays closing of
             ' this form.
-            If modRegSettings.GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True) Then
+            If modRegSettings.GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET) Then
                Call WaitForItemsReset()
             Else
                Call StartTimedResetThread()

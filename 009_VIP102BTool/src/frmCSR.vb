@@ -1822,7 +1822,7 @@ CleanUp:
 			txtDescription.MaxLength = 128
 
 			'Set the auto save setting
-			chkAutoSave.Checked = GetBoolFromReg(REG_KEY_AUTO_SAVE_CSR, True)
+			chkAutoSave.Checked = GetBoolFromReg(REG_KEY_AUTO_SAVE_CSR, REG_DEF_AUTO_SAVE_CSR)
 
 			'Prepare the tooltip
 			ToolTip1.InitialDelay = 250

@@ -30,7 +30,7 @@ Friend Class frmFeatureDefs
             DetailSorter = New clsListViewSorter
 
             'load any saved settings
-            Me.chkConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False)
+            Me.chkConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS)
             Call FillDeviceList()
         Catch exp As Exception
             Trace.WriteLine(exp.ToString())

@@ -804,7 +804,7 @@ Friend Class frmFirmware
                                   "over SSH to help prevent or detect dropped connections."
          ToolTip1.SetToolTip(chkKeepAlive, sToolTip)
          '*** Setup the Keep Alives check ***
-         chkKeepAlive.Checked = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, True)
+         chkKeepAlive.Checked = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, REG_DEF_FIRM_KEEP_ALIVE)
       Catch ex As Exception
          Trace.WriteLine(ex.ToString)
       Finally
@@ -1577,12 +1577,12 @@ Friend Class frmFirmware
             If (m_ProgMode = ModeDevice) Then
                ' The per-device reset dialog is used only in device mode. IP mode always uses the
                ' timed reset display.
-               m_WaitByItem = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True)
+               m_WaitByItem = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET)
             Else
                m_WaitByItem = False
             End If
             bFlagVal = chkKeepAlive.Checked
-            bData = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, True)
+            bData = GetBoolFromReg(REG_KEY_FIRM_KEEP_ALIVE, REG_DEF_FIRM_KEEP_ALIVE)
             '*** Process each program item for processing ***
             For Each lvItem In lvProgram.Items
                ' Rows whose Tag is True were programmed earlier and are skipped.

@@ -31,7 +31,7 @@ Friend Class frmIgnoreList
             ListSorter.ColumnForSort = 1
 
             'Get Ignore List clear setting
-            chkClearIgnore.Checked = modRegSettings.GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True)
+            chkClearIgnore.Checked = modRegSettings.GetBoolFromReg(REG_KEY_CLEAR_IGNORE, REG_DEF_CLEAR_IGNORE)
 
             'Fill view with current Ignore List
             If Not FillIgnoreList() Then

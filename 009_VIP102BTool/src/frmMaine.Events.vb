@@ -447,7 +447,7 @@ Partial Friend Class frmMaine
             SplashManager.CloseSplash(True)
 
             ' Check if we need to display the startup form
-            If GetBoolFromReg(REG_KEY_STARTSCREEN, True) Then
+            If GetBoolFromReg(REG_KEY_STARTSCREEN, REG_DEF_STARTSCREEN) Then
                 Dim StartupForm As frmStartup = New frmStartup
 
                 StartupForm.ShowDialog()
@@ -734,7 +734,7 @@ Partial Friend Class frmMaine
 
                                         If CanResetAgain Then
                                             ' Check for conflicts before performing the update
-                                            If (Not DoCancel) AndAlso GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, True) Then
+                                            If (Not DoCancel) AndAlso GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, REG_DEF_UPDATE_CONFLICTS) Then
                                                 Cursor = Cursors.WaitCursor
                                                 CheckForAllConflicts(Me, True, False, HasConflicts)
                                                 Cursor = Cursors.Default

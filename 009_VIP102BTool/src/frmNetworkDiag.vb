@@ -1993,7 +1993,7 @@ Partial Friend Class frmNetworkDiag
     Public Shared Sub InitBoxFilter()
         Try
             If BoxFilter Is Nothing Then
-                BoxFilter = New clsBoxFilter(Not GetBoolFromReg(REG_KEY_CLEAR_FILTERS, True),
+                BoxFilter = New clsBoxFilter(Not GetBoolFromReg(REG_KEY_CLEAR_FILTERS, REG_DEF_CLEAR_FILTERS),
                                              "FilterDiagAddr",
                                              "FilterDiagName",
                                              "FilterDiagType",

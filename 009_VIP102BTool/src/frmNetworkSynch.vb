@@ -188,7 +188,7 @@ Friend Class frmNetworkSynch
                     "device is resetting."
                 Call UpdateMsgText(ResStr, GOOD_COLOR)
 
-                If (GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True)) Then
+                If (GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET)) Then
                     ' This blocks the worker thread until the reset dialog is closed, because
                     ' Invoke is synchronous. SetEnvironmentDone therefore runs only after that
                     ' wait.

@@ -247,83 +247,83 @@ Friend Class frmOptions
             ErrExist = True
 
             'prompts for adding new devices
-            chkScanPrompt.Checked = GetBoolFromReg(REG_KEY_SCAN_PROMPT, True, SavedValue)
+            chkScanPrompt.Checked = GetBoolFromReg(REG_KEY_SCAN_PROMPT, REG_DEF_SCAN_PROMPT, SavedValue)
             If SavedValue Then ErrExist = False
 
             'waits for beacons after resetting devices
-            chkWaitForReset.Checked = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True, SavedValue)
+            chkWaitForReset.Checked = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows conflicts after scanning
-            chkScanConflicts.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFLICTS, True, SavedValue)
+            chkScanConflicts.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFLICTS, REG_DEF_SCAN_CONFLICTS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows conflicts after reading devices
-            chkUpdateConflicts.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, True, SavedValue)
+            chkUpdateConflicts.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFLICTS, REG_DEF_UPDATE_CONFLICTS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows feature conflicts
-            chkFeatureConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False, SavedValue)
+            chkFeatureConflicts.Checked = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for scanning a network
-            chkScanConfirm.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFIRM, True, SavedValue)
+            chkScanConfirm.Checked = GetBoolFromReg(REG_KEY_SCAN_CONFIRM, REG_DEF_SCAN_CONFIRM, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for updates
-            chkUpdateConfirm.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFIRM, True, SavedValue)
+            chkUpdateConfirm.Checked = GetBoolFromReg(REG_KEY_UPDATE_CONFIRM, REG_DEF_UPDATE_CONFIRM, SavedValue)
             If SavedValue Then ErrExist = False
 
             'prompts for resets
-            chkResetConfirm.Checked = GetBoolFromReg(REG_KEY_RESET_CONFIRM, True, SavedValue)
+            chkResetConfirm.Checked = GetBoolFromReg(REG_KEY_RESET_CONFIRM, REG_DEF_RESET_CONFIRM, SavedValue)
             If SavedValue Then ErrExist = False
 
             'shows the startup screen
-            chkViewStartup.Checked = GetBoolFromReg(REG_KEY_STARTSCREEN, True, SavedValue)
+            chkViewStartup.Checked = GetBoolFromReg(REG_KEY_STARTSCREEN, REG_DEF_STARTSCREEN, SavedValue)
             If SavedValue Then ErrExist = False
 
             'sorts the devices by subnets
-            chkViewSubnets.Checked = GetBoolFromReg(REG_KEY_VIEW_SUBNETS, True, SavedValue)
+            chkViewSubnets.Checked = GetBoolFromReg(REG_KEY_VIEW_SUBNETS, REG_DEF_VIEW_SUBNETS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'offers to remember passwords from new scans
-            chkPasswdFlag.Checked = GetBoolFromReg(REG_KEY_PASSWD_REM_FLAG, True, SavedValue)
+            chkPasswdFlag.Checked = GetBoolFromReg(REG_KEY_PASSWD_REM_FLAG, REG_DEF_PASSWD_REM_FLAG, SavedValue)
             If SavedValue Then ErrExist = False
 
             'sets flag for sending data updates in tar files
-            chkTarUpdates.Checked = GetBoolFromReg(REG_KEY_TAR_DATA_UPDATES, True, SavedValue)
+            chkTarUpdates.Checked = GetBoolFromReg(REG_KEY_TAR_DATA_UPDATES, REG_DEF_TAR_DATA_UPDATES, SavedValue)
             If SavedValue Then ErrExist = False
 
             'use legacy secure communication library
-            chkLegacyComm.Checked = GetBoolFromReg(REG_KEY_LEGACY_COMM, False, SavedValue)
+            chkLegacyComm.Checked = GetBoolFromReg(REG_KEY_LEGACY_COMM, REG_DEF_LEGACY_COMM, SavedValue)
             If SavedValue Then ErrExist = False
 
             'use full shell session instead of exec channel
-            chkUseFullShell.Checked = GetBoolFromReg(REG_KEY_FULL_SHELL, False, SavedValue)
+            chkUseFullShell.Checked = GetBoolFromReg(REG_KEY_FULL_SHELL, REG_DEF_FULL_SHELL, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the network definitions
-            chkClearNetworks.Checked = GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, False, SavedValue)
+            chkClearNetworks.Checked = GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, REG_DEF_CLEAR_NETWORKS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the tool network settings
-            chkClearToolSettings.Checked = GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, False, SavedValue)
+            chkClearToolSettings.Checked = GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, REG_DEF_CLEAR_TOOL_SETTINGS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the job information fields
-            chkClearJobInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False, SavedValue)
+            chkClearJobInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, REG_DEF_CLEAR_JOB_INFO, SavedValue)
             If SavedValue Then ErrExist = False
 
             'clears the Certificate Signing Request information
-            chkClearCSR.Checked = GetBoolFromReg(REG_KEY_CLEAR_CSR, False, SavedValue)
+            chkClearCSR.Checked = GetBoolFromReg(REG_KEY_CLEAR_CSR, REG_DEF_CLEAR_CSR, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the ignore list
-            chkClearIgnore.Checked = GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True, SavedValue)
+            chkClearIgnore.Checked = GetBoolFromReg(REG_KEY_CLEAR_IGNORE, REG_DEF_CLEAR_IGNORE, SavedValue)
             If SavedValue Then ErrExist = False
 
             'Clears the scan filters
-            chkClearFilters.Checked = GetBoolFromReg(REG_KEY_CLEAR_FILTERS, True, SavedValue)
+            chkClearFilters.Checked = GetBoolFromReg(REG_KEY_CLEAR_FILTERS, REG_DEF_CLEAR_FILTERS, SavedValue)
             If SavedValue Then ErrExist = False
 
             'update timeout

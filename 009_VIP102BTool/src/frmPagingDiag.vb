@@ -1226,7 +1226,7 @@ Friend Class frmPagingDiag
                 cmdSample.Visible = False
             End If
             'Setup the check ignore box.
-            If (GetBoolFromReg(REG_KEY_PAGE_IGNORE_DUPS, False)) Then
+            If (GetBoolFromReg(REG_KEY_PAGE_IGNORE_DUPS, REG_DEF_PAGE_IGNORE_DUPS)) Then
                 ' Setting Checked raises chkIgnore_CheckedChanged, which writes the same value
                 ' back to the registry.
                 chkIgnore.Checked = True

@@ -127,7 +127,7 @@ Friend Class frmPasswordChange
             chkSetMain.Checked = True
 
             '   "remember password" is set as per the user's preferences
-            chkRemember.Checked = GetBoolFromReg(REG_KEY_PASSWD_REM_FLAG, True)
+            chkRemember.Checked = GetBoolFromReg(REG_KEY_PASSWD_REM_FLAG, REG_DEF_PASSWD_REM_FLAG)
 
             '   show/hide the "show only boxes with invalid passwords" checkbox
             '   based on the gui tracker options

@@ -1014,7 +1014,7 @@ Friend Class frmRelaySchedule
     Private Function InitializeTimeFormats() As Boolean
 
         Try
-            m_Show24 = GetBoolFromReg(REG_KEY_RELAY_SCHEDULE_24, False)
+            m_Show24 = GetBoolFromReg(REG_KEY_RELAY_SCHEDULE_24, REG_DEF_RELAY_SCHEDULE_24)
             chk24Hour.Checked = m_Show24
             SetTimeFormats()
             InitializeTimeFormats = True

@@ -489,7 +489,7 @@ Friend Class frmReplaceDevices
                     ' When True, ReplaceComplete shows the reset wait dialog for m_ResetMacs after
                     ' the run. When False, each reset restarts the background timer in
                     ' StartTimedResetThread.
-                    m_WaitByItem = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True)
+                    m_WaitByItem = GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET)
 
                     For Each objItem In lvAvail.Items
                         RepDev = Nothing

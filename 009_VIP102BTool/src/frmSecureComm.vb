@@ -361,10 +361,10 @@ Friend Class frmSecureComm
         Try
             chkSecure.Checked = USE_SECURE_COMM
             chkLegacyComm.Visible = True
-            chkLegacyComm.Checked = modRegSettings.GetBoolFromReg(REG_KEY_LEGACY_COMM, False)
+            chkLegacyComm.Checked = modRegSettings.GetBoolFromReg(REG_KEY_LEGACY_COMM, REG_DEF_LEGACY_COMM)
 
-            m_CurrAutoState = modRegSettings.GetBoolFromReg(REG_KEY_AUTO_SECURE, True)
-            m_CurrAskState = modRegSettings.GetBoolFromReg(REG_KEY_ASK_TO_UNSECURE, True)
+            m_CurrAutoState = modRegSettings.GetBoolFromReg(REG_KEY_AUTO_SECURE, REG_DEF_AUTO_SECURE)
+            m_CurrAskState = modRegSettings.GetBoolFromReg(REG_KEY_ASK_TO_UNSECURE, REG_DEF_ASK_TO_UNSECURE)
 
             chkAutoSecure.Checked = m_CurrAutoState
 

@@ -76,21 +76,21 @@ Friend Class frmSecureDisplay
         Try
             InitializeFormSettings = True
 
-            chkDisplayMain.Checked = GetBoolFromReg(REG_KEY_COMM_STATUS, True, bDefault)
+            chkDisplayMain.Checked = GetBoolFromReg(REG_KEY_COMM_STATUS, REG_DEF_COMM_STATUS, bDefault)
             ' Any key that comes back with bDefault set makes the result False, so the Load
             ' handler warns, but the remaining keys are still loaded.
             If bDefault Then InitializeFormSettings = False
 
-            chkSummary.Checked = GetBoolFromReg(REG_KEY_COMM_SUMMARY, True, bDefault)
+            chkSummary.Checked = GetBoolFromReg(REG_KEY_COMM_SUMMARY, REG_DEF_COMM_SUMMARY, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkRequired.Checked = GetBoolFromReg(REG_KEY_COMM_REQUIRED, False, bDefault)
+            chkRequired.Checked = GetBoolFromReg(REG_KEY_COMM_REQUIRED, REG_DEF_COMM_REQUIRED, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkUnchangeable.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_UNCHANGE, False, bDefault)
+            chkUnchangeable.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_UNCHANGE, REG_DEF_COMM_IGNORE_UNCHANGE, bDefault)
             If bDefault Then InitializeFormSettings = False
 
-            chkIndeterminate.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_INDETER, False, bDefault)
+            chkIndeterminate.Checked = GetBoolFromReg(REG_KEY_COMM_IGNORE_INDETER, REG_DEF_COMM_IGNORE_INDETER, bDefault)
             If bDefault Then InitializeFormSettings = False
 
         Catch ex As Exception

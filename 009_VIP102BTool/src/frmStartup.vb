@@ -294,7 +294,7 @@ Friend Class frmStartup
             lv1.HeaderStyle = ColumnHeaderStyle.None
 
             'add any subnets that we know of
-            tmpVal = CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, 1)))
+            tmpVal = CInt(Val(GetStringFromReg(REG_KEY_SUBNET_SORT, REG_DEF_SUBNET_SORT)))
             SortType = CType(tmpVal, SubnetSortTypes)
             If dbAccess.Subnets_GetAll(RetList, False, SortType) Then
 

@@ -1432,9 +1432,9 @@ Friend Class frmSummary
 
 				' Determine if the buttons should show.
 
-				Dim blnShowBtns As Boolean = GetBoolFromReg(REG_KEY_COMM_STATUS, True)
-				If blnShowBtns AndAlso (Not GetBoolFromReg(REG_KEY_COMM_SUMMARY, True)) Then blnShowBtns = False
-				If blnShowBtns AndAlso (Not USE_SECURE_COMM) AndAlso GetBoolFromReg(REG_KEY_COMM_REQUIRED, False) Then blnShowBtns = False
+				Dim blnShowBtns As Boolean = GetBoolFromReg(REG_KEY_COMM_STATUS, REG_DEF_COMM_STATUS)
+				If blnShowBtns AndAlso (Not GetBoolFromReg(REG_KEY_COMM_SUMMARY, REG_DEF_COMM_SUMMARY)) Then blnShowBtns = False
+				If blnShowBtns AndAlso (Not USE_SECURE_COMM) AndAlso GetBoolFromReg(REG_KEY_COMM_REQUIRED, REG_DEF_COMM_REQUIRED) Then blnShowBtns = False
 
 				If blnShowBtns Then
 

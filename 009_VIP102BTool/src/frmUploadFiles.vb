@@ -369,7 +369,7 @@ Friend Class frmUploadFiles
                 End If
 
                 ' Waits until the devices report back after their restart.
-                If (m_ResetMacs.Count > 0) AndAlso GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, True) Then
+                If (m_ResetMacs.Count > 0) AndAlso GetBoolFromReg(REG_KEY_WAIT_FOR_RESET, REG_DEF_WAIT_FOR_RESET) Then
                     Dim WaitForm As New frmResetWait
                     WaitForm.WaitMacs = New HashSet(Of String)(m_ResetMacs)
                     WaitForm.ShowDialog(Me)

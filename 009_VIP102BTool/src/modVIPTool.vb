@@ -344,7 +344,7 @@ Module modVIPTool
         Try
             CheckForAllConflicts = True
             AnyFound = False
-            ShowConfCheckbox = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False)
+            ShowConfCheckbox = GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS)
             If Not dbAccess.Devices_GetAllConflicts(CURRENT_CODE_LENGTH, DetectOnly, ShowConfCheckbox, ConfList) Then
                 CheckForAllConflicts = False
             End If
@@ -541,7 +541,7 @@ Module modVIPTool
 
         Try
             If Not (frmMaine.DefInstance.ShowingConflicts) Then
-                If GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, False) Then
+                If GetBoolFromReg(REG_KEY_FEATURE_CONFLICTS, REG_DEF_FEATURE_CONFLICTS) Then
                     If dbAccess.FeatureDefs_Exists() Then
                         frmMaine.DefInstance.SetConflictsExist(True)
                     End If
@@ -600,13 +600,13 @@ Module modVIPTool
                     ' HasLocalToolData, where the ignore list defaults to cleared and the rest to
                     ' kept. Otherwise data cleared here would be reloaded or reported differently
                     ' there.
-                    If GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True) Then
+                    If GetBoolFromReg(REG_KEY_CLEAR_IGNORE, REG_DEF_CLEAR_IGNORE) Then
                         If Not dbAccess.IgnoreList_DeleteAll() Then
                             ClearLocalToolData = False
                         End If
                     End If
 
-                    If GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False) Then
+                    If GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, REG_DEF_CLEAR_JOB_INFO) Then
                         If Not dbAccess.JobContacts_DeleteAll() Then
                             ClearLocalToolData = False
                         End If
@@ -620,13 +620,13 @@ Module modVIPTool
                         End If
                     End If
 
-                    If GetBoolFromReg(REG_KEY_CLEAR_CSR, False) Then
+                    If GetBoolFromReg(REG_KEY_CLEAR_CSR, REG_DEF_CLEAR_CSR) Then
                         If Not dbAccess.CSRInfo_DeleteAll() Then
                             ClearLocalToolData = False
                         End If
                     End If
 
-                    If GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, False) Then
+                    If GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, REG_DEF_CLEAR_NETWORKS) Then
                         If Not dbAccess.IPPool_DeleteAll() Then
                             ClearLocalToolData = False
                         End If
@@ -640,7 +640,7 @@ Module modVIPTool
                         End If
                     End If
 
-                    If GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, False) Then
+                    If GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, REG_DEF_CLEAR_TOOL_SETTINGS) Then
                         ' Tool settings are reset by saving a defaulted option record through
                         ' NetOptions_Update.
                         Dim netOpt As New dbNetOption
@@ -1087,27 +1087,27 @@ Module modVIPTool
             data.Add(DBConvert.DataFlags.EncryptCache)
 
             ' Must be Unchecked and Enabled to load
-            If Not GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True) Then
+            If Not GetBoolFromReg(REG_KEY_CLEAR_IGNORE, REG_DEF_CLEAR_IGNORE) Then
                 data.Add(DBConvert.DataFlags.IgnoreList)
             End If
 
             ' Must be Unchecked and Enabled to load
-            If Not GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False) Then
+            If Not GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, REG_DEF_CLEAR_JOB_INFO) Then
                 data.Add(DBConvert.DataFlags.JobInfo)
             End If
 
             ' Must be Unchecked and Enabled to load
-            If Not GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, False) Then
+            If Not GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, REG_DEF_CLEAR_NETWORKS) Then
                 data.Add(DBConvert.DataFlags.Subnets)
             End If
 
             ' Must be Unchecked and Enabled to load
-            If Not GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, False) Then
+            If Not GetBoolFromReg(REG_KEY_CLEAR_TOOL_SETTINGS, REG_DEF_CLEAR_TOOL_SETTINGS) Then
                 data.Add(DBConvert.DataFlags.NetOptions)
             End If
 
             ' Must be Unchecked and Enabled to load
-            If Not GetBoolFromReg(REG_KEY_CLEAR_CSR, False) Then
+            If Not GetBoolFromReg(REG_KEY_CLEAR_CSR, REG_DEF_CLEAR_CSR) Then
                 data.Add(DBConvert.DataFlags.CSRInfo)
             End If
 
@@ -1144,7 +1144,7 @@ Module modVIPTool
     ''' </summary>
     Public Function GetVoipShellOptions() As ShellOptions
 
-        Return New ShellOptions With {.UseLegacyComm = GetBoolFromReg(REG_KEY_LEGACY_COMM, False), .UseFullShell = GetBoolFromReg(REG_KEY_FULL_SHELL, False)}
+        Return New ShellOptions With {.UseLegacyComm = GetBoolFromReg(REG_KEY_LEGACY_COMM, REG_DEF_LEGACY_COMM), .UseFullShell = GetBoolFromReg(REG_KEY_FULL_SHELL, REG_DEF_FULL_SHELL)}
 
     End Function
 
@@ -1159,7 +1159,7 @@ Module modVIPTool
             HasLocalToolData = False
 
             If dbAccess IsNot Nothing Then
-                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, False) Or Not VolatileOnly) Then
+                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_NETWORKS, REG_DEF_CLEAR_NETWORKS) Or Not VolatileOnly) Then
                     ' Networks count only through subnets and IP ranges. The IP pool, which
                     ' ClearLocalToolData also clears, is not checked here.
                     If dbAccess.Subnets_GetNum() > 0 Then
@@ -1169,17 +1169,17 @@ Module modVIPTool
                     End If
                 End If
 
-                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False) Or Not VolatileOnly) AndAlso dbAccess.JobInfo_Exists(1) Then
+                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, REG_DEF_CLEAR_JOB_INFO) Or Not VolatileOnly) AndAlso dbAccess.JobInfo_Exists(1) Then
                     Return True
                 End If
 
                 ' The ignore list defaults to True, as in ClearLocalToolData, so with no registry
                 ' value it counts as volatile.
-                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_IGNORE, True) Or Not VolatileOnly) AndAlso dbAccess.IgnoreList_GetNumEntries() > 0 Then
+                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_IGNORE, REG_DEF_CLEAR_IGNORE) Or Not VolatileOnly) AndAlso dbAccess.IgnoreList_GetNumEntries() > 0 Then
                     Return True
                 End If
 
-                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_CSR, False) Or Not VolatileOnly) AndAlso dbAccess.CSRInfo_GetNumEntries() > 0 Then
+                If Not HasLocalToolData AndAlso (GetBoolFromReg(REG_KEY_CLEAR_CSR, REG_DEF_CLEAR_CSR) Or Not VolatileOnly) AndAlso dbAccess.CSRInfo_GetNumEntries() > 0 Then
                     Return True
                 End If
 

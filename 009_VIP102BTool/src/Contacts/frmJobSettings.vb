@@ -58,13 +58,13 @@ Friend Class frmJobSettings
 
             ' The flag is checked after every read, so one failed key marks the whole load as
             ' failed while the other keys still load.
-            Me.chkStatusBar.Checked = GetBoolFromReg(REG_KEY_JOB_STATUS_BAR, True, encounteredErrors)
+            Me.chkStatusBar.Checked = GetBoolFromReg(REG_KEY_JOB_STATUS_BAR, REG_DEF_JOB_STATUS_BAR, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
-            Me.chkAddContacts.Checked = GetBoolFromReg(REG_KEY_AUTO_ADD_CONTACTS, True, encounteredErrors)
+            Me.chkAddContacts.Checked = GetBoolFromReg(REG_KEY_AUTO_ADD_CONTACTS, REG_DEF_AUTO_ADD_CONTACTS, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
-            Me.chkClearInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, False, encounteredErrors)
+            Me.chkClearInfo.Checked = GetBoolFromReg(REG_KEY_CLEAR_JOB_INFO, REG_DEF_CLEAR_JOB_INFO, encounteredErrors)
             If encounteredErrors Then returnSuccess = False
 
             Return returnSuccess
