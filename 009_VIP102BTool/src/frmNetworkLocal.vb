@@ -69,7 +69,7 @@ Friend Class frmNetworkLocal
             ' only when m_HasRCA is set.
             If m_HasRCA Then
                 txtRcaCtlMcast.Text = "239.59.1.10"
-                txtRcaCtlPort.Text = CStr(10010)
+                txtRcaCtlPort.Text = CStr(DEF_RCA_CTL_PORT)
             End If
 
 

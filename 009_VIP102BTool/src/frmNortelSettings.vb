@@ -2,6 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports VoipDataAccess.DataItems
+Imports VoipDeviceInfo
 
 Friend Class frmNortelSettings
 	'local variable(s) to hold property value(s)
@@ -14,7 +15,7 @@ Friend Class frmNortelSettings
 			m_CurrTimer = 0
 			Me.Icon = My.Resources.BoxGray
 			' Two characters allow up to 99, so SaveData still checks the 0 to 60 range.
-			Me.txtPageTimer.MaxLength = Len(CStr(60))
+			Me.txtPageTimer.MaxLength = Len(CStr(NORTEL_PTIME_MAX))
 			Call LoadData()
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
@@ -40,7 +41,7 @@ Friend Class frmNortelSettings
 
 	Private Sub cmdDefaults_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDefaults.Click
 		Try
-			Me.txtPageTimer.Text = CStr(20)
+			Me.txtPageTimer.Text = CStr(DEF_NORTEL_PTIME)
 		Catch ex As Exception
 			Trace.WriteLine(ex.ToString)
 		End Try
@@ -133,7 +134,7 @@ Friend Class frmNortelSettings
 					' Tells the caller this message was already shown, so it does not add its own.
 					MsgShown = True
 					SaveData = False
-					MsgBox("A Page Timer value between " & CStr(0) & " and " & CStr(60) & " is required.", MsgBoxStyle.Exclamation, "Invalid Data")
+					MsgBox("A Page Timer value between " & CStr(NORTEL_PTIME_MIN) & " and " & CStr(NORTEL_PTIME_MAX) & " is required.", MsgBoxStyle.Exclamation, "Invalid Data")
 					Call txtPageTimer.Focus()
 				Else
 					' An unchanged value writes nothing and still returns True, so OK just closes

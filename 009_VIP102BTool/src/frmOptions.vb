@@ -331,7 +331,7 @@ Friend Class frmOptions
             If SavedValue Then ErrExist = False
 
             'MRU list size
-            TempValue = GetStringFromReg(REG_KEY_MRU_ENTRIES, CStr(4), SavedValue)
+            TempValue = GetStringFromReg(REG_KEY_MRU_ENTRIES, CStr(clsMRUList.DEF_MRU_ENTRIES), SavedValue)
             If SavedValue Then ErrExist = False
 
             'find numeric entry
