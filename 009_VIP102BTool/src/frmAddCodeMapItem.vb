@@ -120,7 +120,7 @@ Class frmAddCodeMapItem
             End If
 
             If IsValid = False Then
-                Msg = "A valid " & m_ItemDesc & " number (1 - " & CStr(8) & ") is required for this entry."
+                Msg = "A valid " & m_ItemDesc & " number (1 - 8) is required for this entry."
                 MsgBox(Msg, MsgBoxStyle.Exclamation, "Invalid Data")
                 txtItemNum.Focus()
                 Exit Sub

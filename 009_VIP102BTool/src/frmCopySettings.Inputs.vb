@@ -531,7 +531,7 @@ Partial Friend Class frmCopySettings
                     ElseIf InputConfig = 254 Then
                         ContinueCopy = False
                     Else
-                        InputConfigDesc = GetInputConfigDesc(InputConfig, CStr(False))
+                        InputConfigDesc = GetInputConfigDesc(InputConfig, "False")
                         If InputConfig <> 255 Then
                             NumInputs = GetTBInputCount(CType(InputConfig, DeviceEnums.InputConfigs))
                         End If
@@ -774,7 +774,7 @@ Partial Friend Class frmCopySettings
                                                 ' 255 or 254.
                                                 If CopyRestoreItemSupDetails And Not CopyRestoreItemConfig Then
                                                     If SourceIoChanInfo.Supervised Then
-                                                        If CInt(DestItemConfig) = CInt(255) Or CInt(DestItemConfig) = CInt(254) Then
+                                                        If CInt(DestItemConfig) = 255 Or CInt(DestItemConfig) = 254 Then
                                                             ContinueCopy = False
                                                         End If
                                                     End If

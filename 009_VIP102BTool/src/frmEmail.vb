@@ -594,7 +594,7 @@ Friend Class frmEmail
 
                 Else
                     ErrMsg = "The Server Port must be a valid number between " &
-                        CStr(1) & " and " & CStr(UShort.MaxValue) & "."
+                        "1 and " & CStr(UShort.MaxValue) & "."
                     FocusCtrl = txtEmailPort
 
                 End If

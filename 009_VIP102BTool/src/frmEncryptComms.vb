@@ -1464,7 +1464,7 @@ Friend Class frmEncryptComms
 
                 ' Row height and status strip image size follow the image set, 36 pixels for large
                 ' and 20 for small. LoadData applies m_MinRowHeight to every new row.
-                m_MinRowHeight = CInt(36)
+                m_MinRowHeight = 36
                 cmdAddKey.Image = My.Resources.GreenPlusLarge
                 cmdEditKey.Image = My.Resources.PencilLarge
                 pbNotSupported.Image = My.Resources.WarningLarge
@@ -1479,7 +1479,7 @@ Friend Class frmEncryptComms
                 m_ImageFail = My.Resources.WarningRedSmall
                 m_ImageCheck = My.Resources.GreenCheckSmall
 
-                m_MinRowHeight = CInt(20)
+                m_MinRowHeight = 20
                 cmdAddKey.Image = My.Resources.GreenPlusSmall
                 cmdEditKey.Image = My.Resources.PencilSmall
                 pbNotSupported.Image = My.Resources.WarningSmall

@@ -1202,7 +1202,7 @@ Friend Class frmGroupCache
                                     ' After a successful update the row counts as resolved: Tag
                                     ' False and normal colours on every field. SetMulticastPics
                                     ' relies on that Tag before it resets the dial code colour.
-                                    lvItem.Tag = CBool(False)
+                                    lvItem.Tag = False
                                     lvItem.SubItems(CodeIDCol).Text = GroupID
                                     lvItem.SubItems(CodeNameCol).Text = GroupName
                                     lvItem.SubItems(CodePriCol).Text = CStr(Priority)
@@ -1591,7 +1591,7 @@ Friend Class frmGroupCache
             lvCodeItem.Name = GroupRec.GroupID
             ' Tag False marks a row with no differing sources. LoadData sets it True when a later
             ' record disagrees.
-            lvCodeItem.Tag = CBool(False)
+            lvCodeItem.Tag = False
 
             'Allow colors for subitems
             lvCodeItem.UseItemStyleForSubItems = False
@@ -1754,7 +1754,7 @@ Friend Class frmGroupCache
 
                     Else
                         'Set as a Conflict item
-                        lvItem.Tag = CBool(True)
+                        lvItem.Tag = True
                         lvItem.SubItems(CodeIDCol).ForeColor = CONF_COLOR
 
                         'Check for conflicting name

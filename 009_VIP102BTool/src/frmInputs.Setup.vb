@@ -771,7 +771,7 @@ Partial Friend Class frmInputs
             Me.cboInputConfig.Items.Clear()
 
             'Always add null input config item
-            sDesc = VoipDeviceInfo.DeviceInfo.GetInputConfigDesc(255, CStr(True))
+            sDesc = VoipDeviceInfo.DeviceInfo.GetInputConfigDesc(255, "True")
             ' The null item (255) is always first and selected, so the combo has a valid selection
             ' even when configs are hidden or none match.
             nItem = Me.cboInputConfig.Items.Add(New clsItemForList(DeviceEnums.InputConfigs.Unknown, sDesc, m_NumInputs))
@@ -784,7 +784,7 @@ Partial Friend Class frmInputs
                     'Add arg types to menu
                     For Each nItem In iRes
                         bShow = True
-                        sDesc = VoipDeviceInfo.DeviceInfo.GetInputConfigDesc(nItem, CStr(True))
+                        sDesc = VoipDeviceInfo.DeviceInfo.GetInputConfigDesc(nItem, "True")
                         If (sDesc.Length > 0) Then
                             nItems = VoipDeviceInfo.DeviceInfo.GetTBInputCount(CType(nItem, DeviceEnums.InputConfigs))
 

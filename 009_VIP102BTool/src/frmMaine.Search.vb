@@ -316,7 +316,7 @@ Partial Friend Class frmMaine
                 ' The value is stored as a string and defaults to "4" when absent. A non-numeric
                 ' or overflowing value throws here and is swallowed, so NumResults keeps whatever
                 ' it already had.
-                MainSearchControl.NumResults = CInt(GetStringFromReg(REG_KEY_SEARCH_NUM_RESULTS, CStr(4)))
+                MainSearchControl.NumResults = CInt(GetStringFromReg(REG_KEY_SEARCH_NUM_RESULTS, "4"))
             Catch ex As Exception
             End Try
 

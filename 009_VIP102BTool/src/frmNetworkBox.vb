@@ -2636,7 +2636,7 @@ Friend Class frmNetworkBox
                                 ' CStr(Val()) normalizes the digits, so "0514" becomes "514".
                                 txtSysLogDPort.Text = CStr(Val(CheckStr))
                             Else
-                                ErrMsg = "The Syslog Port must be a valid number between " & CStr(1) & " and " & CStr(UInt16.MaxValue) & "."
+                                ErrMsg = "The Syslog Port must be a valid number between 1 and " & CStr(UInt16.MaxValue) & "."
                                 ValueErrBox = txtSysLogDPort
                             End If
                         End If
@@ -2750,7 +2750,7 @@ Friend Class frmNetworkBox
                     ElseIf ValidPort(EditPort, True) Then
                         txtAppServerPort.Text = CStr(Val(EditPort))
                     Else
-                        ErrMsg = "The CC Server Port must be a number between " & CStr(1) & " and " & CStr(UInt16.MaxValue) & "."
+                        ErrMsg = "The CC Server Port must be a number between 1 and " & CStr(UInt16.MaxValue) & "."
                         ValueErrBox = txtAppServerPort
                     End If
                 End If

@@ -561,8 +561,8 @@ Friend Class frmOptions
 
                     'update seconds range
                     If NumValue < 15 Or NumValue > 60 Then
-                        ErrMsg = "The Data Update Timeout must be between " & CStr(15) _
-                            & " and " & CStr(60) & " seconds."
+                        ErrMsg = "The Data Update Timeout must be between 15" _
+                            & " and 60 seconds."
                         TabSel = TabMisc
                         focusctl = txtUpdateSecs
                     End If

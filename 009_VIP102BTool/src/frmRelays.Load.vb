@@ -601,7 +601,7 @@ Partial Friend Class frmRelays
             SelectStrComboByValue(cboRelayTone, "#")
             lblNotifyDelay.Visible = m_AllowNotifyDelay
             txtNotifyDelay.Visible = m_AllowNotifyDelay
-            txtNotifyDelay.Text = CStr(0)
+            txtNotifyDelay.Text = "0"
 
             If DEVINFO(m_DevType).RelayFailThreshold.HasFeature(m_VersObj) Then
                 lblFailThreshold.Visible = True

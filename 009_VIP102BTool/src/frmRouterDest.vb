@@ -587,7 +587,7 @@ Friend Class frmRouterDest
                 'Port (optional)
                 PortStr = Trim(txtPort.Text)
                 If Not ValidPort(PortStr, True) Then
-                    ErrMsg = "A valid port between " & CStr(1) & " and " & CStr(PORT_MAX) & " is required."
+                    ErrMsg = "A valid port between 1 and " & CStr(PORT_MAX) & " is required."
                 Else
                     ' The normalized port is written back, e.g. "080" becomes 80.
                     ThePort = CInt(PortStr)

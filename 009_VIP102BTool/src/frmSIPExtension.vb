@@ -1678,7 +1678,7 @@ SaveDataExit:
                 ' CheckedItems counts checked groups even while the list is disabled by Dynamic
                 ' Group Entry.
                 If lvGroups.CheckedItems.Count > 50 Then
-                    Reason = "A max of " & CStr(50) & " Audio Groups can be selected for each extension."
+                    Reason = "A max of 50 Audio Groups can be selected for each extension."
                     SignalCtrl = lvGroups
                 End If
             End If

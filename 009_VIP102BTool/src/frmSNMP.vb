@@ -391,7 +391,7 @@ Friend Class frmSNMP
                 Str = Trim(txtPort.Text)
                 If ValidPort(Str, True) = False Then
                     ' The message gives the range 1 to 65535.
-                    Msg = "The SNMP Port must be a valid number between " & CStr(1) & " and " & CStr(PORT_MAX) & "."
+                    Msg = "The SNMP Port must be a valid number between 1 and " & CStr(PORT_MAX) & "."
                     ErrCtrl = txtPort
                 Else
                     Port = CInt(Str)

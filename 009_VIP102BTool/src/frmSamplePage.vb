@@ -1610,7 +1610,7 @@ Friend Class frmSamplePage
             Dim iRepeatInterval As Integer
             Try
                 ' A missing, non-numeric or non-positive value becomes 5.
-                iRepeatInterval = CInt(Val(GetStringFromReg(REG_KEY_SAMPLE_REPEAT_INTERVAL, CStr(5))))
+                iRepeatInterval = CInt(Val(GetStringFromReg(REG_KEY_SAMPLE_REPEAT_INTERVAL, "5")))
             Catch
             End Try
             If (iRepeatInterval <= 0) Then iRepeatInterval = 5

@@ -158,7 +158,7 @@ Friend Class frmSign
         Try
             ' Defaults are capped by the device maximum. With a maximum of 2, fixed, max and min
             ' all become 2.
-            txtFixedBright.Text = CStr(Math.Min(CInt(12), m_MaxBrightAllowed))
+            txtFixedBright.Text = CStr(Math.Min(12, m_MaxBrightAllowed))
             txtMaxBright.Text = CStr(Math.Min(DEF_SIGN_MAX_BRIGHTNESS, m_MaxBrightAllowed))
             txtMinBright.Text = CStr(Math.Min(DEF_SIGN_MIN_BRIGHTNESS, m_MaxBrightAllowed))
             txtHighRaw.Text = CStr(DEF_SIGN_HIGH_RAW)

@@ -884,7 +884,7 @@ Friend Class frmSynApps
                 PortString = Trim(txtPort.Text)
                 If String.IsNullOrWhiteSpace(PortString) Then
                     ' An empty port is replaced by the default 6789 rather than rejected.
-                    txtPort.Text = CInt(DEF_SYNAPPS_PORT)
+                    txtPort.Text = CStr(DEF_SYNAPPS_PORT)
                 ElseIf Not ValidPort(PortString) Then
                     MsgString = "The Control Port must be a valid number between " & _
                                 CStr(PORT_MIN) & " and " & CStr(PORT_MAX) & "."

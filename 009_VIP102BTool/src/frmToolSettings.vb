@@ -84,10 +84,10 @@ Friend Class frmToolSettings
 			txtRouterPort.Text = CStr(DEF_NET_ROUTER_PORT)
 			txtDebugMcast.Text = "239.1.1.5"
 			txtDebugPort.Text = CStr(DEF_NET_DEBUG_PORT)
-			txtFTPTimeout.Text = CStr(10)
-			txtSCPTimeout.Text = CStr(60)
-			txtSFTPTimeout.Text = CStr(30)
-			txtSSHTimeout.Text = CStr(60)
+			txtFTPTimeout.Text = "10"
+			txtSCPTimeout.Text = "60"
+			txtSFTPTimeout.Text = "30"
+			txtSSHTimeout.Text = "60"
 
 			cboMulticast.SelectedIndex = 0
 			' Index 19 selects 20 threads.
@@ -200,14 +200,14 @@ Friend Class frmToolSettings
 			Dim bShowToolTips As Boolean = True
 			Dim sMsg As String
 
-			sMsg = "Connection Timeouts - ( " & CStr(1) & " to " & CStr(300) & " seconds )"
+			sMsg = "Connection Timeouts - ( 1 to 300 seconds )"
 			gbTimeouts.Text = sMsg
 
 			bShowToolTips = False
 
 			If bShowToolTips Then
 
-				sMsg = CStr(1) & " to " & CStr(300) & " seconds"
+				sMsg = "1 to 300 seconds"
 				ToolTip1.SetToolTip(lblFTPTimeout, sMsg)
 				ToolTip1.SetToolTip(lblSCPTimeout, sMsg)
 				ToolTip1.SetToolTip(lblSFTPTimeout, sMsg)
@@ -215,7 +215,7 @@ Friend Class frmToolSettings
 				ToolTip1.SetToolTip(txtSCPTimeout, sMsg)
 				ToolTip1.SetToolTip(txtSFTPTimeout, sMsg)
 
-				sMsg = CStr(1) & " to " & CStr(300) & " seconds"
+				sMsg = "1 to 300 seconds"
 				ToolTip1.SetToolTip(lblSSHTimeout, sMsg)
 				ToolTip1.SetToolTip(txtSSHTimeout, sMsg)
 
@@ -255,25 +255,25 @@ Friend Class frmToolSettings
 				If pDBNetOptions.FTPConnectSeconds > 0 Then
 					txtFTPTimeout.Text = CStr(pDBNetOptions.FTPConnectSeconds)
 				Else
-					txtFTPTimeout.Text = CStr(10)
+					txtFTPTimeout.Text = "10"
 				End If
 
 				If pDBNetOptions.SCPConnectSeconds > 0 Then
 					txtSCPTimeout.Text = CStr(pDBNetOptions.SCPConnectSeconds)
 				Else
-					txtSCPTimeout.Text = CStr(60)
+					txtSCPTimeout.Text = "60"
 				End If
 
 				If pDBNetOptions.SFTPConnectSeconds > 0 Then
 					txtSFTPTimeout.Text = CStr(pDBNetOptions.SFTPConnectSeconds)
 				Else
-					txtSFTPTimeout.Text = CStr(30)
+					txtSFTPTimeout.Text = "30"
 				End If
 
 				If pDBNetOptions.SSHConnectSeconds > 0 Then
 					txtSSHTimeout.Text = CStr(pDBNetOptions.SSHConnectSeconds)
 				Else
-					txtSSHTimeout.Text = CStr(60)
+					txtSSHTimeout.Text = "60"
 				End If
 
 				If pDBNetOptions.MulticastScan Then
@@ -488,13 +488,13 @@ Error_Handler:
 						Else
 							If lFTPTimeout < 1 Or lFTPTimeout > 300 Then
 								lFTPTimeout = 0
-								sMsg = "A valid FTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+								sMsg = "A valid FTP connection timeout between 1 and 300 is required."
 								sMsgHdr = "Invalid Data"
 								ctl = txtFTPTimeout
 							End If
 						End If
 					Else
-						sMsg = "A valid FTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsg = "A valid FTP connection timeout between 1 and 300 is required."
 						sMsgHdr = "Invalid Data"
 						ctl = txtFTPTimeout
 					End If
@@ -515,13 +515,13 @@ Error_Handler:
 						Else
 							If lSCPTimeout < 1 Or lSCPTimeout > 300 Then
 								lSCPTimeout = 0
-								sMsg = "A valid SCP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+								sMsg = "A valid SCP connection timeout between 1 and 300 is required."
 								sMsgHdr = "Invalid Data"
 								ctl = txtSCPTimeout
 							End If
 						End If
 					Else
-						sMsg = "A valid SCP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsg = "A valid SCP connection timeout between 1 and 300 is required."
 						sMsgHdr = "Invalid Data"
 						ctl = txtSCPTimeout
 					End If
@@ -541,13 +541,13 @@ Error_Handler:
 						Else
 							If lSFTPTimeout < 1 Or lSFTPTimeout > 300 Then
 								lSFTPTimeout = 0
-								sMsg = "A valid SFTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+								sMsg = "A valid SFTP connection timeout between 1 and 300 is required."
 								sMsgHdr = "Invalid Data"
 								ctl = txtSFTPTimeout
 							End If
 						End If
 					Else
-						sMsg = "A valid SFTP connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsg = "A valid SFTP connection timeout between 1 and 300 is required."
 						sMsgHdr = "Invalid Data"
 						ctl = txtSFTPTimeout
 					End If
@@ -567,13 +567,13 @@ Error_Handler:
 						Else
 							If lSSHTimeout < 1 Or lSSHTimeout > 300 Then
 								lSSHTimeout = 0
-								sMsg = "A valid SSH connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+								sMsg = "A valid SSH connection timeout between 1 and 300 is required."
 								sMsgHdr = "Invalid Data"
 								ctl = txtSSHTimeout
 							End If
 						End If
 					Else
-						sMsg = "A valid SSH connection timeout between " & CStr(1) & " and " & CStr(300) & " is required."
+						sMsg = "A valid SSH connection timeout between 1 and 300 is required."
 						sMsgHdr = "Invalid Data"
 						ctl = txtSSHTimeout
 					End If

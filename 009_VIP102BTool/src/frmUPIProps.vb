@@ -1454,7 +1454,7 @@ Friend Class frmUPIProps
                         ' far from overflow.
                         If txtData.Length = 0 Then
                             AllOk = True
-                            txtAbsoluteTimeout.Text = CStr(0)
+                            txtAbsoluteTimeout.Text = "0"
                         Else
                             If AllDigits(txtData) Then
                                 Dim CurrValue As Integer = CInt(txtData)
@@ -1463,7 +1463,7 @@ Friend Class frmUPIProps
                             End If
                         End If
                         If AllOk = False Then
-                            ErrMsg = "The 'Absolute Timeout' must be between " + CStr(0) + " and " + CStr(3600) + "."
+                            ErrMsg = "The 'Absolute Timeout' must be between 0 and 3600."
                             TheControl = txtAbsoluteTimeout
                         End If
                     End If
@@ -1477,7 +1477,7 @@ Friend Class frmUPIProps
                         Dim txtData As String = Trim(txtSilenceTimeout.Text)
                         If txtData.Length = 0 Then
                             AllOk = True
-                            txtSilenceTimeout.Text = CStr(0)
+                            txtSilenceTimeout.Text = "0"
                         Else
                             If AllDigits(txtData) Then
                                 Dim CurrValue As Integer = CInt(txtData)
@@ -1486,7 +1486,7 @@ Friend Class frmUPIProps
                             End If
                         End If
                         If AllOk = False Then
-                            ErrMsg = "The 'Silence Timeout' must be between " + CStr(0) + " and " + CStr(600) + "."
+                            ErrMsg = "The 'Silence Timeout' must be between 0 and 600."
                             TheControl = txtSilenceTimeout
                         End If
                     End If
