@@ -1437,7 +1437,7 @@ Friend Class frmInformaCast
                     Else
                         If AllDigits(FieldValue) Then
                             intValue = CInt(FieldValue)
-                            If intValue >= 0 And intValue <= 3600 Then
+                            If intValue >= IC_REG_INTERVAL_MIN And intValue <= IC_REG_INTERVAL_MAX Then
                                 DataOK = True
                                 txtRegInt.Text = CStr(intValue)
                             End If
@@ -1445,7 +1445,7 @@ Friend Class frmInformaCast
                         If DataOK = False Then
                             If EnabledState And rbReg.Checked Then
                                 RetStr = String.Format("A 'Registration Interval' between {0} and {1} is required.", _
-                                          0, 3600)
+                                          IC_REG_INTERVAL_MIN, IC_REG_INTERVAL_MAX)
                                 FocusCtrl = txtRegInt
                             Else
                                 txtRegInt.Text = CStr(DEF_IC_REG_INTERVAL)
@@ -1462,7 +1462,7 @@ Friend Class frmInformaCast
                     Else
                         If AllDigits(FieldValue) Then
                             intValue = CInt(FieldValue)
-                            If intValue >= 0 And intValue <= 3600 Then
+                            If intValue >= IC_KEEP_ALIVE_MIN And intValue <= IC_KEEP_ALIVE_MAX Then
                                 DataOK = True
                                 txtKeepAlive.Text = CStr(intValue)
                             End If
@@ -1471,7 +1471,7 @@ Friend Class frmInformaCast
                             If EnabledState And rbReg.Checked Then
                                 RetStr = String.Format( _
                                          "A 'Capture Keep Alive' value between {0} and {1} is required.", _
-                                         0, 3600)
+                                         IC_KEEP_ALIVE_MIN, IC_KEEP_ALIVE_MAX)
                                 FocusCtrl = txtKeepAlive
                             Else
                                 txtKeepAlive.Text = CStr(DEF_IC_KEEP_ALIVE)

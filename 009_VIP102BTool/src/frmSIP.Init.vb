@@ -111,7 +111,7 @@ Partial Friend Class frmSIP
             cboRTPVideoPayload.MaxLength = Len(CStr(RTP_VIDEO_PAYLOAD_MAX))
             ' 96 to 127 is the dynamic RTP payload type range, so MaxLength is three characters,
             ' the length of "127".
-            For inth As Integer = 96 To 127
+            For inth As Integer = RTP_VIDEO_PAYLOAD_MIN To RTP_VIDEO_PAYLOAD_MAX
                 cboRTPVideoPayload.Items.Add(inth)
             Next
             cboRTPVideoPayload.Text = CStr(DEF_RTP_VIDEO_PAYLOAD)

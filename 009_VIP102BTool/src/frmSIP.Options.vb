@@ -315,11 +315,11 @@ Partial Friend Class frmSIP
         ' Zero or a negative value maps to 3600, not to the minimum. Other values are clamped, so
         ' 5 becomes 20 and 20000 becomes 14200.
         If value <= 0 Then
-            value = 3600
-        ElseIf value < 20 Then
-            value = 20
-        ElseIf value > 14200 Then
-            value = 14200
+            value = DEF_SIP_KEEP_ALIVE_TIMER
+        ElseIf value < SIP_KEEP_ALIVE_TIMER_MIN Then
+            value = SIP_KEEP_ALIVE_TIMER_MIN
+        ElseIf value > SIP_KEEP_ALIVE_TIMER_MAX Then
+            value = SIP_KEEP_ALIVE_TIMER_MAX
         End If
         Return value
     End Function
@@ -328,10 +328,10 @@ Partial Friend Class frmSIP
         ' Zero or a negative value gives 0, 1 to 9 becomes 10, and anything above 300 becomes 300.
         If value <= 0 Then
             value = 0
-        ElseIf value < 10 Then
-            value = 10
-        ElseIf value > 300 Then
-            value = 300
+        ElseIf value < SIP_OPTIONS_TIMER_MIN Then
+            value = SIP_OPTIONS_TIMER_MIN
+        ElseIf value > SIP_OPTIONS_TIMER_MAX Then
+            value = SIP_OPTIONS_TIMER_MAX
         End If
         Return value
     End Function
@@ -340,21 +340,21 @@ Partial Friend Class frmSIP
         ' Zero is kept, which lines up with the "None" entry in the ring timeout list. 1 to 4
         ' becomes 5 and anything above 120 becomes 120.
         If value <= 0 Then
-            value = 0
-        ElseIf value < 5 Then
-            value = 5
-        ElseIf value > 120 Then
-            value = 120
+            value = SIP_RING_TIMEOUT_NONE
+        ElseIf value < SIP_RING_TIMEOUT_MIN Then
+            value = SIP_RING_TIMEOUT_MIN
+        ElseIf value > SIP_RING_TIMEOUT_MAX Then
+            value = SIP_RING_TIMEOUT_MAX
         End If
         Return value
     End Function
 
     Private Function AdjustRTPVideoPayload(ByVal value As Integer) As Integer
         ' Keeps the payload type within 96 to 127, the dynamic RTP payload type range.
-        If value < 96 Then
-            value = 96
-        ElseIf value > 127 Then
-            value = 127
+        If value < RTP_VIDEO_PAYLOAD_MIN Then
+            value = RTP_VIDEO_PAYLOAD_MIN
+        ElseIf value > RTP_VIDEO_PAYLOAD_MAX Then
+            value = RTP_VIDEO_PAYLOAD_MAX
         End If
         Return value
     End Function

@@ -105,7 +105,7 @@ Partial Friend Class frmSIP
                             VIPChannel.RTPVideoPayload = AdjustRTPVideoPayload(CInt(Val(cboRTPVideoPayload.Text)))
                         Else
                             VIPChannel.RTPVideoPort = DeviceInfo.GetRTPVideoPort(m_ChannelNum)
-                            VIPChannel.RTPVideoPayload = 96
+                            VIPChannel.RTPVideoPayload = DEF_RTP_VIDEO_PAYLOAD
                         End If
                         If DeviceSupport.IsDefinedAddress(ServerVals.ServerAddress) Then
                             VIPChannel.ProxyAddress = ServerVals.ServerAddress
@@ -188,7 +188,7 @@ Partial Friend Class frmSIP
                             VIPChannel.KeepAliveTimer = AdjustKeepAliveTimer(CInt(Val(txtKeepAlive.Text)))
                         Else
                             VIPChannel.OptionsTimer = 0
-                            VIPChannel.KeepAliveTimer = 3600
+                            VIPChannel.KeepAliveTimer = DEF_SIP_KEEP_ALIVE_TIMER
                         End If
                         ' These basic-mode fields are set only without the advanced settings.
                         ' Otherwise they keep their InitDefaults values.

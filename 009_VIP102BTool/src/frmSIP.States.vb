@@ -3,6 +3,7 @@
 Imports System.Collections.Generic
 Imports System.Text.RegularExpressions
 Imports Nortavio.Common
+Imports VoipDeviceInfo
 
 #End Region 'Imports
 
@@ -325,7 +326,7 @@ Partial Friend Class frmSIP
                 ' Edit, Delete and Copy depend on the current selection, not just on the count.
                 SetExtSelectedButtons()
                 ' Adding stops at 100 extensions; editing and deleting stay available.
-                If Count >= 100 Then
+                If Count >= MAX_SIP_EXTENSIONS Then
                     cmdAdd.Enabled = False
                     cmdAddRange.Enabled = False
                 Else

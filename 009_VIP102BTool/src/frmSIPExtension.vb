@@ -845,7 +845,7 @@ Friend Class frmSIPExtension
                     For CurrVal As Long = FromVal To ToVal
                         ' ExistingIDS holds every ID on the device, not just numeric ones, so
                         ' non-numeric extensions also count toward the 100 limit.
-                        If ExistingIDS.Count >= 100 Then
+                        If ExistingIDS.Count >= MAX_SIP_EXTENSIONS Then
                             MaxReached = True
                             Exit For
                         End If

@@ -344,8 +344,8 @@ Friend Class frmSign
             txtLowRaw.MaxLength = StrLowRaw.Length
 
             lblEcoMinutes.Text = String.Format("Minutes: ({0} - {1})", 0, 30)
-            lblHighRaw.Text = String.Format("Sensor High: ({0} - {1})", 1, 3000)
-            lblLowRaw.Text = String.Format("Sensor Low: ({0} - {1})", 1, 3000)
+            lblHighRaw.Text = String.Format("Sensor High: ({0} - {1})", SIGN_RAW_MIN, SIGN_RAW_MAX)
+            lblLowRaw.Text = String.Format("Sensor Low: ({0} - {1})", SIGN_RAW_MIN, SIGN_RAW_MAX)
 
             If Not InitializeBrightness() Then
                 Return False
@@ -1059,7 +1059,7 @@ Friend Class frmSign
                     StrInfo = Trim(txtHighRaw.Text)
                     If IsDigitString(StrInfo) Then
                         NumVal = CInt(StrInfo)
-                        If NumVal >= 1 And NumVal <= 3000 Then
+                        If NumVal >= SIGN_RAW_MIN And NumVal <= SIGN_RAW_MAX Then
                             IsOK = True
                             MaxVal = NumVal
                             txtHighRaw.Text = CStr(NumVal)
@@ -1077,7 +1077,7 @@ Friend Class frmSign
                     StrInfo = Trim(txtLowRaw.Text)
                     If IsDigitString(StrInfo) Then
                         NumVal = CInt(StrInfo)
-                        If NumVal >= 1 And NumVal <= 3000 Then
+                        If NumVal >= SIGN_RAW_MIN And NumVal <= SIGN_RAW_MAX Then
                             IsOK = True
                             MinVal = NumVal
                             txtLowRaw.Text = CStr(NumVal)

@@ -421,7 +421,7 @@ Friend Class frmTalkback
             EnableDefaultButton = False
 
             If (Not EnableDefaultButton) Then
-                If (Val(txtThreshold.Text) <> 1500) Then
+                If (Val(txtThreshold.Text) <> DEF_TB_THRESHOLD) Then
                     EnableDefaultButton = True
                 End If
             End If
@@ -481,7 +481,7 @@ Friend Class frmTalkback
                 If Len(DataStr) > 0 AndAlso AllDigits(DataStr) Then
                     Threshold = CInt(Val(DataStr))
 
-                    If Threshold >= 1 And Threshold <= 32767 Then
+                    If Threshold >= TB_THRESHOLD_MIN And Threshold <= TB_THRESHOLD_MAX Then
                         ThresholdOK = True
                     End If
                 End If

@@ -1107,7 +1107,7 @@ Friend Class frmUPIProps
 
             If m_HasFXOOutOrig = False Then
                 ' 1500 ms is the same default VerifyData puts in an empty field.
-                NewRec.FXOOutHookDelay = 1500
+                NewRec.FXOOutHookDelay = DEF_UPI_FXO_OUT_HOOK_DELAY
             Else
                 ' VerifyData checked this field under the same condition and rewrote it as plain
                 ' digits, so CInt sees a checked value from 250 to 10000.
@@ -1550,7 +1550,7 @@ Friend Class frmUPIProps
                         If AllDigits(txtData) Then
                             Dim CurrValue As Integer = CInt(txtData)
                             txtFXOOutHookDelay.Text = CStr(CurrValue)
-                            If CurrValue >= 250 And CurrValue <= 10000 Then AllOk = True
+                            If CurrValue >= UPI_HOOK_DELAY_MIN And CurrValue <= UPI_HOOK_DELAY_MAX Then AllOk = True
                         End If
                     End If
                     If AllOk = False Then
