@@ -3353,7 +3353,7 @@ Class clsCleanDevice
                     ' Every trunk-only delete in this method uses channel 9999: audio groups,
                     ' SIP control, extensions, servers, channels and the address list. Change
                     ' them together.
-                    If (dbAccess.SIPAudioGroups_DeleteChnl(MacNum, 9999, Changed) = False) Then
+                    If (dbAccess.SIPAudioGroups_DeleteChnl(MacNum, SIP_TRUNK_CHANNEL, Changed) = False) Then
                         RetVal = False
 
                     ElseIf (Changed = True) Then
@@ -3374,7 +3374,7 @@ Class clsCleanDevice
             Else
                 If (CleanTrunk = True) Then
                     'DELETE SIPCONTROL RECORDS FOR 'SPECIAL CHANNELS' IF DEVICE DOES NOT SUPPORT THEM
-                    If (dbAccess.SIPControl_DeleteChnl(MacNum, 9999, Changed) = False) Then
+                    If (dbAccess.SIPControl_DeleteChnl(MacNum, SIP_TRUNK_CHANNEL, Changed) = False) Then
                         RetVal = False
 
                     ElseIf (Changed = True) Then
@@ -3394,7 +3394,7 @@ Class clsCleanDevice
             Else
                 'RETURN DEVICE TO USE NO VALUE (-1) FOR SPECIAL CHANNEL IF DEVICE DOES NOT SUPPORT SPECIAL CHANNELS
                 If (CleanTrunk = True) Then
-                    If (dbAccess.SIPExtensions_DeleteChnl(MacNum, 9999, Changed) = False) Then
+                    If (dbAccess.SIPExtensions_DeleteChnl(MacNum, SIP_TRUNK_CHANNEL, Changed) = False) Then
                         RetVal = False
 
                     ElseIf (Changed = True) Then
@@ -3484,7 +3484,7 @@ Class clsCleanDevice
             Else
                 'DELETE SIPSERVER RECORDS FOR TRUNKS IF TRUNKING NOT SUPPORTED
                 If (CleanTrunk = True) Then
-                    If (dbAccess.SIPServers_DeleteChnl(MacNum, 9999, Changed) = False) Then
+                    If (dbAccess.SIPServers_DeleteChnl(MacNum, SIP_TRUNK_CHANNEL, Changed) = False) Then
                         RetVal = False
 
                     ElseIf (Changed = True) Then
@@ -3504,7 +3504,7 @@ Class clsCleanDevice
             Else
                 If (CleanTrunk = True) Then
                     'DELETE SIPCHANNELS RECORDS FOR TRUNKS IF TRUNKING NOT SUPPORTED
-                    If (dbAccess.SIPChannels_Delete(MacNum, 9999, Changed) = False) Then
+                    If (dbAccess.SIPChannels_Delete(MacNum, SIP_TRUNK_CHANNEL, Changed) = False) Then
                         RetVal = False
 
                     ElseIf (Changed = True) Then
@@ -3719,7 +3719,7 @@ Class clsCleanDevice
             Else
                 If (CleanTrunk = True) Then
                     'DELETE ADDRESS LIST FOR TRUNK CHANNELS IF TRUNKING NOT SUPPORTED
-                    If (dbAccess.SIPAddressList_DeleteItems(MacNum, True, 9999, ChangedBoxes) = False) Then
+                    If (dbAccess.SIPAddressList_DeleteItems(MacNum, True, SIP_TRUNK_CHANNEL, ChangedBoxes) = False) Then
                         RetVal = False
                     End If
                 End If

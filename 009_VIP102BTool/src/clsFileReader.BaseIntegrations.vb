@@ -238,7 +238,7 @@ Partial Friend Class clsFileReader
                                 ' Default channel data is read only when the loaded set lacks the
                                 ' entry 9999. When the entry is present, no channel record is
                                 ' added in this pass.
-                                If FirstChnList.Contains(9999) = False Then
+                                If FirstChnList.Contains(SIP_TRUNK_CHANNEL) = False Then
                                     'no Channel 1, add defaults
                                     DoSipChan = True
                                 End If
@@ -251,7 +251,7 @@ Partial Friend Class clsFileReader
                             If dbAccess.SIPExtensions_GetLoadedFirstExtChannels(MacNum, FirstExtChannelList) = False Then
                                 OK = False
                             Else
-                                If FirstExtChannelList.Contains(9999) = False Then
+                                If FirstExtChannelList.Contains(SIP_TRUNK_CHANNEL) = False Then
                                     'no Channel 1, add defaults
                                     DoSipExt = True
                                 End If
@@ -262,7 +262,7 @@ Partial Friend Class clsFileReader
                             If dbAccess.SIPControl_GetLoadedNums(MacNum, ChannelList) = False Then
                                 OK = False
                             Else
-                                If ChannelList.Contains(9999) = False Then
+                                If ChannelList.Contains(SIP_TRUNK_CHANNEL) = False Then
                                     'no Channel 1, add defaults
                                     DoSipCntrl = True
                                 End If
@@ -313,7 +313,7 @@ Partial Friend Class clsFileReader
                                     ' The channel save above comes first in this pass. Keep that
                                     ' order if this dial code lookup must see a channel record
                                     ' added here.
-                                    Dim DialCodeExists As Boolean = dbAccess.SIPChannels_GetReqDialCode(MacNum, 9999)
+                                    Dim DialCodeExists As Boolean = dbAccess.SIPChannels_GetReqDialCode(MacNum, SIP_TRUNK_CHANNEL)
                                     SIPCntrl.Validate(DialCodeExists, NeedsMore)
                                     ' Sample devices are never flagged for more setup, but their
                                     ' control record is still saved.

@@ -92,7 +92,7 @@ Partial Friend Class clsFileReader
                             ' And binds tighter than Or here, so a line passes when its type is 0
                             ' with any channel, or its type is 1 with channel 9999; any other
                             ' type/channel pair is flagged rather than stored.
-                            If (lItemType = 0) Or (lItemType = 1) And (lChannel = 9999) Then
+                            If (lItemType = 0) Or (lItemType = 1) And (lChannel = SIP_TRUNK_CHANNEL) Then
                                 If (Len(sBaseAddress) > 0) And (Len(sProxyAddress) > 0) Then
                                     blnValid = True
                                 End If

@@ -80,11 +80,11 @@ Partial Friend Class clsFileReader
             InactivityTimeout = DEVINFO(DevType).DefaultIdleTimeout
             CallTimer = DEVINFO(DevType).DefaultCallTimer
 
-            Call InitDefaults(SIPRec, DevType, 9999)
+            Call InitDefaults(SIPRec, DevType, SIP_TRUNK_CHANNEL)
             SIPRec.MacNum = MacNum
-            SIPRec.Channel = 9999
+            SIPRec.Channel = SIP_TRUNK_CHANNEL
 
-            Call InitDefaults(CtrlRec, 9999)
+            Call InitDefaults(CtrlRec, SIP_TRUNK_CHANNEL)
             CtrlRec.MacNum = MacNum
 
             ' In the old format this record is number 1, and keys inside [SIPEXT] sections are
@@ -96,7 +96,7 @@ Partial Friend Class clsFileReader
                 CurExtRec = New dbSIPExtension
                 Call InitDefaults(CurExtRec, DevType, VersObj)
                 CurExtRec.MacNum = MacNum
-                CurExtRec.Channel = 9999
+                CurExtRec.Channel = SIP_TRUNK_CHANNEL
                 CurExtRec.ExtensionNum = 1
 
             End If
@@ -205,7 +205,7 @@ Partial Friend Class clsFileReader
                                 CurExtRec = New dbSIPExtension
                                 Call InitDefaults(CurExtRec, DevType, VersObj)
                                 CurExtRec.MacNum = MacNum
-                                CurExtRec.Channel = 9999
+                                CurExtRec.Channel = SIP_TRUNK_CHANNEL
                                 CurExtRec.ExtensionNum = NextExtNum
                                 ' New extensions take the trunk's inactivitytimeout and
                                 ' connectiontimeout read so far. They only carry over when
@@ -302,7 +302,7 @@ Partial Friend Class clsFileReader
                                         If String.IsNullOrWhiteSpace(TmpServerAddress) Then Exit Select
                                         CurServerRec = New dbSIPServer
                                         CurServerRec.MacNum = MacNum
-                                        CurServerRec.Channel = 9999
+                                        CurServerRec.Channel = SIP_TRUNK_CHANNEL
                                         CurServerRec.ServerID = RecCount
                                         CurServerRec.ServerAddress = TmpServerAddress
                                         CurServerRec.ServerPort = CInt(Val(Value))
@@ -546,7 +546,7 @@ Partial Friend Class clsFileReader
                                         CurExtAudGroups.Add(GroupID)
                                         CurGroupRec = New dbSIPAudioGroup
                                         CurGroupRec.MacNum = MacNum
-                                        CurGroupRec.Channel = 9999
+                                        CurGroupRec.Channel = SIP_TRUNK_CHANNEL
                                         CurGroupRec.ExtensionNum = CurExtRec.ExtensionNum
                                         CurGroupRec.GroupID = GroupID
                                         GroupRecs.Add(CurGroupRec)

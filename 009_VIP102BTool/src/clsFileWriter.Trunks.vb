@@ -491,31 +491,31 @@ Partial Friend Class clsFileWriter
 
 
             '  load channel data
-            If OK AndAlso Not dbAccess.SIPChannels_GetItem(chann, MacNum, 9999) Then
+            If OK AndAlso Not dbAccess.SIPChannels_GetItem(chann, MacNum, SIP_TRUNK_CHANNEL) Then
                 OK = False
             End If
 
             '  load trunk extension
             If OK Then
                 If DualDest Then
-                    If Not dbAccess.SIPExtensions_GetItem(SIPExt, MacNum, 9999, 1) Then
+                    If Not dbAccess.SIPExtensions_GetItem(SIPExt, MacNum, SIP_TRUNK_CHANNEL, 1) Then
                         OK = False
                     End If
-                ElseIf Not dbAccess.SIPExtensions_GetAll(MacNum, 9999, SIPExts) Then
+                ElseIf Not dbAccess.SIPExtensions_GetAll(MacNum, SIP_TRUNK_CHANNEL, SIPExts) Then
                     OK = False
                 End If
             End If
 
             '  load control
             If OK And ControlFeat Then
-                If Not dbAccess.SIPControl_GetItem(control, MacNum, 9999) Then
+                If Not dbAccess.SIPControl_GetItem(control, MacNum, SIP_TRUNK_CHANNEL) Then
                     OK = False
                 End If
             End If
 
             '  load backup servers
             If OK Then
-                If Not dbAccess.SIPServers_GetServers(MacNum, 9999, SIPSvrs) Then
+                If Not dbAccess.SIPServers_GetServers(MacNum, SIP_TRUNK_CHANNEL, SIPSvrs) Then
                     OK = False
                 End If
             End If
@@ -662,7 +662,7 @@ Partial Friend Class clsFileWriter
                             ' A failed group lookup stops the loop and returns False, but the
                             ' sections already written stay in the file, which is still flushed
                             ' and closed after the loop.
-                            If Not dbAccess.SIPAudioGroups_GetGroups(MacNum, 9999, ExtNum, Grplist) Then
+                            If Not dbAccess.SIPAudioGroups_GetGroups(MacNum, SIP_TRUNK_CHANNEL, ExtNum, Grplist) Then
                                 OK = False
                                 Exit For
                             End If

@@ -215,17 +215,17 @@ Partial Friend Class frmCopySettings
             Select Case m_CopyType
                 Case CopyTypes.CopySIPMain
                     Dim sipRecs As List(Of dbSIPChannel) = Nothing
-                    If dbAccess.SIPChannels_GetDevChannels("", (m_ItemNum = 9999), sipRecs) = False Then
+                    If dbAccess.SIPChannels_GetDevChannels("", (m_ItemNum = SIP_TRUNK_CHANNEL), sipRecs) = False Then
                         allOk = False
                     Else
                         For Each sipRec As dbSIPChannel In sipRecs
                             candidates.Add(Tuple.Create(sipRec.MacNum, sipRec.Channel, _
-                             If(sipRec.Channel = 9999, "Trunk", CStr(sipRec.Channel + 1)), sipRec.PhoneNumber))
+                             If(sipRec.Channel = SIP_TRUNK_CHANNEL, "Trunk", CStr(sipRec.Channel + 1)), sipRec.PhoneNumber))
                         Next
                     End If
                 Case CopyTypes.CopySIPExt
                     Dim extRecs As List(Of dbSIPExtension) = Nothing
-                    If dbAccess.SIPExtensions_GetAll("", 9999, extRecs) = False Then
+                    If dbAccess.SIPExtensions_GetAll("", SIP_TRUNK_CHANNEL, extRecs) = False Then
                         allOk = False
                     Else
                         For Each extRec As dbSIPExtension In extRecs

@@ -123,7 +123,7 @@ Partial Friend Class frmCopySettings
 			rsSIPServerHOST = New List(Of dbSIPServer)
 
 			'Check to see if copying from the key system port
-			bSourceIsKeySys = (m_ItemNum = 9999)
+			bSourceIsKeySys = (m_ItemNum = SIP_TRUNK_CHANNEL)
 
 			'initialize dictionary
 			dictScopeSets = New Dictionary(Of String, Dictionary(Of String, Integer))
@@ -516,13 +516,13 @@ Partial Friend Class frmCopySettings
 										' channel. A mismatch rolls back and reports Failed.
 										If bSourceIsKeySys Then
 
-											If iDestItem <> 9999 Then
+											If iDestItem <> SIP_TRUNK_CHANNEL Then
 
 												bOK = False
 
 											End If
 
-										ElseIf iDestItem = 9999 Then
+										ElseIf iDestItem = SIP_TRUNK_CHANNEL Then
 
 											bOK = False
 
@@ -1241,7 +1241,7 @@ Partial Friend Class frmCopySettings
 
 					If bCopySIPExt = True Then
 
-						If dbAccess.SIPExtensions_GetItem(objSIPExtension, m_MacNum, 9999, m_ItemNum) = False Then
+						If dbAccess.SIPExtensions_GetItem(objSIPExtension, m_MacNum, SIP_TRUNK_CHANNEL, m_ItemNum) = False Then
 
 							bOK = False
 
@@ -1255,7 +1255,7 @@ Partial Friend Class frmCopySettings
 
 					If bCopySIPAudio = True Then
 
-						If dbAccess.SIPAudioGroups_GetGroups(m_MacNum, 9999, m_ItemNum, colCopyGroups) = False Then
+						If dbAccess.SIPAudioGroups_GetGroups(m_MacNum, SIP_TRUNK_CHANNEL, m_ItemNum, colCopyGroups) = False Then
 
 							bOK = False
 
@@ -1388,7 +1388,7 @@ Partial Friend Class frmCopySettings
 												bOK_TransTemp = False
 
 												'remove from destination
-												If dbAccess.SIPAudioGroups_DeleteExt(sDestBox, 9999, iDestItem, bOK_TransTemp) = False Then
+												If dbAccess.SIPAudioGroups_DeleteExt(sDestBox, SIP_TRUNK_CHANNEL, iDestItem, bOK_TransTemp) = False Then
 
 													bOK = False
 
@@ -1436,7 +1436,7 @@ Partial Friend Class frmCopySettings
 														objSIPAudioGroup = New dbSIPAudioGroup()
 
 														objSIPAudioGroup.MacNum = sDestBox
-														objSIPAudioGroup.Channel = 9999
+														objSIPAudioGroup.Channel = SIP_TRUNK_CHANNEL
 														objSIPAudioGroup.ExtensionNum = iDestItem
 														objSIPAudioGroup.GroupID = sGroupName
 

@@ -112,7 +112,7 @@ Partial Friend Class frmCopySettings
                     sIDName &= " : Input Channel " & CStr(m_BaseIndex + 1)
                 Case CopyTypes.CopySIPMain
                     'SIP Identities labeled by item number + 1
-                    If m_ItemNum = 9999 Then
+                    If m_ItemNum = SIP_TRUNK_CHANNEL Then
                         ' An item number of 9999 selects the trunk rather than an identity. The
                         ' bShowTrunkNumGroup flag set here later hides Call Fwd Busy and the call
                         ' timers unless the SIP level is One. It also hides Night Ring and changes
@@ -1070,7 +1070,7 @@ Partial Friend Class frmCopySettings
                     ' Extensions are listed only at SIP level Advanced. At any other level the list
                     ' stays empty and the return value stays True.
                     If eSIPLevel = DeviceEnums.SIPLevels.Advanced Then
-                        If Not dbAccess.SIPExtensions_GetItem(dbSIPExt, m_MacNum, 9999, m_ItemNum) Then
+                        If Not dbAccess.SIPExtensions_GetItem(dbSIPExt, m_MacNum, SIP_TRUNK_CHANNEL, m_ItemNum) Then
                             bRetVal = False
                         Else
                             ' Appends the extension ID to the label already set from sIDName.

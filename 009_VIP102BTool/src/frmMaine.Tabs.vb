@@ -638,7 +638,7 @@ Partial Friend Class frmMaine
                                         If IndexDescPrefix.Length > 0 Then
                                             ' For SIP callers, IndexValue 9999 is labelled "SIP
                                             ' Trunk" even when IndexCount is 1.
-                                            If blnSIPCaller And sr.IndexValue = 9999 Then
+                                            If blnSIPCaller And sr.IndexValue = SIP_TRUNK_CHANNEL Then
                                                 'This achieves the goal of allowing the Trunk to be represented
                                                 '(even when hidden) for Transfer-to-Identity selections via SIP and Forwarding.
                                                 ri.IndexDesc = "SIP Trunk"

@@ -134,7 +134,7 @@ Partial Friend Class frmSIP
 
             ' Channel 9999 without a required dial code must have a start key, so the blank entry
             ' is dropped and "#" becomes the default.
-            If m_ChannelNum = 9999 And Not ReqDialCode Then
+            If m_ChannelNum = SIP_TRUNK_CHANNEL And Not ReqDialCode Then
                 AllowNoStartKey = False
                 DefaultSel = "#"
             End If
@@ -502,7 +502,7 @@ Partial Friend Class frmSIP
             If Not SelectStrComboByValue(cboStartKey, CtrlRec.StartKey) Then
                 'Defaults are a little odd here!
                 Dim DefaultSel As String = ""
-                If m_ChannelNum = 9999 And Not ReqDialCode Then DefaultSel = "#"
+                If m_ChannelNum = SIP_TRUNK_CHANNEL And Not ReqDialCode Then DefaultSel = "#"
                 If Not SelectStrComboByValue(cboStartKey, DefaultSel) Then
                     cboStartKey.SelectedIndex = -1
                 End If

@@ -385,7 +385,7 @@ Partial Friend Class frmSIP
                     ' 9999 marks trunk mode rather than a channel index. SetupMaxCallsCombo checks
                     ' for it and then hides the max-calls combo. It must stay out of the range of
                     ' real tab indexes.
-                    m_ChannelNum = 9999
+                    m_ChannelNum = SIP_TRUNK_CHANNEL
                     m_LastChannel = m_ChannelNum
 
                     TabControl1.Visible = False
@@ -665,7 +665,7 @@ Partial Friend Class frmSIP
         Dim NumValues As Integer = 1
 
         Try
-            If Not (m_ChannelNum = 9999) Then
+            If Not (m_ChannelNum = SIP_TRUNK_CHANNEL) Then
                 If AllowMaxCalls() Then
                     CanForward = True
 

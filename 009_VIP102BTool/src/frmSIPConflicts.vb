@@ -414,7 +414,7 @@ Friend Class frmSIPConflicts
 
                     If SIPAddress.IsTrunkExtension Then
                         lvItem.SubItems.Add("Extension")
-                    ElseIf SIPAddress.Channel = 9999 Then
+                    ElseIf SIPAddress.Channel = SIP_TRUNK_CHANNEL Then
                         lvItem.SubItems.Add("Trunk")
                     Else
                         lvItem.SubItems.Add(CStr(SIPAddress.Channel + 1))

@@ -562,7 +562,7 @@ Friend Class frmSIPExtension
             If m_EditMode = EditModes.EditExt Then
                 '   get existing item
                 '   -----------------
-                If Not dbAccess.SIPExtensions_GetItem(SingleItem, m_MacNum, 9999, m_EditNum) Then
+                If Not dbAccess.SIPExtensions_GetItem(SingleItem, m_MacNum, SIP_TRUNK_CHANNEL, m_EditNum) Then
                     ReturnVal = False
 
                 Else
@@ -601,7 +601,7 @@ Friend Class frmSIPExtension
                 '   get groups values that are selected
                 '   -----------------------------------
                 If lvGroups.Items.Count > 0 Then
-                    If Not dbAccess.SIPAudioGroups_GetGroups(m_MacNum, 9999, m_EditNum, GroupsList) Then
+                    If Not dbAccess.SIPAudioGroups_GetGroups(m_MacNum, SIP_TRUNK_CHANNEL, m_EditNum, GroupsList) Then
                         ReturnVal = False
 
                     ElseIf GroupsList IsNot Nothing AndAlso GroupsList.Count > 0 Then
@@ -703,7 +703,7 @@ Friend Class frmSIPExtension
             '   get proxy address (if available)
             '   --------------------------------
             If ReturnVal Then
-                If Not dbAccess.SIPChannels_GetItem(ChanItem, m_MacNum, 9999) Then
+                If Not dbAccess.SIPChannels_GetItem(ChanItem, m_MacNum, SIP_TRUNK_CHANNEL) Then
                     ReturnVal = False
                 Else
                     ProxyAddress = ChanItem.ProxyAddress
@@ -739,7 +739,7 @@ Friend Class frmSIPExtension
                 AddTemplate = New dbSIPExtension
                 InitDefaults(AddTemplate, DeviceType, m_VersObj)
                 AddTemplate.MacNum = m_MacNum
-                AddTemplate.Channel = 9999
+                AddTemplate.Channel = SIP_TRUNK_CHANNEL
                 AddTemplate.ExtensionNum = TransChan
                 AddTemplate.ExtensionID = FieldStr
 
@@ -824,7 +824,7 @@ Friend Class frmSIPExtension
                     '   ------------------------------
                     NewExtensions.Add(AddTemplate)
 
-                ElseIf dbAccess.SIPExtensions_GetIDS(m_MacNum, 9999, ExistingIDS) = False Then
+                ElseIf dbAccess.SIPExtensions_GetIDS(m_MacNum, SIP_TRUNK_CHANNEL, ExistingIDS) = False Then
                     ReturnVal = False
 
                 ElseIf dbAccess.SIPAddress_GetAllBaseIDS(ProxyAddress, AllBaseIDS) = False Then
@@ -833,7 +833,7 @@ Friend Class frmSIPExtension
                 Else
                     ' Passing 0 excludes no extension, so this counts every Store and Play user
                     ' already on the device.
-                    NumOther = dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, 9999, 0)
+                    NumOther = dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, SIP_TRUNK_CHANNEL, 0)
 
                     FromVal = Val(FieldStr)
                     ToVal = Val(BaseID)
@@ -929,7 +929,7 @@ NextExt:
                         For Index2 = 0 To AudioGroupsList.Count - 1
                             tmpGroupRec = New dbSIPAudioGroup
                             tmpGroupRec.MacNum = m_MacNum
-                            tmpGroupRec.Channel = 9999
+                            tmpGroupRec.Channel = SIP_TRUNK_CHANNEL
                             tmpGroupRec.ExtensionNum = NewExtensions.Item(Index1).ExtensionNum
                             tmpGroupRec.GroupID = AudioGroupsList.Item(Index2)
 
@@ -965,7 +965,7 @@ NextExt:
                         If m_EditMode = EditModes.EditExt Then
                             ' Editing replaces memberships: every existing group row for the
                             ' extension is deleted before the checked set is added again.
-                            If Not dbAccess.SIPAudioGroups_DeleteExt(m_MacNum, 9999, AddTemplate.ExtensionNum, AnyChanged) Then
+                            If Not dbAccess.SIPAudioGroups_DeleteExt(m_MacNum, SIP_TRUNK_CHANNEL, AddTemplate.ExtensionNum, AnyChanged) Then
                                 ReturnVal = False
                             End If
                         End If
@@ -976,7 +976,7 @@ NextExt:
                     End If
 
                     If ReturnVal Then
-                        If Not dbAccess.SIPChannels_ResetCtrlTimers(m_MacNum, DeviceType, 9999, AnyChanged) Then ReturnVal = False
+                        If Not dbAccess.SIPChannels_ResetCtrlTimers(m_MacNum, DeviceType, SIP_TRUNK_CHANNEL, AnyChanged) Then ReturnVal = False
                     End If
 
                     If ReturnVal Then
@@ -1297,7 +1297,7 @@ SaveDataExit:
                 ' Excluding EditNum keeps the edited extension from counting against itself. A box
                 ' that is already checked stays enabled so that it can be turned off. This runs
                 ' only during load.
-                If dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, 9999, m_EditNum) >= m_MaxStorePlay Then
+                If dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, SIP_TRUNK_CHANNEL, m_EditNum) >= m_MaxStorePlay Then
                     If chkStorePlay.Checked = False Then
                         StorePlayEnabled = False
                     End If
@@ -1485,7 +1485,7 @@ SaveDataExit:
                 If m_EditMode <> EditModes.EditExt Then
                     ' The limit is checked only when adding. A range that starts below 100 is
                     ' capped later inside SaveData.
-                    If dbAccess.SIPExtensions_GetNumExtensions(m_MacNum, 9999) >= MAX_SIP_EXTENSIONS Then
+                    If dbAccess.SIPExtensions_GetNumExtensions(m_MacNum, SIP_TRUNK_CHANNEL) >= MAX_SIP_EXTENSIONS Then
                         Reason = "The max of " & CStr(MAX_SIP_EXTENSIONS) & " extensions on this device has already been reached."
                     End If
                 End If
@@ -1561,7 +1561,7 @@ SaveDataExit:
                 '   ----------------------------------------------
                 If RangeEntry = False Then
                     ' Excluding EditNum lets an edited extension keep its own ID.
-                    If dbAccess.SIPExtensions_IDUsed(m_MacNum, 9999, m_EditNum, LowerVal) Then
+                    If dbAccess.SIPExtensions_IDUsed(m_MacNum, SIP_TRUNK_CHANNEL, m_EditNum, LowerVal) Then
                         Reason = "The entered Extension is already present on this device."
                         SignalCtrl = txtLowerExt
                     End If
@@ -1578,7 +1578,7 @@ SaveDataExit:
                         ' This placeholder is used only for the conflict check, because
                         ' ProxyAddress is a ByVal copy.
                         If Len(ProxyAddress) = 0 Then ProxyAddress = "0.0.0.0"
-                        If Not dbAccess.SIPAddress_CheckForConflicts(m_MacNum, 9999, _
+                        If Not dbAccess.SIPAddress_CheckForConflicts(m_MacNum, SIP_TRUNK_CHANNEL, _
                                                                      m_EditNum, LowerVal, _
                                                                      ProxyAddress, ConflictingExts) Then
                             Reason = "The validity of the entered Extension could not be determined."
@@ -1591,7 +1591,7 @@ SaveDataExit:
                             tmpObj.ConfType = frmSIPConflicts.ConfTypes.NumberEntered
                             tmpObj.EntryType = frmSIPConflicts.EntryTypes.Extension
                             tmpObj.EnteredMacNum = m_MacNum
-                            tmpObj.EnteredChannel = 9999
+                            tmpObj.EnteredChannel = SIP_TRUNK_CHANNEL
                             tmpObj.EnteredExtensionNum = m_EditNum
                             tmpObj.EnteredBaseAddress = LowerVal
                             tmpObj.EnteredProxyAddress = ProxyAddress
@@ -1664,7 +1664,7 @@ SaveDataExit:
                 ' switched off for the extensions beyond the limit.
                 If Not RangeEntry And m_MaxStorePlay > 0 Then
                     If Not chkNightRing.Checked And chkStorePlay.Checked Then
-                        If dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, 9999, m_EditNum) >= m_MaxStorePlay Then
+                        If dbAccess.SIPExtensions_GetNumOtherStorePlay(m_MacNum, SIP_TRUNK_CHANNEL, m_EditNum) >= m_MaxStorePlay Then
                             Reason = "A max of " & m_MaxStorePlay & " extensions on a single device can use Store and Play."
                             SignalCtrl = chkStorePlay
                         End If
