@@ -1,3 +1,5 @@
+Imports VoipDeviceInfo
+
 Partial Friend Class frmChannels
     Inherits System.Windows.Forms.Form
 
@@ -515,10 +517,10 @@ Partial Friend Class frmChannels
     Private Function AdjustCallTimer(ByVal CallTimer As Integer) As Integer
 
         ' Clamped to 0–600. For example, 750 becomes 600 and -5 becomes 0.
-        If CallTimer < 0 Then
-            CallTimer = 0
-        ElseIf CallTimer > 600 Then
-            CallTimer = 600
+        If CallTimer < CALL_TIMER_MIN Then
+            CallTimer = CALL_TIMER_MIN
+        ElseIf CallTimer > CALL_TIMER_MAX Then
+            CallTimer = CALL_TIMER_MAX
         End If
 
         Return CallTimer
@@ -528,10 +530,10 @@ Partial Friend Class frmChannels
     Private Function AdjustIdleTimeout(ByVal IdleTimeout As Integer) As Integer
 
         ' Clamped to 0–60.
-        If IdleTimeout < 0 Then
-            IdleTimeout = 0
-        ElseIf IdleTimeout > 60 Then
-            IdleTimeout = 60
+        If IdleTimeout < IDLE_TIMEOUT_MIN Then
+            IdleTimeout = IDLE_TIMEOUT_MIN
+        ElseIf IdleTimeout > IDLE_TIMEOUT_MAX Then
+            IdleTimeout = IDLE_TIMEOUT_MAX
         End If
 
         Return IdleTimeout

@@ -88,7 +88,7 @@ Partial Friend Class frmChannels
             'We do one item every 15 seconds.
             Dim val As Integer
             ' Gives 41 items: 0, 15, 30 up to 600. MaxLength is 3, the length of "600".
-            For val = 0 To 600 Step 15
+            For val = CALL_TIMER_MIN To CALL_TIMER_MAX Step CALL_TIMER_STEP
                 cboCallTimer.Items.Add(val)
             Next
 
@@ -268,7 +268,7 @@ Partial Friend Class frmChannels
             cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
             'Multiples of 5.
-            For val As Integer = 0 To 60 Step 5
+            For val As Integer = IDLE_TIMEOUT_MIN To IDLE_TIMEOUT_MAX Step IDLE_TIMEOUT_STEP
                 cboIdleTimeout.Items.Add(val)
             Next
 

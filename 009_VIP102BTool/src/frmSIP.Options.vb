@@ -292,20 +292,20 @@ Partial Friend Class frmSIP
     Private Function AdjustCallTimer(ByVal CallTimer As Integer) As Integer
         ' This clamps without rounding to the 15-second steps in the call timer list, so 100 stays
         ' 100 even though the list has no such entry.
-        If CallTimer < 0 Then
-            CallTimer = 0
-        ElseIf CallTimer > 600 Then
-            CallTimer = 600
+        If CallTimer < CALL_TIMER_MIN Then
+            CallTimer = CALL_TIMER_MIN
+        ElseIf CallTimer > CALL_TIMER_MAX Then
+            CallTimer = CALL_TIMER_MAX
         End If
 
         Return CallTimer
     End Function
 
     Private Function AdjustIdleTimeout(ByVal IdleTimeout As Integer) As Integer
-        If IdleTimeout < 0 Then
-            IdleTimeout = 0
-        ElseIf IdleTimeout > 60 Then
-            IdleTimeout = 60
+        If IdleTimeout < IDLE_TIMEOUT_MIN Then
+            IdleTimeout = IDLE_TIMEOUT_MIN
+        ElseIf IdleTimeout > IDLE_TIMEOUT_MAX Then
+            IdleTimeout = IDLE_TIMEOUT_MAX
         End If
 
         Return IdleTimeout
@@ -681,7 +681,7 @@ Partial Friend Class frmSIP
             cboCallTimer.MaxLength = Len(CStr(CALL_TIMER_MAX))
 
             'Time in seconds = Range From 0 To 600 Increment 15
-            For i = 0 To 600 Step 15
+            For i = CALL_TIMER_MIN To CALL_TIMER_MAX Step CALL_TIMER_STEP
                 cboCallTimer.Items.Add(i)
             Next
 
@@ -707,7 +707,7 @@ Partial Friend Class frmSIP
             cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
             'Time in seconds = Range From 0 To 60 Increment 5
-            For i = 0 To 60 Step 5
+            For i = IDLE_TIMEOUT_MIN To IDLE_TIMEOUT_MAX Step IDLE_TIMEOUT_STEP
                 cboIdleTimeout.Items.Add(i)
             Next
 
@@ -855,7 +855,7 @@ Partial Friend Class frmSIP
             cboRingTimeout.MaxLength = CStr(SIP_RING_TIMEOUT_MAX).Length
 
             'Time in seconds = Range From 5 To 120 Increment 1
-            For i = 5 To 120
+            For i = SIP_RING_TIMEOUT_MIN To SIP_RING_TIMEOUT_MAX
                 cboRingTimeout.Items.Add(i)
             Next
 

@@ -365,11 +365,11 @@ Friend Class frmSIPExtension
     Private Function AdjustCallTimer(CallTimer As Integer) As Integer
 
         ' Clamps to 0 to 600 seconds, for example 900 becomes 600.
-        If CallTimer < 0 Then
-            CallTimer = 0
+        If CallTimer < CALL_TIMER_MIN Then
+            CallTimer = CALL_TIMER_MIN
 
-        ElseIf CallTimer > 600 Then
-            CallTimer = 600
+        ElseIf CallTimer > CALL_TIMER_MAX Then
+            CallTimer = CALL_TIMER_MAX
         End If
 
         Return CallTimer
@@ -378,11 +378,11 @@ Friend Class frmSIPExtension
     Private Function AdjustIdleTimeout(IdleTimeout As Integer) As Integer
 
         ' Clamps to 0 to 60 seconds, for example 90 becomes 60.
-        If IdleTimeout < 0 Then
-            IdleTimeout = 0
+        If IdleTimeout < IDLE_TIMEOUT_MIN Then
+            IdleTimeout = IDLE_TIMEOUT_MIN
 
-        ElseIf IdleTimeout > 60 Then
-            IdleTimeout = 60
+        ElseIf IdleTimeout > IDLE_TIMEOUT_MAX Then
+            IdleTimeout = IDLE_TIMEOUT_MAX
         End If
 
         Return IdleTimeout
@@ -399,7 +399,7 @@ Friend Class frmSIPExtension
 
             ' This gives 41 choices, 0, 15, 30 and so on up to 600. Other values can still be
             ' typed and are clamped on save.
-            For Index As Integer = 0 To 600 Step 15
+            For Index As Integer = CALL_TIMER_MIN To CALL_TIMER_MAX Step CALL_TIMER_STEP
                 cboCallTimer.Items.Add(Index)
             Next
 
@@ -427,7 +427,7 @@ Friend Class frmSIPExtension
             ' 5.
             cboIdleTimeout.MaxLength = Len(CStr(IDLE_TIMEOUT_MAX))
 
-            For Index As Integer = 0 To 60 Step 5
+            For Index As Integer = IDLE_TIMEOUT_MIN To IDLE_TIMEOUT_MAX Step IDLE_TIMEOUT_STEP
                 cboIdleTimeout.Items.Add(Index)
             Next
 
