@@ -89,7 +89,7 @@ Partial Friend Class frmNetworkDiag
 
     Private Sub AddDevicesToSystem(UseDefaults As Boolean)
         Dim lngAns As Integer
-        Dim ScanState As Integer
+        Dim ImageValue As Integer
         Dim CanLoad As Boolean
         Dim BoxLookup As Dictionary(Of String, dbBox) = Nothing
         Dim IsBlocked As Boolean
@@ -173,12 +173,12 @@ Partial Friend Class frmNetworkDiag
                             BeaconItem = NetDiagItem.BeaconItem
                             With NetDiagItem.GridRow
 
-                                ScanState = GetLoadedImageValue(BeaconItem)
+                                ImageValue = GetLoadedImageValue(BeaconItem)
                                 CanLoad = DeviceCanBeLoaded(BeaconItem)
-                                If ScanState = IMAGE_CHECK Or Not CanLoad Then .Cells(IndexCheck).Value = False
+                                If ImageValue = IMAGE_CHECK Or Not CanLoad Then .Cells(IndexCheck).Value = False
                                 .Cells(IndexCheck).ReadOnly = Not CanLoad
-                                .Cells(IndexLoaded).Tag = ScanState
-                                .Cells(IndexLoaded).Value = GetLoadedImageFromValue(ScanState)
+                                .Cells(IndexLoaded).Tag = ImageValue
+                                .Cells(IndexLoaded).Value = GetLoadedImageFromValue(ImageValue)
 
                             End With
                         End While
