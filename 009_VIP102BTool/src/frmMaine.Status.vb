@@ -575,7 +575,7 @@ Partial Friend Class frmMaine
 #Region "Status Members"
 
     ''' <summary>
-    ''' Node images (NetImg to TLIImag) and tab images (TAB_ERROR_IMAGE, TAB_INFO_IMAGE), sized for
+    ''' Node images (NetImg to TLIImg) and tab images (TAB_ERROR_IMAGE, TAB_INFO_IMAGE), sized for
     ''' the current scale. The device pictures are blank placeholders.
     ''' </summary>
     Private Sub BuildImageLists()

@@ -1318,7 +1318,7 @@ Partial Class frmMaine
             Case DeviceEnums.DeviceTypes.DevRCA
                 Return RCAImg
             Case DeviceEnums.DeviceTypes.DevTLI
-                Return TLIImag
+                Return TLIImg
             Case Else
                 Return GenericImg
         End Select

@@ -144,7 +144,7 @@ Partial Friend Class frmMaine
 #Region "Navigation Members"
 
     ''' <summary>
-    ''' One Integer per node kind, counting up from 0. TLIImag must stay the highest value because
+    ''' One Integer per node kind, counting up from 0. TLIImg must stay the highest value because
     ''' LAST_NODE_IMAGE is defined from it.
     ''' </summary>
     Private Const NetImg As Integer = 0
@@ -193,13 +193,13 @@ Partial Friend Class frmMaine
     Private Const SipCtlImg As Integer = 43
     Private Const IPConsoleImg As Integer = 44
     Private Const RCAImg As Integer = 45
-    Private Const TLIImag As Integer = 46
+    Private Const TLIImg As Integer = 46
     ''' <summary>
-    ''' Holds the highest node image index, so any constant added after TLIImag must also become the
+    ''' Holds the highest node image index, so any constant added after TLIImg must also become the
     ''' value here. The constants above run from 0 to 46 with no gaps or repeats, which is 47 values
     ''' in all.
     ''' </summary>
-    Private Const LAST_NODE_IMAGE As Integer = TLIImag
+    Private Const LAST_NODE_IMAGE As Integer = TLIImg
 
     Private Const BOX_PREFIX As String = "B"
     Private Const DEVICE_PREFIX As String = "D"
