@@ -1,4 +1,3 @@
-Imports VoipDeviceInfo
 
 Partial Friend Class frmChannels
     Inherits System.Windows.Forms.Form

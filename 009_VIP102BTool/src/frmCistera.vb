@@ -1,6 +1,5 @@
 Option Explicit On
 Option Strict On
-Imports VoipDeviceInfo
 
 Friend Class frmCistera
     Inherits System.Windows.Forms.Form

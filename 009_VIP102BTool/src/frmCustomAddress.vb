@@ -5,7 +5,6 @@ Imports Nortavio.Common.CommonFuncs
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
-Imports VoipDeviceInfo
 
 Friend Class frmCustomAddress
 

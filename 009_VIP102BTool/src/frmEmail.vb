@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.Runtime.Remoting.Messaging
 Imports VoipDataAccess.DataItems
 Imports VoipDeviceInfo.DeviceEnums
-Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Edits one device's email alert settings and saves them in a transaction. It can also ask the

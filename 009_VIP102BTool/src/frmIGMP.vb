@@ -1,4 +1,3 @@
-Imports VoipDeviceInfo
 
 Friend Class frmIGMP
 	

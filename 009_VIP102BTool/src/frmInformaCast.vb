@@ -1,7 +1,6 @@
 Option Explicit On
 Option Strict On
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 ''' <summary>
 ''' Settings page for one device, chosen by MacNum. Device features read in LoadData decide which
 ''' discovery choices appear, and SaveData writes the main record and server list in one

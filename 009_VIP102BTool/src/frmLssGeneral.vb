@@ -2,7 +2,6 @@ Imports System.Text.RegularExpressions
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataItemsLSS
 Imports Nortavio.VoipShell
-Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Settings form for one device. LoadData reads the device named by MacNum, so MacNum is set before

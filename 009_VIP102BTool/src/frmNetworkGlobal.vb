@@ -3,7 +3,6 @@ Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
 Imports VoipDeviceInfo.DeviceEnums
-Imports VoipDeviceInfo
 
 Partial Friend Class frmNetworkGlobal
 

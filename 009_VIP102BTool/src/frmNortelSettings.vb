@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 
 Friend Class frmNortelSettings
 	'local variable(s) to hold property value(s)

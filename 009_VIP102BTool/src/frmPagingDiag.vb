@@ -5,7 +5,6 @@ Imports VIP102BTool.VoipComm
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
 Imports Nortavio.Common
-Imports VoipDeviceInfo
 ''' <summary>
 ''' The form lists paging start and stop messages and keeps a map from SSRC to the start row so
 ''' packet counts can be updated live. All list and map changes happen on the UI thread under

@@ -3,7 +3,6 @@ Imports VoipDeviceInfo.DeviceSupport
 Imports VoipDeviceInfo.DeviceInfo
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 
 Friend Class frmRouterEdit
     Inherits System.Windows.Forms.Form

@@ -1,5 +1,4 @@
 Imports Nortavio.Common.VCDataTypes
-Imports VoipDeviceInfo
 
 Friend Class frmRouterManual
 

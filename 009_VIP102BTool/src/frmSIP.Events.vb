@@ -1,4 +1,3 @@
-Imports VoipDeviceInfo
 
 Partial Friend Class frmSIP
     Inherits System.Windows.Forms.Form

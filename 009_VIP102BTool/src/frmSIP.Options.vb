@@ -1,6 +1,5 @@
 Imports Nortavio.VoIP
 Imports Nortavio.VoIP.WinTool.clsItemForStrList
-Imports VoipDeviceInfo
 
 Partial Friend Class frmSIP
     Inherits System.Windows.Forms.Form

@@ -3,7 +3,6 @@
 Imports System.Collections.Generic
 Imports System.Text.RegularExpressions
 Imports Nortavio.Common
-Imports VoipDeviceInfo
 
 #End Region 'Imports
 

@@ -1,5 +1,4 @@
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Dialog for adding one SIP extension, adding a numbered range, or editing one extension. MacNum,

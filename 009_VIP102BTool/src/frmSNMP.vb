@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports VoipShell
-Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Edits the SNMP settings of the one device named by MacNum. MacNum must be set before the form is

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Threading
 Imports VoipShell
-Imports VoipDeviceInfo
 
 ''' <summary>
 ''' Sample-page dialog. Set the public properties before the dialog is shown. AddAutoChannel,

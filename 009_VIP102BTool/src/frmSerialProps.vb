@@ -1,7 +1,6 @@
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipDataAccess.DataSupport
-Imports VoipDeviceInfo
 Friend Class frmSerialProps
     Private Const NO_PORT As Integer = -1
     Private m_MacNum As String

@@ -1,6 +1,5 @@
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 
 Friend Class frmSynApps
 

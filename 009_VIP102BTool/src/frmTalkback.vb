@@ -4,7 +4,6 @@ Option Explicit On
 Imports VoipDataAccess
 Imports VoipDataAccess.DataItems
 Imports VoipSearch
-Imports VoipDeviceInfo
 
 Friend Class frmTalkback
 	Inherits System.Windows.Forms.Form

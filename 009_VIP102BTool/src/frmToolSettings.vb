@@ -1,7 +1,6 @@
 Option Strict On
 Option Explicit On
 Imports VoipDataAccess.DataItems
-Imports VoipDeviceInfo
 
 Friend Class frmToolSettings
 

@@ -6,7 +6,6 @@
 '05/10/13	Major database overhaul, added data layer
 '********************************************************************************************
 Option Strict On
-Imports VoipDeviceInfo
 ''' <summary>
 ''' Factory defaults, one InitDefaults overload per record type, plus checks for whether
 ''' telephone-line, volume and Wi-Fi settings are still at their defaults. Every overload traps its

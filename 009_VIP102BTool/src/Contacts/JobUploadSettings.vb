@@ -1,5 +1,4 @@
 Imports EnterpriseDT.Net.Ftp
-Imports VoipDeviceInfo
 
 Namespace Contacts
 Class JobUploadSettings
