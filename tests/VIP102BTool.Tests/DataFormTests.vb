@@ -188,14 +188,8 @@ Public Class DataFormTests
     Public Sub GroupWithDisagreeingAddressesLoadsNoMarkerIntoTheAddressBox()
         ' The system's group 101 and a device's copy of it name different multicast addresses.
         Dim Mac As String = ToolData.AddSamples(DeviceTypes.DevPage, 1)(0)
-        Using Conn As New System.Data.SQLite.SQLiteConnection("Data Source=" & VoipShared.SYSTEM_DB)
-            Conn.Open()
-            Using Cmd As New System.Data.SQLite.SQLiteCommand("INSERT INTO GROUPS (MacNum, GroupID, GroupName, MulticastAddr, MulticastPort, Priority) " &
-                    "VALUES ('00-00-00-00-00-00', '101', 'Lobby', '239.1.1.1', 5000, 10), (@p0, '101', 'Lobby', '239.1.1.2', 5000, 10)", Conn)
-                Cmd.Parameters.AddWithValue("@p0", Mac)
-                Cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        RunSql(VoipShared.SYSTEM_DB, "INSERT INTO GROUPS (MacNum, GroupID, GroupName, MulticastAddr, MulticastPort, Priority) " &
+               "VALUES ('00-00-00-00-00-00', '101', 'Lobby', '239.1.1.1', 5000, 10), (@p0, '101', 'Lobby', '239.1.1.2', 5000, 10)", Mac)
 
         Using F As frmGroupCache = Shown(New frmGroupCache)
             F.lvCodes.Items.Cast(Of ListViewItem).Single(Function(i) Texts(i).Contains("101")).Selected = True

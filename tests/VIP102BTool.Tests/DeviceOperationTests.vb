@@ -68,6 +68,19 @@ Public MustInherit Class ToolData
         Return Added
     End Function
 
+    ''' <summary>Runs Sql on DbFile with Values as its parameters @p0, @p1, ...</summary>
+    Public Shared Sub RunSql(DbFile As String, Sql As String, ParamArray Values As Object())
+        Using Conn As New SQLiteConnection("Data Source=" & DbFile)
+            Conn.Open()
+            Using Cmd As New SQLiteCommand(Sql, Conn)
+                For i As Integer = 0 To Values.Length - 1
+                    Cmd.Parameters.AddWithValue("@p" & i, Values(i))
+                Next
+                Cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Serves Dir over FTP on Address:Port (Debian's python3-pyftpdlib) to User with Passwd and
     ''' returns once the server answers. The caller kills the returned server.

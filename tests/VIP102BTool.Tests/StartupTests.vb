@@ -46,18 +46,6 @@ Public Class StartupTests
         Return Method.Invoke(m_App, Args)
     End Function
 
-    Private Shared Sub RunSql(DbFile As String, Sql As String, ParamArray Values As Object())
-        Using Conn As New SQLiteConnection("Data Source=" & DbFile)
-            Conn.Open()
-            Using Cmd As New SQLiteCommand(Sql, Conn)
-                For i As Integer = 0 To Values.Length - 1
-                    Cmd.Parameters.AddWithValue("@p" & i, Values(i))
-                Next
-                Cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>Opens the system database as the start does and returns its version.</summary>
     Private Shared Function OpenSystemDB() As BaseAccess
         Dim Access As New BaseAccess(VoipShared.SYSTEM_DB, VoipShared.DB_PASSWD, modVIPTool.DEVINFO, False)
@@ -76,7 +64,7 @@ Public Class StartupTests
 
     Private Shared Sub InstallSystemDB(Version As Integer)
         File.Copy(VoipShared.DEFAULT_DB, VoipShared.SYSTEM_DB)
-        RunSql(VoipShared.SYSTEM_DB, "UPDATE DBVERSION SET DBVersion = @p0", Version)
+        ToolData.RunSql(VoipShared.SYSTEM_DB, "UPDATE DBVERSION SET DBVersion = @p0", Version)
     End Sub
 
     <Fact>
@@ -100,7 +88,7 @@ Public Class StartupTests
     <Fact>
     Public Sub OlderDatabaseIsConvertedKeepingItsNetworks()
         InstallSystemDB(270)
-        RunSql(VoipShared.SYSTEM_DB, "INSERT INTO SUBNETS (SubnetID, Active, CIDR, Subnet, NetMask, Description) VALUES (1, 1, 24, @p0, @p1, @p2)",
+        ToolData.RunSql(VoipShared.SYSTEM_DB, "INSERT INTO SUBNETS (SubnetID, Active, CIDR, Subnet, NetMask, Description) VALUES (1, 1, 24, @p0, @p1, @p2)",
                "10.1.2.0", "255.255.255.0", "old network")
         Assert.Equal(270, ReadVersion())
 
@@ -118,7 +106,7 @@ Public Class StartupTests
     <Fact>
     Public Sub NewerDatabaseIsRefusedUnlessReplacedByTheDefault()
         InstallSystemDB(272)
-        RunSql(VoipShared.SYSTEM_DB, "INSERT INTO SUBNETS (SubnetID, Subnet, Description) VALUES (1, @p0, @p1)", "10.1.2.0", "newer network")
+        ToolData.RunSql(VoipShared.SYSTEM_DB, "INSERT INTO SUBNETS (SubnetID, Subnet, Description) VALUES (1, @p0, @p1)", "10.1.2.0", "newer network")
 
         ' Read as the start reads it: above 271, which the start only accepts by replacing it.
         Assert.Equal(272, ReadVersion())
