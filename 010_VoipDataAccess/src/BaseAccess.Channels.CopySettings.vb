@@ -442,7 +442,7 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'extension receive volume
-								If Not gwOneWay AndAlso CopyItems.Contains(ItemsToCopy.ChnlExtXmtVol) AndAlso _
+								If Not gwOneWay AndAlso CopyItems.Contains(ItemsToCopy.ChnlExtRecVol) AndAlso _
 								DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.ExtRecVol) Then
 									' Extended receive volume follows the same one-way rule as
 									' receive volume.
@@ -453,7 +453,7 @@ Partial Public Class BaseAccess
 									End If
 								End If
 								'extension transmit volume
-								If CopyItems.Contains(ItemsToCopy.ChnlExtRecVol) AndAlso _
+								If CopyItems.Contains(ItemsToCopy.ChnlExtXmtVol) AndAlso _
 								  DEVINFO(DevType).HasVolume(FeatSet, FirmwareVersion, VolumeTypes.ExtXmtVol) Then
 									If r1.Item("ExtXmtVol") <> ChanRec.ExtXmtVol Then
 										r1.Item("ExtXmtVol") = ChanRec.ExtXmtVol

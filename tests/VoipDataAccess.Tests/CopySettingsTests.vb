@@ -65,4 +65,29 @@ Public Class CopySettingsTests
         Assert.Equal(1, Result.DownVerbosity)
     End Sub
 
+    ''' <summary>
+    ''' "External Input Volume" (ChnlExtRecVol) copies the extended receive volume and leaves the
+    ''' extended transmit volume alone.
+    ''' </summary>
+    <Fact>
+    Public Sub ExtRecVolItemCopiesOnlyTheExtRecVol()
+        Assert.True(m_Access.Boxes_Add(New dbBox With {.MacNum = DEST_MAC}))
+        Assert.True(m_Access.Channels_Add(New dbChannel With {.MacNum = DEST_MAC, .Channel = 0, .DialCode = "", .ExtRecVol = 1, .ExtXmtVol = 2}))
+        Dim Feats As New FeatureSet(DEST_MAC)
+        Feats.Add(DeviceEnums.FeatureTypes.GB_VolumeControls)
+        Feats.Add(DeviceEnums.FeatureTypes.GB_ExtRecVol)
+        Feats.Add(DeviceEnums.FeatureTypes.GB_ExtXmtVol)
+        Dim Dest As New CopyDestItem With {.ItemKey = DEST_MAC & ";0", .MacNum = DEST_MAC, .ItemNum = 0,
+                                           .DevType = DeviceEnums.DeviceTypes.DevStation, .VersObj = New Version(1, 0, 0)}
+        Dim Changed, VolsChanged, VOXChanged, NewVOX, Skipped As Boolean
+
+        Assert.True(m_Access.Channels_CopySettings(New dbChannel With {.MacNum = SRC_MAC, .ExtRecVol = 5, .ExtXmtVol = 6}, Dest, Feats,
+                                                   New HashSet(Of DeviceEnums.ItemsToCopy) From {DeviceEnums.ItemsToCopy.ChnlExtRecVol},
+                                                   Changed, VolsChanged, VOXChanged, NewVOX, Skipped))
+        Dim Result As dbChannel = Nothing
+        Assert.True(m_Access.Channels_GetItem(Result, DEST_MAC, 0))
+        Assert.Equal(5, Result.ExtRecVol)
+        Assert.Equal(2, Result.ExtXmtVol)
+    End Sub
+
 End Class
